@@ -63,8 +63,8 @@ Namespace DAL.Silos.ActionFilter
 					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetActionFilter)
 
 					Dim conn As New Connection
-					Dim sqlComm As SqlCommand
-					Dim sqlDataAdapt As New SqlDataAdapter
+					Dim cmd As SqlCommand
+					Dim adapter As New SqlDataAdapter
 					Dim dt As New DataTable
 					' Taken before the connection opens, so ExecutionTime includes connection
 					' time.
@@ -74,11 +74,11 @@ Namespace DAL.Silos.ActionFilter
 					Try
 						RENNONOR.ShowDALHourGlass?.Invoke()
 						If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-						sqlComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
-						sqlComm.Parameters.AddRange(result.SQLParameters.ToArray)
-						sqlDataAdapt.SelectCommand = sqlComm
+						cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+						cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+						adapter.SelectCommand = cmd
 						dt.BeginLoadData()
-						sqlDataAdapt.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 						' Extra rows are dropped and flagged. For example, 620 rows with a MaxRows
 						' of 500 keep the first 500 and set IsMaxRows.
@@ -100,7 +100,7 @@ Namespace DAL.Silos.ActionFilter
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()
-						sqlDataAdapt.Dispose()
+						adapter.Dispose()
 					End Try
 
 					' Only a successful load reaches Add, so failures are never cached and the

@@ -10,16 +10,16 @@ Namespace DAL.Silos.ActionFilter
 
 		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 			Get
-				Dim param As New List(Of SqlParameter)
-				Return param
+				Dim parameters As New List(Of SqlParameter)
+				Return parameters
 			End Get
 		End Property
 
 		Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 			Get
-				Dim param As New List(Of SqlParameter)
-				param.AddRange(SQLParameters)
-				Return param
+				Dim parameters As New List(Of SqlParameter)
+				parameters.AddRange(SQLParameters)
+				Return parameters
 			End Get
 		End Property
 

@@ -61,8 +61,8 @@ Namespace DAL.Silos.ActionPriority
 					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetActionPriority)
 
 					Dim conn As New Connection
-					Dim sqlComm As SqlCommand
-					Dim sqlDataAdapt As New SqlDataAdapter
+					Dim cmd As SqlCommand
+					Dim adapter As New SqlDataAdapter
 					Dim dt As New DataTable
 					' Started before the connection opens, so the logged time covers opening the
 					' connection too.
@@ -72,11 +72,11 @@ Namespace DAL.Silos.ActionPriority
 					Try
 						RENNONOR.ShowDALHourGlass?.Invoke()
 						If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-						sqlComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
-						sqlComm.Parameters.AddRange(result.SQLParameters.ToArray)
-						sqlDataAdapt.SelectCommand = sqlComm
+						cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+						cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+						adapter.SelectCommand = cmd
 						dt.BeginLoadData()
-						sqlDataAdapt.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 						' Rows past MaxRows are cut off. For example, 300 rows with a MaxRows of
 						' 200 keep 200 and set IsMaxRows for the handler.
@@ -98,7 +98,7 @@ Namespace DAL.Silos.ActionPriority
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()
-						sqlDataAdapt.Dispose()
+						adapter.Dispose()
 					End Try
 
 					' A failed load never reaches Add, so nothing is cached and the next call

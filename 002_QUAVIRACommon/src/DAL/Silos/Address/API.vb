@@ -116,7 +116,7 @@ Namespace DAL.Silos.Address
                     'connect, copy data, stop connection.
                     Dim conn As New Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
-                    Dim ad As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
                     ' Start time in ticks, handed to Finalise with the outcome.
                     Dim startTicks As Long = DateTime.Now.Ticks
@@ -145,13 +145,13 @@ Namespace DAL.Silos.Address
 
                             cmd.Parameters.AddRange(requiredCacheItem.SQLParameters.ToArray)
 
-                            ad.SelectCommand = cmd
+                            adapter.SelectCommand = cmd
 
                             ' BeginLoadData suspends notifications, index upkeep and constraint
                             ' checks during Fill; EndLoadData restores them and can throw if
                             ' loaded rows break a constraint.
                             dt.BeginLoadData()
-                            ad.Fill(dt)
+                            adapter.Fill(dt)
                             dt.EndLoadData()
 
                             ' The server still sends every row; only the first MaxRows are kept.
@@ -185,7 +185,7 @@ Namespace DAL.Silos.Address
                         If conn IsNot Nothing Then conn.CloseConn()
 
                         conn.Dispose()
-                        ad.Dispose()
+                        adapter.Dispose()
 
                     End Try
 
@@ -250,7 +250,7 @@ Namespace DAL.Silos.Address
                 Parameters.Add(Helpers.ParameterHelper.CreateParameter("IsMainInvoiceAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainInvoiceAddress))
 
                 ' Built before connecting so every Catch has a result to Finalise.
-                Dim save_result As New Framework.ProcResult With {
+                Dim result As New Framework.ProcResult With {
                                                                 .ProcName = "usp_SaveAddress",
                                                                 .RootName = "Address",
                                                                 .Parameters = Parameters,
@@ -273,7 +273,7 @@ Namespace DAL.Silos.Address
 
                         If (Not .OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then Throw New Exception(.ConnectionError)
 
-                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveAddress), .CommandText = save_result.ProcName}
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveAddress), .CommandText = result.ProcName}
                         cmd.Parameters.AddRange(Parameters.ToArray)
 
                         cmd.ExecuteNonQuery()
@@ -282,16 +282,16 @@ Namespace DAL.Silos.Address
                         ' A DBNull id throws into the general Catch, so the save is finalised with
                         ' that error.
                         If cmd.Parameters("@AddressID").Value Is DBNull.Value Then Throw New Exception("No value was returned for AddressID")
-                        save_result.ReturnValue = cmd.Parameters("@AddressID").Value
+                        result.ReturnValue = cmd.Parameters("@AddressID").Value
 
-                        save_result.Finalise(webUserName, startTicks)
+                        result.Finalise(webUserName, startTicks)
 
                     End With
 
                 Catch ex As SqlClient.SqlException
-                    save_result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    save_result.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                 Finally
                     'Expire cache for environment as data has been updated!
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -302,7 +302,7 @@ Namespace DAL.Silos.Address
 
                 End Try
 
-                Return save_result
+                Return result
 
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke
@@ -326,7 +326,7 @@ Namespace DAL.Silos.Address
 
                 Parameters.Add(Helpers.ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
 
-                Dim delete_result As New Framework.ProcResult With {
+                Dim result As New Framework.ProcResult With {
                                                                 .ProcName = "usp_DeleteAddress",
                                                                 .RootName = "Address",
                                                                 .Parameters = Parameters,
@@ -349,7 +349,7 @@ Namespace DAL.Silos.Address
 
                         If (Not .OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then Throw New Exception(.ConnectionError)
 
-                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteAddress), .CommandText = delete_result.ProcName}
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteAddress), .CommandText = result.ProcName}
                         cmd.Parameters.AddRange(Parameters.ToArray)
 
                         ' The affected-row count is discarded, so a delete matching no row takes
@@ -357,14 +357,14 @@ Namespace DAL.Silos.Address
                         cmd.ExecuteNonQuery()
 
 
-                        delete_result.Finalise(webUserName, startTicks)
+                        result.Finalise(webUserName, startTicks)
 
                     End With
 
                 Catch ex As SqlClient.SqlException
-                    delete_result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    delete_result.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                 Finally
                     'Expire cache for environment as data has been updated!
                     CacheExpiry.ExpireDeleteRelatedCache()
@@ -375,7 +375,7 @@ Namespace DAL.Silos.Address
 
                 End Try
 
-                Return delete_result
+                Return result
 
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke

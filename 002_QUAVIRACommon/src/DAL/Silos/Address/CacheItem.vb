@@ -20,9 +20,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim _parameters As New List(Of SqlClient.SqlParameter)()
-            _parameters.Add(ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, Me.AddressID))
-            Return _parameters
+            Dim parameters As New List(Of SqlClient.SqlParameter)()
+            parameters.Add(ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, Me.AddressID))
+            Return parameters
         End Get
     End Property
 
@@ -31,9 +31,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim _parameters As New List(Of SqlClient.SqlParameter)
-            _parameters.AddRange(Me.SQLParameters)
-            Return _parameters
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(Me.SQLParameters)
+            Return parameters
         End Get
     End Property
 #End Region

@@ -51,7 +51,7 @@ Public Class API
         Try
             parameters.Add(ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
 
-            Dim pr As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_ProcessAddress_Copy",
                 .RootName = "Address_Copy",
                 .Parameters = parameters,
@@ -73,24 +73,24 @@ Public Class API
                     .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessAddress_Copy)
-                    .CommandText = pr.ProcName
+                    .CommandText = result.ProcName
                     .Parameters.AddRange(parameters.ToArray)
 
                     ' Attached before executing so server messages raised by the procedure end up
-                    ' in pr.Information.
+                    ' in result.Information.
                     AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     .ExecuteNonQuery()
-                    pr.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 End With
             Catch ex As SqlClient.SqlException
                 ' SqlException must be caught before Exception, which would otherwise take it into
                 ' the other argument slot.
-                pr.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                pr.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
-                pr.Information = _infoMessage
+                result.Information = _infoMessage
 
                 If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -100,7 +100,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return pr
+            Return result
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try

@@ -48,7 +48,7 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
-            Dim pr As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_ProcessAddress_DeleteOrphans",
                 .RootName = "Address_DeleteOrphans",
                 .Parameters = parameters,
@@ -71,20 +71,20 @@ Public Class API
                     .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessAddress_DeleteOrphans)
-                    .CommandText = pr.ProcName
+                    .CommandText = result.ProcName
                     .Parameters.AddRange(parameters.ToArray)
 
                     AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     .ExecuteNonQuery()
-                    pr.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 End With
             Catch ex As SqlClient.SqlException
-                pr.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                pr.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
-                pr.Information = _infoMessage
+                result.Information = _infoMessage
 
                 ' Detached before closing so the handler does not outlive this call.
                 If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -95,7 +95,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return pr
+            Return result
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try

@@ -88,39 +88,39 @@ Public Class API
                 cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetAddress_List)
                 cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetAddress_List)
 
-                Dim dba As New Connection
-                Dim command As SqlCommand
-                Dim adaptor As New SqlDataAdapter
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim dataTable As New DataTable
                 Dim startTicks As Long = System.DateTime.Now.Ticks
                 cachedItem.Parameters = cachedItem.SQLParameters
                 Try
                     ShowDALHourGlass?.Invoke()
 
-                    If Not dba.OpenConn(_appDbCredentials.Server,
+                    If Not conn.OpenConn(_appDbCredentials.Server,
                                         _appDbCredentials.Database,
                                         _appDbCredentials.UserName,
                                         _appDbCredentials.Password) Then
                         'could not open connection.
-                        Throw New Exception(dba.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     'create, populate & execute command.
-                    command = New SqlCommand With {
-                                        .Connection = dba.Conn,
+                    cmd = New SqlCommand With {
+                                        .Connection = conn.Conn,
                                         .CommandType = CommandType.StoredProcedure,
                                         .CommandTimeout = cachedItem.QueryTimeout,
                                         .CommandText = cachedItem.ProcName}
                     ' SQLParameters builds new SqlParameter objects on each read. SqlClient
                     ' rejects a parameter that already belongs to another command.
-                    command.Parameters.AddRange(cachedItem.SQLParameters.ToArray)
+                    cmd.Parameters.AddRange(cachedItem.SQLParameters.ToArray)
 
                     'Execute query.
-                    adaptor.SelectCommand = command
+                    adapter.SelectCommand = cmd
                     ' BeginLoadData suspends notifications, index upkeep and constraints during
                     ' Fill, and EndLoadData re-checks them.
                     dataTable.BeginLoadData()
-                    adaptor.Fill(dataTable)
+                    adapter.Fill(dataTable)
                     dataTable.EndLoadData()
 
                     'do we need to cap the number of rows returned?
@@ -150,9 +150,9 @@ Public Class API
 
                 Finally
                     'Cleardown.
-                    dba?.CloseConn()
-                    dba.Dispose()
-                    adaptor.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed load returns here and skips the max-rows notice.
                 If Not cachedItem.Success Then

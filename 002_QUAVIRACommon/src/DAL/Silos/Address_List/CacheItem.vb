@@ -18,13 +18,13 @@ Public Class CacheItem
 
         Get
             ' A new list and parameter are built on every read, so no two commands share one.
-            Dim result = New List(Of SqlParameter)
-            result.Add(ParameterHelper.CreateParameter("ClientID",
+            Dim parameters = New List(Of SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("ClientID",
                                         SqlDbType.Int,
                                         ParameterDirection.Input,
                                         ClientID))
 
-            Return result
+            Return parameters
         End Get
 
     End Property
@@ -32,12 +32,12 @@ Public Class CacheItem
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 
         Get
-            Dim result = New List(Of SqlParameter)
+            Dim parameters = New List(Of SqlParameter)
 
             'transfer each SQL parameter across to the Linq parameter list.
-            result.AddRange(SQLParameters)
+            parameters.AddRange(SQLParameters)
 
-            Return result
+            Return parameters
         End Get
 
     End Property

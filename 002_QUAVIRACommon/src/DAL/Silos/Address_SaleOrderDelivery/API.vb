@@ -70,7 +70,7 @@ Public Class API
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsClientAddressUpdate", SqlDbType.Bit, ParameterDirection.Input, IsClientAddressUpdate))
 
-            Dim DALResult As New ProcResult With
+            Dim result As New ProcResult With
             {
                 .ProcName = "usp_SaveAddress_SaleOrderDelivery",
                 .RootName = "Address_SaleOrderDelivery",
@@ -98,7 +98,7 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                      .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveAddress_SaleOrderDelivery),
-                      .CommandText = DALResult.ProcName
+                      .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
 
@@ -107,14 +107,14 @@ Public Class API
                 ' A DBNull output would fail the cast below anyway; this gives a clear message
                 ' instead, and either way the general Catch records the save as failed.
                 If cmd.Parameters("@AddressID").Value Is DBNull.Value Then Throw New Exception("No value was returned for AddressID")
-                DALResult.ReturnValue = CType(cmd.Parameters("@AddressID").Value, Int32?)
-                DALResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                result.ReturnValue = CType(cmd.Parameters("@AddressID").Value, Int32?)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlException
-                DALResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
             Catch ex As Exception
-                DALResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
             Finally
                 ' ###########################
@@ -126,7 +126,7 @@ Public Class API
                 ' Caller should handle any exceptions and check the success status
             End Try
 
-            Return DALResult
+            Return result
         Finally
             ' Runs on every exit, including an exception thrown before the hourglass was shown.
             RENNONOR.HideDALHourGlass?.Invoke()

@@ -66,8 +66,8 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
                     ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDeliveryList)
                     ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDeliveryList)
                     Dim Conn As New Connection()
-                    Dim Comm As SqlCommand
-                    Dim DA As New SqlDataAdapter
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim DT As New DataTable
                     Dim startTicks As Long = Now.Ticks
                     ret.Parameters = ret.SQLParameters
@@ -77,16 +77,16 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
                         If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                             Throw New Exception(Conn.ConnectionError)
                         End If
-                        Comm = New SqlCommand With {
+                        cmd = New SqlCommand With {
                             .Connection = Conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = ret.QueryTimeout,
                             .CommandText = ret.ProcName
                         }
-                        Comm.Parameters.AddRange(ret.SQLParameters.ToArray)
-                        DA.SelectCommand = Comm
+                        cmd.Parameters.AddRange(ret.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
                         DT.BeginLoadData()
-                        DA.Fill(DT)
+                        adapter.Fill(DT)
                         DT.EndLoadData()
 
                         Dim v = DT.Rows.Count
@@ -107,7 +107,7 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
                     Finally
                         Conn?.CloseConn()
                         Conn.Dispose()
-                        DA.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failure returns here without the max-rows notice.
                     If Not ret.Success Then Return ret
@@ -135,17 +135,17 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
         ''' </summary>
         Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
             Get
-                Dim ret As New List(Of SqlParameter)
-                ret.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-                Return ret
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
             Get
-                Dim ret As New List(Of SqlParameter)
-                ret.AddRange(SQLParameters)
-                Return ret
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -64,28 +64,28 @@ Namespace DAL.Silos.Address_SalesOrderInvoice
           resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcID:=20029)
           resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcID:=20029)
 
-          Dim dbConn As New Connection
-          Dim sqlCmd As SqlCommand
-          Dim sqlDA As New SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlCommand
+          Dim adapter As New SqlDataAdapter
           Dim dt As New DataTable
           Dim start As Long = Date.Now.Ticks
           resultItem.Parameters = resultItem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              sqlCmd = New SqlCommand With {
-                              .Connection = dbConn.Conn,
+            If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              cmd = New SqlCommand With {
+                              .Connection = conn.Conn,
                               .CommandType = CommandType.StoredProcedure,
                               .CommandTimeout = resultItem.QueryTimeout,
                               .CommandText = resultItem.ProcName
                             }
-              sqlCmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
-              sqlDA.SelectCommand = sqlCmd
+              cmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
+              adapter.SelectCommand = cmd
               ' BeginLoadData suspends constraint checks during Fill. EndLoadData restores them
               ' and can throw, which ends as a failed load.
               dt.BeginLoadData()
-              sqlDA.Fill(dt)
+              adapter.Fill(dt)
               dt.EndLoadData()
               ' Every row is fetched before the cap applies. With MaxRows 500 and 620 rows, only
               ' the first 500 are kept and IsMaxRows is set. A MaxRows of 0 keeps an empty table
@@ -102,7 +102,7 @@ Namespace DAL.Silos.Address_SalesOrderInvoice
                                  start)
               '------------------------------------------------------------------------------
             Else
-              Throw New Exception(dbConn.ConnectionError)
+              Throw New Exception(conn.ConnectionError)
             End If
 
           Catch sqlEx As SqlException
@@ -116,9 +116,9 @@ Namespace DAL.Silos.Address_SalesOrderInvoice
           Finally
             ' Runs on success and on failure, so the connection and adapter are released even when
             ' Fill throws.
-            If dbConn IsNot Nothing Then dbConn.CloseConn()
-            dbConn.Dispose()
-            sqlDA.Dispose()
+            If conn IsNot Nothing Then conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           If Not resultItem.Success Then

@@ -24,19 +24,19 @@ Namespace DAL.Silos.Address_SalesOrderInvoice
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
       Get
-        Dim result As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
 
-        result.Add(CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
-        Return result
+        parameters.Add(CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
+        Return parameters
       End Get
     End Property
 
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
       Get
-        Dim result As New List(Of SQLParameter)
-        result.AddRange(SQLParameters)
+        Dim parameters As New List(Of SQLParameter)
+        parameters.AddRange(SQLParameters)
 
-        Return result
+        Return parameters
       End Get
     End Property
 

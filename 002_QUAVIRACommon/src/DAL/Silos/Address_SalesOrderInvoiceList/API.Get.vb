@@ -69,9 +69,9 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
           resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcID:=20023)
           resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcID:=20023)
 
-          Dim dbConn As New Connection
-          Dim sqlCmd As SqlCommand
-          Dim sqlDA As New SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlCommand
+          Dim adapter As New SqlDataAdapter
           Dim dt As New DataTable
           Dim start As Long = Date.Now.Ticks
           ' SQLParameters builds a new list on each read, so the command gets its own list, not
@@ -82,17 +82,17 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
 
             ' A False from OpenConn is thrown so that the Catch records ConnectionError through
             ' Finalise.
-            If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              sqlCmd = New SqlCommand With {
-                              .Connection = dbConn.Conn,
+            If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              cmd = New SqlCommand With {
+                              .Connection = conn.Conn,
                               .CommandType = CommandType.StoredProcedure,
                               .CommandTimeout = resultItem.QueryTimeout,
                               .CommandText = resultItem.ProcName
                             }
-              sqlCmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
-              sqlDA.SelectCommand = sqlCmd
+              cmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
+              adapter.SelectCommand = cmd
               dt.BeginLoadData()
-              sqlDA.Fill(dt)
+              adapter.Fill(dt)
               dt.EndLoadData()
               ' Every row is fetched before the cap applies. With MaxRows 500 and 620 rows,
               ' IsMaxRows is set and the first 500 are kept. A MaxRows of 0 keeps an empty table
@@ -109,7 +109,7 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
                                  start)
               '------------------------------------------------------------------------------
             Else
-              Throw New Exception(dbConn.ConnectionError)
+              Throw New Exception(conn.ConnectionError)
             End If
 
           Catch sqlEx As SqlException
@@ -121,11 +121,11 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
                                start,
                                exception:=ex)
           Finally
-            If dbConn IsNot Nothing Then
-              dbConn.CloseConn()
-              dbConn.Dispose()
+            If conn IsNot Nothing Then
+              conn.CloseConn()
+              conn.Dispose()
             End If
-            sqlDA?.Dispose()
+            adapter?.Dispose()
           End Try
 
           If Not resultItem.Success Then

@@ -11,21 +11,21 @@ Public Class CacheItem
     Public Property BondedPickListID As Integer?
     Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
         Get
-            Dim myList As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             ' A Nothing ID is handed to CreateParameter unchanged, so that helper decides how a
             ' missing key becomes a SQL value.
-            myList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
-            Return myList
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+            Return parameters
         End Get
     End Property
     '' ''<WW_CodeGen:DD_ObjectTemplate_CopyFromWordDoc(KeyFields)>
     Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
         Get
-            Dim myList As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             ' Returns a new list on each get, so callers may add parameters without touching the
             ' key's own list.
-            myList.AddRange(SQLParameters)
-            Return myList
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
     '' ''</WW_CodeGen:DD_ObjectTemplate_CopyFromWordDoc>

@@ -64,9 +64,9 @@ Namespace DAL.Silos.BondedPickListItem
           resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcID:=590)
           resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcID:=590)
 
-          Dim dbConn As New Connection
-          Dim sqlCmd As SqlCommand
-          Dim sqlDA As New SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlCommand
+          Dim adapter As New SqlDataAdapter
           Dim dt As New DataTable
           Dim start As Long = Date.Now.Ticks
           ' SQLParameters builds a new list on each read, so the command gets its own list.
@@ -74,17 +74,17 @@ Namespace DAL.Silos.BondedPickListItem
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              sqlCmd = New SqlCommand With {
-                              .Connection = dbConn.Conn,
+            If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              cmd = New SqlCommand With {
+                              .Connection = conn.Conn,
                               .CommandType = CommandType.StoredProcedure,
                               .CommandTimeout = resultItem.QueryTimeout,
                               .CommandText = resultItem.ProcName
                             }
-              sqlCmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
-              sqlDA.SelectCommand = sqlCmd
+              cmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
+              adapter.SelectCommand = cmd
               dt.BeginLoadData()
-              sqlDA.Fill(dt)
+              adapter.Fill(dt)
               dt.EndLoadData()
               ' Every row is fetched before the cap applies. With MaxRows 500 and 620 rows, only
               ' the first 500 are kept and IsMaxRows is set. A MaxRows of 0 keeps an empty table
@@ -101,7 +101,7 @@ Namespace DAL.Silos.BondedPickListItem
                                  start)
               '------------------------------------------------------------------------------
             Else
-              Throw New Exception(dbConn.ConnectionError)
+              Throw New Exception(conn.ConnectionError)
             End If
 
           Catch sqlEx As SqlException
@@ -113,9 +113,9 @@ Namespace DAL.Silos.BondedPickListItem
                                start,
                                exception:=ex)
           Finally
-            If dbConn IsNot Nothing Then dbConn.CloseConn()
-            dbConn.Dispose()
-            sqlDA.Dispose()
+            If conn IsNot Nothing Then conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed load returns here and never reaches the max-rows handler.

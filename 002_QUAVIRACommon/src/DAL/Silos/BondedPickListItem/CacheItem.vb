@@ -24,11 +24,11 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
 
-            Dim arrParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
-            arrParams.Add(CreateParameter("BondedPickListItemID", SqlDbType.Int, ParameterDirection.Input, BondedPickListItemID))
+            parameters.Add(CreateParameter("BondedPickListItemID", SqlDbType.Int, ParameterDirection.Input, BondedPickListItemID))
 
-            Return arrParams
+            Return parameters
 
         End Get
     End Property
@@ -40,13 +40,13 @@ Public Class CacheItem
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
 
-            Dim arrParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
             ' Mirrors SQLParameters. Each read builds a new list, so adding to the result does not
             ' change what is sent to SQL.
-            arrParams.AddRange(SQLParameters)
+            parameters.AddRange(SQLParameters)
 
-            Return arrParams
+            Return parameters
 
         End Get
     End Property

@@ -97,9 +97,9 @@ Public Class API
                 searchCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedPickListItem_List) ' <><><>
                 searchCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedPickListItem_List) ' <><><>
 
-                Dim objConnection = New Connection()
-                Dim objCommand As SqlCommand
-                Dim objAdapter = New SqlDataAdapter()
+                Dim conn = New Connection()
+                Dim cmd As SqlCommand
+                Dim adapter = New SqlDataAdapter()
                 Dim objDataTable As New DataTable
                 ' The timestamp is taken before the connection opens, so the time passed to
                 ' Finalise covers both the open and the fill.
@@ -110,22 +110,22 @@ Public Class API
                     RENNONOR.ShowDALHourGlass?.Invoke() ' ADD 42762
                     ' A failed open is turned into an exception. The catch below then records it
                     ' through Finalise.
-                    If Not objConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' MOD END 42734
-                        Throw New Exception(objConnection.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     Else
-                        objCommand = New SqlCommand With {
-                                    .Connection = objConnection.Conn,
+                        cmd = New SqlCommand With {
+                                    .Connection = conn.Conn,
                                     .CommandType = CommandType.StoredProcedure,
                                     .CommandTimeout = searchCacheItem.QueryTimeout,
                                     .CommandText = searchCacheItem.ProcName
                                 }
 
-                        objCommand.Parameters.AddRange(searchCacheItem.SQLParameters.ToArray)
-                        objAdapter.SelectCommand = objCommand
+                        cmd.Parameters.AddRange(searchCacheItem.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
 
                         objDataTable.BeginLoadData()
-                        objAdapter.Fill(objDataTable)
+                        adapter.Fill(objDataTable)
                         objDataTable.EndLoadData()
 
                         Dim lngRowCount = objDataTable.Rows.Count
@@ -152,11 +152,11 @@ Public Class API
                 Catch ex As Exception
                     searchCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If objConnection IsNot Nothing Then
-                        objConnection.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    objConnection.Dispose()
-                    objAdapter.Dispose()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed item is returned unfiltered and uncached.

@@ -33,20 +33,20 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
 
-            Dim arrParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
             ' Parameter names must match the stored procedure's parameter names. The order follows
             ' the constructor's key order.
-            arrParams.Add(CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-            arrParams.Add(CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID)) ' <><><>
-            arrParams.Add(CreateParameter("HasStock", SqlDbType.Bit, ParameterDirection.Input, HasStock)) ' <><><>
-            arrParams.Add(CreateParameter("IsNotZero", SqlDbType.Bit, ParameterDirection.Input, IsNotZero)) ' <><><>
-            arrParams.Add(CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID)) ' <><><>
-            arrParams.Add(CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID)) ' <><><>
-            arrParams.Add(CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo)) ' <><><>
-            arrParams.Add(CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID)) ' <><><>
+            parameters.Add(CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+            parameters.Add(CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID)) ' <><><>
+            parameters.Add(CreateParameter("HasStock", SqlDbType.Bit, ParameterDirection.Input, HasStock)) ' <><><>
+            parameters.Add(CreateParameter("IsNotZero", SqlDbType.Bit, ParameterDirection.Input, IsNotZero)) ' <><><>
+            parameters.Add(CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID)) ' <><><>
+            parameters.Add(CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID)) ' <><><>
+            parameters.Add(CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo)) ' <><><>
+            parameters.Add(CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID)) ' <><><>
 
-            Return arrParams
+            Return parameters
 
         End Get
     End Property
@@ -58,11 +58,11 @@ Public Class CacheItem
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
 
-            Dim arrParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
-            arrParams.AddRange(SQLParameters)
+            parameters.AddRange(SQLParameters)
 
-            Return arrParams
+            Return parameters
 
         End Get
     End Property

@@ -18,16 +18,16 @@ Public Class CacheItem
 
         Public Overloads ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                Return parameters
             End Get
         End Property
 
         Public Overloads ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                params.AddRange(SQLParameters)
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 
@@ -111,9 +111,9 @@ Public Class API
                 masterCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedPickListType)
 
                 ' Nothing in the cache - reload data from the database
-                Dim cnSql As New Framework.Connection
-                Dim cmSQL As SqlCommand
-                Dim adpSQL As New SqlDataAdapter
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim tblDB As New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
 
@@ -125,15 +125,15 @@ Public Class API
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
                     ' Create DB connection object 
-                    If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     ' Create command and parameters
-                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = masterCacheItem.QueryTimeout, .CommandText = masterCacheItem.ProcName}
-                    cmSQL.Parameters.AddRange(masterCacheItem.SQLParameters.ToArray)
-                    adpSQL.SelectCommand = cmSQL
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = masterCacheItem.QueryTimeout, .CommandText = masterCacheItem.ProcName}
+                    cmd.Parameters.AddRange(masterCacheItem.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
 
                     tblDB.BeginLoadData()
-                    adpSQL.Fill(tblDB)
+                    adapter.Fill(tblDB)
                     tblDB.EndLoadData()
 
                     Dim rowCount As Integer = tblDB.Rows.Count
@@ -160,9 +160,9 @@ Public Class API
                     masterCacheItem.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' Free resources
-                    If cnSql IsNot Nothing Then cnSql.CloseConn()
-                    cnSql.Dispose()
-                    adpSQL.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed load returns here, so the max-rows handler never runs for it.

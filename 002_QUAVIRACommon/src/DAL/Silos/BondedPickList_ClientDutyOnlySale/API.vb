@@ -34,7 +34,7 @@ Public Class API
 
         Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
-        Dim procResultInstance As ProcResult
+        Dim result As ProcResult
 
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -43,7 +43,7 @@ Public Class API
             ' InputOutput so the procedure can send back the sales order number it creates; that
             ' value becomes ReturnValue.
             parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
-            procResultInstance = New ProcResult With {
+            result = New ProcResult With {
                 .ProcName = "usp_ProcessBondedPickList_ClientDutyOnlySale",
                 .RootName = "BondedPickList_ClientDutyOnlySale",
                 .Parameters = parameters,
@@ -64,7 +64,7 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_ClientDutyOnlySale)
 
-                cmd.CommandText = procResultInstance.ProcName
+                cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray)
                 ' Attached before execution so that messages the procedure prints while running
                 ' are collected.
@@ -73,18 +73,18 @@ Public Class API
 
                 ' DBNull means no order number came back; it is mapped to Nothing, not cast.
                 If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then
-                    procResultInstance.ReturnValue = Nothing
+                    result.ReturnValue = Nothing
                 Else
-                    procResultInstance.ReturnValue = CType(cmd.Parameters("@SalesOrderID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@SalesOrderID").Value, Integer?)
                 End If
 
-                procResultInstance.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
-                procResultInstance.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                procResultInstance.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
-                procResultInstance.Information = _infoMessage
+                result.Information = _infoMessage
                 ' Detached so later messages on this connection are not appended to this
                 ' instance's builder.
                 If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -95,7 +95,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return procResultInstance
+            Return result
         Finally
             ' Outer Finally hides the hourglass on every path, including failures while building
             ' parameters.

@@ -127,11 +127,11 @@ Namespace DAL.Silos.BondedPickList_List
 					oWhere.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedPickList_List)
 					oWhere.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedPickList_List)
 
-					Dim cnnWW As New Connection
-					Dim cmdData As SqlClient.SqlCommand
+					Dim conn As New Connection
+					Dim cmd As SqlClient.SqlCommand
 
 					'Create new data adapter to connect to the stored procedure.
-					Dim daData As New SqlClient.SqlDataAdapter
+					Dim adapter As New SqlClient.SqlDataAdapter
 					Dim dtData As New DataTable
 
 					Dim startTicks As Long = DateTime.Now.Ticks
@@ -139,24 +139,24 @@ Namespace DAL.Silos.BondedPickList_List
 					oWhere.Parameters = oWhere.SQLParameters
 					Try
 						RENNONOR.ShowDALHourGlass?.Invoke()
-						If cnnWW.OpenConn(_appDbCredentials.Server, _appDbCredentials.[Database], _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-							Throw New Exception(cnnWW.ConnectionError)
+						If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.[Database], _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+							Throw New Exception(conn.ConnectionError)
 						Else
-							cmdData = New SqlClient.SqlCommand With {
-							.Connection = cnnWW.Conn,
+							cmd = New SqlClient.SqlCommand With {
+							.Connection = conn.Conn,
 							.CommandType = CommandType.StoredProcedure,
 							.CommandTimeout = oWhere.QueryTimeout,
 							.CommandText = oWhere.ProcName
 					}
 
 							'Add parameters to the stored procedure call.
-							cmdData.Parameters.AddRange(oWhere.SQLParameters.ToArray())
+							cmd.Parameters.AddRange(oWhere.SQLParameters.ToArray())
 
 							'Query the database.
-							daData.SelectCommand = cmdData
+							adapter.SelectCommand = cmd
 
 							dtData.BeginLoadData()
-							daData.Fill(dtData)
+							adapter.Fill(dtData)
 							dtData.EndLoadData()
 
 							'Take only up to the max rows from the results
@@ -177,16 +177,16 @@ Namespace DAL.Silos.BondedPickList_List
 
 						oWhere.Finalise(webUserName, startTicks)
 
-					Catch sex As SqlClient.SqlException
-						oWhere.Finalise(webUserName, startTicks, SQLException:=sex)
+					Catch sqlEx As SqlClient.SqlException
+						oWhere.Finalise(webUserName, startTicks, SQLException:=sqlEx)
 					Catch ex As Exception
 						oWhere.Finalise(webUserName, startTicks, Exception:=ex)
 					Finally
-						If cnnWW IsNot Nothing Then cnnWW.CloseConn()
-						cnnWW.Dispose()
+						If conn IsNot Nothing Then conn.CloseConn()
+						conn.Dispose()
 
 						'ADO.Net cleanup
-						daData.Dispose()
+						adapter.Dispose()
 					End Try
 
 					' A failed result skips the max rows handler and the filtering.

@@ -26,16 +26,16 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
         Get
-            Dim _params As New List(Of SqlParameter)
-            _params.Add(ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, DateFrom))
-            _params.Add(ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, DateTo))
-            _params.Add(ParameterHelper.CreateParameter("BondedPickListTypeID", SqlDbType.Int, ParameterDirection.Input, BondedPickListTypeID))
-            _params.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-            _params.Add(ParameterHelper.CreateParameter("FromLocationID", SqlDbType.Int, ParameterDirection.Input, FromLocationID))
-            _params.Add(ParameterHelper.CreateParameter("IsUnconfirmed", SqlDbType.Bit, ParameterDirection.Input, IsUnconfirmed))
-            _params.Add(ParameterHelper.CreateParameter("ToLocationID", SqlDbType.Int, ParameterDirection.Input, ToLocationID))
-            _params.Add(ParameterHelper.CreateParameter("BondedPickListRef", SqlDbType.VarChar, ParameterDirection.Input, BondedPickListRef))
-            Return _params
+            Dim parameters As New List(Of SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, DateFrom))
+            parameters.Add(ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, DateTo))
+            parameters.Add(ParameterHelper.CreateParameter("BondedPickListTypeID", SqlDbType.Int, ParameterDirection.Input, BondedPickListTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            parameters.Add(ParameterHelper.CreateParameter("FromLocationID", SqlDbType.Int, ParameterDirection.Input, FromLocationID))
+            parameters.Add(ParameterHelper.CreateParameter("IsUnconfirmed", SqlDbType.Bit, ParameterDirection.Input, IsUnconfirmed))
+            parameters.Add(ParameterHelper.CreateParameter("ToLocationID", SqlDbType.Int, ParameterDirection.Input, ToLocationID))
+            parameters.Add(ParameterHelper.CreateParameter("BondedPickListRef", SqlDbType.VarChar, ParameterDirection.Input, BondedPickListRef))
+            Return parameters
         End Get
     End Property
 

@@ -94,7 +94,7 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
 
                     Dim connection As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim sqlCommand As SqlClient.SqlCommand
-                    Dim dataAdapter As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dataTable As New DataTable
                     Dim startTicks As Long = Date.Now.Ticks
 
@@ -121,10 +121,10 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
                         ' not the objects stored in Parameters.
                         sqlCommand.Parameters.AddRange(cacheItem.SQLParameters.ToArray())
 
-                        dataAdapter.SelectCommand = sqlCommand
+                        adapter.SelectCommand = sqlCommand
 
                         dataTable.BeginLoadData()
-                        dataAdapter.Fill(dataTable)
+                        adapter.Fill(dataTable)
                         dataTable.EndLoadData()
 
                         Dim rowCount As Integer = dataTable.Rows.Count
@@ -150,7 +150,7 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
                     Finally
                         connection.CloseConn()
                         connection.Dispose()
-                        dataAdapter.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     ' A failure returns the item with its error state and skips filtering.
@@ -189,21 +189,21 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
 
-                Dim prms As New List(Of SqlClient.SqlParameter)
+                Dim parameters As New List(Of SqlClient.SqlParameter)
 
-                prms.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-                prms.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+                parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+                parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
 
-                Return prms
+                Return parameters
 
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim prms As New List(Of SqlClient.SqlParameter)
-                prms.AddRange(SQLParameters)
-                Return prms
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -25,11 +25,11 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
             ' A new list on each read, so changing the returned list never alters the item.
-            Dim params As List(Of SqlParameter) = New List(Of SqlParameter)
+            Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
 
-            params.Add(CreateParameter("OriginalPurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, OriginalPurchaseOrderLineID))
+            parameters.Add(CreateParameter("OriginalPurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, OriginalPurchaseOrderLineID))
 
-            Return params
+            Return parameters
         End Get
     End Property
 
@@ -42,11 +42,11 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim params As List(Of SqlParameter) = New List(Of SqlParameter)
+            Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
 
-            params.AddRange(SQLParameters)
+            parameters.AddRange(SQLParameters)
 
-            Return params
+            Return parameters
         End Get
     End Property
 

@@ -201,9 +201,9 @@ Public Class API
                 resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary)
                 resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary)
 
-                Dim dbConnection As Connection = New Connection
-                Dim sqlCmd As SqlCommand
-                Dim sqlDA As SqlDataAdapter = New SqlDataAdapter
+                Dim conn As Connection = New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As SqlDataAdapter = New SqlDataAdapter
                 Dim sqlDT As DataTable = New DataTable
                 Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -214,17 +214,17 @@ Public Class API
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
                     ' A failed open becomes an exception, so the general catch below records it.
-                    If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                    sqlCmd = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = resultItem.QueryTimeout, .CommandText = resultItem.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = resultItem.QueryTimeout, .CommandText = resultItem.ProcName}
 
                     ' SQLParameters builds new SqlParameter objects on each read, so the command
                     ' gets its own set, apart from the list stored in Parameters.
-                    sqlCmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
+                    cmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
 
-                    sqlDA.SelectCommand = sqlCmd
+                    adapter.SelectCommand = cmd
                     sqlDT.BeginLoadData()
-                    sqlDA.Fill(sqlDT)
+                    adapter.Fill(sqlDT)
                     sqlDT.EndLoadData()
 
                     Dim rowCount As Integer = sqlDT.Rows.Count
@@ -255,9 +255,9 @@ Public Class API
 
                 Finally
                     ' Runs on success and failure alike, so the connection is always closed.
-                    dbConnection?.CloseConn()
-                    dbConnection.Dispose()
-                    sqlDA.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
 
                 End Try
 

@@ -89,22 +89,22 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
                     result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary_Search)
                     result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary_Search)
                     result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary_Search)
-                    Dim cn As New Framework.Connection
-                    Dim daCmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim conn As New Framework.Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks As Long = Date.Now.Ticks
                     result.Parameters = result.SQLParameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
-                        If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(cn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
-                        daCmd = New SqlCommand() With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
-                        daCmd.Parameters.AddRange(result.SQLParameters.ToArray)
-                        da.SelectCommand = daCmd
+                        cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+                        cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         'If the number of rows returned is > MaxRows, then we need to flag this
                         'whole set of data as Is MaxRows (meaning that this data set is a subset
@@ -125,11 +125,11 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
                     Catch ex As Exception
                         result.Finalise(webUserName, startTicks, Nothing, ex)
                     Finally
-                        If cn IsNot Nothing Then
-                            cn.CloseConn()
+                        If conn IsNot Nothing Then
+                            conn.CloseConn()
                         End If
-                        cn.Dispose()
-                        da.Dispose()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed item is returned as it stands, without filtering.
                     If result.Success = False Then

@@ -23,20 +23,20 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                params.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-                params.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-                params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-                params.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+                parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                params.AddRange(SQLParameters)
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

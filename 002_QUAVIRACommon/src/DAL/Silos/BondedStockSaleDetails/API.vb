@@ -107,9 +107,9 @@ Namespace DAL.Silos.BondedStockSaleDetails
                     result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSaleDetails)
                     result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockSaleDetails)
 
-                    Dim cn As New Connection
-                    Dim cm As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
 
                     ' Start ticks, taken before connecting, are passed to Finalise.
@@ -120,19 +120,19 @@ Namespace DAL.Silos.BondedStockSaleDetails
 
                         RENNONOR.ShowDALHourGlass?.Invoke()
 
-                        If cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-                            cm = New SqlCommand With {.Connection = cn.Conn,
+                            cmd = New SqlCommand With {.Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = result.QueryTimeout,
             .CommandText = result.ProcName}
 
-                            Call cm.Parameters.AddRange(result.SQLParameters.ToArray)
+                            Call cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
-                            da.SelectCommand = cm
+                            adapter.SelectCommand = cmd
 
                             dt.BeginLoadData()
-                            da.Fill(dt)
+                            adapter.Fill(dt)
                             dt.EndLoadData()
 
                             'strip out excess rows if MaxRows specified
@@ -152,7 +152,7 @@ Namespace DAL.Silos.BondedStockSaleDetails
                             Call CacheItemList.Add(result)
                             Call result.Finalise([error], q, Nothing, Nothing, Nothing, False)
                         Else
-                            Throw New Exception(cn.ConnectionError)
+                            Throw New Exception(conn.ConnectionError)
                         End If
 
                     Catch ex As SqlException
@@ -161,9 +161,9 @@ Namespace DAL.Silos.BondedStockSaleDetails
                         Call result.Finalise([error], q, Nothing, ex, Nothing, False)
                     Finally
                         ' Runs on success, failure and connection refusal alike.
-                        cn?.CloseConn()
-                        cn.Dispose()
-                        da.Dispose()
+                        conn?.CloseConn()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     'if error simply return

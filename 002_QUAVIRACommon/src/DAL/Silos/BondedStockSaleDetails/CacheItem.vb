@@ -19,19 +19,19 @@ Public Property SalesOrderLineID As Integer?
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Dim result As New List(Of SqlParameter)
-            result.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-            result.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-            result.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
-            Return result
+            Dim parameters As New List(Of SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+            parameters.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
+            Return parameters
         End Get
     End Property
 
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim result As New List(Of SqlParameter)
-            result.AddRange(SQLParameters)
-            Return result
+            Dim parameters As New List(Of SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 #End Region

@@ -93,9 +93,9 @@ Namespace DAL.Silos.BondedStockSaleDutyDetails
                     result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSaleDutyDetails)
                     result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockSaleDutyDetails)
 
-                    Dim cn As New Connection
-                    Dim cm As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
 
                     q = Date.Now.Ticks
@@ -105,19 +105,19 @@ Namespace DAL.Silos.BondedStockSaleDutyDetails
 
                         RENNONOR.ShowDALHourGlass?.Invoke()
 
-                        If cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-                            cm = New SqlCommand With {.Connection = cn.Conn,
+                            cmd = New SqlCommand With {.Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = result.QueryTimeout,
             .CommandText = result.ProcName}
 
-                            Call cm.Parameters.AddRange(result.SQLParameters.ToArray)
+                            Call cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
-                            da.SelectCommand = cm
+                            adapter.SelectCommand = cmd
 
                             dt.BeginLoadData()
-                            da.Fill(dt)
+                            adapter.Fill(dt)
                             dt.EndLoadData()
 
                             'strip out excess rows if MaxRows specified
@@ -134,7 +134,7 @@ Namespace DAL.Silos.BondedStockSaleDutyDetails
                             Call CacheItemList.Add(result)
                             Call result.Finalise([error], q, Nothing, Nothing, Nothing, False)
                         Else
-                            Throw New Exception(cn.ConnectionError)
+                            Throw New Exception(conn.ConnectionError)
                         End If
 
                     Catch ex As SqlException
@@ -142,9 +142,9 @@ Namespace DAL.Silos.BondedStockSaleDutyDetails
                     Catch ex As Exception
                         Call result.Finalise([error], q, Nothing, ex, Nothing, False)
                     Finally
-                        cn?.CloseConn()
-                        cn.Dispose()
-                        da.Dispose()
+                        conn?.CloseConn()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     'if error simply return

@@ -17,9 +17,9 @@ Public Class CacheItem : Inherits QUAVIRA.Common.DAL.Framework.CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Dim result As New List(Of SqlParameter)
-            result.Add(ParameterHelper.CreateParameter("OriginalSalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, OriginalSalesOrderLineID))
-            Return result
+            Dim parameters As New List(Of SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("OriginalSalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, OriginalSalesOrderLineID))
+            Return parameters
         End Get
     End Property
 
@@ -28,9 +28,9 @@ Public Class CacheItem : Inherits QUAVIRA.Common.DAL.Framework.CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim result As New List(Of SqlParameter)
-            result.AddRange(SQLParameters)
-            Return result
+            Dim parameters As New List(Of SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 #End Region

@@ -91,7 +91,7 @@ Public Class API
 
                 Dim conn As New Connection()
                 Dim cmd As SqlClient.SqlCommand
-                Dim da As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
                 Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -119,11 +119,11 @@ Public Class API
                     cmd.Parameters.AddRange(requestItem.SQLParameters.ToArray())
 
                     'Open data adapter to command
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
 
                     'Fill data table by data adapter
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     ' Example: MaxRows 500 with 620 rows keeps the first 500 and sets IsMaxRows.
@@ -157,7 +157,7 @@ Public Class API
                         conn.CloseConn()
                     End If
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
 
                 End Try
 

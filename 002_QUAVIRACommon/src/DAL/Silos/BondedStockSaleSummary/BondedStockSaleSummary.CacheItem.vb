@@ -19,21 +19,21 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
         Get
 
-            Dim params As New List(Of SqlClient.SqlParameter)
-            params.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-            params.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
-            params.Add(ParameterHelper.CreateParameter("HasStock", SqlDbType.Bit, ParameterDirection.Input, HasStock))
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+            parameters.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
+            parameters.Add(ParameterHelper.CreateParameter("HasStock", SqlDbType.Bit, ParameterDirection.Input, HasStock))
 
-            Return params
+            Return parameters
 
         End Get
     End Property
 
     Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
         Get
-            Dim params As New List(Of SqlClient.SqlParameter)
-            params.AddRange(SQLParameters)
-            Return params
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -226,9 +226,9 @@ Public Class API
                 result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary_List)
                 result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary_List)
 
-                Dim db As New DAL.Framework.Connection
-                Dim rowCmd As SqlClient.SqlCommand
-                Dim rowAdapter As New SqlClient.SqlDataAdapter
+                Dim conn As New DAL.Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim rowData As New DataTable 'holds the master list
                 ' Passed to Finalise on both success and failure.
                 Dim startTicks As Int64 = DateTime.Now.Ticks  'date required to populate cache item and/or the log table
@@ -241,20 +241,20 @@ Public Class API
 
                     ' A failed open is turned into an exception so the general Catch below records
                     ' it through Finalise.
-                    If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(db.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                    rowCmd = New SqlClient.SqlCommand With {
-                        .Connection = db.Conn,
+                    cmd = New SqlClient.SqlCommand With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = result.QueryTimeout,
                         .CommandText = result.ProcName
                     }
 
-                    rowCmd.Parameters.AddRange(result.SQLParameters.ToArray)
-                    rowAdapter.SelectCommand = rowCmd
+                    cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
 
                     rowData.BeginLoadData()
-                    rowAdapter.Fill(rowData)
+                    adapter.Fill(rowData)
                     rowData.EndLoadData()
 
                     sqlRows = rowData.Rows.Count
@@ -274,15 +274,15 @@ Public Class API
 
                     result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-                Catch sqlExc As SqlClient.SqlException
-                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlExc, False)
-                Catch exc As Exception
-                    result.Finalise(webUserName, startTicks, Nothing, exc, Nothing, False)
+                Catch sqlEx As SqlClient.SqlException
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
+                Catch ex As Exception
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
-                    If db IsNot Nothing Then db.CloseConn()
-                    db.Dispose()
-                    rowAdapter.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
 
                 End Try
 

@@ -69,43 +69,43 @@ Namespace DAL.Silos.BondedStockSaleSummary_List
                 Get
                     ' Each read builds a new list with one input parameter per filter property,
                     ' named after that property.
-                    Dim result As New List(Of SqlParameter)
+                    Dim parameters As New List(Of SqlParameter)
                     ' Nullable IDs are passed even when they have no value, so every parameter is
                     ' always present in the list.
-                    result.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
-                    result.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
-                    result.Add(ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, Me.ColourID))
-                    result.Add(ParameterHelper.CreateParameter("FilterRegionID", SqlDbType.Int, ParameterDirection.Input, Me.FilterRegionID))
-                    result.Add(ParameterHelper.CreateParameter("FilterVarietyID", SqlDbType.Int, ParameterDirection.Input, Me.FilterVarietyID))
-                    result.Add(ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, Me.IsBiodynamic))
-                    result.Add(ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, Me.IsFineWine))
-                    result.Add(ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, Me.IsOrganic))
-                    result.Add(ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, Me.IsSparkling))
-                    result.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, Me.LocationID))
-                    result.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, Me.ProducerID))
-                    result.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductCategoryID))
-                    result.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
-                    result.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductSubCategoryID))
-                    result.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ProductTypeID))
-                    result.Add(ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderNo))
-                    result.Add(ParameterHelper.CreateParameter("SalesOrderNo", SqlDbType.Int, ParameterDirection.Input, Me.SalesOrderNo))
-                    result.Add(ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotWWAgency))
-                    result.Add(ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsWWAgency))
-                    result.Add(ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegan))
-                    result.Add(ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegetarian))
-                    result.Add(ParameterHelper.CreateParameter("IsNotWooCommerce", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotWooCommerce))
-                    result.Add(ParameterHelper.CreateParameter("IsWooCommerce", SqlDbType.Bit, ParameterDirection.Input, Me.IsWooCommerce))
-                    result.Add(ParameterHelper.CreateParameter("IsNonZeroStock", SqlDbType.Bit, ParameterDirection.Input, Me.IsNonZeroStock))
-                    Return result
+                    parameters.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
+                    parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
+                    parameters.Add(ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, Me.ColourID))
+                    parameters.Add(ParameterHelper.CreateParameter("FilterRegionID", SqlDbType.Int, ParameterDirection.Input, Me.FilterRegionID))
+                    parameters.Add(ParameterHelper.CreateParameter("FilterVarietyID", SqlDbType.Int, ParameterDirection.Input, Me.FilterVarietyID))
+                    parameters.Add(ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, Me.IsBiodynamic))
+                    parameters.Add(ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, Me.IsFineWine))
+                    parameters.Add(ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, Me.IsOrganic))
+                    parameters.Add(ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, Me.IsSparkling))
+                    parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, Me.LocationID))
+                    parameters.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, Me.ProducerID))
+                    parameters.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductCategoryID))
+                    parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
+                    parameters.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductSubCategoryID))
+                    parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ProductTypeID))
+                    parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderNo))
+                    parameters.Add(ParameterHelper.CreateParameter("SalesOrderNo", SqlDbType.Int, ParameterDirection.Input, Me.SalesOrderNo))
+                    parameters.Add(ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotWWAgency))
+                    parameters.Add(ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsWWAgency))
+                    parameters.Add(ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegan))
+                    parameters.Add(ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegetarian))
+                    parameters.Add(ParameterHelper.CreateParameter("IsNotWooCommerce", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotWooCommerce))
+                    parameters.Add(ParameterHelper.CreateParameter("IsWooCommerce", SqlDbType.Bit, ParameterDirection.Input, Me.IsWooCommerce))
+                    parameters.Add(ParameterHelper.CreateParameter("IsNonZeroStock", SqlDbType.Bit, ParameterDirection.Input, Me.IsNonZeroStock))
+                    Return parameters
                 End Get
             End Property
 
             Public ReadOnly Property LinqParameters As List(Of SqlParameter)
                 Get
                     ' Holds exactly the parameters of SQLParameters, rebuilt on each read.
-                    Dim result As New List(Of SqlParameter)
-                    result.AddRange(Me.SQLParameters)
-                    Return result
+                    Dim parameters As New List(Of SqlParameter)
+                    parameters.AddRange(Me.SQLParameters)
+                    Return parameters
                 End Get
             End Property
 

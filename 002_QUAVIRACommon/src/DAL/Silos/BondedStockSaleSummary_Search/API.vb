@@ -126,10 +126,10 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                     Dim connection As New Connection
 
                     ' Declare the Command object
-                    Dim command As SqlCommand
+                    Dim cmd As SqlCommand
 
                     ' Instantiate a new DataAdapter object
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
 
                     ' Instantiate a new DataTable object
                     Dim dt As New DataTable
@@ -156,22 +156,22 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                         End If
 
                         ' Instantiate a new Command object and set the CommandTimeout, CommandType, CommandText properties
-                        command = New SqlCommand With {.Connection = connection.Conn,
+                        cmd = New SqlCommand With {.Connection = connection.Conn,
                                                         .CommandType = CommandType.StoredProcedure,
                                                         .CommandTimeout = cacheItem.QueryTimeout,
                                                         .CommandText = cacheItem.ProcName}
 
                         ' The master is fetched with the request's full criteria, which later
                         ' requests may narrow further.
-                        command.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
                         ' Set the command into the Adapter
-                        da.SelectCommand = command
+                        adapter.SelectCommand = cmd
 
                         ' Fetch the Data
                         dt.BeginLoadData()
                         ' BeginLoadData suspends notifications and constraints while rows load.
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         ' Check row count
@@ -207,7 +207,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                         connection.Dispose()
 
                         ' Dispose DataAdapter
-                        da.Dispose()
+                        adapter.Dispose()
 
                     End Try
 

@@ -23,14 +23,14 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
             Get
                 ' Each read builds a new list from the current property values. The names must
                 ' match the procedure's parameter names.
-                Dim params As New List(Of SqlParameter) From {
+                Dim parameters As New List(Of SqlParameter) From {
                     ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText),
                     ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID),
                     ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, Me.LocationID),
                     ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID),
                     ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, Me.SalesOrderLineID)
                    }
-                Return params
+                Return parameters
             End Get
         End Property
 
@@ -39,10 +39,10 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
         ''' </summary>
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                params.AddRange(Me.SQLParameters)
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(Me.SQLParameters)
 
-                Return params
+                Return parameters
             End Get
         End Property
 

@@ -77,9 +77,9 @@ Namespace DAL.Silos.BondedStockSummary
 
           ' OK so no cache item available _ CREATE it by calling DB !
 
-          Dim oDBConn As New Connection
-          Dim oSQLComm As SqlClient.SqlCommand
-          Dim oAdapter As New SqlClient.SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlClient.SqlCommand
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
           Dim startTicks As Long = Date.Now.Ticks
 
@@ -89,23 +89,23 @@ Namespace DAL.Silos.BondedStockSummary
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            If Not oDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(oDBConn.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
-            oSQLComm = New SqlClient.SqlCommand()
-            With oSQLComm
-              .Connection = oDBConn.Conn
+            cmd = New SqlClient.SqlCommand()
+            With cmd
+              .Connection = conn.Conn
               .CommandType = CommandType.StoredProcedure
               .CommandTimeout = _cacheItem.QueryTimeout
               .CommandText = _cacheItem.ProcName
             End With
 
-            oSQLComm.Parameters.AddRange(_cacheItem.SQLParameters.ToArray)
+            cmd.Parameters.AddRange(_cacheItem.SQLParameters.ToArray)
 
-            oAdapter.SelectCommand = oSQLComm
+            adapter.SelectCommand = cmd
             dt.BeginLoadData()
-            oAdapter.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' does result contain MaxRows or more Rows than specified ?
@@ -133,9 +133,9 @@ Namespace DAL.Silos.BondedStockSummary
             _cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             ' Runs on every path, so the connection is closed even when Fill throws.
-            oDBConn.CloseConn()
-            oDBConn.Dispose()
-            oAdapter.Dispose()
+            conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed load is returned unfiltered, with its error recorded.

@@ -17,18 +17,18 @@ Namespace DAL.Silos.BondedStockSummary
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim parameterList As New List(Of SqlClient.SqlParameter)
-        parameterList.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
-        parameterList.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-        Return parameterList
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+        parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+        Return parameters
       End Get
     End Property
 
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim parameterList As New List(Of SqlClient.SqlParameter)
-        parameterList.AddRange(SQLParameters)
-        Return parameterList
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

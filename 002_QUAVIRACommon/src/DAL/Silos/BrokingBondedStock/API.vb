@@ -98,10 +98,10 @@ Namespace DAL.Silos.BrokingBondedStock
                     cacheResult.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBrokingBondedStock)
                     cacheResult.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBrokingBondedStock)
 
-                    Using dbConn As New Connection
+                    Using conn As New Connection
 
-                        Dim sqlComm As SqlCommand
-                        Dim da As New SqlDataAdapter
+                        Dim cmd As SqlCommand
+                        Dim adapter As New SqlDataAdapter
                         Dim proxyData As New DataTable
                         Dim startTicks As Long = Now.Ticks
 
@@ -111,18 +111,18 @@ Namespace DAL.Silos.BrokingBondedStock
                             RENNONOR.ShowDALHourGlass?.Invoke()
                             ' OpenConn reports failure by returning False, so this throws to route
                             ' ConnectionError through the catch blocks into Finalise.
-                            If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(dbConn.ConnectionError)
-                            sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheResult.QueryTimeout, .CommandText = cacheResult.ProcName}
+                            If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
+                            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheResult.QueryTimeout, .CommandText = cacheResult.ProcName}
                             ' SQLParameters builds new SqlParameter objects on every read, so
                             ' these are not the ones stored in Parameters. One parameter cannot
                             ' sit in two command collections.
-                            sqlComm.Parameters.AddRange(cacheResult.SQLParameters.ToArray)
-                            da.SelectCommand = sqlComm
+                            cmd.Parameters.AddRange(cacheResult.SQLParameters.ToArray)
+                            adapter.SelectCommand = cmd
 
                             ' Suspends notifications and constraint checks while Fill loads the
                             ' rows.
                             proxyData.BeginLoadData()
-                            da.Fill(proxyData)
+                            adapter.Fill(proxyData)
                             proxyData.EndLoadData()
 
                             ' Example: with MaxRows 500 and 620 rows returned, only the first 500
@@ -143,9 +143,9 @@ Namespace DAL.Silos.BrokingBondedStock
                         Catch ex As Exception
                             cacheResult.Finalise(webUserName, startTicks, Nothing, ex)
                         Finally
-                            dbConn.CloseConn()
-                            dbConn.Dispose()
-                            da.Dispose()
+                            conn.CloseConn()
+                            conn.Dispose()
+                            adapter.Dispose()
                         End Try
 
                         ' On failure the unfiltered result goes back with MasterData still

@@ -21,14 +21,14 @@ Namespace DAL.Silos.BrokingBondedStock
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
 
-                Dim lst As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                lst.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.Input, BrokingBondedStockID))
-                lst.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-                lst.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-                lst.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.Input, BrokingBondedStockID))
+                parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
 
-                Return lst
+                Return parameters
             End Get
         End Property
 
@@ -39,9 +39,9 @@ Namespace DAL.Silos.BrokingBondedStock
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
 
-                Dim lst As New List(Of SqlParameter)
-                lst.AddRange(SQLParameters)
-                Return lst
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

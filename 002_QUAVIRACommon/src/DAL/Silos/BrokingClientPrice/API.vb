@@ -124,19 +124,19 @@ Public Class API
         CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBrokingClientPrice)
         CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBrokingClientPrice)
         CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBrokingClientPrice)
-        Dim cnn As New Connection
+        Dim conn As New Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim da As New SqlClient.SqlDataAdapter
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As New DataTable
         Dim StartTicks As Long = Date.Now.Ticks
         CacheItem.Parameters = CacheItem.SQLParameters
         Try
           ' Shown only on a cache miss; the outer Finally hides it on every call.
           RENNONOR.ShowDALHourGlass?.Invoke()
-          If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnn.ConnectionError)
-          cmd = New SqlClient.SqlCommand With {.Connection = cnn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = CacheItem.QueryTimeout, .CommandText = CacheItem.ProcName}
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+          cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = CacheItem.QueryTimeout, .CommandText = CacheItem.ProcName}
           cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
-          da.SelectCommand = cmd : dt.BeginLoadData() : da.Fill(dt) : dt.EndLoadData()
+          adapter.SelectCommand = cmd : dt.BeginLoadData() : adapter.Fill(dt) : dt.EndLoadData()
           ' Example: MaxRows 1000 with 1500 rows returned keeps the first 1000 and flags the item.
           ' A Nothing MaxRows makes the comparison Nothing, so no cap applies.
           If dt.Rows.Count > CacheItem.MaxRows Then
@@ -152,9 +152,9 @@ Public Class API
         Catch ex As Exception
           CacheItem.Finalise(webUserName, StartTicks, , ex)
         Finally
-          If Not cnn Is Nothing Then cnn.CloseConn()
-          cnn.Dispose()
-          da.Dispose()
+          If Not conn Is Nothing Then conn.CloseConn()
+          conn.Dispose()
+          adapter.Dispose()
         End Try
         ' A failed read returns the empty, unfiltered item and skips the max-rows handler.
         If Not CacheItem.Success Then Return CacheItem

@@ -34,47 +34,47 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Dim pp As New List(Of SqlParameter)
-            pp.Add(ParameterHelper.CreateParameter("DBSearchText",
+            Dim parameters As New List(Of SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("DBSearchText",
                    SqlDbType.VarChar,
                    ParameterDirection.Input, DBSearchText))
-            pp.Add(ParameterHelper.CreateParameter("IsBiodynamic",
+            parameters.Add(ParameterHelper.CreateParameter("IsBiodynamic",
                    SqlDbType.Bit,
                    ParameterDirection.Input, IsBiodynamic))
-            pp.Add(ParameterHelper.CreateParameter("IsFineWine",
+            parameters.Add(ParameterHelper.CreateParameter("IsFineWine",
                    SqlDbType.Bit,
                    ParameterDirection.Input, IsFineWine))
-            pp.Add(ParameterHelper.CreateParameter("IsOrganic",
+            parameters.Add(ParameterHelper.CreateParameter("IsOrganic",
                    SqlDbType.Bit,
                    ParameterDirection.Input, IsOrganic))
-            pp.Add(ParameterHelper.CreateParameter("IsSparkling",
+            parameters.Add(ParameterHelper.CreateParameter("IsSparkling",
                    SqlDbType.Bit,
                    ParameterDirection.Input, IsSparkling))
-            pp.Add(ParameterHelper.CreateParameter("ProducerID",
+            parameters.Add(ParameterHelper.CreateParameter("ProducerID",
                    SqlDbType.Int,
                    ParameterDirection.Input, ProducerID))
-            pp.Add(ParameterHelper.CreateParameter("ProductCategoryID",
+            parameters.Add(ParameterHelper.CreateParameter("ProductCategoryID",
                    SqlDbType.Int,
                    ParameterDirection.Input, ProductCategoryID))
-            pp.Add(ParameterHelper.CreateParameter("ProductID",
+            parameters.Add(ParameterHelper.CreateParameter("ProductID",
                    SqlDbType.Int,
                    ParameterDirection.Input, ProductID))
-            pp.Add(ParameterHelper.CreateParameter("ProductSubCategoryID",
+            parameters.Add(ParameterHelper.CreateParameter("ProductSubCategoryID",
                    SqlDbType.Int,
                    ParameterDirection.Input, ProductSubCategoryID))
-            pp.Add(ParameterHelper.CreateParameter("ProductTypeID",
+            parameters.Add(ParameterHelper.CreateParameter("ProductTypeID",
                    SqlDbType.Int,
                    ParameterDirection.Input, ProductTypeID))
-            pp.Add(ParameterHelper.CreateParameter("SellingClientID",
+            parameters.Add(ParameterHelper.CreateParameter("SellingClientID",
                    SqlDbType.Int,
                    ParameterDirection.Input, SellingClientID))
-            pp.Add(ParameterHelper.CreateParameter("IsVegan",
+            parameters.Add(ParameterHelper.CreateParameter("IsVegan",
                     SqlDbType.Bit,
                     ParameterDirection.Input, IsVegan))
-            pp.Add(ParameterHelper.CreateParameter("IsVegetarian",
+            parameters.Add(ParameterHelper.CreateParameter("IsVegetarian",
                          SqlDbType.Bit,
                     ParameterDirection.Input, IsVegetarian))
-            Return pp
+            Return parameters
         End Get
     End Property
 
@@ -84,9 +84,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim pp As List(Of SqlParameter) = New List(Of SqlParameter)
-            pp.AddRange(SQLParameters)
-            Return pp
+            Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -113,7 +113,7 @@ Namespace DAL.Silos.BrokingStock_CombinedList
                     CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBrokingStock_CombinedList)
                     CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBrokingStock_CombinedList)
                     Dim connection As New Connection
-                    Dim command As SqlClient.SqlCommand
+                    Dim cmd As SqlClient.SqlCommand
                     Dim adapter As New SqlClient.SqlDataAdapter
                     Dim table As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
@@ -127,7 +127,7 @@ Namespace DAL.Silos.BrokingStock_CombinedList
                         ' Finalise.
                         If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
 
-                        command = New SqlCommand With {
+                        cmd = New SqlCommand With {
                         .Connection = connection.Conn,
                         .CommandType = System.Data.CommandType.StoredProcedure,
                         .CommandTimeout = CacheItem.QueryTimeout,
@@ -136,9 +136,9 @@ Namespace DAL.Silos.BrokingStock_CombinedList
 
                         ' Each read of SQLParameters builds new SqlParameter objects; one already
                         ' held in another parameter collection cannot be added to this command.
-                        command.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
 
-                        adapter.SelectCommand = command
+                        adapter.SelectCommand = cmd
 
                         ' Suspends notifications, index upkeep and constraint checks while the
                         ' adapter fills the table.

@@ -87,8 +87,8 @@ Public Class API
                 CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient)
 
                 Dim Conn As New Connection
-                Dim Comm As SqlCommand
-                Dim DA As New SqlClient.SqlDataAdapter
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim DT As New DataTable
                 ' Start ticks are passed to Finalise along with the result.
                 Dim startTicks As Long = DateTime.Now.Ticks
@@ -102,19 +102,19 @@ Public Class API
 
                     If Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-                        Comm = New SqlCommand() With {
+                        cmd = New SqlCommand() With {
                             .Connection = Conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = CacheItem.QueryTimeout,
                             .CommandText = CacheItem.ProcName
                         }
 
-                        Comm.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
 
-                        DA.SelectCommand = Comm
+                        adapter.SelectCommand = cmd
 
                         DT.BeginLoadData()
-                        DA.Fill(DT)
+                        adapter.Fill(DT)
                         DT.EndLoadData()
 
                         'Set any flags and trim DT if neccessary
@@ -152,7 +152,7 @@ Public Class API
                 Finally
                     If Conn IsNot Nothing Then Conn.CloseConn()
                     Conn.Dispose()
-                    DA.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed read returns here, skipping the max-rows handler; the outer Finally

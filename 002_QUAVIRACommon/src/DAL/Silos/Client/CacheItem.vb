@@ -16,21 +16,21 @@ Namespace DAL.Silos.Client
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim _SQLParameters As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                _SQLParameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
 
-                Return _SQLParameters
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim _LinqParameters As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                _LinqParameters.AddRange(SQLParameters)
+                parameters.AddRange(SQLParameters)
 
-                Return _LinqParameters
+                Return parameters
             End Get
         End Property
 

@@ -24,23 +24,23 @@ Namespace DAL.Silos.ClientInvoiceSummary
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Dim l_Params As New List(Of SqlParameter)
-            l_Params.Add(ParameterHelper.CreateParameter("StatementDateFrom", SqlDbType.Date, ParameterDirection.Input, Me.StatementDateFrom))
-            l_Params.Add(ParameterHelper.CreateParameter("StatementDateTo", SqlDbType.Date, ParameterDirection.Input, Me.StatementDateTo))
-            l_Params.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
-            l_Params.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, Me.ClientInvoiceSummaryID))
-            l_Params.Add(ParameterHelper.CreateParameter("IsNotSent", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotSent))
-            l_Params.Add(ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotWWAgency))
-            l_Params.Add(ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsWWAgency))
-            Return l_Params
+            Dim parameters As New List(Of SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("StatementDateFrom", SqlDbType.Date, ParameterDirection.Input, Me.StatementDateFrom))
+            parameters.Add(ParameterHelper.CreateParameter("StatementDateTo", SqlDbType.Date, ParameterDirection.Input, Me.StatementDateTo))
+            parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
+            parameters.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, Me.ClientInvoiceSummaryID))
+            parameters.Add(ParameterHelper.CreateParameter("IsNotSent", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotSent))
+            parameters.Add(ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotWWAgency))
+            parameters.Add(ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsWWAgency))
+            Return parameters
         End Get
     End Property
 
     Public Overloads ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim l_Params As New List(Of SqlParameter)
-            l_Params.AddRange(Me.SQLParameters)
-            Return l_Params
+            Dim parameters As New List(Of SqlParameter)
+            parameters.AddRange(Me.SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -31,7 +31,7 @@ Public Class API
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             parameters.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, ClientInvoiceSummaryID))
-            Dim x_res As New ProcResult() With {.ProcName = "usp_ProcessClientInvoiceSummary_MarkAsSent",
+            Dim result As New ProcResult() With {.ProcName = "usp_ProcessClientInvoiceSummary_MarkAsSent",
                                                        .RootName = "ClientInvoiceSummary_MarkAsSent",
                                                        .Parameters = parameters,
                                                        .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.PROCESS}
@@ -51,21 +51,21 @@ Public Class API
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientInvoiceSummary_MarkAsSent)
-                    cmd.CommandText = x_res.ProcName
+                    cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
                     ' Finalise takes a SQL error and any other error in separate slots, so each
                     ' Catch passes its exception in a different position.
-                    x_res.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 End If
             Catch ex As SqlException
-                x_res.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                x_res.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs on the success path and the failure path alike.
-                x_res.Information = Me._infoMessage
+                result.Information = Me._infoMessage
                 If Not cmd.Connection Is Nothing Then
                     RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 End If
@@ -75,7 +75,7 @@ Public Class API
                 If Not conn Is Nothing Then conn.CloseConn()
                 conn.Dispose()
             End Try
-            Return x_res
+            Return result
         Finally
             ' The outer Finally hides the hourglass even when setup before the inner Try throws.
             RENNONOR.HideDALHourGlass?.Invoke()

@@ -71,9 +71,9 @@ Namespace DAL.Silos.ClientPrice
                     cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPrice)
 
                     'Step 4B Config objects/Start Time
-                    Dim dbConnection As New Framework.Connection
+                    Dim conn As New Framework.Connection
                     Dim sqlCommand As System.Data.SqlClient.SqlCommand
-                    Dim adap As New System.Data.SqlClient.SqlDataAdapter
+                    Dim adapter As New System.Data.SqlClient.SqlDataAdapter
                     Dim table As New System.Data.DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -85,12 +85,12 @@ Namespace DAL.Silos.ClientPrice
                         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                         ' OpenConn reports failure by returning False. Rethrowing its message
                         ' sends it to the generic catch and into Finalise.
-                        If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(dbConnection.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
                         sqlCommand = New System.Data.SqlClient.SqlCommand
                         With sqlCommand
-                            .Connection = dbConnection.Conn
+                            .Connection = conn.Conn
                             .CommandType = CommandType.StoredProcedure
                             .CommandTimeout = cacheItem.QueryTimeout
                             .CommandText = cacheItem.ProcName
@@ -98,9 +98,9 @@ Namespace DAL.Silos.ClientPrice
                             ' its own instances, separate from those stored in Parameters.
                             .Parameters.AddRange(cacheItem.SQLParameters.ToArray)
                         End With
-                        adap.SelectCommand = sqlCommand
+                        adapter.SelectCommand = sqlCommand
                         table.BeginLoadData()
-                        adap.Fill(table)
+                        adapter.Fill(table)
                         table.EndLoadData()
                         ' Example: with MaxRows 500 and 520 rows, the first 500 are kept and
                         ' IsMaxRows is set. With MaxRows 0 and any row, Take yields nothing and
@@ -124,9 +124,9 @@ Namespace DAL.Silos.ClientPrice
                     Catch ex As Exception
                         cacheItem.Finalise(webUserName, startTicks, , ex)
                     Finally
-                        If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-                        dbConnection.Dispose()
-                        adap.Dispose()
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     If Not cacheItem.Success Then

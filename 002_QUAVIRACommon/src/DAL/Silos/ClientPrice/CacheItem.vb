@@ -13,9 +13,9 @@ Namespace DAL.Silos.ClientPrice
 
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                params.Add(ParameterHelper.CreateParameter("ClientPriceID", SqlDbType.Int, ParameterDirection.Input, Me.ClientPriceID))
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter("ClientPriceID", SqlDbType.Int, ParameterDirection.Input, Me.ClientPriceID))
+                Return parameters
             End Get
         End Property
 
@@ -25,9 +25,9 @@ Namespace DAL.Silos.ClientPrice
         ''' </summary>
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                params.AddRange(Me.SQLParameters)
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(Me.SQLParameters)
+                Return parameters
             End Get
         End Property
 

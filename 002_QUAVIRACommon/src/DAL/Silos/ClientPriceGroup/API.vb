@@ -77,9 +77,9 @@ Public Class API
                 cacheItem.CacheExpiryMins = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientPriceGroup)
                 cacheItem.MaxRows = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPriceGroup)
 
-                Dim AppDBConnection As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim da As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
 
@@ -87,12 +87,12 @@ Public Class API
 
                 Try
                     Global.QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-                    If Not AppDBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(AppDBConnection.ConnectionError)
-                    cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                    cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
                     cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
                     Dim rowCount As Integer = dt.Rows.Count
                     ' For example, with MaxRows 500 and 620 rows returned, the first 500 are kept
@@ -112,9 +112,9 @@ Public Class API
                 Catch ex As Exception
                     cacheItem.Finalise(webUserName, startTicks, , ex)
                 Finally
-                    AppDBConnection?.CloseConn()
-                    AppDBConnection.Dispose()
-                    da.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' On failure the unfiltered item is returned so the caller can read its error
                 ' state.

@@ -89,7 +89,7 @@ Public Class API
       item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPriceGroupPrice) 'set by the client at the time
 
       Using conn As New Framework.Connection
-        Using da As New SqlDataAdapter
+        Using adapter As New SqlDataAdapter
           Dim dt As New DataTable
           Dim cmd As SqlCommand
           ' Ticks are captured before connecting, so the recorded timing includes connection time.
@@ -116,11 +116,11 @@ Public Class API
 
             'Add parameters
             cmd.Parameters.AddRange(item.SQLParameters.ToArray)
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             'Load the results directly into the data table
             dt.BeginLoadData()
-            da.Fill(dt) 'execute the sql and fill data table
+            adapter.Fill(dt) 'execute the sql and fill data table
             dt.EndLoadData()
 
             'Handle returning MaxRows + 1 so that you can check if there were more rows returned than would normally have been returned

@@ -21,22 +21,22 @@ Public Class CacheItem
     ''' </summary>
     ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim Params As New List(Of SqlClient.SqlParameter)
-            Params.Add(ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, ClientPriceGroupID))
-            Params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-            Params.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
-            Params.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-            Params.Add(ParameterHelper.CreateParameter("MaxProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MaxProductStrength))
-            Params.Add(ParameterHelper.CreateParameter("MinProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MinProductStrength))
-            Return Params
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, ClientPriceGroupID))
+            parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+            parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+            parameters.Add(ParameterHelper.CreateParameter("MaxProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MaxProductStrength))
+            parameters.Add(ParameterHelper.CreateParameter("MinProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MinProductStrength))
+            Return parameters
         End Get
     End Property
 
     ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim Params As New List(Of SqlClient.SqlParameter)
-            Params.AddRange(SQLParameters)
-            Return Params
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -30,7 +30,7 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
         End Sub
 
         Public Function Execute() As Framework.ProcResult
-            Dim _procResult As Framework.ProcResult
+            Dim result As Framework.ProcResult
             Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
             ' Activity time is stamped before the call, so a failed run still counts as activity.
@@ -41,7 +41,7 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
 
                 ' parameters stays empty. The same list is kept on the result and added to the
                 ' command.
-                _procResult = New Framework.ProcResult With {.ProcName = "usp_ProcessClientPrice_DaysSinceLastSale", .RootName = "ClientPrice_DaysSinceLastSale",
+                result = New Framework.ProcResult With {.ProcName = "usp_ProcessClientPrice_DaysSinceLastSale", .RootName = "ClientPrice_DaysSinceLastSale",
                     .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 
                 ' Shown inside the outer Try, so the Finally hides it on every exit. Nothing
@@ -70,7 +70,7 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
                         ' The timeout comes from the data layer, so it can be set for this call
                         ' without changing the code here.
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientPrice_DaysSinceLastSale)
-                        .CommandText = _procResult.ProcName
+                        .CommandText = result.ProcName
 
                         .Parameters.AddRange(parameters.ToArray)
 
@@ -82,21 +82,21 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
 
                         ' Reached only when ExecuteNonQuery did not throw, so this is the success
                         ' outcome.
-                        _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                        result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     End With
 
                 Catch SQLEx As SqlException
                     ' Must stay ahead of the general Exception clause. SqlException derives from
                     ' Exception, so a later clause would never run.
-                    _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, SQLEx, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, SQLEx, False)
 
                 Catch ex As Exception
-                    _procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' Server messages are attached to the result whatever the outcome.
-                    _procResult.Information = _infoMessage
+                    result.Information = _infoMessage
                     ' Connection is unset when the open failed, and then there is no handler to
                     ' detach. Detaching stops the connection from referring to this instance.
                     If cmd.Connection IsNot Nothing Then
@@ -115,7 +115,7 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
 
                 ' The Return sits inside the outer Try, so the hourglass is hidden after the
                 ' result is ready.
-                Return _procResult
+                Return result
 
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke()

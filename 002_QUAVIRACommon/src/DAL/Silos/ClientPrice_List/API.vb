@@ -219,29 +219,29 @@ Namespace DAL.Silos.ClientPrice_List
                     result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientPrice_List)
                     result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPrice_List)
 
-                    Dim DBConn As New Connection
-                    Dim sqlCom As SqlCommand
-                    Dim dataAdapter As New SqlDataAdapter
+                    Dim conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim sqlDataTable As New DataTable
                     Dim startTicks As Long = Date.Now.Ticks
                     result.Parameters = result.SQLParameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
-                        If Not DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(DBConn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         Else
-                            sqlCom = New SqlClient.SqlCommand
-                            With sqlCom
-                                .Connection = DBConn.Conn
+                            cmd = New SqlClient.SqlCommand
+                            With cmd
+                                .Connection = conn.Conn
                                 .CommandType = CommandType.StoredProcedure
                                 .CommandTimeout = result.QueryTimeout
                                 .CommandText = result.ProcName
                                 .Parameters.AddRange(result.SQLParameters.ToArray)
                             End With
-                            dataAdapter.SelectCommand = sqlCom
+                            adapter.SelectCommand = cmd
                             With sqlDataTable
                                 .BeginLoadData()
-                                dataAdapter.Fill(sqlDataTable)
+                                adapter.Fill(sqlDataTable)
                                 .EndLoadData()
 
                                 ' Worked example: with MaxRows 500 and 620 rows returned, the
@@ -267,9 +267,9 @@ Namespace DAL.Silos.ClientPrice_List
                     Catch ex As Exception
                         result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
-                        DBConn?.CloseConn()
-                        DBConn.Dispose()
-                        dataAdapter.Dispose()
+                        conn?.CloseConn()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed fetch returns at once, with no max-rows notice and no in-memory
                     ' filtering.

@@ -190,9 +190,9 @@ Public Class API
                 cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientReceipt)
                 cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientReceipt)
 
-                Dim dbConn As New Framework.Connection
-                Dim dbCmd As SqlClient.SqlCommand
-                Dim dbDataAdapter As New SqlClient.SqlDataAdapter        'dispose before exiting 
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter        'dispose before exiting 
                 Dim allData As New DataTable
 
                 Dim dateTime As Long = Date.Now.Ticks
@@ -204,22 +204,22 @@ Public Class API
                     ' The hourglass is shown only when the database is actually queried.
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    dbCmd = New SqlClient.SqlCommand() With {
-                        .Connection = dbConn.Conn,
+                    cmd = New SqlClient.SqlCommand() With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = cacheItem.QueryTimeout,
                         .CommandText = cacheItem.ProcName
                     }
 
-                    dbCmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                    dbDataAdapter.SelectCommand = dbCmd
+                    cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
 
                     allData.BeginLoadData()
-                    dbDataAdapter.Fill(allData)
+                    adapter.Fill(allData)
                     allData.EndLoadData()
 
                     Dim totalRows As Integer = allData.Rows.Count
@@ -247,9 +247,9 @@ Public Class API
                     cacheItem.Finalise(webUserName, dateTime, Nothing, ex, Nothing, False)
 
                 Finally
-                    dbConn?.CloseConn()
-                    dbConn.Dispose()
-                    dbDataAdapter.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' On failure the error details go back unfiltered and nothing is added to the
@@ -304,7 +304,7 @@ Public Class API
             parameters.Add(ParameterHelper.CreateParameter("VoucherNo", SqlDbType.Int, ParameterDirection.Input, VoucherNo))
             parameters.Add(ParameterHelper.CreateParameter("WooCommerceTransactionID", SqlDbType.VarChar, ParameterDirection.Input, WooCommerceTransactionID))
 
-            Dim icud As New ProcResult() With {
+            Dim result As New ProcResult() With {
                 .ProcName = "usp_SaveClientReceipt",
                 .RootName = "ClientReceipt",
                 .Parameters = parameters,
@@ -327,7 +327,7 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientReceipt),
-                    .CommandText = icud.ProcName
+                    .CommandText = result.ProcName
                 }
 
                 cmd.Parameters.AddRange(parameters.ToArray)
@@ -337,15 +337,15 @@ Public Class API
                 If cmd.Parameters("@ClientReceiptID").Value Is DBNull.Value Then
                     Throw New Exception("No value was returned for ClientReceiptID")
                 Else
-                    icud.ReturnValue = CType(cmd.Parameters("@ClientReceiptID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@ClientReceiptID").Value, Integer?)
                 End If
 
-                icud.Finalise(webUserName, dateTime, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, dateTime, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlClient.SqlException
-                icud.Finalise(webUserName, dateTime, Nothing, Nothing, sqlEx, False)
+                result.Finalise(webUserName, dateTime, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-                icud.Finalise(webUserName, dateTime, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, dateTime, Nothing, ex, Nothing, False)
             Finally
                 ' Runs whether the save succeeded or failed, so cached lists are never served
                 ' after a save attempt that may have changed data.
@@ -354,7 +354,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return icud
+            Return result
 
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()

@@ -109,7 +109,7 @@ IsWWAgency
                     i.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientReceiptReconciliation)
                     Dim conn As New DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
-                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
                     i.Parameters = i.SQLParameters
@@ -118,11 +118,11 @@ IsWWAgency
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                         cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = i.QueryTimeout, .CommandText = i.ProcName}
                         cmd.Parameters.AddRange(i.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' BeginLoadData suspends notifications and constraint checks while Fill
                         ' runs. EndLoadData restores them.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         Dim rowCount = dt.Rows.Count
                         ' Get MaxRows
@@ -142,7 +142,7 @@ IsWWAgency
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' On failure the unfiltered item carrying the error is returned, and ApplyLinq
                     ' is skipped.

@@ -24,23 +24,23 @@ Namespace DAL.Silos.ClientReceiptReconciliation
     ''' </summary>
     Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
       Get
-        Dim cmdparams As New List(Of SqlParameter)
-        cmdparams.Add(ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, DateFrom))
-        cmdparams.Add(ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, DateTo))
-        cmdparams.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-        cmdparams.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-        cmdparams.Add(ParameterHelper.CreateParameter("PaymentMethodID", SqlDbType.Int, ParameterDirection.Input, PaymentMethodID))
-        cmdparams.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-        cmdparams.Add(ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsNotWWAgency))
-        cmdparams.Add(ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
-        Return cmdparams
+        Dim parameters As New List(Of SqlParameter)
+        parameters.Add(ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, DateFrom))
+        parameters.Add(ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, DateTo))
+        parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+        parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+        parameters.Add(ParameterHelper.CreateParameter("PaymentMethodID", SqlDbType.Int, ParameterDirection.Input, PaymentMethodID))
+        parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+        parameters.Add(ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsNotWWAgency))
+        parameters.Add(ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
+        Return parameters
       End Get
     End Property
     Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
       Get
-        Dim cmdparams As New List(Of SqlParameter)
-        cmdparams.AddRange(SQLParameters)
-        Return cmdparams
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
     Public Sub New()

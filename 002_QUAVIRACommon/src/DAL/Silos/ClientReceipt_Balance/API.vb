@@ -83,8 +83,8 @@ Public Class API
         item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientReceipt_Balance)
         item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientReceipt_Balance)
         Dim conn As New Connection
-        Dim sqlComm As SqlCommand
-        Dim da As New SqlDataAdapter
+        Dim cmd As SqlCommand
+        Dim adapter As New SqlDataAdapter
         Dim dt As New DataTable
         Dim startTicks As Long = DateTime.Now.Ticks
         item.Parameters = item.SQLParameters
@@ -97,18 +97,18 @@ Public Class API
               Throw New Exception(conn.ConnectionError)
             End If
 
-            sqlComm = New SqlCommand
-            With sqlComm
+            cmd = New SqlCommand
+            With cmd
               .Connection = conn.Conn
               .CommandType = Data.CommandType.StoredProcedure
               .CommandTimeout = item.QueryTimeout
               .CommandText = item.ProcName
             End With
-            sqlComm.Parameters.AddRange(item.SQLParameters.ToArray)
+            cmd.Parameters.AddRange(item.SQLParameters.ToArray)
 
-            da.SelectCommand = sqlComm
+            adapter.SelectCommand = cmd
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' See whether we have reached the max row return level for this data 
@@ -128,9 +128,9 @@ Public Class API
             ' item.Success.
             item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-          Catch sex As SqlException
+          Catch sqlEx As SqlException
             ' Some sql error
-            item.Finalise(webUserName, startTicks, Nothing, Nothing, sex, False)
+            item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
             item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           End Try
@@ -139,7 +139,7 @@ Public Class API
             conn.CloseConn()
           End If
           conn.Dispose()
-          da.Dispose()
+          adapter.Dispose()
         End Try
 
         ' A failed fetch returns before the max-rows handler runs.

@@ -31,9 +31,9 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property SQLParameters As List(Of SqlParameter)
     Get
-      Dim params As New List(Of SqlParameter)
-      params.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
-      Return params
+      Dim parameters As New List(Of SqlParameter)
+      parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
+      Return parameters
     End Get
   End Property
 
@@ -42,9 +42,9 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property LinqParameters As List(Of SqlParameter)
     Get
-      Dim params As New List(Of SqlParameter)
-      params.AddRange(Me.SQLParameters)
-      Return params
+      Dim parameters As New List(Of SqlParameter)
+      parameters.AddRange(Me.SQLParameters)
+      Return parameters
     End Get
   End Property
 

@@ -29,19 +29,19 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property SQLParameters As List(Of SqlParameter)
     Get
-      Dim params As New List(Of SqlParameter)
-      params.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
-      params.Add(ParameterHelper.CreateParameter("LastUnallocatedInvoiceDateFrom", SqlDbType.Date, ParameterDirection.Input, Me.LastUnallocatedInvoiceDateFrom))
-      params.Add(ParameterHelper.CreateParameter("LastUnallocatedInvoiceDateTo", SqlDbType.Date, ParameterDirection.Input, Me.LastUnallocatedInvoiceDateTo))
-      params.Add(ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, Me.AccountManagerUID))
-      params.Add(ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ClientTypeID))
-      params.Add(ParameterHelper.CreateParameter("FilterDirectDebitScheduleTypeID", SqlDbType.Int, ParameterDirection.Input, Me.FilterDirectDebitScheduleTypeID))
-      params.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, Me.IsActive))
-      params.Add(ParameterHelper.CreateParameter("IsNotReconciled", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotReconciled))
-      params.Add(ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotWWAgency))
-      params.Add(ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsWWAgency))
-      params.Add(ParameterHelper.CreateParameter("LastSaleLocationID", SqlDbType.Int, ParameterDirection.Input, Me.LastSaleLocationID))
-      Return params
+      Dim parameters As New List(Of SqlParameter)
+      parameters.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
+      parameters.Add(ParameterHelper.CreateParameter("LastUnallocatedInvoiceDateFrom", SqlDbType.Date, ParameterDirection.Input, Me.LastUnallocatedInvoiceDateFrom))
+      parameters.Add(ParameterHelper.CreateParameter("LastUnallocatedInvoiceDateTo", SqlDbType.Date, ParameterDirection.Input, Me.LastUnallocatedInvoiceDateTo))
+      parameters.Add(ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, Me.AccountManagerUID))
+      parameters.Add(ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ClientTypeID))
+      parameters.Add(ParameterHelper.CreateParameter("FilterDirectDebitScheduleTypeID", SqlDbType.Int, ParameterDirection.Input, Me.FilterDirectDebitScheduleTypeID))
+      parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, Me.IsActive))
+      parameters.Add(ParameterHelper.CreateParameter("IsNotReconciled", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotReconciled))
+      parameters.Add(ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotWWAgency))
+      parameters.Add(ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsWWAgency))
+      parameters.Add(ParameterHelper.CreateParameter("LastSaleLocationID", SqlDbType.Int, ParameterDirection.Input, Me.LastSaleLocationID))
+      Return parameters
     End Get
   End Property
 
@@ -51,9 +51,9 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property LinqParameters As List(Of SqlParameter)
     Get
-      Dim params As New List(Of SqlParameter)
-      params.AddRange(Me.SQLParameters)
-      Return params
+      Dim parameters As New List(Of SqlParameter)
+      parameters.AddRange(Me.SQLParameters)
+      Return parameters
     End Get
   End Property
 

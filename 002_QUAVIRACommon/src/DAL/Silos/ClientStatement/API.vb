@@ -75,7 +75,7 @@ Public Class API
 
         Dim conn As New Framework.Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim da As New SqlClient.SqlDataAdapter
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As New Data.DataTable
         Dim startTicks = DateTime.Now.Ticks
         cacheItem.Parameters = cacheItem.SQLParameters
@@ -85,9 +85,9 @@ Public Class API
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
           cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
           cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-          da.SelectCommand = cmd
+          adapter.SelectCommand = cmd
           dt.BeginLoadData()
-          da.Fill(dt)
+          adapter.Fill(dt)
           dt.EndLoadData()
 
           ' Example: MaxRows 500 and 620 rows returned keeps the first 500 and flags the item.
@@ -102,14 +102,14 @@ Public Class API
           ' call queries again.
           CacheItemList.Add(cacheItem)
           cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-        Catch exSQL As SqlClient.SqlException
-          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL, False)
+        Catch sqlEx As SqlClient.SqlException
+          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
           cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
-          da.Dispose()
+          adapter.Dispose()
         End Try
 
         ' Failed loads return here without the max-rows callback; callers check Success.
@@ -162,8 +162,8 @@ Public Class API
         If cmd.Parameters("@ClientStatementID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientStatementID")
         result.ReturnValue = DirectCast(cmd.Parameters("@ClientStatementID").Value, Integer?)
         result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-      Catch exSQL As SqlClient.SqlException
-        result.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL, False)
+      Catch sqlEx As SqlClient.SqlException
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
       Catch ex As Exception
         result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
@@ -203,8 +203,8 @@ Public Class API
         cmd.Parameters.AddRange(parameters.ToArray)
         cmd.ExecuteNonQuery()
         result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-      Catch exSQL As SqlClient.SqlException
-        result.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL, False)
+      Catch sqlEx As SqlClient.SqlException
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
       Catch ex As Exception
         result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally

@@ -15,9 +15,9 @@ Public Class CacheItem
 
   Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim params As New List(Of SqlClient.SqlParameter)
-      params.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
-      Return params
+      Dim parameters As New List(Of SqlClient.SqlParameter)
+      parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
+      Return parameters
     End Get
   End Property
 
@@ -26,9 +26,9 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim params As New List(Of SqlClient.SqlParameter)
-      params.AddRange(SQLParameters)
-      Return params
+      Dim parameters As New List(Of SqlClient.SqlParameter)
+      parameters.AddRange(SQLParameters)
+      Return parameters
     End Get
   End Property
 

@@ -65,8 +65,8 @@ Public Class API
                 sqlItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientStatementReceipt)
 
                 Dim conn As New Framework.Connection
-                Dim comm As SqlClient.SqlCommand
-                Dim adp As New SqlClient.SqlDataAdapter
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
                 sqlItem.Parameters = sqlItem.SQLParameters
@@ -75,16 +75,16 @@ Public Class API
                     ' The outer Finally hides it on every exit.
                     RENNONOR.ShowDALHourGlass?.Invoke()
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    comm = New SqlClient.SqlCommand With {.Connection = conn.Conn,
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn,
                                                           .CommandType = CommandType.StoredProcedure,
                                                           .CommandTimeout = sqlItem.QueryTimeout,
                                                           .CommandText = sqlItem.ProcName}
-                    comm.Parameters.AddRange(sqlItem.SQLParameters.ToArray)
-                    adp.SelectCommand = comm
+                    cmd.Parameters.AddRange(sqlItem.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
 
                     'Call proc
                     dt.BeginLoadData()
-                    adp.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
                     ' With MaxRows 500 and 520 rows, the first 500 are kept. With MaxRows 0 and
                     ' any rows, an empty table with the same columns is kept.
@@ -107,7 +107,7 @@ Public Class API
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    adp.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 If Not sqlItem.Success Then Return sqlItem

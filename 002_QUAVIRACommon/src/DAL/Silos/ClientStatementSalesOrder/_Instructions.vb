@@ -16,19 +16,19 @@ Partial Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
         Get
-            Dim result As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
 
-            result.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, Me.ClientStatementID))
-            Return result
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, Me.ClientStatementID))
+            Return parameters
         End Get
     End Property
 
     Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
         Get
-            Dim result As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
 
-            result.AddRange(Me.SQLParameters)
-            Return result
+            parameters.AddRange(Me.SQLParameters)
+            Return parameters
         End Get
     End Property
 

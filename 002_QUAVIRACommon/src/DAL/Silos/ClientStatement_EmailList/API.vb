@@ -86,7 +86,7 @@ Public Class API
                 ' Create objects needed to get information from the database.
                 Dim conn As New DAL.Framework.Connection()
                 Dim cmd As SqlClient.SqlCommand
-                Dim da As New SqlClient.SqlDataAdapter()
+                Dim adapter As New SqlClient.SqlDataAdapter()
                 Dim dt As New DataTable()
                 Dim startTicks As Long = DateTime.Now.Ticks
                 currentCacheItem.Parameters = currentCacheItem.SQLParameters
@@ -104,9 +104,9 @@ Public Class API
                         .CommandText = currentCacheItem.ProcName
                     }
                     cmd.Parameters.AddRange(currentCacheItem.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     ' Fill reads every returned row, then rows beyond MaxRows are dropped, e.g.
@@ -130,7 +130,7 @@ Public Class API
                     ' either way.
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' Failed loads return here, before the max-rows handler runs.

@@ -12,12 +12,12 @@ Public Class CacheItem
 
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim result As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
 
             ' Rebuilt on every read from the current ClientStatementID.
-            result.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
 
-            Return result
+            Return parameters
         End Get
     End Property
 
@@ -26,9 +26,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim result As New List(Of SqlClient.SqlParameter)
-            result.AddRange(SQLParameters)
-            Return result
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -160,7 +160,7 @@ Public Class API
                 ' Create objects needed to get information from the database.
                 Dim conn As New DAL.Framework.Connection()
                 Dim cmd As SqlClient.SqlCommand
-                Dim da As New SqlClient.SqlDataAdapter()
+                Dim adapter As New SqlClient.SqlDataAdapter()
                 Dim dt As New DataTable()
                 Dim startTicks As Long = DateTime.Now.Ticks
                 currentCacheItem.Parameters = currentCacheItem.SQLParameters
@@ -178,9 +178,9 @@ Public Class API
                         .CommandText = currentCacheItem.ProcName
                     }
                     cmd.Parameters.AddRange(currentCacheItem.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     ' E.g. 1200 rows with MaxRows 1000 keeps the first 1000 and sets IsMaxRows.
@@ -204,7 +204,7 @@ Public Class API
                     ' either way.
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' Failed loads return here unfiltered, before the max-rows handler runs.

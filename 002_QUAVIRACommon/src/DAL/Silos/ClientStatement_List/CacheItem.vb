@@ -30,21 +30,21 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property SQLParameters As List(Of SqlParameter)
     Get
-      Dim _p As New List(Of SqlParameter)
-      _p.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
-      _p.Add(ParameterHelper.CreateParameter("FromDate", SqlDbType.Date, ParameterDirection.Input, Me.FromDate))
-      _p.Add(ParameterHelper.CreateParameter("ToDate", SqlDbType.Date, ParameterDirection.Input, Me.ToDate))
-      _p.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
-      _p.Add(ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ClientTypeID))
-      _p.Add(ParameterHelper.CreateParameter("IsNotSent", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotSent))
-      _p.Add(ParameterHelper.CreateParameter("FilterDirectDebitScheduleTypeID", SqlDbType.Int, ParameterDirection.Input, Me.FilterDirectDebitScheduleTypeID))
-      _p.Add(ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotWWAgency))
-      _p.Add(ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsWWAgency))
-      _p.Add(ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, Me.AccountManagerUID))
-      _p.Add(ParameterHelper.CreateParameter("LastSaleLocationID", SqlDbType.Int, ParameterDirection.Input, Me.LastSaleLocationID))
-      _p.Add(ParameterHelper.CreateParameter("HasPositiveStatementBalance", SqlDbType.Bit, ParameterDirection.Input, Me.HasPositiveStatementBalance))
-      _p.Add(ParameterHelper.CreateParameter("HasStatementContact", SqlDbType.Bit, ParameterDirection.Input, Me.HasStatementContact))
-      Return _p
+      Dim parameters As New List(Of SqlParameter)
+      parameters.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
+      parameters.Add(ParameterHelper.CreateParameter("FromDate", SqlDbType.Date, ParameterDirection.Input, Me.FromDate))
+      parameters.Add(ParameterHelper.CreateParameter("ToDate", SqlDbType.Date, ParameterDirection.Input, Me.ToDate))
+      parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
+      parameters.Add(ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ClientTypeID))
+      parameters.Add(ParameterHelper.CreateParameter("IsNotSent", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotSent))
+      parameters.Add(ParameterHelper.CreateParameter("FilterDirectDebitScheduleTypeID", SqlDbType.Int, ParameterDirection.Input, Me.FilterDirectDebitScheduleTypeID))
+      parameters.Add(ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotWWAgency))
+      parameters.Add(ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsWWAgency))
+      parameters.Add(ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, Me.AccountManagerUID))
+      parameters.Add(ParameterHelper.CreateParameter("LastSaleLocationID", SqlDbType.Int, ParameterDirection.Input, Me.LastSaleLocationID))
+      parameters.Add(ParameterHelper.CreateParameter("HasPositiveStatementBalance", SqlDbType.Bit, ParameterDirection.Input, Me.HasPositiveStatementBalance))
+      parameters.Add(ParameterHelper.CreateParameter("HasStatementContact", SqlDbType.Bit, ParameterDirection.Input, Me.HasStatementContact))
+      Return parameters
     End Get
   End Property
   ''' <summary>
@@ -52,9 +52,9 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property LinqParameters As List(Of SqlParameter)
     Get
-      Dim _p As New List(Of SqlParameter)
-      _p.AddRange(Me.SQLParameters)
-      Return _p
+      Dim parameters As New List(Of SqlParameter)
+      parameters.AddRange(Me.SQLParameters)
+      Return parameters
     End Get
   End Property
   Public Sub New()
@@ -119,8 +119,8 @@ Public Class CacheItem
                 If(_ci.HasStatementContact AndAlso (Not _ci.HasStatementContact OrElse Not row.Field(Of Boolean)(Fields.HASSTATEMENTCONTACT)), False, True)
       Select row
         rows = rows.ToList()
-      Catch _ex As Exception
-        Throw New Exception("Linq filtering exception for ClientStatement_List", _ex)
+      Catch ex As Exception
+        Throw New Exception("Linq filtering exception for ClientStatement_List", ex)
       End Try
       ' CopyToDataTable throws on an empty sequence, so an empty result uses Clone instead. Clone
       ' keeps the schema but has no rows.

@@ -39,7 +39,7 @@ Public Class API
     RENNONOR.LastActivityDateTime = Date.Now
     Try
       parameters.Add(ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
-      Dim _result As New ProcResult With {.ProcName = "usp_ProcessClientStatement_MarkAsSent",
+      Dim result As New ProcResult With {.ProcName = "usp_ProcessClientStatement_MarkAsSent",
                                                       .RootName = "ClientStatement_MarkAsSent",
                                                       .Parameters = parameters,
                                                       .ProcType = ProcType.PROCESS}
@@ -59,27 +59,27 @@ Public Class API
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientStatement_MarkAsSent)
-          cmd.CommandText = _result.ProcName
+          cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
           ' Attached before ExecuteNonQuery so that messages raised by the procedure are captured.
           ' It is removed in Finally.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
-          _result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         End If
-      Catch _sqlExc As SqlException
-        _result.Finalise(webUserName, startTicks, Nothing, Nothing, _sqlExc, False)
-      Catch _exc As Exception
-        _result.Finalise(webUserName, startTicks, Nothing, _exc, Nothing, False)
+      Catch sqlEx As SqlException
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
+      Catch ex As Exception
+        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
-        _result.Information = _infoMessage
+        result.Information = _infoMessage
         If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         ' Runs in Finally, so the statement caches are cleared even when the call fails.
         CacheExpiry.ExpireProcessRelatedCache()
         If conn IsNot Nothing Then conn.CloseConn()
         conn.Dispose()
       End Try
-      Return _result
+      Return result
     Finally
       ' The outer Finally hides the hourglass even when building the parameters or the result
       ' throws.

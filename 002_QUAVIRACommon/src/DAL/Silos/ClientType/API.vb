@@ -74,28 +74,28 @@ Public Class API
 				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientType)
 				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientType)
 				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientType)
-				Dim thisConnection As New Connection
-				Dim sqlCmd As SqlCommand
-				Dim dataAdapter As New SqlDataAdapter
+				Dim conn As New Connection
+				Dim cmd As SqlCommand
+				Dim adapter As New SqlDataAdapter
 				Dim dataTable As New DataTable
 				Dim startTicks As Long = Date.Now.Ticks
 
 				cacheItem.Parameters = cacheItem.SQLParameters
 				Try
 					RENNONOR.ShowDALHourGlass?.Invoke
-					If thisConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
-											_appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(thisConnection.ConnectionError)
-					sqlCmd = New SqlCommand() With {
-						.Connection = thisConnection.Conn,
+					If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+											_appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
+					cmd = New SqlCommand() With {
+						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
 						.CommandTimeout = cacheItem.QueryTimeout,
 						.CommandText = cacheItem.ProcName
 					}
-					sqlCmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray())
-					dataAdapter.SelectCommand = sqlCmd
+					cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray())
+					adapter.SelectCommand = cmd
 
 					dataTable.BeginLoadData()
-					dataAdapter.Fill(dataTable)
+					adapter.Fill(dataTable)
 					dataTable.EndLoadData()
 
 					'Check if maxRows has been exceeded; if so, mark as IsMaxRows and save MaxRows number of records to MasterData
@@ -119,9 +119,9 @@ Public Class API
 				Catch ex As Exception
 					cacheItem.Finalise(webUserName, startTicks, exception:=ex)
 				Finally
-					thisConnection?.CloseConn
-					thisConnection.Dispose
-					dataAdapter.Dispose
+					conn?.CloseConn
+					conn.Dispose
+					adapter.Dispose
 				End Try
 				' A failed load returns the item with its error, without ApplyLinq filtering.
 				If cacheItem.Success = False Then Return cacheItem

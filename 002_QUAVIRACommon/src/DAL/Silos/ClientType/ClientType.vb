@@ -24,9 +24,9 @@ Public Class CacheItem : Inherits QUAVIRA.Common.DAL.Framework.CacheItem
 #Region " Parameters "
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim _SQLParameters As New List(Of SqlClient.SqlParameter)
-            _SQLParameters.Add(CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ClientTypeID))
-            Return _SQLParameters
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.Add(CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ClientTypeID))
+            Return parameters
         End Get
     End Property
 
@@ -36,9 +36,9 @@ Public Class CacheItem : Inherits QUAVIRA.Common.DAL.Framework.CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim _LinqParameters As New List(Of SqlClient.SqlParameter)
-            _LinqParameters.AddRange(SQLParameters)
-            Return _LinqParameters
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 #End Region

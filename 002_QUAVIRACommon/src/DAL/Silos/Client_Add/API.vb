@@ -88,7 +88,7 @@ Namespace DAL.Silos.Client_Add
                 parameters.Add(ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
                 parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
-                Dim p As New ProcResult With {
+                Dim result As New ProcResult With {
                     .ProcName = "usp_ProcessClient_Add",
                     .RootName = "Client_Add",
                     .Parameters = parameters,
@@ -116,7 +116,7 @@ Namespace DAL.Silos.Client_Add
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClient_Add)
-                    cmd.CommandText = p.ProcName
+                    cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
                     ' A new builder is created before the handler is attached, so the handler
                     ' always has a target.
@@ -126,21 +126,21 @@ Namespace DAL.Silos.Client_Add
                     ' DBNull means the procedure left no ID. It is stored as an empty Integer? so
                     ' callers test for Nothing, not DBNull.
                     If cmd.Parameters("@ClientID").Value Is DBNull.Value Then
-                        p.ReturnValue = New Integer?()
+                        result.ReturnValue = New Integer?()
                     Else
-                        p.ReturnValue = DirectCast(cmd.Parameters("@ClientID").Value, Integer?)
+                        result.ReturnValue = DirectCast(cmd.Parameters("@ClientID").Value, Integer?)
                     End If
 
-                    p.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlClient.SqlException
-                    p.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    p.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs on success and failure alike. On failure it holds the messages that
                     ' arrived before the error.
-                    p.Information = _infoMessage
+                    result.Information = _infoMessage
                     If cmd.Connection IsNot Nothing Then
                         ' Detaching the handler stops the connection from keeping a reference to
                         ' this instance.
@@ -152,7 +152,7 @@ Namespace DAL.Silos.Client_Add
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return p
+                Return result
             Finally
                 QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try

@@ -81,7 +81,7 @@ Namespace DAL.Silos.Client_DirectDebitList
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks = Date.Now.Ticks
                     item.Parameters = item.SQLParameters
@@ -98,11 +98,11 @@ Namespace DAL.Silos.Client_DirectDebitList
                             .CommandText = item.ProcName
                         }
                         cmd.Parameters.AddRange(item.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' Suspends notifications, index upkeep and constraints while Fill loads
                         ' rows.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         Dim totalRows = dt.Rows.Count
@@ -125,7 +125,7 @@ Namespace DAL.Silos.Client_DirectDebitList
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     ' A failed item returns with its error, skipping the max-rows handler and the

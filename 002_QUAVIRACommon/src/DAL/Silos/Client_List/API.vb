@@ -153,7 +153,7 @@ Public Class API
                 cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_List)
                 cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_List)
 
-                Dim appDBConnection = New Framework.Connection
+                Dim conn = New Framework.Connection
                 Dim sqlCommand As SqlCommand
                 Dim sqlDataAdapter = New SqlDataAdapter
                 Dim dataTable = New DataTable
@@ -166,16 +166,16 @@ Public Class API
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If Not appDBConnection.OpenConn(
+                    If Not conn.OpenConn(
                         _appDbCredentials.Server,
                         _appDbCredentials.Database,
                         _appDbCredentials.UserName,
                         _appDbCredentials.Password) Then
-                        Throw New Exception(appDBConnection.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     sqlCommand = New SqlCommand With {
-                        .Connection = appDBConnection.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = cacheItem.QueryTimeout,
                         .CommandText = cacheItem.ProcName
@@ -233,10 +233,10 @@ Public Class API
                         False
                         )
                 Finally
-                    If Not appDBConnection Is Nothing Then
-                        appDBConnection.CloseConn()
+                    If Not conn Is Nothing Then
+                        conn.CloseConn()
                     End If
-                    appDBConnection.Dispose()
+                    conn.Dispose()
                     sqlDataAdapter.Dispose()
                 End Try
 

@@ -87,33 +87,33 @@ Namespace DAL.Silos.Client_List
       Get
         ' A new list is built on each read, so callers may change it without affecting later
         ' reads.
-        Dim myParameters = New List(Of SqlClient.SqlParameter)
+        Dim parameters = New List(Of SqlClient.SqlParameter)
 
         ' Each name must match a parameter of the procedure named by ProcName.
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
    
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
 
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, ClientPriceGroupID))
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, ClientPriceGroupID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
 
         ' These flags are always sent. False means no filter, not "only inactive" or "only
         ' anonymous".
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
 
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotAnonymous", SqlDbType.Bit, ParameterDirection.Input, IsNotAnonymous))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotAnonymous", SqlDbType.Bit, ParameterDirection.Input, IsNotAnonymous))
 
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("FilterDirectDebitScheduleTypeID", SqlDbType.Int, ParameterDirection.Input, FilterDirectDebitScheduleTypeID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("FilterDirectDebitScheduleTypeID", SqlDbType.Int, ParameterDirection.Input, FilterDirectDebitScheduleTypeID))
 
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsNotWWAgency))
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsNotWWAgency))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
 
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsWooCommerce", SqlDbType.Bit, ParameterDirection.Input, IsWooCommerce))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsWooCommerce", SqlDbType.Bit, ParameterDirection.Input, IsWooCommerce))
 
-        myParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotWooCommerce", SqlDbType.Bit, ParameterDirection.Input, IsNotWooCommerce))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotWooCommerce", SqlDbType.Bit, ParameterDirection.Input, IsNotWooCommerce))
 
-        Return myParameters
+        Return parameters
       End Get
     End Property
 
@@ -124,9 +124,9 @@ Namespace DAL.Silos.Client_List
     Public Shadows ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
       Get
         ' This is a separate list from the one SQLParameters returns.
-        Dim myParameters = New List(Of SqlClient.SqlParameter)
-        myParameters.AddRange(SQLParameters)
-        Return myParameters
+        Dim parameters = New List(Of SqlClient.SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

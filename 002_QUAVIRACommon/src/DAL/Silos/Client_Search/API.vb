@@ -147,10 +147,10 @@ Namespace DAL.Silos.Client_Search
                     cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_Search)
                     cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_Search)
 
-                    Dim genDAL = New DAL.Framework.Connection
-                    With genDAL
-                        Dim sqlCmd As SqlClient.SqlCommand
-                        Dim sda = New SqlClient.SqlDataAdapter
+                    Dim conn = New DAL.Framework.Connection
+                    With conn
+                        Dim cmd As SqlClient.SqlCommand
+                        Dim adapter = New SqlClient.SqlDataAdapter
                         Dim dtResults = New DataTable
 
                         Dim startTicks As Long = Date.Now.Ticks
@@ -164,20 +164,20 @@ Namespace DAL.Silos.Client_Search
                             ' finalises the item with the error.
                             If Not .OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(.ConnectionError)
 
-                            sqlCmd = New SqlClient.SqlCommand With {
-                                .Connection = genDAL.Conn,
+                            cmd = New SqlClient.SqlCommand With {
+                                .Connection = conn.Conn,
                                 .CommandType = CommandType.StoredProcedure,
                                 .CommandTimeout = cacheItem.QueryTimeout,
                                 .CommandText = cacheItem.ProcName
                             }
 
                             ' The getter builds a new parameter list on every read.
-                            sqlCmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray())
+                            cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray())
 
-                            sda.SelectCommand = sqlCmd
+                            adapter.SelectCommand = cmd
 
                             dtResults.BeginLoadData()
-                            sda.Fill(dtResults)
+                            adapter.Fill(dtResults)
                             dtResults.EndLoadData()
 
                             Dim returnedRowCount As Int32 = dtResults.Rows.Count
@@ -203,9 +203,9 @@ Namespace DAL.Silos.Client_Search
                         Finally
                             ' Runs whether or not the fill succeeded, so the connection and
                             ' adapter are released on every path.
-                            If genDAL IsNot Nothing Then .CloseConn()
+                            If conn IsNot Nothing Then .CloseConn()
                             .Dispose()
-                            sda.Dispose()
+                            adapter.Dispose()
                         End Try
 
                         ' MasterData can still be Nothing here, and ApplyLinq needs a table, so
@@ -258,25 +258,25 @@ Namespace DAL.Silos.Client_Search
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim paramList As New List(Of SqlClient.SqlParameter)
-                paramList.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-                paramList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-                paramList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
-                paramList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-                paramList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotAnonymous", SqlDbType.Bit, ParameterDirection.Input, IsNotAnonymous))
-                paramList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsNotWWAgency))
-                paramList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
-                paramList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ParentClientTypeID", SqlDbType.Int, ParameterDirection.Input, ParentClientTypeID))
-                Return paramList
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotAnonymous", SqlDbType.Bit, ParameterDirection.Input, IsNotAnonymous))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsNotWWAgency))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ParentClientTypeID", SqlDbType.Int, ParameterDirection.Input, ParentClientTypeID))
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim paramList As New List(Of SqlClient.SqlParameter)
-                paramList.AddRange(SQLParameters)
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
 
-                Return paramList
+                Return parameters
             End Get
         End Property
 

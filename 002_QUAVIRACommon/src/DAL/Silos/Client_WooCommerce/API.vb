@@ -47,7 +47,7 @@ Public Class API
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
 
-            Dim objResult As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_ProcessClient_WooCommerce",
                 .RootName = "Client_WooCommerce",
                 .Parameters = parameters,
@@ -68,7 +68,7 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClient_WooCommerce),
-                    .CommandText = objResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -77,15 +77,15 @@ Public Class API
                 If cmd.Parameters("@ClientID").Value Is System.DBNull.Value Then
                     Throw New Exception("No value was returned for ClientID")
                 Else
-                    objResult.ReturnValue = CType(cmd.Parameters("@ClientID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@ClientID").Value, Integer?)
                 End If
-                objResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
-                objResult.Information = _infoMessage
+                result.Information = _infoMessage
                 If cmd IsNot Nothing AndAlso cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 CacheExpiry.ExpireProcessRelatedCache()
 
@@ -93,7 +93,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return objResult
+            Return result
         Finally
             HideDALHourGlass?.Invoke()
         End Try

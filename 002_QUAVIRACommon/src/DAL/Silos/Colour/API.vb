@@ -60,8 +60,8 @@ Public Class API
                 objCacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetColour)
 
 
-                Dim objConnn As New Connection
-                Dim cmdd As SqlCommand
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
                 Dim Adapter As New SqlDataAdapter
                 Dim dt As New DataTable
                 Dim StartTicks As Long = DateTime.Now.Ticks 'YES THIS IS in sync ticks
@@ -72,18 +72,18 @@ Public Class API
                 Try
                     'get connections
                     ShowDALHourGlass?.Invoke()
-                    If Not objConnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(objConnn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    cmdd = New SqlCommand With {
-                        .Connection = objConnn.Conn,
+                    cmd = New SqlCommand With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = objCacheItem.QueryTimeout,
                         .CommandText = objCacheItem.ProcName
                     }
-                    cmdd.Parameters.AddRange(objCacheItem.SQLParameters.ToArray)
+                    cmd.Parameters.AddRange(objCacheItem.SQLParameters.ToArray)
 
-                    Adapter.SelectCommand = cmdd
+                    Adapter.SelectCommand = cmd
                     dt.BeginLoadData()
                     Adapter.Fill(dt)
                     dt.EndLoadData()
@@ -108,8 +108,8 @@ Public Class API
                 Catch ex As Exception
                     objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
-                    If objConnn IsNot Nothing Then objConnn.CloseConn()
-                    objConnn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                     Adapter.Dispose()
                 End Try
 
@@ -140,7 +140,7 @@ Public Class API
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.InputOutput, ColourID))
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourName", SqlDbType.VarChar, ParameterDirection.Input, ColourName))
 
-            Dim objSaveResult As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_SaveColour",
                 .RootName = "Colour",
                 .Parameters = parameters,
@@ -160,7 +160,7 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveColour),
-                    .CommandText = objSaveResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -169,13 +169,13 @@ Public Class API
                 If cmd.Parameters("@ColourID").Value Is System.DBNull.Value Then
                     Throw New Exception("No value was returned for ColourID")
                 Else
-                    objSaveResult.ReturnValue = CType(cmd.Parameters("@ColourID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@ColourID").Value, Integer?)
                 End If
-                objSaveResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objSaveResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objSaveResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 ' Related caches are expired in Finally, so this happens whether the save
                 ' succeeded or failed.
@@ -185,7 +185,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return objSaveResult
+            Return result
         Finally
             HideDALHourGlass?.Invoke()
         End Try
@@ -206,8 +206,8 @@ Public Class API
             'build params
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
 
-            'build objDeleteResult
-            Dim objDeleteResult As New ProcResult With {
+            'build result
+            Dim result As New ProcResult With {
                 .ProcName = "usp_DeleteColour",
                 .RootName = "Colour",
                 .Parameters = parameters,
@@ -226,15 +226,15 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteColour),
-                    .CommandText = objDeleteResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
-                objDeleteResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objDeleteResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objDeleteResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 ' As with Save, related caches are expired even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
@@ -243,7 +243,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return objDeleteResult
+            Return result
 
         Finally
             HideDALHourGlass?.Invoke()

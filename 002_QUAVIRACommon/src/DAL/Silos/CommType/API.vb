@@ -68,7 +68,7 @@ Namespace DAL.Silos.CommType
 					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCommType)
 					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCommType)
 					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCommType)
-					Dim dbConnection As New Connection
+					Dim conn As New Connection
 					Dim sqlCommand As SqlCommand
 					Dim sqlDataAdapter As New SqlDataAdapter
 					Dim dataTable As New DataTable
@@ -82,11 +82,11 @@ Namespace DAL.Silos.CommType
 						RENNONOR.ShowDALHourGlass?.Invoke()
 
 						'Get data from database
-						If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+						If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 						sqlCommand = New SqlCommand
 						With cacheitem
 							With sqlCommand
-								.Connection = dbConnection.Conn
+								.Connection = conn.Conn
 								.CommandType = CommandType.StoredProcedure
 								.CommandTimeout = cacheitem.QueryTimeout
 								.CommandText = cacheitem.ProcName
@@ -123,15 +123,15 @@ Namespace DAL.Silos.CommType
 						' there instead.
 						cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlException, False)
 
-					Catch generalException As Exception
+					Catch ex As Exception
 
-						cacheitem.Finalise(webUserName, startTicks, Nothing, generalException, Nothing, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 					Finally
-						If dbConnection IsNot Nothing Then
-							dbConnection.CloseConn()
+						If conn IsNot Nothing Then
+							conn.CloseConn()
 						End If
-						dbConnection.Dispose()
+						conn.Dispose()
 						sqlDataAdapter.Dispose()
 					End Try
 

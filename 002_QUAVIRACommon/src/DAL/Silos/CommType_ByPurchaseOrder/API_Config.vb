@@ -12,9 +12,9 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
         ''' </summary>
         Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
             Get
-                Dim ListVar As New List(Of SqlParameter)
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderID))
-                Return ListVar
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderID))
+                Return parameters
             End Get
         End Property
 
@@ -23,9 +23,9 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
         ''' </summary>
         Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
             Get
-                Dim ListVar As New List(Of SqlParameter)
-                ListVar.AddRange(Me.SQLParameters)
-                Return ListVar
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(Me.SQLParameters)
+                Return parameters
             End Get
         End Property
 
@@ -116,9 +116,9 @@ Namespace DAL.Silos.Config
                     cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetConfig)
                     cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetConfig)
 
-                    Dim dbconn As New Framework.Connection
+                    Dim conn As New Framework.Connection
                     Dim cmd As SqlCommand
-                    Dim dad As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -130,22 +130,22 @@ Namespace DAL.Silos.Config
                         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                         ' open connection
-                        If Not dbconn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbconn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                         ' Add the parameters to the command object
                         cmd = New SqlCommand()
                         With cmd
-                            .Connection = dbconn.Conn
+                            .Connection = conn.Conn
                             .CommandType = CommandType.StoredProcedure
                             .CommandTimeout = cacheItem.QueryTimeout
                             .CommandText = cacheItem.ProcName
                         End With
 
                         cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                        dad.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
 
                         dt.BeginLoadData()
-                        dad.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         Dim dtRowCount = dt.Rows.Count
@@ -174,8 +174,8 @@ Namespace DAL.Silos.Config
                     Finally
                         ' Runs whether the fill succeeded or not, so the connection is closed and
                         ' disposed on both paths.
-                        If dbconn IsNot Nothing Then dbconn.CloseConn() : dbconn.Dispose()
-                        dad.Dispose()
+                        If conn IsNot Nothing Then conn.CloseConn() : conn.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     ' current data object nothing and error in obtaining data
@@ -204,54 +204,54 @@ Namespace DAL.Silos.Config
 
         Public Function [Save](ByVal BankDetailsText As String, ByVal CompanyFooterText As String, ByVal CompanyName As String, ByVal ConfigID As Nullable(Of Integer), ByVal CriticalStockLevelPercent As Nullable(Of Decimal), ByVal CurrentDateTime As Nullable(Of Date), ByVal PurchaseOrderEmailCC As String, ByVal ReportTitle As String, ByVal RRPMargin As Nullable(Of Decimal), ByVal SageFromDate As Nullable(Of Date), ByVal SageToDate As Nullable(Of Date), ByVal TestEmailAddress As String, ByVal WWAgencyBankDetailsText As String, ByVal WWAgencyCompanyFooterText As String) As Framework.ProcResult
 
-            Dim ListVar As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
 
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("BankDetailsText", SqlDbType.VarChar, ParameterDirection.Input, BankDetailsText))
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CompanyFooterText", SqlDbType.VarChar, ParameterDirection.Input, CompanyFooterText))
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CompanyName", SqlDbType.VarChar, ParameterDirection.Input, CompanyName))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("BankDetailsText", SqlDbType.VarChar, ParameterDirection.Input, BankDetailsText))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CompanyFooterText", SqlDbType.VarChar, ParameterDirection.Input, CompanyFooterText))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CompanyName", SqlDbType.VarChar, ParameterDirection.Input, CompanyName))
                 ' InputOutput so the proc can send back the ID of the row it saved.
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ConfigID", SqlDbType.Int, ParameterDirection.InputOutput, ConfigID))
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CriticalStockLevelPercent", SqlDbType.Decimal, ParameterDirection.Input, CriticalStockLevelPercent))
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CurrentDateTime", SqlDbType.DateTime, ParameterDirection.Input, CurrentDateTime))
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderEmailCC", SqlDbType.VarChar, ParameterDirection.Input, PurchaseOrderEmailCC))
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ReportTitle", SqlDbType.VarChar, ParameterDirection.Input, ReportTitle))
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("RRPMargin", SqlDbType.Decimal, ParameterDirection.Input, RRPMargin))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ConfigID", SqlDbType.Int, ParameterDirection.InputOutput, ConfigID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CriticalStockLevelPercent", SqlDbType.Decimal, ParameterDirection.Input, CriticalStockLevelPercent))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CurrentDateTime", SqlDbType.DateTime, ParameterDirection.Input, CurrentDateTime))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderEmailCC", SqlDbType.VarChar, ParameterDirection.Input, PurchaseOrderEmailCC))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ReportTitle", SqlDbType.VarChar, ParameterDirection.Input, ReportTitle))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("RRPMargin", SqlDbType.Decimal, ParameterDirection.Input, RRPMargin))
                 ' SqlDbType.Date sends only the date part of the Sage dates, unlike
                 ' CurrentDateTime, which goes as DateTime.
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SageFromDate", SqlDbType.Date, ParameterDirection.Input, SageFromDate))
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SageToDate", SqlDbType.Date, ParameterDirection.Input, SageToDate))
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("TestEmailAddress", SqlDbType.VarChar, ParameterDirection.Input, TestEmailAddress))
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("WWAgencyBankDetailsText", SqlDbType.VarChar, ParameterDirection.Input, WWAgencyBankDetailsText))
-                ListVar.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("WWAgencyCompanyFooterText", SqlDbType.VarChar, ParameterDirection.Input, WWAgencyCompanyFooterText))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SageFromDate", SqlDbType.Date, ParameterDirection.Input, SageFromDate))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SageToDate", SqlDbType.Date, ParameterDirection.Input, SageToDate))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("TestEmailAddress", SqlDbType.VarChar, ParameterDirection.Input, TestEmailAddress))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("WWAgencyBankDetailsText", SqlDbType.VarChar, ParameterDirection.Input, WWAgencyBankDetailsText))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("WWAgencyCompanyFooterText", SqlDbType.VarChar, ParameterDirection.Input, WWAgencyCompanyFooterText))
 
                 Dim procResult As New QUAVIRA.Common.DAL.Framework.ProcResult
                 With procResult
                     .ProcName = "usp_System_SaveConfig"
                     .RootName = "Config"
-                    .Parameters = ListVar
+                    .Parameters = parameters
                     .ProcType = Constants.Enums.ProcType.SAVE
                 End With
 
                 ' RENNONOR function to show hour glass
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim dbconn As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
                     ' open connection
-                    If Not dbconn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbconn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     ' Add the parameters to the command object
                     cmd = New SqlCommand()
                     With cmd
-                        .Connection = dbconn.Conn
+                        .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
                         ' The save uses the SaveConfig timeout, separate from the one used for
                         ' reading Config.
@@ -259,7 +259,7 @@ Namespace DAL.Silos.Config
                         .CommandText = procResult.ProcName
                     End With
 
-                    cmd.Parameters.AddRange(ListVar.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
                     ' The proc must hand back the saved row's ID through the InputOutput
@@ -278,7 +278,7 @@ Namespace DAL.Silos.Config
                 Finally
                     ' expire cache
                     CacheExpiry.ExpireSaveRelatedCache()
-                    If dbconn IsNot Nothing Then dbconn.CloseConn() : dbconn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn() : conn.Dispose()
                 End Try
 
                 Return procResult

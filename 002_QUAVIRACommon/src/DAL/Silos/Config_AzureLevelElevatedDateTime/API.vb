@@ -33,7 +33,7 @@ Public Class API
     ''' Process AzureLevelElevatedDateTime.
     ''' </summary>
     Public Function Execute(Optional IsElevated As Boolean = False) As ProcResult
-        Dim _result As ProcResult
+        Dim result As ProcResult
         Dim parameters = New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
@@ -48,7 +48,7 @@ Public Class API
             End With
 
             'Initialise result
-            _result = New ProcResult With {.ProcName = "usp_System_ProcessConfig_AzureLevelElevatedDateTime" _
+            result = New ProcResult With {.ProcName = "usp_System_ProcessConfig_AzureLevelElevatedDateTime" _
                                             , .RootName = "Config_AzureLevelElevatedDateTime" _
                                             , .Parameters = parameters _
                                             , .ProcType = ProcType.PROCESS}
@@ -79,7 +79,7 @@ Public Class API
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_AzureLevelElevatedDateTime)
-                cmd.CommandText = _result.ProcName
+                cmd.CommandText = result.ProcName
 
                 cmd.Parameters.AddRange(parameters.ToArray)
 
@@ -89,19 +89,19 @@ Public Class API
 
                 cmd.ExecuteNonQuery()
 
-                _result.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
 
             Catch ex As SqlClient.SqlException
                 ' The SqlException catch must stay ahead of the general Exception catch.
                 ' SqlException derives from Exception, so the general catch would otherwise take
                 ' it.
-                _result.Finalise(webUserName, startTicks,, ,ex)
+                result.Finalise(webUserName, startTicks,, ,ex)
             Catch ex As Exception
-                _result.Finalise(webUserName, startTicks, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
 
                 'Capture information messages and free handler
-                _result.Information = _infoMessage
+                result.Information = _infoMessage
                 If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 'Expire relevant caches
@@ -116,7 +116,7 @@ Public Class API
 
             ' Errors from opening the connection or running the procedure come back inside this
             ' result, so callers must check it.
-            Return _result
+            Return result
 
         Finally
 

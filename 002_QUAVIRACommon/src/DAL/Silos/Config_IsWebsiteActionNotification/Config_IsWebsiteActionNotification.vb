@@ -59,7 +59,7 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
         parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsWebsiteActionNotification", Data.SqlDbType.Bit, Data.ParameterDirection.Input, IsWebsiteActionNotification))
 
         ' Execute proc
-        Dim oProcResult As New Framework.ProcResult With {.ProcName = "usp_ProcessConfig_IsWebsiteActionNotification", .RootName = "Config_IsWebsiteActionNotification", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
+        Dim result As New Framework.ProcResult With {.ProcName = "usp_ProcessConfig_IsWebsiteActionNotification", .RootName = "Config_IsWebsiteActionNotification", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
         ' The null-conditional call makes this a no-op when no hourglass handler is set. The same
         ' applies to the hide call.
         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -91,26 +91,26 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
             .CommandType = Data.CommandType.StoredProcedure
             ' The timeout comes from the data layer for this key, not from the command's default.
             .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessConfig_IsWebsiteActionNotification)
-            .CommandText = oProcResult.ProcName
+            .CommandText = result.ProcName
             .Parameters.AddRange(parameters.ToArray)
             ' Attached only after the connection is open, so only messages raised while the proc
             ' runs are collected.
             AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
             .ExecuteNonQuery()
             ' No exceptions are passed, which marks the call as successful.
-            oProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           End With
 
         Catch ex As SqlClient.SqlException ' caught here to prevent the Proc_InfoMessage event swallowing the exception
           ' A SQL error goes in the fifth argument and any other error in the fourth, so callers
           ' can tell them apart. Both are returned in the result, not rethrown.
-          oProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
         Catch ex As Exception
-          oProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           ' Runs in Finally, so server messages are attached and the related caches are cleared
           ' whether the proc succeeded, raised a SQL error or failed to connect.
-          oProcResult.Information = _infoMessage
+          result.Information = _infoMessage
           ' Connection is still Nothing when OpenConn fails, so the check avoids a null reference
           ' here. Detaching the handler stops the connection holding a reference to this instance.
           If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -121,7 +121,7 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
         End Try
 
         ' Return results from the proc call
-        Return oProcResult
+        Return result
 
       Finally
         QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()

@@ -43,7 +43,7 @@ Namespace DAL.Silos.Config_MaskData
         Public Function [Execute]() As DAL.Framework.ProcResult
 
             ' The procedure takes no parameters; the list stays empty, so AddRange adds nothing.
-            Dim sqlParamList = New List(Of System.Data.SqlClient.SqlParameter)
+            Dim parameters = New List(Of System.Data.SqlClient.SqlParameter)
             Dim webUserName As String = Nothing
 
             ' Set before the call, so activity is recorded even when the procedure fails.
@@ -57,7 +57,7 @@ Namespace DAL.Silos.Config_MaskData
                 Dim procResult = New DAL.Framework.ProcResult() With {
                     .ProcName = "usp_ProcessConfig_MaskData",
                     .RootName = "Config_MaskData",
-                    .Parameters = sqlParamList,
+                    .Parameters = parameters,
                     .ProcType = DAL.Constants.Enums.ProcType.PROCESS
                     }
 
@@ -66,8 +66,8 @@ Namespace DAL.Silos.Config_MaskData
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
 
-                Dim dbConn As New DAL.Framework.Connection
-                Dim dbCmd As New SqlClient.SqlCommand
+                Dim conn As New DAL.Framework.Connection
+                Dim cmd As New SqlClient.SqlCommand
 
                 ' Taken before the connection opens, so the recorded time includes connecting.
                 ' Ticks are 100 ns each, e.g. 2 seconds is 20,000,000 ticks.
@@ -78,17 +78,17 @@ Namespace DAL.Silos.Config_MaskData
                     ' OpenConn reports failure by returning False, not by throwing; its
                     ' ConnectionError text becomes a plain Exception, so the general catch records
                     ' it as a non-SQL error.
-                    If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConn.ConnectionError)
-                    dbCmd.Connection = dbConn.Conn
-                    dbCmd.CommandType = CommandType.StoredProcedure
-                    dbCmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessConfig_MaskData)
-                    dbCmd.CommandText = procResult.ProcName
-                    dbCmd.Parameters.AddRange(sqlParamList.ToArray)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessConfig_MaskData)
+                    cmd.CommandText = procResult.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     ' The handler is attached after the builder is created so that server messages
                     ' arriving during ExecuteNonQuery never append to a null builder.
-                    AddHandler dbCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-                    dbCmd.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
                     procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException  ' Handle the SQL exception
@@ -104,15 +104,15 @@ Namespace DAL.Silos.Config_MaskData
                     procResult.Information = _infoMessage
                     ' Connection stays Nothing when OpenConn failed before the assignment above,
                     ' so the guard avoids a null reference here.
-                    If dbCmd.Connection IsNot Nothing Then RemoveHandler dbCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     ' Runs in Finally, so every process-related cache is cleared even when the
                     ' connection fails to open or the procedure raises an error, and callers
                     ' reload on their next read either way.
                     CacheExpiry.ExpireProcessRelatedCache()
 
-                    If dbConn IsNot Nothing Then dbConn.CloseConn()
-                    dbConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 Return procResult

@@ -93,10 +93,10 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 						Throw New Exception(conn.ConnectionError)
 					End If
 
-				Catch ex1 As SqlException
+				Catch sqlEx As SqlException
 					' SqlException must be caught before Exception, which would otherwise take it;
 					' it is passed in its own argument.
-					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex1, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
 				Catch ex As Exception
 					procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)

@@ -35,7 +35,7 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
 
       Try
 
-        Dim r As New ProcResult With {
+        Dim result As New ProcResult With {
           .ProcName = "usp_System_ProcessConfig_SetIsDeploymentInProgress",
           .RootName = "Config_SetIsDeploymentInProgress",
           .Parameters = parameters,
@@ -62,30 +62,30 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_SetIsDeploymentInProgress)
-          cmd.CommandText = r.ProcName
+          cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
 
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           cmd.ExecuteNonQuery()
 
-          r.Finalise(webUserName, startTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlClient.SqlException
 
           ' A SqlException goes in a different argument slot from other exceptions, so Finalise
           ' can tell the two kinds apart.
-          r.Finalise(webUserName, startTicks, , , ex)
+          result.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
 
-          r.Finalise(webUserName, startTicks, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
 
           ' This is set in Finally, so the server messages reach the caller even when the call
           ' failed.
-          r.Information = _infoMessage
+          result.Information = _infoMessage
 
           ' The connection is Nothing if OpenConn failed before it was assigned.
           If cmd.Connection IsNot Nothing Then
@@ -102,7 +102,7 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
 
         End Try
 
-        Return r
+        Return result
 
       Finally
 

@@ -112,10 +112,10 @@ Public Class API
                 myCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContact)
                 myCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContact)
 
-                Using myConn As New Connection
+                Using conn As New Connection
 
-                    Dim myCommand As SqlClient.SqlCommand
-                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim cmd As SqlClient.SqlCommand
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -125,22 +125,22 @@ Public Class API
                         ' Shown only when the database is queried. A cache hit never shows it.
                         RENNONOR.ShowDALHourGlass?.Invoke()
 
-                        If Not myConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(myConn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
-                        myCommand = New SqlClient.SqlCommand() With {
-                            .Connection = myConn.Conn,
+                        cmd = New SqlClient.SqlCommand() With {
+                            .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = myCacheItem.QueryTimeout,
                             .CommandText = myCacheItem.ProcName
                         }
-                        myCommand.Parameters.AddRange(myCacheItem.SQLParameters.ToArray)
-                        da.SelectCommand = myCommand
+                        cmd.Parameters.AddRange(myCacheItem.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
 
                         ' BeginLoadData suspends notifications, index upkeep and constraints while
                         ' Fill loads. EndLoadData restores them.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         Dim rowCount As Integer = dt.Rows.Count
@@ -165,8 +165,8 @@ Public Class API
                     Catch ex As Exception
                         myCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
-                        myConn?.CloseConn()
-                        da?.Dispose()
+                        conn?.CloseConn()
+                        adapter?.Dispose()
                     End Try
 
                 End Using
@@ -226,7 +226,7 @@ Public Class API
             parameters.Add(ParameterHelper.CreateParameter("IsStatementContact", SqlDbType.Bit, ParameterDirection.Input, IsStatementContact))
 
             'Set up ProcResult object
-            Dim myProcResult As New ProcResult() With {
+            Dim result As New ProcResult() With {
                 .ProcName = "usp_SaveContact",
                 .RootName = "Contact",
                 .Parameters = parameters,
@@ -247,7 +247,7 @@ Public Class API
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContact),
-                        .CommandText = myProcResult.ProcName
+                        .CommandText = result.ProcName
                     }
                     cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
@@ -257,13 +257,13 @@ Public Class API
                         Throw New Exception("No value was returned for ContactID")
                     End If
 
-                    myProcResult.ReturnValue = CType(cmd.Parameters("@ContactID").Value, Integer?)
-                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.ReturnValue = CType(cmd.Parameters("@ContactID").Value, Integer?)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    myProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -272,7 +272,7 @@ Public Class API
 
             End Using
 
-            Return myProcResult
+            Return result
 
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
@@ -295,7 +295,7 @@ Public Class API
             parameters.Add(ParameterHelper.CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.Input, ContactID))
 
             'Set up ProcResult object
-            Dim myProcResult As New ProcResult() With {
+            Dim result As New ProcResult() With {
                 .ProcName = "usp_DeleteContact",
                 .RootName = "Contact",
                 .Parameters = parameters,
@@ -316,16 +316,16 @@ Public Class API
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteContact),
-                        .CommandText = myProcResult.ProcName
+                        .CommandText = result.ProcName
                     }
                     cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
-                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    myProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireDeleteRelatedCache()
@@ -334,7 +334,7 @@ Public Class API
 
             End Using
 
-            Return myProcResult
+            Return result
 
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()

@@ -24,12 +24,12 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim result As New List(Of SqlClient.SqlParameter)
-      result.Add(CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-      result.Add(CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.Input, ContactID))
-      result.Add(CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-      result.Add(CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-      Return result
+      Dim parameters As New List(Of SqlClient.SqlParameter)
+      parameters.Add(CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+      parameters.Add(CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.Input, ContactID))
+      parameters.Add(CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+      parameters.Add(CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+      Return parameters
     End Get
   End Property
 
@@ -39,9 +39,9 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim result As New List(Of SqlClient.SqlParameter)
-      result.AddRange(SQLParameters)
-      Return result
+      Dim parameters As New List(Of SqlClient.SqlParameter)
+      parameters.AddRange(SQLParameters)
+      Return parameters
     End Get
   End Property
 

@@ -23,8 +23,8 @@ Namespace DAL.Silos.ContactLog
 
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim Result As New List(Of SqlParameter)
-                Return Result
+                Dim parameters As New List(Of SqlParameter)
+                Return parameters
             End Get
         End Property
 
@@ -33,12 +33,12 @@ Namespace DAL.Silos.ContactLog
         ''' </summary>
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim Result As New List(Of SqlParameter)
-                Result.AddRange(SQLParameters)
-                Result.CreateIntParameter(Fields.CLIENTID, ClientID)
-                Result.CreateIntParameter(Fields.CONTACTLOGID, ContactLogID)
-                Result.CreateIntParameter(Fields.SUPPLIERID, SupplierID)
-                Return Result
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                parameters.CreateIntParameter(Fields.CLIENTID, ClientID)
+                parameters.CreateIntParameter(Fields.CONTACTLOGID, ContactLogID)
+                parameters.CreateIntParameter(Fields.SUPPLIERID, SupplierID)
+                Return parameters
             End Get
         End Property
 

@@ -58,22 +58,22 @@ Namespace DAL.Silos.ContactLogStatus
                     Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContactLogStatus)
                     Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContactLogStatus)
                     Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContactLogStatus)
-                    Dim db As New Connection
-                    Dim comm As SqlCommand
-                    Dim dad As New SqlDataAdapter
+                    Dim conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New Data.DataTable
                     Dim startTicks As Long = Now.Ticks
                     Result.Parameters = Result.SQLParameters 'Add SQLParameters to Parameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
-                        If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(db.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
-                        comm = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Result.QueryTimeout, .CommandText = Result.ProcName}
-                        comm.Parameters.AddRange(Result.SQLParameters.ToArray)
-                        dad.SelectCommand = comm
+                        cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Result.QueryTimeout, .CommandText = Result.ProcName}
+                        cmd.Parameters.AddRange(Result.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        dad.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         Dim CountFromSQL As Integer = dt.Rows.Count
@@ -89,14 +89,14 @@ Namespace DAL.Silos.ContactLogStatus
                         CacheItemList.Add(Result)
                         Result.Finalise(webUserName, startTicks)
 
-                    Catch exSQL As SqlException
-                        Result.Finalise(webUserName, startTicks, , , exSQL)
+                    Catch sqlEx As SqlException
+                        Result.Finalise(webUserName, startTicks, , , sqlEx)
                     Catch ex As Exception
                         Result.Finalise(webUserName, startTicks, , ex)
                     Finally
-                        db?.CloseConn()
-                        db.Dispose() 'Includes call to CloseConn
-                        dad?.Dispose()
+                        conn?.CloseConn()
+                        conn.Dispose() 'Includes call to CloseConn
+                        adapter?.Dispose()
                     End Try
                     ' On failure this returns without calling the max-rows handler. The outer
                     ' Finally still hides the hourglass.

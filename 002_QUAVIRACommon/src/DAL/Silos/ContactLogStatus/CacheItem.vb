@@ -10,8 +10,8 @@ Namespace DAL.Silos.ContactLogStatus
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim Result As New List(Of SqlParameter)
-                Return Result
+                Dim parameters As New List(Of SqlParameter)
+                Return parameters
             End Get
         End Property
 
@@ -20,9 +20,9 @@ Namespace DAL.Silos.ContactLogStatus
         ''' </summary>
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim Result As New List(Of SqlParameter)
-                Result.AddRange(SQLParameters)
-                Return Result
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -107,8 +107,8 @@ Public Class API
         CacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContactLog_List)
 
         Dim conn As New Connection
-        Dim comm As SqlCommand
-        Dim adpt As New SqlDataAdapter
+        Dim cmd As SqlCommand
+        Dim adapter As New SqlDataAdapter
         Dim dt As New DataTable
         Dim startTicks As Long = Date.Now.Ticks
 
@@ -126,7 +126,7 @@ Public Class API
             Throw New Exception(conn.ConnectionError)
           End If
 
-          comm = New SqlCommand() With
+          cmd = New SqlCommand() With
             {
               .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
@@ -134,12 +134,12 @@ Public Class API
               .CommandText = CacheItem.ProcName
             }
 
-          comm.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+          cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
 
-          adpt.SelectCommand = comm
+          adapter.SelectCommand = cmd
 
           dt.BeginLoadData()
-          adpt.Fill(dt)
+          adapter.Fill(dt)
           dt.EndLoadData()
 
           ' With MaxRows 500 and 620 rows returned, the first 500 are kept and IsMaxRows is set.
@@ -162,7 +162,7 @@ Public Class API
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
-          adpt.Dispose()
+          adapter.Dispose()
         End Try
 
         If Not CacheItem.Success Then Return CacheItem

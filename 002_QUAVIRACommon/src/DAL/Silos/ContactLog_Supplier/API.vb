@@ -51,7 +51,7 @@ Public Class API
             parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
 
             'Set up ProcResult object
-            Dim myProcResult As New ProcResult() With {
+            Dim result As New ProcResult() With {
                 .ProcName = "usp_SaveContactLog_Supplier",
                 .RootName = "ContactLog_Supplier",
                 .Parameters = parameters,
@@ -74,7 +74,7 @@ Public Class API
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContactLog_Supplier),
-                        .CommandText = myProcResult.ProcName
+                        .CommandText = result.ProcName
                     }
                     cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
@@ -86,13 +86,13 @@ Public Class API
 
                     ' The output parameter is read only after ExecuteNonQuery, because its value
                     ' is set when the procedure finishes.
-                    myProcResult.ReturnValue = CType(cmd.Parameters("@ContactLogID").Value, Integer?)
-                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.ReturnValue = CType(cmd.Parameters("@ContactLogID").Value, Integer?)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    myProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -101,7 +101,7 @@ Public Class API
 
             End Using
 
-            Return myProcResult
+            Return result
 
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()

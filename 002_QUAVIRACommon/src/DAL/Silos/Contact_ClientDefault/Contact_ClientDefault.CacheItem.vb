@@ -14,9 +14,9 @@ Public Class CacheItem
 
   Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim result As New List(Of SqlClient.SqlParameter)
-      result.Add(CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-      Return result
+      Dim parameters As New List(Of SqlClient.SqlParameter)
+      parameters.Add(CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+      Return parameters
     End Get
   End Property
 
@@ -26,9 +26,9 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim result As New List(Of SqlClient.SqlParameter)
-      result.AddRange(SQLParameters)
-      Return result
+      Dim parameters As New List(Of SqlClient.SqlParameter)
+      parameters.AddRange(SQLParameters)
+      Return parameters
     End Get
   End Property
 

@@ -90,8 +90,8 @@ Public Class API
         '************************ fields to change - end **************************
 
         Dim conn As New Framework.Connection
-        Dim sqlCmd As SqlClient.SqlCommand
-        Dim da As New SqlClient.SqlDataAdapter
+        Dim cmd As SqlClient.SqlCommand
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As New DataTable
         Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -104,21 +104,21 @@ Public Class API
             Throw New Exception(conn.ConnectionError)  '*will be handled below
           End If
 
-          sqlCmd = New SqlClient.SqlCommand
-          sqlCmd.Connection = conn.Conn
-          sqlCmd.CommandType = CommandType.StoredProcedure
-          sqlCmd.CommandTimeout = result.QueryTimeout
-          sqlCmd.CommandText = result.ProcName
+          cmd = New SqlClient.SqlCommand
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = result.QueryTimeout
+          cmd.CommandText = result.ProcName
           ' SQLParameters builds fresh objects, so these are not the ones stored in
           ' result.Parameters. An SqlParameter can belong to only one command's collection.
-          sqlCmd.Parameters.AddRange(result.SQLParameters.ToArray)
-          da.SelectCommand = sqlCmd
+          cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+          adapter.SelectCommand = cmd
 
           ' BeginLoadData suspends notifications, index upkeep and constraints during Fill.
           ' EndLoadData restores them and can throw ConstraintException.
           dt.BeginLoadData()
 
-          da.Fill(dt)
+          adapter.Fill(dt)
 
           dt.EndLoadData()
 
@@ -138,16 +138,16 @@ Public Class API
 
           result.Finalise(webUserName, startTicks)
 
-        Catch ex1 As SqlClient.SqlException
-          result.Finalise(webUserName, startTicks, , , ex1)
+        Catch sqlEx As SqlClient.SqlException
+          result.Finalise(webUserName, startTicks, , , sqlEx)
 
-        Catch ex2 As Exception
-          result.Finalise(webUserName, startTicks, , ex2)
+        Catch ex As Exception
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
-          da.Dispose()
+          adapter.Dispose()
         End Try
 
         If result.Success = False Then

@@ -26,13 +26,13 @@ Namespace DAL.Silos.Contact_SimpleList
 
         Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
             Get
-                Dim params As New List(Of SqlClient.SqlParameter)
+                Dim parameters As New List(Of SqlClient.SqlParameter)
 
-                params.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-                params.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-                params.Add(Helpers.ParameterHelper.CreateParameter("IsInvoiceContact", SqlDbType.Bit, ParameterDirection.Input, IsInvoiceContact))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("IsInvoiceContact", SqlDbType.Bit, ParameterDirection.Input, IsInvoiceContact))
 
-                Return params
+                Return parameters
             End Get
         End Property
 
@@ -41,9 +41,9 @@ Namespace DAL.Silos.Contact_SimpleList
         ''' </summary>
         Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
             Get
-                Dim params As New List(Of SqlClient.SqlParameter)
-                params.AddRange(SQLParameters)
-                Return params
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

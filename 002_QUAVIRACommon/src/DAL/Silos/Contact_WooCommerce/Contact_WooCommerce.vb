@@ -49,7 +49,7 @@ Namespace DAL.Silos.Contact_WooCommerce
 				parameters.Add(Helpers.ParameterHelper.CreateParameter("LastName", SqlDbType.VarChar, ParameterDirection.Input, LastName))
 				parameters.Add(Helpers.ParameterHelper.CreateParameter("MobilePhone", SqlDbType.VarChar, ParameterDirection.Input, MobilePhone))
 
-				Dim pd As New Framework.ProcResult With {
+				Dim result As New Framework.ProcResult With {
 					.ProcName = "usp_ProcessContact_WooCommerce",
 					.RootName = "Contact_WooCommerce",
 					.Parameters = parameters,
@@ -78,7 +78,7 @@ Namespace DAL.Silos.Contact_WooCommerce
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
 						.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessContact_WooCommerce)
-						.CommandText = pd.ProcName
+						.CommandText = result.ProcName
 						.Parameters.AddRange(parameters.ToArray)
 					End With
 
@@ -89,19 +89,19 @@ Namespace DAL.Silos.Contact_WooCommerce
 					' A NULL output becomes Nothing; otherwise the boxed Integer is unboxed into
 					' Integer?.
 					If cmd.Parameters("@ContactID").Value Is DBNull.Value Then
-						pd.ReturnValue = Nothing
+						result.ReturnValue = Nothing
 					Else
-						pd.ReturnValue = DirectCast(cmd.Parameters("@ContactID").Value, Integer?)
+						result.ReturnValue = DirectCast(cmd.Parameters("@ContactID").Value, Integer?)
 					End If
 
-					pd.Finalise(webUserName, startTicks)
+					result.Finalise(webUserName, startTicks)
 
-				Catch elSql As SqlClient.SqlException
-					pd.Finalise(webUserName, startTicks, , , elSql)
-				Catch el As Exception
-					pd.Finalise(webUserName, startTicks, , el)
+				Catch sqlEx As SqlClient.SqlException
+					result.Finalise(webUserName, startTicks, , , sqlEx)
+				Catch ex As Exception
+					result.Finalise(webUserName, startTicks, , ex)
 				Finally
-					pd.Information = _infoMessage
+					result.Information = _infoMessage
 					' Detached so the connection object does not keep calling back into this
 					' instance after the call.
 					If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -112,7 +112,7 @@ Namespace DAL.Silos.Contact_WooCommerce
 					conn.Dispose()
 				End Try
 
-				Return pd
+				Return result
 			Finally
 				QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 			End Try

@@ -17,16 +17,16 @@ Public Class CacheItem
 	Public Property IsActive As Boolean
 	Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 		Get
-			Dim params As New List(Of SQLParameter)
-			params.Add(CreateParameter("IsActive", System.Data.SqlDbType.Bit, ParameterDirection.Input, IsActive))
-			Return params
+			Dim parameters As New List(Of SQLParameter)
+			parameters.Add(CreateParameter("IsActive", System.Data.SqlDbType.Bit, ParameterDirection.Input, IsActive))
+			Return parameters
 		End Get
 	End Property
 	Public ReadOnly Property LinqParameters As List(Of SQLParameter)
 		Get
-			Dim params As New List(Of SQLParameter)
-			params.AddRange(SQLParameters)
-			Return params
+			Dim parameters As New List(Of SQLParameter)
+			parameters.AddRange(SQLParameters)
+			Return parameters
 		End Get
 	End Property
 	Public Sub New()
@@ -127,21 +127,21 @@ Public Class API
 				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCreditType_PurchaseOrderAction)
 				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCreditType_PurchaseOrderAction)
 				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCreditType_PurchaseOrderAction)
-				Dim cn As New Connection
+				Dim conn As New Connection
 				Dim cmd As System.Data.SqlClient.SqlCommand
-				Dim sda As New System.Data.SqlClient.SqlDataAdapter
+				Dim adapter As New System.Data.SqlClient.SqlDataAdapter
 				Dim dt As New DataTable
 				Dim startTicks As Int64 = Date.Now.Ticks
 				' Records on the item the IsActive value used for this load.
 				cacheItem.parameters = cacheItem.SQLParameters
 				Try
 					RENNONOR.ShowDALHourGlass?.Invoke()
-					If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
-					cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
 					cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-					sda.SelectCommand = cmd
+					adapter.SelectCommand = cmd
 					dt.BeginLoadData()
-					sda.Fill(dt)
+					adapter.Fill(dt)
 					dt.EndLoadData()
 					rowCount = dt.Rows.Count
 					If rowCount > cacheItem.MaxRows Then
@@ -156,9 +156,9 @@ Public Class API
 				Catch ex As Exception
 					cacheItem.Finalise(webUserName, startTicks,, ex, Nothing, False)
 				Finally
-					If cn IsNot Nothing Then cn.CloseConn()
-					cn.Dispose()
-					sda.Dispose()
+					If conn IsNot Nothing Then conn.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 				If Not cacheItem.Success Then Return cacheItem
 			End If

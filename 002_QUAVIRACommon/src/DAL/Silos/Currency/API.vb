@@ -94,31 +94,31 @@ Public Class API
                 o.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCurrency)
                 o.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCurrency)
                 o.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCurrency)
-                Dim dbConn As New Connection
-                Dim sqlcmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
                 Dim startTicks = Date.Now.Ticks
                 o.Parameters = o.SQLParameters
 
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
-                    If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     'Build the query that will obtain the required data
-                    sqlcmd = New SqlCommand()
-                    With sqlcmd
-                        .Connection = dbConn.Conn
+                    cmd = New SqlCommand()
+                    With cmd
+                        .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
                         .CommandTimeout = o.QueryTimeout
                         .CommandText = o.ProcName
                         .Parameters.AddRange(o.SQLParameters.ToArray)
                     End With
-                    da.SelectCommand = sqlcmd
+                    adapter.SelectCommand = cmd
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
                     Dim rowCount = dt.Rows.Count
                     ' If MaxRows is Nothing the comparison yields Nothing and no rows are dropped.
@@ -142,11 +142,11 @@ Public Class API
                 Catch ex As Exception
                     o.Finalise(webUserName, startTicks, , ex)
                 Finally
-                    If Not dbConn Is Nothing Then
-                        dbConn.CloseConn()
+                    If Not conn Is Nothing Then
+                        conn.CloseConn()
                     End If
-                    dbConn.Dispose()
-                    da.Dispose()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed query returns the item unfiltered, with Success False, and skips the
                 ' max-rows handler.

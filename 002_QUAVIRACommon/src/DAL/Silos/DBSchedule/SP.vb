@@ -70,7 +70,7 @@ Namespace DAL.Silos.DBSchedule
 
 
                     Dim Connection As New Connection
-                    Dim Command As SqlCommand
+                    Dim cmd As SqlCommand
                     Dim Adapter As New SqlClient.SqlDataAdapter
                     Dim Datatable As New DataTable
                     Dim StartTicks As Long = DateTime.Now.Ticks
@@ -82,15 +82,15 @@ Namespace DAL.Silos.DBSchedule
                         If Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                             Throw New Exception(Connection.ConnectionError)
                         Else
-                            Command = New SqlCommand
-                            Command.Connection = Connection.Conn
-                            Command.CommandType = CommandType.StoredProcedure
-                            Command.CommandTimeout = CacheItem.QueryTimeout
-                            Command.CommandText = CacheItem.ProcName
+                            cmd = New SqlCommand
+                            cmd.Connection = Connection.Conn
+                            cmd.CommandType = CommandType.StoredProcedure
+                            cmd.CommandTimeout = CacheItem.QueryTimeout
+                            cmd.CommandText = CacheItem.ProcName
                             ' Fresh parameter objects on each read, separate from those stored in
                             ' Parameters.
-                            Command.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
-                            Adapter.SelectCommand = Command
+                            cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                            Adapter.SelectCommand = cmd
 
                             Datatable.BeginLoadData()
                             Adapter.Fill(Datatable)

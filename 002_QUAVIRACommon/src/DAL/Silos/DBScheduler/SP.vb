@@ -68,7 +68,7 @@ Namespace DAL.Silos.DBScheduler
 
 
                     Dim Connection As New Connection
-                    Dim Command As SqlCommand
+                    Dim cmd As SqlCommand
                     Dim Adapter As New SqlClient.SqlDataAdapter
                     Dim Datatable As New DataTable
                     Dim StartTicks As Long = DateTime.Now.Ticks
@@ -84,16 +84,16 @@ Namespace DAL.Silos.DBScheduler
                         If Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                             Throw New Exception(Connection.ConnectionError)
                         Else
-                            Command = New SqlCommand
-                            Command.Connection = Connection.Conn
-                            Command.CommandType = CommandType.StoredProcedure
-                            Command.CommandTimeout = CacheItem.QueryTimeout
-                            Command.CommandText = CacheItem.ProcName
+                            cmd = New SqlCommand
+                            cmd.Connection = Connection.Conn
+                            cmd.CommandType = CommandType.StoredProcedure
+                            cmd.CommandTimeout = CacheItem.QueryTimeout
+                            cmd.CommandText = CacheItem.ProcName
                             ' SQLParameters builds new SqlParameter objects on each read, so these
                             ' are not the ones stored in Parameters; a parameter can belong to
                             ' only one collection.
-                            Command.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
-                            Adapter.SelectCommand = Command
+                            cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                            Adapter.SelectCommand = cmd
 
                             Datatable.BeginLoadData()
                             Adapter.Fill(Datatable)
@@ -154,16 +154,16 @@ Namespace DAL.Silos.DBScheduler
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim _SQLParameters = New List(Of SqlClient.SqlParameter)
-                _SQLParameters.Add(ParameterHelper.CreateParameter("SchedulerName", SqlDbType.VarChar, ParameterDirection.Input, SchedulerName))
-                Return _SQLParameters
+                Dim parameters = New List(Of SqlClient.SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter("SchedulerName", SqlDbType.VarChar, ParameterDirection.Input, SchedulerName))
+                Return parameters
             End Get
         End Property
         Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim _LinqParameters = New List(Of SqlClient.SqlParameter)
-                _LinqParameters.AddRange(SQLParameters)
-                Return _LinqParameters
+                Dim parameters = New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -56,7 +56,7 @@ Namespace DAL.Silos.DBScheduler_List
 
 
                     Dim Connection As New Connection
-                    Dim Command As SqlCommand
+                    Dim cmd As SqlCommand
                     Dim Adapter As New SqlClient.SqlDataAdapter
                     Dim Datatable As New DataTable
                     Dim StartTicks As Long = DateTime.Now.Ticks
@@ -71,13 +71,13 @@ Namespace DAL.Silos.DBScheduler_List
                         If Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                             Throw New Exception(Connection.ConnectionError)
                         Else
-                            Command = New SqlCommand
-                            Command.Connection = Connection.Conn
-                            Command.CommandType = CommandType.StoredProcedure
-                            Command.CommandTimeout = CacheItem.QueryTimeout
-                            Command.CommandText = CacheItem.ProcName
-                            Command.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
-                            Adapter.SelectCommand = Command
+                            cmd = New SqlCommand
+                            cmd.Connection = Connection.Conn
+                            cmd.CommandType = CommandType.StoredProcedure
+                            cmd.CommandTimeout = CacheItem.QueryTimeout
+                            cmd.CommandText = CacheItem.ProcName
+                            cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                            Adapter.SelectCommand = cmd
 
                             Datatable.BeginLoadData()
                             Adapter.Fill(Datatable)
@@ -139,9 +139,9 @@ Namespace DAL.Silos.DBScheduler_List
         End Property
         Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim _LinqParameters = New List(Of SqlClient.SqlParameter)
-                _LinqParameters.AddRange(SQLParameters)
-                Return _LinqParameters
+                Dim parameters = New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

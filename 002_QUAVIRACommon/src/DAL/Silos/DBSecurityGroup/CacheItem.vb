@@ -17,9 +17,9 @@ Public Class CacheItem
     Public Property IsUserConfigurable As Boolean
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim sqlParams As New List(Of SqlClient.SqlParameter)
-            sqlParams.Add(Helpers.ParameterHelper.CreateParameter("IsUserConfigurable", SqlDbType.Bit, ParameterDirection.Input, IsUserConfigurable))
-            Return sqlParams
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsUserConfigurable", SqlDbType.Bit, ParameterDirection.Input, IsUserConfigurable))
+            Return parameters
         End Get
     End Property
     ''' <summary>
@@ -27,9 +27,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim sqlParams As New List(Of SqlClient.SqlParameter)
-            sqlParams.AddRange(SQLParameters)
-            Return sqlParams
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

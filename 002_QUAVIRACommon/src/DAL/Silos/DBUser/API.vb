@@ -65,7 +65,7 @@ Namespace DAL.Silos.DBUser
                     CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser)
                     Dim conn As New Framework.Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim results As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
                     ' Set before executing so Finalise can log the parameters on the failure paths
@@ -79,12 +79,12 @@ Namespace DAL.Silos.DBUser
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                         cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = CacheItem.QueryTimeout, .CommandText = CacheItem.ProcName}
                         cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' BeginLoadData suspends notifications, index upkeep and constraints
                         ' during Fill. EndLoadData turns them back on and can throw if loaded rows
                         ' break a constraint; that lands in the general catch.
                         results.BeginLoadData()
-                        da.Fill(results)
+                        adapter.Fill(results)
                         results.EndLoadData()
                         ' More than MaxRows rows sets the flag, but exactly MaxRows does not. For
                         ' example, 1,200 rows with MaxRows 1,000 keeps the first 1,000 and sets
@@ -107,7 +107,7 @@ Namespace DAL.Silos.DBUser
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' On failure the item is returned as it is, skipping the max-rows handler and
                     ' ApplyLinq.
@@ -143,30 +143,30 @@ Namespace DAL.Silos.DBUser
                 parameters.Add(Helpers.ParameterHelper.CreateParameter("CurrentLocationID", SqlDbType.Int, ParameterDirection.Input, CurrentLocationID))
                 parameters.Add(Helpers.ParameterHelper.CreateParameter("IsAccountManager", SqlDbType.Bit, ParameterDirection.Input, IsAccountManager))
                 ' Create Save Cache Item
-                Dim SaveCacheItem As New DAL.Framework.ProcResult
-                SaveCacheItem.ProcName = "usp_Permissions_SaveDBUser"
-                SaveCacheItem.RootName = "DBUser"
-                SaveCacheItem.Parameters = parameters
-                SaveCacheItem.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE
+                Dim result As New DAL.Framework.ProcResult
+                result.ProcName = "usp_Permissions_SaveDBUser"
+                result.RootName = "DBUser"
+                result.Parameters = parameters
+                result.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser), .CommandText = SaveCacheItem.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser), .CommandText = result.ProcName}
                     cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
                     ' Looking up "@DBUserID" needs CreateParameter to have named the parameter
                     ' with an @ prefix, because the collection indexer throws for an unknown name.
                     ' A DBNull output counts as a failed save.
                     If cmd.Parameters("@DBUserID").Value Is DBNull.Value Then Throw New Exception("No value was returned for DBUserID")
-                    SaveCacheItem.ReturnValue = cmd.Parameters("@DBUserID").Value
-                    SaveCacheItem.Finalise(webUserName, startTicks)
+                    result.ReturnValue = cmd.Parameters("@DBUserID").Value
+                    result.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    SaveCacheItem.Finalise(webUserName, startTicks, SqlException:=ex)
+                    result.Finalise(webUserName, startTicks, SqlException:=ex)
                 Catch ex As Exception
-                    SaveCacheItem.Finalise(webUserName, startTicks, exception:=ex)
+                    result.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' This is in Finally, so related cache is expired whether the save succeeded
                     ' or failed.
@@ -176,7 +176,7 @@ Namespace DAL.Silos.DBUser
                 End Try
                 ' Errors are recorded by Finalise and not thrown, so callers learn the outcome
                 ' only from the returned result.
-                Return SaveCacheItem
+                Return result
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke()
             End Try
@@ -189,25 +189,25 @@ Namespace DAL.Silos.DBUser
                 ' Create parameters
                 parameters.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
                 ' Create Delete Cache Item
-                Dim DeleteCacheItem As New DAL.Framework.ProcResult
-                DeleteCacheItem.ProcName = "usp_Permissions_DeleteDBUser"
-                DeleteCacheItem.RootName = "DBUser"
-                DeleteCacheItem.Parameters = parameters
-                DeleteCacheItem.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE
+                Dim result As New DAL.Framework.ProcResult
+                result.ProcName = "usp_Permissions_DeleteDBUser"
+                result.RootName = "DBUser"
+                result.Parameters = parameters
+                result.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUser), .CommandText = DeleteCacheItem.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUser), .CommandText = result.ProcName}
                     cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
-                    DeleteCacheItem.Finalise(webUserName, startTicks)
+                    result.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    DeleteCacheItem.Finalise(webUserName, startTicks, SqlException:=ex)
+                    result.Finalise(webUserName, startTicks, SqlException:=ex)
                 Catch ex As Exception
-                    DeleteCacheItem.Finalise(webUserName, startTicks, exception:=ex)
+                    result.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' This is in Finally, so related cache is expired whether the delete succeeded
                     ' or failed.
@@ -215,7 +215,7 @@ Namespace DAL.Silos.DBUser
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return DeleteCacheItem
+                Return result
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke()
             End Try

@@ -11,9 +11,9 @@ Namespace DAL.Silos.DBUser
 		Public Property DBUserID As Integer? = Nothing
 		Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
 			Get
-				Dim list_ As New List(Of SqlClient.SqlParameter)
-				list_.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
-				Return list_
+				Dim parameters As New List(Of SqlClient.SqlParameter)
+				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
+				Return parameters
 			End Get
 		End Property
 
@@ -23,10 +23,10 @@ Namespace DAL.Silos.DBUser
 		Public Property IsAccountManager As Boolean = Nothing
 		Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
 			Get
-				Dim list_ As New List(Of SqlClient.SqlParameter)
-				list_.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsAccountManager", SqlDbType.Bit, ParameterDirection.Input, IsAccountManager))
-				list_.AddRange(SQLParameters)
-				Return list_
+				Dim parameters As New List(Of SqlClient.SqlParameter)
+				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsAccountManager", SqlDbType.Bit, ParameterDirection.Input, IsAccountManager))
+				parameters.AddRange(SQLParameters)
+				Return parameters
 			End Get
 		End Property
 
@@ -63,8 +63,8 @@ Namespace DAL.Silos.DBUser
 						Where Not newCacheItem.IsAccountManager OrElse (newCacheItem.IsAccountManager AndAlso row.Field(Of Boolean)(Fields.ISACCOUNTMANAGER)) _
 						Select row
 					qResults = qResults.ToList()
-				Catch exLinq As Exception
-					Throw New Exception("Linq filtering exception for " & "DBUser", exLinq)
+				Catch ex As Exception
+					Throw New Exception("Linq filtering exception for " & "DBUser", ex)
 				End Try
 				' CopyToDataTable throws on an empty sequence, so an empty result gets the column
 				' layout with no rows.

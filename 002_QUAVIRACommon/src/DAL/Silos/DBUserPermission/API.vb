@@ -77,7 +77,7 @@ Public Class API
                 objCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserPermission)
                 Dim conn As New Connection
                 Dim sqlCommand As SqlClient.SqlCommand
-                Dim adptr As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
                 Dim startTicks As Int64 = Date.Now.Ticks
                 objCacheItem.Parameters = objCacheItem.SQLParameters
@@ -91,9 +91,9 @@ Public Class API
                         .CommandText = objCacheItem.ProcName
                         }
                     sqlCommand.Parameters.AddRange(objCacheItem.SQLParameters.ToArray)
-                    adptr.SelectCommand = sqlCommand
+                    adapter.SelectCommand = sqlCommand
                     dt.BeginLoadData()
-                    adptr.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     Dim rowCount As Integer = dt.Rows.Count
@@ -114,7 +114,7 @@ Public Class API
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    adptr.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed load returns here and does not raise the max-rows event.
                 If Not objCacheItem.Success Then Return objCacheItem

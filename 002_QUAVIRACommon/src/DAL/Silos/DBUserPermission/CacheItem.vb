@@ -15,19 +15,19 @@ Public Class CacheItem
 
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim para = New List(Of SqlClient.SqlParameter)
+            Dim parameters = New List(Of SqlClient.SqlParameter)
 
-            para.Add(ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
-            Return para
+            parameters.Add(ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
+            Return parameters
         End Get
 
     End Property
 
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim para = New List(Of SqlClient.SqlParameter)
-            para.AddRange(SQLParameters)
-            Return para
+            Dim parameters = New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -93,9 +93,9 @@ Namespace DAL.Silos.DBUserRoleSecurity
                     ' New connection
                     Dim conn As Connection = New Connection()
 
-                    Dim dbCommand As SqlCommand
+                    Dim cmd As SqlCommand
 
-                    Dim dbDataAdapter As SqlDataAdapter = New SqlDataAdapter()
+                    Dim adapter As SqlDataAdapter = New SqlDataAdapter()
 
                     Dim dt As DataTable = New DataTable
 
@@ -113,19 +113,19 @@ Namespace DAL.Silos.DBUserRoleSecurity
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                         'Create Command
-                        dbCommand = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = useFromCache.QueryTimeout, .CommandText = useFromCache.ProcName}
+                        cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = useFromCache.QueryTimeout, .CommandText = useFromCache.ProcName}
 
                         'add parameters
-                        dbCommand.Parameters.AddRange(useFromCache.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(useFromCache.SQLParameters.ToArray)
 
                         'Set up the adapter to transfer data between SQL server and the data table
-                        dbDataAdapter.SelectCommand = dbCommand
+                        adapter.SelectCommand = cmd
 
                         'start load data into datatable
                         dt.BeginLoadData()
 
                         ' Add rows to the data table.
-                        dbDataAdapter.Fill(dt)
+                        adapter.Fill(dt)
 
                         'end load data
                         dt.EndLoadData()
@@ -163,7 +163,7 @@ Namespace DAL.Silos.DBUserRoleSecurity
 
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        dbDataAdapter.Dispose()
+                        adapter.Dispose()
 
                     End Try
 

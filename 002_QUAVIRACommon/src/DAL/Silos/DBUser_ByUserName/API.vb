@@ -65,7 +65,7 @@ Namespace DAL.Silos.DBUser_ByUserName
 
 					Dim conn As New Framework.Connection
 					Dim cmd As SqlClient.SqlCommand
-					Dim sdap As New SqlClient.SqlDataAdapter
+					Dim adapter As New SqlClient.SqlDataAdapter
 					Dim dt As New DataTable
 					Dim startTicks As Long = Date.Now.Ticks
 					userCacheItem.Parameters = userCacheItem.SQLParameters
@@ -80,9 +80,9 @@ Namespace DAL.Silos.DBUser_ByUserName
 						cmd.CommandTimeout = userCacheItem.QueryTimeout
 						cmd.CommandText = userCacheItem.ProcName
 						cmd.Parameters.AddRange(userCacheItem.SQLParameters.ToArray)
-						sdap.SelectCommand = cmd
+						adapter.SelectCommand = cmd
 						dt.BeginLoadData()
-						sdap.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 						' Check for cache overflow
 						If dt.Rows.Count > userCacheItem.MaxRows Then
@@ -96,14 +96,14 @@ Namespace DAL.Silos.DBUser_ByUserName
 						' never cached.
 						Me.CacheItemList.Add(userCacheItem)
 						userCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-					Catch exSql As SqlClient.SqlException
-						userCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, exSql, False)
+					Catch sqlEx As SqlClient.SqlException
+						userCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 					Catch ex As Exception
 						userCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()
-						sdap?.Dispose()
+						adapter?.Dispose()
 					End Try
 					' A failed item is returned with its error, and HandleDALIsMaxRows is not
 					' raised.

@@ -33,7 +33,7 @@ Namespace DAL.Silos.DBUser_CheckPassword
 				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
 				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserPassword", SqlDbType.VarChar, ParameterDirection.Input, UserPassword))
 				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
-				Dim processCacheItem As New Framework.ProcResult With {
+				Dim result As New Framework.ProcResult With {
 					.ProcName = "usp_Permissions_ProcessDBUser_CheckPassword",
 					.RootName = "DBUser_CheckPassword",
 					.IsHideParameterText = True,
@@ -54,24 +54,24 @@ Namespace DAL.Silos.DBUser_CheckPassword
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
 					cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_CheckPassword)
-					cmd.CommandText = processCacheItem.ProcName
+					cmd.CommandText = result.ProcName
 					cmd.Parameters.AddRange(parameters.ToArray)
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 					cmd.ExecuteNonQuery()
 					' A null ID from the procedure gives a ReturnValue of Nothing.
 					If cmd.Parameters("@DBUserID").Value Is DBNull.Value Then
-						processCacheItem.ReturnValue = Nothing
+						result.ReturnValue = Nothing
 					Else
-						processCacheItem.ReturnValue = CType(cmd.Parameters("@DBUserID").Value, Integer?)
+						result.ReturnValue = CType(cmd.Parameters("@DBUserID").Value, Integer?)
 					End If
-					processCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-				Catch exSql As SqlClient.SqlException
-					processCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, exSql, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+				Catch sqlEx As SqlClient.SqlException
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 				Catch ex As Exception
-					processCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Set in Finally so that messages sent before an error still reach the caller.
-					processCacheItem.Information = _infoMessage
+					result.Information = _infoMessage
 					' Connection is set only after OpenConn succeeds. Without this check, a failed
 					' open would make RemoveHandler fail on Nothing.
 					If cmd?.Connection IsNot Nothing Then
@@ -82,7 +82,7 @@ Namespace DAL.Silos.DBUser_CheckPassword
 					conn?.CloseConn()
 					conn.Dispose()
 				End Try
-				Return processCacheItem
+				Return result
 			Finally
 				' Also runs when building the parameters fails before ShowDALHourGlass is called.
 				QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()

@@ -39,7 +39,7 @@ Public Class API
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAutoCollapseFilterPanel", SqlDbType.Bit, ParameterDirection.Input, IsAutoCollapseFilterPanel))
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("HasChangeLog", SqlDbType.Bit, ParameterDirection.Input, HasChangeLog))
 
-            Dim objResult As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_Permissions_SaveDBUser_Options",
                 .RootName = "DBUser_Options",
                 .Parameters = parameters,
@@ -58,7 +58,7 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser_Options),
-                    .CommandText = objResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -66,13 +66,13 @@ Public Class API
                 If cmd.Parameters("@DBUserID").Value Is System.DBNull.Value Then
                     Throw New Exception("No value was returned for DBUserID")
                 Else
-                    objResult.ReturnValue = CType(cmd.Parameters("@DBUserID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@DBUserID").Value, Integer?)
                 End If
-                objResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
 
@@ -80,7 +80,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return objResult
+            Return result
         Finally
             HideDALHourGlass?.Invoke()
         End Try

@@ -37,7 +37,7 @@ Public Class API
         Try
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
 
-            Dim objResult As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_Permissions_ProcessDBUser_PasswordResetEmailSent",
                 .RootName = "DBUser_PasswordResetEmailSent",
                 .Parameters = parameters,
@@ -58,18 +58,18 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_PasswordResetEmailSent),
-                    .CommandText = objResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
-                objResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
-                objResult.Information = _infoMessage
+                result.Information = _infoMessage
                 If cmd IsNot Nothing AndAlso cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 CacheExpiry.ExpireProcessRelatedCache()
 
@@ -77,7 +77,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return objResult
+            Return result
         Finally
             HideDALHourGlass?.Invoke()
         End Try

@@ -39,7 +39,7 @@ Public Class API
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("TemporaryPassword", SqlDbType.VarChar, ParameterDirection.Input, TemporaryPassword))
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsSQLLoginMissing", SqlDbType.Bit, ParameterDirection.Input, IsSQLLoginMissing))
 
-            Dim objResult As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_Permissions_ProcessDBUser_PasswordResetRequest",
                 .RootName = "DBUser_PasswordResetRequest",
                 .Parameters = parameters,
@@ -60,18 +60,18 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_PasswordResetRequest),
-                    .CommandText = objResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
-                objResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
-                objResult.Information = _infoMessage
+                result.Information = _infoMessage
                 If cmd IsNot Nothing AndAlso cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 CacheExpiry.ExpireProcessRelatedCache()
 
@@ -79,7 +79,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return objResult
+            Return result
         Finally
             HideDALHourGlass?.Invoke()
         End Try

@@ -84,7 +84,7 @@ Public Class API
                 item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDBUser_SimpleList)
                 item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDBUser_SimpleList)
                 Dim conn As New Connection
-                Dim sqlComm As SqlClient.SqlCommand
+                Dim cmd As SqlClient.SqlCommand
                 Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
@@ -94,14 +94,14 @@ Public Class API
                     ' A failed open becomes an exception, so it is recorded on the item by the
                     ' general Catch.
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    sqlComm = New SqlClient.SqlCommand With {
+                    cmd = New SqlClient.SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = item.QueryTimeout,
                         .CommandText = item.ProcName
                     }
-                    sqlComm.Parameters.AddRange(item.SQLParameters.ToArray)
-                    adapter.SelectCommand = sqlComm
+                    cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
                     dt.BeginLoadData()
                     adapter.Fill(dt)
                     dt.EndLoadData()
@@ -119,10 +119,10 @@ Public Class API
                     ' cache.
                     CacheItemList.Add(item)
                     item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-                Catch sqlExp As SqlException
-                    item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlExp, False)
-                Catch exp As Exception
-                    item.Finalise(webUserName, startTicks, Nothing, exp, Nothing, False)
+                Catch sqlEx As SqlException
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
+                Catch ex As Exception
+                    item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     conn.CloseConn() 'Always close the connection
                     conn.Dispose()

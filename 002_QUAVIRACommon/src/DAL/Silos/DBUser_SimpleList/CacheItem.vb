@@ -16,10 +16,10 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Dim parms As New List(Of SqlParameter)
-            parms.Add(Helpers.ParameterHelper.CreateParameter("IsAccountManager", SqlDbType.Bit, ParameterDirection.Input, IsAccountManager))
-            parms.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-            Return parms
+            Dim parameters As New List(Of SqlParameter)
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsAccountManager", SqlDbType.Bit, ParameterDirection.Input, IsAccountManager))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            Return parameters
         End Get
     End Property
 
@@ -28,9 +28,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim parms As New List(Of SqlParameter)
-            parms.AddRange(SQLParameters)
-            Return parms
+            Dim parameters As New List(Of SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 
@@ -67,8 +67,8 @@ Public Class CacheItem
                                  (Not cacheItemFiltered.IsActive OrElse (cacheItemFiltered.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE)))
                            Select row
                 viewData = viewData.ToList()
-            Catch exp As Exception
-                Throw New Exception("Linq filtering exception for DBUser_SimpleList", exp)
+            Catch ex As Exception
+                Throw New Exception("Linq filtering exception for DBUser_SimpleList", ex)
             End Try
             ' CopyToDataTable throws on an empty sequence, so when nothing matches, Clone gives
             ' the same columns with no rows.

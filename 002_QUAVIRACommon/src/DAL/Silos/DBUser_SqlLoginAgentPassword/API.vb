@@ -58,10 +58,10 @@ Public Class API
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
                 result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-            Catch sqlExp As SqlException
-                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlExp, False)
-            Catch exp As Exception
-                result.Finalise(webUserName, startTicks, Nothing, exp, Nothing, False)
+            Catch sqlEx As SqlException
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
+            Catch ex As Exception
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Set in Finally so the messages are attached whether the proc succeeded or
                 ' failed.

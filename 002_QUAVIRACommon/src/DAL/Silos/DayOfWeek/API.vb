@@ -61,7 +61,7 @@ Public Class API
                 objCacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDayOfWeek)
                 objCacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDayOfWeek)
 
-                Dim objConn As New Connection
+                Dim conn As New Connection
                 Dim cmd As SqlCommand
                 Dim Adapter As New SqlDataAdapter
                 Dim dt As New DataTable
@@ -71,11 +71,11 @@ Public Class API
 
                 Try
                     ShowDALHourGlass?.Invoke()
-                    If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(objConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
                     cmd = New SqlCommand With {
-                        .Connection = objConn.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = objCacheItem.QueryTimeout,
                         .CommandText = objCacheItem.ProcName
@@ -99,8 +99,8 @@ Public Class API
                 Catch ex As Exception
                     objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
-                    If objConn IsNot Nothing Then objConn.CloseConn()
-                    objConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                     Adapter.Dispose()
                 End Try
 

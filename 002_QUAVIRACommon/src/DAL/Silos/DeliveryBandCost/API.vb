@@ -85,9 +85,9 @@ Public Class API
 				newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryBandCost)
 
 				'Execute proc
-				Dim dbConnection As New Connection
-				Dim dbCommand As SqlClient.SqlCommand
-				Dim da As New SqlClient.SqlDataAdapter
+				Dim conn As New Connection
+				Dim cmd As SqlClient.SqlCommand
+				Dim adapter As New SqlClient.SqlDataAdapter
 				Dim dbTable As New DataTable
 				' Timing starts before the connection opens, so the time passed to Finalise
 				' includes connecting.
@@ -102,20 +102,20 @@ Public Class API
 
 					' OpenConn reports failure by returning False, so it is turned into an
 					' exception here and Finalise records it.
-					If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						Throw New Exception(dbConnection.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New Exception(conn.ConnectionError)
 					End If
 
-					dbCommand = New SqlClient.SqlCommand()
-					dbCommand.Connection = dbConnection.Conn
-					dbCommand.CommandType = CommandType.StoredProcedure
-					dbCommand.CommandTimeout = newCacheItem.QueryTimeout
-					dbCommand.CommandText = newCacheItem.ProcName
-					dbCommand.Parameters.AddRange(newCacheItem.SQLParameters.ToArray())
-					da.SelectCommand = dbCommand
+					cmd = New SqlClient.SqlCommand()
+					cmd.Connection = conn.Conn
+					cmd.CommandType = CommandType.StoredProcedure
+					cmd.CommandTimeout = newCacheItem.QueryTimeout
+					cmd.CommandText = newCacheItem.ProcName
+					cmd.Parameters.AddRange(newCacheItem.SQLParameters.ToArray())
+					adapter.SelectCommand = cmd
 
 					dbTable.BeginLoadData()
-					da.Fill(dbTable)
+					adapter.Fill(dbTable)
 					dbTable.EndLoadData()
 
 					Dim RowCount As Integer = dbTable.Rows.Count
@@ -143,9 +143,9 @@ Public Class API
 				Catch ex As Exception
 					newCacheItem.Finalise(webUserName, startTicks, , ex)
 				Finally
-					If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-					dbConnection.Dispose()
-					da.Dispose()
+					If conn IsNot Nothing Then conn.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 
 
@@ -191,11 +191,11 @@ Public Class API
 			parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
 			parameters.Add(ParameterHelper.CreateParameter("MaxItemQty", SqlDbType.Int, ParameterDirection.Input, MaxItemQty))
 
-			Dim r As New ProcResult
-			r.ProcName = "usp_SaveDeliveryBandCost"
-			r.RootName = "DeliveryBandCost"
-			r.Parameters = parameters
-			r.ProcType = Constants.Enums.ProcType.SAVE
+			Dim result As New ProcResult
+			result.ProcName = "usp_SaveDeliveryBandCost"
+			result.RootName = "DeliveryBandCost"
+			result.Parameters = parameters
+			result.ProcType = Constants.Enums.ProcType.SAVE
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
 			Dim conn As New Connection
@@ -210,7 +210,7 @@ Public Class API
 				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
 				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryBandCost)
-				cmd.CommandText = r.ProcName
+				cmd.CommandText = result.ProcName
 				cmd.Parameters.AddRange(parameters.ToArray)
 
 				cmd.ExecuteNonQuery()
@@ -219,23 +219,23 @@ Public Class API
 				If cmd.Parameters("@DeliveryBandCostID").Value Is DBNull.Value Then
 					Throw New Exception("No value was returned for DeliveryBandCostID")
 				Else
-					r.ReturnValue = CType(cmd.Parameters("@DeliveryBandCostID").Value, Integer?)
+					result.ReturnValue = CType(cmd.Parameters("@DeliveryBandCostID").Value, Integer?)
 				End If
 
-				r.Finalise(webUserName, startTicks)
+				result.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(webUserName, startTicks, , , ex)
+				result.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(webUserName, startTicks, , ex)
+				result.Finalise(webUserName, startTicks, , ex)
 			Finally
-			' This runs even when the save failed. A throw here would escape before r is returned.
+			' This runs even when the save failed. A throw here would escape before result is returned.
 			CacheExpiry.ExpireSaveRelatedCache()
 			If conn IsNot Nothing Then conn.CloseConn()
 			conn.Dispose()
 			End Try
 
-			Return r
+			Return result
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()
 		End Try
@@ -254,11 +254,11 @@ Public Class API
 		Try
 			parameters.Add(ParameterHelper.CreateParameter("DeliveryBandCostID", SqlDbType.Int, ParameterDirection.Input, DeliveryBandCostID))
 
-			Dim r As New ProcResult
-			r.ProcName = "usp_DeleteDeliveryBandCost"
-			r.RootName = "DeliveryBandCost"
-			r.Parameters = parameters
-			r.ProcType = Constants.Enums.ProcType.DELETE
+			Dim result As New ProcResult
+			result.ProcName = "usp_DeleteDeliveryBandCost"
+			result.RootName = "DeliveryBandCost"
+			result.Parameters = parameters
+			result.ProcType = Constants.Enums.ProcType.DELETE
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
 			Dim conn As New Connection
@@ -273,19 +273,19 @@ Public Class API
 				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
 				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryBandCost)
-				cmd.CommandText = r.ProcName
+				cmd.CommandText = result.ProcName
 				cmd.Parameters.AddRange(parameters.ToArray)
 
 				cmd.ExecuteNonQuery()
 
-				r.Finalise(webUserName, startTicks)
+				result.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(webUserName, startTicks, , , ex)
+				result.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(webUserName, startTicks, , ex)
+				result.Finalise(webUserName, startTicks, , ex)
 			Finally
-			' This runs even when the delete failed. A throw here would escape before r is
+			' This runs even when the delete failed. A throw here would escape before result is
 			' returned.
 			CacheExpiry.ExpireDeleteRelatedCache()
 			If conn IsNot Nothing Then conn.CloseConn()
@@ -293,7 +293,7 @@ Public Class API
 			End Try
 
 
-			Return r
+			Return result
 
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()

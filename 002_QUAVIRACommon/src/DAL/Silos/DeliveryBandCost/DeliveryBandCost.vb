@@ -17,13 +17,13 @@ Namespace DAL.Silos.DeliveryBandCost
 
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim Params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
                 ' The list is rebuilt on every read, so each SqlCommand gets its own parameter
                 ' objects.
-                Params.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
 
-                Return Params
+                Return parameters
             End Get
         End Property
 
@@ -32,11 +32,11 @@ Namespace DAL.Silos.DeliveryBandCost
         ''' </summary>
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim Params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                Params.AddRange(SQLParameters)
+                parameters.AddRange(SQLParameters)
 
-                Return Params
+                Return parameters
             End Get
         End Property
 

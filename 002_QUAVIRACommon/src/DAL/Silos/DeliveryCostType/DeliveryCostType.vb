@@ -67,7 +67,7 @@ Namespace DAL.Silos.DeliveryCostType
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
                     _cacheItem.Parameters = _cacheItem.SQLParameters
@@ -84,9 +84,9 @@ Namespace DAL.Silos.DeliveryCostType
                             .CommandText = _cacheItem.ProcName
                         }
                         cmd.Parameters.AddRange(_cacheItem.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         Dim rowCount As Integer = dt.Rows.Count
                         ' Example: MaxRows 500 and 620 rows returned keeps the first 500 and flags
@@ -110,7 +110,7 @@ Namespace DAL.Silos.DeliveryCostType
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed read returns before the max-rows handler is called.
                     If Not _cacheItem.Success Then
@@ -138,20 +138,20 @@ Namespace DAL.Silos.DeliveryCostType
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim Params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
 
-                Return Params
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim Params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                Params.AddRange(SQLParameters)
+                parameters.AddRange(SQLParameters)
 
-                Return Params
+                Return parameters
             End Get
         End Property
 

@@ -75,7 +75,7 @@ Namespace DAL.Silos.DeliveryItemCost
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
                     ' Kept on the item so Finalise and the max-rows handler can see which filter
@@ -94,9 +94,9 @@ Namespace DAL.Silos.DeliveryItemCost
                             .CommandText = _cacheItem.ProcName
                         }
                         cmd.Parameters.AddRange(_cacheItem.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         Dim rowCount As Integer = dt.Rows.Count
                         ' Example: MaxRows 500 and 620 rows keeps the first 500 and flags
@@ -119,7 +119,7 @@ Namespace DAL.Silos.DeliveryItemCost
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' On failure the max-rows handler is skipped.
                     If Not _cacheItem.Success Then
@@ -157,7 +157,7 @@ Namespace DAL.Silos.DeliveryItemCost
                 parameters.Add(ParameterHelper.CreateParameter("ItemCost", SqlDbType.Money, ParameterDirection.Input, ItemCost))
                 parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
 
-                Dim _procResult As New ProcResult() With {
+                Dim result As New ProcResult() With {
                 .ProcName = "usp_SaveDeliveryItemCost",
                 .RootName = "DeliveryItemCost",
                 .Parameters = parameters,
@@ -179,7 +179,7 @@ Namespace DAL.Silos.DeliveryItemCost
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryItemCost),
-                    .CommandText = _procResult.ProcName
+                    .CommandText = result.ProcName
                 }
                     cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
@@ -190,14 +190,14 @@ Namespace DAL.Silos.DeliveryItemCost
                         Throw New Exception("No value was returned for DeliveryItemCostID")
                     Else
                         ' The boxed Integer unboxes directly into Integer?.
-                        _procResult.ReturnValue = DirectCast(cmd.Parameters("@DeliveryItemCostID").Value, Integer?)
+                        result.ReturnValue = DirectCast(cmd.Parameters("@DeliveryItemCostID").Value, Integer?)
                     End If
 
-                    _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
-                    _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    _procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs even when the save fails, so cached item costs and delivery methods are
                     ' always refetched on the next read.
@@ -205,7 +205,7 @@ Namespace DAL.Silos.DeliveryItemCost
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return _procResult
+                Return result
             Finally
                 ' Runs on every exit, including exceptions thrown while building the parameters.
                 RENNONOR.HideDALHourGlass?.Invoke()
@@ -225,7 +225,7 @@ Namespace DAL.Silos.DeliveryItemCost
             Try
                 ' Input only, unlike Save, because nothing is returned.
                 parameters.Add(ParameterHelper.CreateParameter("DeliveryItemCostID", SqlDbType.Int, ParameterDirection.Input, DeliveryItemCostID))
-                Dim _procResult As New ProcResult() With {
+                Dim result As New ProcResult() With {
                 .ProcName = "usp_DeleteDeliveryItemCost",
                 .RootName = "DeliveryItemCost",
                 .Parameters = parameters,
@@ -245,23 +245,23 @@ Namespace DAL.Silos.DeliveryItemCost
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryItemCost),
-                    .CommandText = _procResult.ProcName
+                    .CommandText = result.ProcName
                 }
                     cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
-                    _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
-                    _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    _procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Clears the caches whether or not the delete succeeded.
                     CacheExpiry.ExpireDeleteRelatedCache()
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return _procResult
+                Return result
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke()
             End Try
@@ -280,21 +280,21 @@ Namespace DAL.Silos.DeliveryItemCost
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim Params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                Params.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
 
-                Return Params
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim Params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                Params.AddRange(SQLParameters)
+                parameters.AddRange(SQLParameters)
 
-                Return Params
+                Return parameters
             End Get
         End Property
 

@@ -119,7 +119,7 @@ Public Class API
                 Dim conn As New Framework.Connection
 
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim masterTable As New DataTable
 
                 Dim startTicks As Long = Date.Now.Ticks
@@ -144,13 +144,13 @@ Public Class API
 
                     cmd.Parameters.AddRange(item.SQLParameters.ToArray)
 
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
 
                     ' Load mode suspends notifications, index upkeep and constraint checks during
                     ' Fill; EndLoadData restores them.
                     masterTable.BeginLoadData()
 
-                    da.Fill(masterTable)
+                    adapter.Fill(masterTable)
 
                     masterTable.EndLoadData()
 
@@ -175,9 +175,9 @@ Public Class API
 
                     item.Finalise(webUserName, startTicks)
 
-                Catch sEx As SqlException
+                Catch sqlEx As SqlException
 
-                    item.Finalise(webUserName, startTicks, Nothing, Nothing, sEx)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
                 Catch ex As Exception
 
@@ -193,7 +193,7 @@ Public Class API
 
                     conn.Dispose()
 
-                    da.Dispose()
+                    adapter.Dispose()
 
                 End Try
 
@@ -251,7 +251,7 @@ Public Class API
             parameters.Add(ParameterHelper.CreateParameter("ShippingCostFirstBatch", SqlDbType.Money, ParameterDirection.Input, ShippingCostFirstBatch))
             parameters.Add(ParameterHelper.CreateParameter("ShippingCostSubsequentBatch", SqlDbType.Money, ParameterDirection.Input, ShippingCostSubsequentBatch))
 
-            Dim pResult As New ProcResult With {.ProcName = "usp_SaveDeliveryMethod",
+            Dim result As New ProcResult With {.ProcName = "usp_SaveDeliveryMethod",
                                                 .RootName = "DeliveryMethod",
                                                 .Parameters = parameters,
                                                 .ProcType = Constants.Enums.ProcType.SAVE}
@@ -274,7 +274,7 @@ Public Class API
                 cmd = New SqlCommand With {.Connection = conn.Conn,
                                            .CommandType = CommandType.StoredProcedure,
                                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryMethod),
-                                           .CommandText = pResult.ProcName}
+                                           .CommandText = result.ProcName}
 
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -282,17 +282,17 @@ Public Class API
                 ' If no ID comes back, the general Catch records the failure and ReturnValue stays
                 ' unset.
                 If cmd.Parameters("@DeliveryMethodID").Value Is DBNull.Value Then Throw New Exception("No value was returned for DeliveryMethodID")
-                pResult.ReturnValue = DirectCast(cmd.Parameters("@DeliveryMethodID").Value, Integer?)
+                result.ReturnValue = DirectCast(cmd.Parameters("@DeliveryMethodID").Value, Integer?)
 
-                pResult.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
 
-            Catch sEx As SqlException
+            Catch sqlEx As SqlException
 
-                pResult.Finalise(webUserName, startTicks, Nothing, Nothing, sEx)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
             Catch ex As Exception
 
-                pResult.Finalise(webUserName, startTicks, Nothing, ex)
+                result.Finalise(webUserName, startTicks, Nothing, ex)
 
             Finally
 
@@ -304,7 +304,7 @@ Public Class API
 
             End Try
 
-            Return pResult
+            Return result
 
         Finally
 
@@ -336,7 +336,7 @@ Public Class API
 
             parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
 
-            Dim pResult As New ProcResult With {.ProcName = "usp_DeleteDeliveryMethod",
+            Dim result As New ProcResult With {.ProcName = "usp_DeleteDeliveryMethod",
                                                 .RootName = "DeliveryMethod",
                                                 .Parameters = parameters,
                                                 .ProcType = Constants.Enums.ProcType.DELETE}
@@ -359,20 +359,20 @@ Public Class API
                 cmd = New SqlCommand With {.Connection = conn.Conn,
                                            .CommandType = CommandType.StoredProcedure,
                                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryMethod),
-                                           .CommandText = pResult.ProcName}
+                                           .CommandText = result.ProcName}
 
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
-                pResult.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
 
-            Catch sEx As SqlException
+            Catch sqlEx As SqlException
 
-                pResult.Finalise(webUserName, startTicks, Nothing, Nothing, sEx)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
             Catch ex As Exception
 
-                pResult.Finalise(webUserName, startTicks, Nothing, ex)
+                result.Finalise(webUserName, startTicks, Nothing, ex)
 
             Finally
 
@@ -385,7 +385,7 @@ Public Class API
 
             End Try
 
-            Return pResult
+            Return result
 
         Finally
 

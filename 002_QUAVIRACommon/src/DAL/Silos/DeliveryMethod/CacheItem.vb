@@ -19,11 +19,11 @@ Namespace DAL.Silos.DeliveryMethod
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of System.Data.SqlClient.SqlParameter)
       Get
-        Dim Params As New List(Of System.Data.SqlClient.SqlParameter)
+        Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)
 
-        Params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DeliveryMethodID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, DeliveryMethodID))
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DeliveryMethodID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, DeliveryMethodID))
 
-        Return Params
+        Return parameters
       End Get
     End Property
 
@@ -32,11 +32,11 @@ Namespace DAL.Silos.DeliveryMethod
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of System.Data.SqlClient.SqlParameter)
       Get
-        Dim Params As New List(Of System.Data.SqlClient.SqlParameter)
+        Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)
 
-        Params.AddRange(SQLParameters)
+        parameters.AddRange(SQLParameters)
 
-        Return Params
+        Return parameters
       End Get
     End Property
 

@@ -42,10 +42,10 @@ Namespace DAL.Silos.DeliveryMethod_List
     Public Function [Get]( Optional IsActive As Boolean = Nothing ) As CacheItem
 
    	  'declare variables
-      Dim DDA As SqlDataAdapter
+      Dim adapter As SqlDataAdapter
       Dim DT As DataTable
-      Dim SQLConn As QUAVIRA.Common.DAL.Framework.Connection
-      Dim SQLComm As SqlCommand
+      Dim conn As QUAVIRA.Common.DAL.Framework.Connection
+      Dim cmd As SqlCommand
       Dim ProfilingID As Long
 
       Dim CacheItem As New CacheItem( IsActive )
@@ -105,8 +105,8 @@ Namespace DAL.Silos.DeliveryMethod_List
           CacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins( Constants.Enums.DBProcData.usp_GetDeliveryMethod_List )
           CacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows( Constants.Enums.DBProcData.usp_GetDeliveryMethod_List )
 
-          SQLConn = New QUAVIRA.Common.DAL.Framework.Connection
-          DDA = New SqlDataAdapter
+          conn = New QUAVIRA.Common.DAL.Framework.Connection
+          adapter = New SqlDataAdapter
           DT = New DataTable
           ProfilingID = DateTime.Now.Ticks
 
@@ -118,22 +118,22 @@ Namespace DAL.Silos.DeliveryMethod_List
               Invoke()
 
             'open the connection
-            If Not SQLConn.OpenConn( _appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password ) Then Throw New Exception( SQLConn.ConnectionError )
+            If Not conn.OpenConn( _appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password ) Then Throw New Exception( conn.ConnectionError )
 
             'setup the command
-            SQLComm = New SqlCommand With {
-             .Connection = SQLConn.Conn,
+            cmd = New SqlCommand With {
+             .Connection = conn.Conn,
              .CommandType = CommandType.StoredProcedure,
              .CommandTimeout = CacheItem.QueryTimeout,
              .CommandText = CacheItem.ProcName}
-            SQLComm.Parameters.AddRange( CacheItem.SQLParameters.ToArray )
+            cmd.Parameters.AddRange( CacheItem.SQLParameters.ToArray )
 
             'setup the adapter
-            DDA.SelectCommand = SQLComm
+            adapter.SelectCommand = cmd
 
             'load the data
             DT.BeginLoadData()
-            DDA.Fill( DT )
+            adapter.Fill( DT )
             DT.EndLoadData()
 
             'dont cache the whole thing if were over max rows
@@ -158,9 +158,9 @@ Namespace DAL.Silos.DeliveryMethod_List
           Catch ex As Exception
             CacheItem.Finalise( ErrorMessage, ProfilingID, Nothing, ex, Nothing, False )
           Finally
-            If SQLConn IsNot Nothing Then SQLConn.CloseConn()
-            SQLConn.Dispose()
-            DDA.Dispose()
+            If conn IsNot Nothing Then conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' On failure the uncached item is returned with its error, skipping the max rows handler

@@ -20,9 +20,9 @@ Namespace DAL.Silos.DeliveryMethod_List
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
       Get
-        Dim parameterList As New List(Of SqlParameter)
-        parameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, Me.IsActive))
-        Return parameterList
+        Dim parameters As New List(Of SqlParameter)
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, Me.IsActive))
+        Return parameters
       End Get
     End Property
     ''' <summary>
@@ -31,9 +31,9 @@ Namespace DAL.Silos.DeliveryMethod_List
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
       Get
-        Dim parameterList As New List(Of SqlParameter)
-        parameterList.AddRange(Me.SQLParameters)
-        Return parameterList
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(Me.SQLParameters)
+        Return parameters
       End Get
     End Property
 #End Region

@@ -79,7 +79,7 @@ Namespace DAL.Silos.DeliveryOrderLine
           cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine)
 
           Dim conn As Connection = New Connection
-          Dim selectCmd As SqlCommand
+          Dim cmd As SqlCommand
           Dim adapter As SqlDataAdapter = New SqlDataAdapter
           Dim newMasterData As DataTable = New DataTable
           Dim startTicks As Long = DateTime.Now.Ticks
@@ -94,17 +94,17 @@ Namespace DAL.Silos.DeliveryOrderLine
 
             If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-              selectCmd = New SqlCommand()
-              With selectCmd
+              cmd = New SqlCommand()
+              With cmd
                 .Connection = conn.Conn
                 .CommandType = CommandType.StoredProcedure
                 .CommandTimeout = cacheEntry.QueryTimeout
                 .CommandText = cacheEntry.ProcName
               End With
 
-              selectCmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
+              cmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
 
-              adapter.SelectCommand = selectCmd
+              adapter.SelectCommand = cmd
 
               ' Load mode suspends notifications, index upkeep and constraints during Fill and
               ' restores them at EndLoadData.
@@ -135,10 +135,10 @@ Namespace DAL.Silos.DeliveryOrderLine
               Throw New Exception(conn.ConnectionError)
             End If
 
-          Catch exSql As SqlException
+          Catch sqlEx As SqlException
             ' Handled before the general Exception because it is more specific. It goes to a
             ' different Finalise argument.
-            cacheEntry.Finalise(webUserName, startTicks, , , exSql)
+            cacheEntry.Finalise(webUserName, startTicks, , , sqlEx)
 
           Catch ex As Exception
             cacheEntry.Finalise(webUserName, startTicks, , ex)
@@ -242,11 +242,11 @@ Namespace DAL.Silos.DeliveryOrderLine
         parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduledDeliveryDate", SqlDbType.Date, ParameterDirection.Input, ScheduledDeliveryDate))
 
 
-        Dim pResult As New ProcResult
-        pResult.ProcName = "usp_SaveDeliveryOrderLine"
-        pResult.RootName = "DeliveryOrderLine"
-        pResult.Parameters = parameters
-        pResult.ProcType = Enums.ProcType.SAVE
+        Dim result As New ProcResult
+        result.ProcName = "usp_SaveDeliveryOrderLine"
+        result.RootName = "DeliveryOrderLine"
+        result.Parameters = parameters
+        result.ProcType = Enums.ProcType.SAVE
 
         RENNONOR.ShowDALHourGlass?.Invoke
 
@@ -266,7 +266,7 @@ Namespace DAL.Silos.DeliveryOrderLine
             .Connection = conn.Conn
             .CommandType = CommandType.StoredProcedure
             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryOrderLine)
-            .CommandText = pResult.ProcName
+            .CommandText = result.ProcName
           End With
 
           cmd.Parameters.AddRange(parameters.ToArray)
@@ -277,17 +277,17 @@ Namespace DAL.Silos.DeliveryOrderLine
           If cmd.Parameters("@DeliveryOrderLineID").Value Is DBNull.Value Then
             Throw New Exception("No value was returned for DeliveryOrderLineID")
           Else
-            pResult.ReturnValue = cmd.Parameters("@DeliveryOrderLineID").Value
+            result.ReturnValue = cmd.Parameters("@DeliveryOrderLineID").Value
           End If
 
           'checks for success / failure
-          pResult.Finalise(webUserName, startTicks)
+          result.Finalise(webUserName, startTicks)
 
-        Catch exSQL As SqlException
-          pResult.Finalise(webUserName, startTicks, , , exSQL)
+        Catch sqlEx As SqlException
+          result.Finalise(webUserName, startTicks, , , sqlEx)
 
         Catch ex As Exception
-          pResult.Finalise(webUserName, startTicks, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
           ' Runs in Finally, so related cache is cleared even when the save fails, and later reads
@@ -300,7 +300,7 @@ Namespace DAL.Silos.DeliveryOrderLine
           conn.Dispose()
         End Try
 
-        Return pResult
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke
@@ -327,11 +327,11 @@ Namespace DAL.Silos.DeliveryOrderLine
         parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.Input, DeliveryOrderLineID))
 
 
-        Dim pResult As New ProcResult
-        pResult.ProcName = "usp_DeleteDeliveryOrderLine"
-        pResult.RootName = "DeliveryOrderLine"
-        pResult.Parameters = parameters
-        pResult.ProcType = Enums.ProcType.DELETE
+        Dim result As New ProcResult
+        result.ProcName = "usp_DeleteDeliveryOrderLine"
+        result.RootName = "DeliveryOrderLine"
+        result.Parameters = parameters
+        result.ProcType = Enums.ProcType.DELETE
 
         RENNONOR.ShowDALHourGlass?.Invoke
 
@@ -349,20 +349,20 @@ Namespace DAL.Silos.DeliveryOrderLine
             .Connection = conn.Conn
             .CommandType = CommandType.StoredProcedure
             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryOrderLine)
-            .CommandText = pResult.ProcName
+            .CommandText = result.ProcName
           End With
 
           cmd.Parameters.AddRange(parameters.ToArray)
           cmd.ExecuteNonQuery()
 
           'checks for success / failure
-          pResult.Finalise(webUserName, startTicks)
+          result.Finalise(webUserName, startTicks)
 
-        Catch exSQL As SqlException
-          pResult.Finalise(webUserName, startTicks, , , exSQL)
+        Catch sqlEx As SqlException
+          result.Finalise(webUserName, startTicks, , , sqlEx)
 
         Catch ex As Exception
-          pResult.Finalise(webUserName, startTicks, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
           ' Runs in Finally, so related cache is cleared whether or not the delete succeeded.
@@ -374,7 +374,7 @@ Namespace DAL.Silos.DeliveryOrderLine
           conn.Dispose()
         End Try
 
-        Return pResult
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke

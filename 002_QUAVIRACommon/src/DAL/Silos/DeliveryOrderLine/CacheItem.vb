@@ -44,9 +44,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Dim l_SQLParameters As New List(Of SqlParameter)
-            l_SQLParameters.Add(ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.Input, DeliveryOrderLineID))
-            Return l_SQLParameters
+            Dim parameters As New List(Of SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.Input, DeliveryOrderLineID))
+            Return parameters
         End Get
     End Property
 
@@ -55,9 +55,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim l_LinqParameters As New List(Of SqlParameter)
-            l_LinqParameters.AddRange(SQLParameters)
-            Return l_LinqParameters
+            Dim parameters As New List(Of SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -99,7 +99,7 @@ Public Class API
                 l_CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine_List)
                 l_CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine_List)
 
-                Dim l_Conn As New Connection
+                Dim conn As New Connection
                 Dim cmd As SqlCommand
                 Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
@@ -111,13 +111,13 @@ Public Class API
 
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If Not l_Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(l_Conn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     cmd = New SqlCommand()
 
-                    cmd.Connection = l_Conn.Conn
+                    cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = l_CacheItem.QueryTimeout
                     cmd.CommandText = l_CacheItem.ProcName
@@ -153,10 +153,10 @@ Public Class API
                 Catch ex As Exception
                     l_CacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If l_Conn IsNot Nothing Then
-                        l_Conn.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    l_Conn.Dispose()
+                    conn.Dispose()
                     adapter.Dispose()
                 End Try
 

@@ -59,7 +59,7 @@ Namespace DAL.Silos.DeliveryServiceLevel
 
                     Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
-                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
 
                     Dim startTicks = Date.Now.Ticks
@@ -81,12 +81,12 @@ Namespace DAL.Silos.DeliveryServiceLevel
                             }
                         cmd.Parameters.AddRange(newCacheItem.SQLParameters.ToArray)
 
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
 
                         ' Suspends notifications, index upkeep and constraint checks during Fill;
                         ' EndLoadData turns them back on.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         'If MaxRows has been specified, then trim as necessary
@@ -105,16 +105,16 @@ Namespace DAL.Silos.DeliveryServiceLevel
 
                         newCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-                    Catch sqlX As SqlClient.SqlException
-                        newCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlX, False)
+                    Catch sqlEx As SqlClient.SqlException
+                        newCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
-                    Catch x As Exception
-                        newCacheItem.Finalise(webUserName, startTicks, Nothing, x, Nothing, False)
+                    Catch ex As Exception
+                        newCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     'If the SqlCall fails, return the CacheItem immediately...

@@ -15,9 +15,9 @@ Namespace DAL.Silos.DeliveryServiceLevel
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim parameterList As New List(Of SqlClient.SqlParameter)
+                Dim parameters As New List(Of SqlClient.SqlParameter)
 
-                Return parameterList
+                Return parameters
             End Get
         End Property
 
@@ -26,9 +26,9 @@ Namespace DAL.Silos.DeliveryServiceLevel
         ''' </summary>
         Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim linqParameterList As New List(Of SqlClient.SqlParameter)
-                linqParameterList.AddRange(SQLParameters)
-                Return linqParameterList
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 #End Region

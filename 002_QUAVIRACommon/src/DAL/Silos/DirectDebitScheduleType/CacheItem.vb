@@ -18,10 +18,10 @@ Namespace DAL.Silos.DirectDebitScheduleType
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
       Get
-        Dim tmpList As New List(Of SqlParameter)
-        tmpList.Add(ParameterHelper.CreateParameter("IsDirectDebit", SqlDbType.Bit, ParameterDirection.Input, IsDirectDebit))
-        tmpList.Add(ParameterHelper.CreateParameter("IsNotComposite", SqlDbType.Bit, ParameterDirection.Input, IsNotComposite))
-        Return tmpList
+        Dim parameters As New List(Of SqlParameter)
+        parameters.Add(ParameterHelper.CreateParameter("IsDirectDebit", SqlDbType.Bit, ParameterDirection.Input, IsDirectDebit))
+        parameters.Add(ParameterHelper.CreateParameter("IsNotComposite", SqlDbType.Bit, ParameterDirection.Input, IsNotComposite))
+        Return parameters
       End Get
     End Property
 
@@ -30,9 +30,9 @@ Namespace DAL.Silos.DirectDebitScheduleType
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
       Get
-        Dim tmpList As New List(Of SqlParameter)
-        tmpList.AddRange(SQLParameters)
-        Return tmpList
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

@@ -33,7 +33,7 @@ Namespace DAL.Silos.DropAllFunctions
       RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
-        Dim tmpProcResult As New ProcResult With {.ProcName = "usp_Admin_ProcessDropAllFunctions", .RootName = "DropAllFunctions",
+        Dim result As New ProcResult With {.ProcName = "usp_Admin_ProcessDropAllFunctions", .RootName = "DropAllFunctions",
           .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
 
         RENNONOR.ShowDALHourGlass?.Invoke()
@@ -49,22 +49,22 @@ Namespace DAL.Silos.DropAllFunctions
           cmd.Connection = conn.Conn
           cmd.CommandType = System.Data.CommandType.StoredProcedure
           cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessDropAllFunctions)
-          cmd.CommandText = tmpProcResult.ProcName
+          cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
           ' The handler is attached before ExecuteNonQuery so that server messages raised by the
           ' procedure are captured.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
           'Check for success
-          tmpProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-        Catch sex As SqlException
-          tmpProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, sex, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+        Catch sqlEx As SqlException
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
-          tmpProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           ' Set on the failure paths too, so messages printed before an error still reach the
           ' caller.
-          tmpProcResult.Information = _infoMessage
+          result.Information = _infoMessage
           ' Connection is only assigned after OpenConn succeeds, so it is Nothing when the open
           ' failed.
           If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -73,7 +73,7 @@ Namespace DAL.Silos.DropAllFunctions
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
         End Try
-        Return tmpProcResult
+        Return result
       Finally
         ' The hourglass is hidden on every path, including when Finalise throws.
         RENNONOR.HideDALHourGlass?.Invoke()

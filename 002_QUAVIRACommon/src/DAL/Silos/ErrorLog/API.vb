@@ -112,25 +112,25 @@ Namespace DAL.Silos.ErrorLog
           tmpCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetErrorLog)
 
           'Run process
-          Dim MyConnection As New Connection
-          Dim MyCommand As SqlCommand
-          Dim MyAdapter As New SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlCommand
+          Dim adapter As New SqlDataAdapter
           Dim tmpMasterDataTable = New DataTable
           Dim ExecutionTicks = DateTime.Now.Ticks
           tmpCacheItem.Parameters = tmpCacheItem.SQLParameters
 
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If Not MyConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(MyConnection.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
-            MyCommand = New SqlCommand With {.Connection = MyConnection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = tmpCacheItem.QueryTimeout, .CommandText = tmpCacheItem.ProcName}
-            MyCommand.Parameters.AddRange(tmpCacheItem.SQLParameters.ToArray)
-            MyAdapter.SelectCommand = MyCommand
+            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = tmpCacheItem.QueryTimeout, .CommandText = tmpCacheItem.ProcName}
+            cmd.Parameters.AddRange(tmpCacheItem.SQLParameters.ToArray)
+            adapter.SelectCommand = cmd
             ' BeginLoadData suspends notifications, index upkeep and constraints during Fill.
             ' EndLoadData restores them.
             tmpMasterDataTable.BeginLoadData()
-            MyAdapter.Fill(tmpMasterDataTable)
+            adapter.Fill(tmpMasterDataTable)
             tmpMasterDataTable.EndLoadData()
             'Check MaxRows if set & cull excess results
             Dim RowCount = tmpMasterDataTable.Rows.Count
@@ -145,14 +145,14 @@ Namespace DAL.Silos.ErrorLog
             ' Only a completed fetch is cached, so failed runs never enter the list.
             CacheItemList.Add(tmpCacheItem)
             tmpCacheItem.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, Nothing, False)
-          Catch sex As SqlException
-            tmpCacheItem.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sex, False)
+          Catch sqlEx As SqlException
+            tmpCacheItem.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
             tmpCacheItem.Finalise(ProcError, ExecutionTicks, Nothing, ex, Nothing, False)
           Finally
-            If MyConnection IsNot Nothing Then MyConnection.CloseConn()
-            MyConnection.Dispose()
-            MyAdapter.Dispose()
+            If conn IsNot Nothing Then conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed run is returned as it is, without filtering and without the max-rows handler.
@@ -189,7 +189,7 @@ Namespace DAL.Silos.ErrorLog
         parameters.Add(ParameterHelper.CreateParameter("ParameterText", SqlDbType.VarChar, ParameterDirection.Input, ParameterText))
         parameters.Add(ParameterHelper.CreateParameter("WebUserName", SqlDbType.VarChar, ParameterDirection.Input, WebUserName))
 
-        Dim tmpProcResult As New ProcResult With {.ProcName = "usp_System_SaveErrorLog", .RootName = "ErrorLog",
+        Dim result As New ProcResult With {.ProcName = "usp_System_SaveErrorLog", .RootName = "ErrorLog",
           .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
 
         RENNONOR.ShowDALHourGlass?.Invoke()
@@ -199,26 +199,26 @@ Namespace DAL.Silos.ErrorLog
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(conn.ConnectionError)
           End If
-          Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveErrorLog), .CommandText = tmpProcResult.ProcName}
+          Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveErrorLog), .CommandText = result.ProcName}
           cmd.Parameters.AddRange(parameters.ToArray)
           cmd.ExecuteNonQuery()
           'Check for success then set ReturnValue
           If cmd.Parameters("@ErrorLogID").Value Is DBNull.Value Then
             Throw New Exception("No value was returned for ErrorLogID")
           End If
-          tmpProcResult.ReturnValue = DirectCast(cmd.Parameters("@ErrorLogID").Value, Integer?)
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, Nothing, False)
-        Catch sex As SqlException
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sex, False)
+          result.ReturnValue = DirectCast(cmd.Parameters("@ErrorLogID").Value, Integer?)
+          result.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, Nothing, False)
+        Catch sqlEx As SqlException
+          result.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, ex, Nothing, False)
+          result.Finalise(ProcError, ExecutionTicks, Nothing, ex, Nothing, False)
         Finally
           ' Caches are cleared even when the save failed, since this runs in Finally.
           CacheExpiry.ExpireSaveRelatedCache()
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
         End Try
-        Return tmpProcResult
+        Return result
       Finally
         ' The hourglass is hidden on every path, including when building the parameters throws.
         RENNONOR.HideDALHourGlass?.Invoke()

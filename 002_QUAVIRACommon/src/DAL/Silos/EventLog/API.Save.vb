@@ -29,7 +29,7 @@ Partial Public Class API
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RequestedByUID", SqlDbType.Int, ParameterDirection.Input, RequestedByUID))
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ParameterText", SqlDbType.VarChar, ParameterDirection.Input, ParameterText))
 
-            Dim objResult As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_System_SaveEventLog",
                 .RootName = "EventLog",
                 .Parameters = parameters,
@@ -48,7 +48,7 @@ Partial Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveEventLog),
-                    .CommandText = objResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -56,19 +56,19 @@ Partial Public Class API
                 If cmd.Parameters("@EventLogID").Value Is System.DBNull.Value Then
                     Throw New Exception("No value was returned for EventLogID")
                 Else
-                    objResult.ReturnValue = CType(cmd.Parameters("@EventLogID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@EventLogID").Value, Integer?)
                 End If
-                objResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
             End Try
 
-            Return objResult
+            Return result
         Finally
             HideDALHourGlass?.Invoke()
         End Try

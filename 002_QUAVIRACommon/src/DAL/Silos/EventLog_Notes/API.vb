@@ -37,7 +37,7 @@ Public Class API
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.InputOutput, EventLogID))
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
 
-            Dim objResult As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_System_SaveEventLog_Notes",
                 .RootName = "EventLog_Notes",
                 .Parameters = parameters,
@@ -56,7 +56,7 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveEventLog_Notes),
-                    .CommandText = objResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -64,13 +64,13 @@ Public Class API
                 If cmd.Parameters("@EventLogID").Value Is System.DBNull.Value Then
                     Throw New Exception("No value was returned for EventLogID")
                 Else
-                    objResult.ReturnValue = CType(cmd.Parameters("@EventLogID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@EventLogID").Value, Integer?)
                 End If
-                objResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
 
@@ -78,7 +78,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return objResult
+            Return result
         Finally
             HideDALHourGlass?.Invoke()
         End Try

@@ -38,14 +38,14 @@ Namespace DAL.Silos.EventLog_Overnight
         ''' </summary>
         Public Function Execute() As ProcResult
 
-            Dim processrslt As ProcResult
+            Dim result As ProcResult
             Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
 
-                processrslt = New ProcResult With {
+                result = New ProcResult With {
                     .ProcName = "usp_System_ProcessEventLog_Overnight",
                     .RootName = "EventLog_Overnight",
                     .Parameters = parameters,
@@ -67,18 +67,18 @@ Namespace DAL.Silos.EventLog_Overnight
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessEventLog_Overnight)
-                    cmd.CommandText = processrslt.ProcName
+                    cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
                     AddHandler cmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
                     cmd.ExecuteNonQuery()
-                    processrslt.Finalise(webUserName, startTicks, , , , False)
+                    result.Finalise(webUserName, startTicks, , , , False)
 
                 Catch ex As SqlException
-                    processrslt.Finalise(webUserName, startTicks, , , ex, False)
+                    result.Finalise(webUserName, startTicks, , , ex, False)
                 Catch ex As Exception
-                    processrslt.Finalise(webUserName, startTicks, , ex, , False)
+                    result.Finalise(webUserName, startTicks, , ex, , False)
                 Finally
-                    processrslt.Information = _infoMessage
+                    result.Information = _infoMessage
                     ' Connection is only set after OpenConn succeeds, so after a failed open there
                     ' is no handler to remove.
                     If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
@@ -88,7 +88,7 @@ Namespace DAL.Silos.EventLog_Overnight
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return processrslt
+                Return result
 
             Finally
                 ' Hidden in the outer Finally so the indicator is cleared on every exit path.

@@ -63,9 +63,9 @@ Namespace DAL.Silos.EventLog_Sage
                     processrslt.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetEventLog_Sage)
                     processrslt.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetEventLog_Sage)
                     processrslt.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetEventLog_Sage)
-                    Dim DataBaseConn As New Connection
-                    Dim sqlCmd As SqlCommand
-                    Dim sqlDA As New SqlDataAdapter
+                    Dim conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim sqlDT As New DataTable
                     Dim startTicks = DateTime.Now.Ticks
                     processrslt.Parameters = processrslt.SQLParameters
@@ -73,17 +73,17 @@ Namespace DAL.Silos.EventLog_Sage
                         ' The indicator is shown only on a cache miss, but the outer Finally hides
                         ' it on every exit.
                         RENNONOR.ShowDALHourGlass?.Invoke()
-                        If Not DataBaseConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DataBaseConn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                        sqlCmd = New SqlCommand
-                        sqlCmd.Connection = DataBaseConn.Conn
-                        sqlCmd.CommandType = CommandType.StoredProcedure
-                        sqlCmd.CommandTimeout = processrslt.QueryTimeout
-                        sqlCmd.CommandText = processrslt.ProcName
-                        sqlCmd.Parameters.AddRange(processrslt.SQLParameters.ToArray)
-                        sqlDA.SelectCommand = sqlCmd
+                        cmd = New SqlCommand
+                        cmd.Connection = conn.Conn
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.CommandTimeout = processrslt.QueryTimeout
+                        cmd.CommandText = processrslt.ProcName
+                        cmd.Parameters.AddRange(processrslt.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
                         sqlDT.BeginLoadData()
-                        sqlDA.Fill(sqlDT)
+                        adapter.Fill(sqlDT)
                         sqlDT.EndLoadData()
                         Dim _actualrows = sqlDT.Rows.Count
                         ' Keeps the first MaxRows rows and flags truncation, e.g. 1,200 rows with
@@ -104,9 +104,9 @@ Namespace DAL.Silos.EventLog_Sage
                     Catch ex As Exception
                         processrslt.Finalise(webUserName, startTicks, , ex, , False)
                     Finally
-                        If DataBaseConn IsNot Nothing Then DataBaseConn.CloseConn()
-                        DataBaseConn.Dispose()
-                        sqlDA.Dispose()
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
+                        adapter.Dispose()
 
                     End Try
 
@@ -141,9 +141,9 @@ Namespace DAL.Silos.EventLog_Sage
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
 
-                Dim sParams As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                Return sParams
+                Return parameters
 
             End Get
         End Property

@@ -65,7 +65,7 @@ Public Class API
                 Dim conn As New DAL.Framework.Connection
 
                 Dim cmd As SqlClient.SqlCommand
-                Dim da As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
 
                 Dim TimeSpan = DateTime.Now.Ticks
@@ -87,9 +87,9 @@ Public Class API
 
                     cmd.Parameters.AddRange(returnData.SQLParameters.ToArray)
 
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     Dim rowCnt = dt.Rows.Count
@@ -123,7 +123,7 @@ Public Class API
 
                     conn?.CloseConn()
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed query returns here without the max-rows handler; the outer Finally

@@ -76,9 +76,9 @@ Namespace DAL.Silos.Location
           cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation)
 
           ' setup sql params
-          Dim dbConnection As New Connection
-          Dim cmdSQL As SqlCommand
-          Dim adpSQL As New SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlCommand
+          Dim adapter As New SqlDataAdapter
           Dim dstSQL As New DataTable
           Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -91,16 +91,16 @@ Namespace DAL.Silos.Location
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             ' open the connection and create the data adapter and table
-            If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-            cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
-            cmdSQL.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+            cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
-            adpSQL.SelectCommand = cmdSQL
+            adapter.SelectCommand = cmd
 
             ' Fill the datatable
             dstSQL.BeginLoadData()
-            adpSQL.Fill(dstSQL)
+            adapter.Fill(dstSQL)
             dstSQL.EndLoadData()
 
             ' Track if the max rows value for the procedure has been exceeded
@@ -127,9 +127,9 @@ Namespace DAL.Silos.Location
           Catch ex As Exception
             cacheItem.Finalise(webUserName, startTicks, exception:=ex)
           Finally
-            dbConnection?.CloseConn()
-            dbConnection.Dispose()
-            adpSQL.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed lookup returns before ApplyLinq and the max rows handler. It was never added
@@ -170,7 +170,7 @@ Namespace DAL.Silos.Location
         parameters.Add(ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.Input, RemoteServerID))
         parameters.Add(ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
         parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-        Dim saveResult As New ProcResult With {.ProcName = "usp_SaveLocation", .RootName = "Location", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
+        Dim result As New ProcResult With {.ProcName = "usp_SaveLocation", .RootName = "Location", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
 
         ' inform any linked UIs that data access is starting
         RENNONOR.ShowDALHourGlass?.Invoke()
@@ -183,7 +183,7 @@ Namespace DAL.Silos.Location
 
           ' open the connection and create the procedure command object
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-          cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveLocation), .CommandText = saveResult.ProcName}
+          cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveLocation), .CommandText = result.ProcName}
           cmd.Parameters.AddRange(parameters.ToArray)
 
           ' execute the procedure
@@ -195,16 +195,16 @@ Namespace DAL.Silos.Location
             ' caller sees it only through the returned result.
             Throw New Exception("No value was returned for LocationID")
           Else
-            saveResult.ReturnValue = CType(cmd.Parameters("@LocationID").Value, Integer?)
+            result.ReturnValue = CType(cmd.Parameters("@LocationID").Value, Integer?)
           End If
 
           ' update the process result and write to the query audit
-          saveResult.Finalise(webUserName, startTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          saveResult.Finalise(webUserName, startTicks, sQLException:=ex)
+          result.Finalise(webUserName, startTicks, sQLException:=ex)
         Catch ex As Exception
-          saveResult.Finalise(webUserName, startTicks, exception:=ex)
+          result.Finalise(webUserName, startTicks, exception:=ex)
         Finally
 
           ' Expire RelatedTo Cache
@@ -217,7 +217,7 @@ Namespace DAL.Silos.Location
 
         ' SQL and other errors are recorded on the result rather than rethrown, so callers must
         ' check it for success.
-        Return saveResult
+        Return result
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()
       End Try
@@ -235,7 +235,7 @@ Namespace DAL.Silos.Location
         parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
         ' Errors from the procedure are recorded on this result rather than rethrown, so callers
         ' must check it.
-        Dim deleteResult As New ProcResult With {.ProcName = "usp_DeleteLocation", .RootName = "Location", .Parameters = parameters, .ProcType = Enums.ProcType.DELETE}
+        Dim result As New ProcResult With {.ProcName = "usp_DeleteLocation", .RootName = "Location", .Parameters = parameters, .ProcType = Enums.ProcType.DELETE}
 
         ' inform any linked UIs that data access is starting
         RENNONOR.ShowDALHourGlass?.Invoke()
@@ -248,19 +248,19 @@ Namespace DAL.Silos.Location
 
           ' open the connection and create the procedure command object
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-          cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteLocation), .CommandText = deleteResult.ProcName}
+          cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteLocation), .CommandText = result.ProcName}
           cmd.Parameters.AddRange(parameters.ToArray)
 
           ' execute the procedure
           cmd.ExecuteNonQuery()
 
           ' update the process result and write to the query audit
-          deleteResult.Finalise(webUserName, startTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          deleteResult.Finalise(webUserName, startTicks, sQLException:=ex)
+          result.Finalise(webUserName, startTicks, sQLException:=ex)
         Catch ex As Exception
-          deleteResult.Finalise(webUserName, startTicks, exception:=ex)
+          result.Finalise(webUserName, startTicks, exception:=ex)
         Finally
 
           ' Expire RelatedTo Cache
@@ -271,7 +271,7 @@ Namespace DAL.Silos.Location
           conn.Dispose()
         End Try
 
-        Return deleteResult
+        Return result
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()
       End Try

@@ -22,25 +22,25 @@ Namespace DAL.Silos.Location
 
 		Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
 			Get
-				Dim output As New List(Of SqlClient.SqlParameter)
+				Dim parameters As New List(Of SqlClient.SqlParameter)
 
-				output.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-				output.Add(Helpers.ParameterHelper.CreateParameter("IsHeadOffice", SqlDbType.Bit, ParameterDirection.Input, IsHeadOffice))
-				output.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-				output.Add(Helpers.ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("IsHeadOffice", SqlDbType.Bit, ParameterDirection.Input, IsHeadOffice))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
 
-				Return output
+				Return parameters
 			End Get
 		End Property
 
 
 		Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
 			Get
-				Dim output As New List(Of SqlClient.SqlParameter)
+				Dim parameters As New List(Of SqlClient.SqlParameter)
 
-				output.AddRange(SQLParameters)
+				parameters.AddRange(SQLParameters)
 
-				Return output
+				Return parameters
 			End Get
 		End Property
 

@@ -22,12 +22,12 @@ Namespace DAL.Silos.Location_ByStockType
     ''' </summary>
     Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
       Get
-        Dim lsp As New List(Of SqlParameter)()
-        lsp.Add(ParameterHelper.CreateParameter("InBondDelivery", SqlDbType.Bit, ParameterDirection.Input, InBondDelivery))
-        lsp.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
-        lsp.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-        lsp.Add(ParameterHelper.CreateParameter("CanDutyPaidDispatchFromBond", SqlDbType.Bit, ParameterDirection.Input, CanDutyPaidDispatchFromBond))
-        Return lsp
+        Dim parameters As New List(Of SqlParameter)()
+        parameters.Add(ParameterHelper.CreateParameter("InBondDelivery", SqlDbType.Bit, ParameterDirection.Input, InBondDelivery))
+        parameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
+        parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+        parameters.Add(ParameterHelper.CreateParameter("CanDutyPaidDispatchFromBond", SqlDbType.Bit, ParameterDirection.Input, CanDutyPaidDispatchFromBond))
+        Return parameters
       End Get
     End Property
     ''' <summary>
@@ -35,9 +35,9 @@ Namespace DAL.Silos.Location_ByStockType
     ''' </summary>
     Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
       Get
-        Dim lsp As New List(Of SqlParameter)()
-        lsp.AddRange(SQLParameters)
-        Return lsp
+        Dim parameters As New List(Of SqlParameter)()
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
     Public Sub New()

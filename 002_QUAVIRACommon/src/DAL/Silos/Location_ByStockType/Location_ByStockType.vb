@@ -92,9 +92,9 @@ Namespace DAL.Silos.Location_ByStockType
                     result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation_ByStockType)
                     result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation_ByStockType)
 
-                    Dim cn As New Framework.Connection
-                    Dim cm As SqlClient.SqlCommand
-                    Dim dp As New SqlClient.SqlDataAdapter
+                    Dim conn As New Framework.Connection
+                    Dim cmd As SqlClient.SqlCommand
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks As Long = Date.Now.Ticks
 
@@ -104,22 +104,22 @@ Namespace DAL.Silos.Location_ByStockType
 
                         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-                        If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(cn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         Else
 
-                            cm = New SqlClient.SqlCommand With {
-                                .Connection = cn.Conn,
+                            cmd = New SqlClient.SqlCommand With {
+                                .Connection = conn.Conn,
                                 .CommandType = CommandType.StoredProcedure,
                                 .CommandTimeout = result.QueryTimeout,
                                 .CommandText = result.ProcName
                             }
-                            cm.Parameters.AddRange(result.SQLParameters.ToArray)
+                            cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
-                            dp.SelectCommand = cm
+                            adapter.SelectCommand = cmd
 
                             dt.BeginLoadData()
-                            dp.Fill(dt)
+                            adapter.Fill(dt)
                             dt.EndLoadData()
 
                             Dim rowCount As Integer = dt.Rows.Count
@@ -145,11 +145,11 @@ Namespace DAL.Silos.Location_ByStockType
                     Catch ex As Exception
                         result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
-                        If cn IsNot Nothing Then
-                            cn.CloseConn()
+                        If conn IsNot Nothing Then
+                            conn.CloseConn()
                         End If
-                        cn.Dispose()
-                        dp.Dispose()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     If Not result.Success Then

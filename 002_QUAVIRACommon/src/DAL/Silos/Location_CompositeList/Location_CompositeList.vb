@@ -22,15 +22,15 @@ Namespace DAL.Silos.Location_CompositeList
     ''' </summary>
     Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
       Get
-        Dim lsp As New List(Of SqlParameter)()
-        Return lsp
+        Dim parameters As New List(Of SqlParameter)()
+        Return parameters
       End Get
     End Property
     Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
       Get
-        Dim lsp As New List(Of SqlParameter)()
-        lsp.AddRange(SQLParameters)
-        Return lsp
+        Dim parameters As New List(Of SqlParameter)()
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
     Public Sub New()

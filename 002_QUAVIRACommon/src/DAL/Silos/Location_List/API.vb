@@ -66,20 +66,20 @@ Namespace DAL.Silos.Location_List
           lrs.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLocation_List)
           lrs.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation_List)
           lrs.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation_List)
-          Dim appDBConn As Connection = New Connection()
-          Dim SQLComm As SqlCommand
-          Dim DataAdapt As SqlDataAdapter = New SqlDataAdapter()
+          Dim conn As Connection = New Connection()
+          Dim cmd As SqlCommand
+          Dim adapter As SqlDataAdapter = New SqlDataAdapter()
           Dim apiData As DataTable = New DataTable()
           Dim startTicks As Long = Date.Now.Ticks
           lrs.Parameters = lrs.SQLParameters()
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If Not appDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(appDBConn.ConnectionError)
-            SQLComm = New SqlCommand() With {.Connection = appDBConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = lrs.QueryTimeout, .CommandText = lrs.ProcName}
-            SQLComm.Parameters.AddRange(lrs.SQLParameters.ToArray())
-            DataAdapt.SelectCommand = SQLComm
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+            cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = lrs.QueryTimeout, .CommandText = lrs.ProcName}
+            cmd.Parameters.AddRange(lrs.SQLParameters.ToArray())
+            adapter.SelectCommand = cmd
             apiData.BeginLoadData()
-            DataAdapt.Fill(apiData)
+            adapter.Fill(apiData)
             apiData.EndLoadData()
             Dim rowCount As Integer = apiData.Rows.Count
             ' For example, with MaxRows 500 and 620 rows returned, the first 500 are kept and
@@ -96,9 +96,9 @@ Namespace DAL.Silos.Location_List
           Catch ex As Exception
             lrs.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            appDBConn?.CloseConn()
-            appDBConn.Dispose()
-            DataAdapt.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
           ' Returning here still runs the outer Finally, so the hourglass is hidden on failure
           ' too.

@@ -53,22 +53,22 @@ Namespace DAL.Silos.Movement
         ''' </summary>
         Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
             Get
-                Dim p As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                p.Add(ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, Me.DateFrom))
-                p.Add(ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, Me.DateTo))
-                p.Add(ParameterHelper.CreateParameter("AddedByUID", SqlDbType.Int, ParameterDirection.Input, Me.AddedByUID))
-                p.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
-                p.Add(ParameterHelper.CreateParameter("IsCurrent", SqlDbType.Bit, ParameterDirection.Input, Me.IsCurrent))
-                p.Add(ParameterHelper.CreateParameter("IsOurStock", SqlDbType.Bit, ParameterDirection.Input, Me.IsOurStock))
-                p.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, Me.LocationID))
-                p.Add(ParameterHelper.CreateParameter("MovementTypeID", SqlDbType.Int, ParameterDirection.Input, Me.MovementTypeID))
-                p.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
-                p.Add(ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, Me.StockLocationID))
-                p.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, Me.StockTypeID))
-                p.Add(ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderNo))
-                p.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ProductTypeID))
-                Return p
+                parameters.Add(ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, Me.DateFrom))
+                parameters.Add(ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, Me.DateTo))
+                parameters.Add(ParameterHelper.CreateParameter("AddedByUID", SqlDbType.Int, ParameterDirection.Input, Me.AddedByUID))
+                parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
+                parameters.Add(ParameterHelper.CreateParameter("IsCurrent", SqlDbType.Bit, ParameterDirection.Input, Me.IsCurrent))
+                parameters.Add(ParameterHelper.CreateParameter("IsOurStock", SqlDbType.Bit, ParameterDirection.Input, Me.IsOurStock))
+                parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, Me.LocationID))
+                parameters.Add(ParameterHelper.CreateParameter("MovementTypeID", SqlDbType.Int, ParameterDirection.Input, Me.MovementTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
+                parameters.Add(ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, Me.StockLocationID))
+                parameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, Me.StockTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderNo))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ProductTypeID))
+                Return parameters
             End Get
         End Property
 
@@ -79,9 +79,9 @@ Namespace DAL.Silos.Movement
         ''' </summary>
         Public Overloads ReadOnly Property LinqParameters() As List(Of SqlParameter)
             Get
-                Dim p As New List(Of SqlParameter)
-                p.AddRange(Me.SQLParameters)
-                Return p
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(Me.SQLParameters)
+                Return parameters
             End Get
         End Property
 

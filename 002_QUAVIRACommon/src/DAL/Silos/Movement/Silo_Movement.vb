@@ -91,9 +91,9 @@ Namespace DAL.Silos.Movement
           newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement)
           newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement)
 
-          Dim dbOperator As New Framework.Connection
+          Dim conn As New Framework.Connection
           Dim cmd As SqlClient.SqlCommand
-          Dim da As New SqlClient.SqlDataAdapter
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
           Dim startTicks As Long = Date.Now.Ticks
 
@@ -102,10 +102,10 @@ Namespace DAL.Silos.Movement
           Try
             Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-            If Not dbOperator.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbOperator.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
             cmd = New SqlClient.SqlCommand With {
-              .Connection = dbOperator.Conn,
+              .Connection = conn.Conn,
               .CommandType = System.Data.CommandType.StoredProcedure,
               .CommandTimeout = newItem.QueryTimeout,
               .CommandText = newItem.ProcName
@@ -113,10 +113,10 @@ Namespace DAL.Silos.Movement
 
             cmd.Parameters.AddRange(newItem.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             Dim rowCount As Integer = dt.Rows.Count
@@ -140,9 +140,9 @@ Namespace DAL.Silos.Movement
           Catch ex As Exception
             newItem.Finalise(webUserName, startTicks, exception:=ex)
           Finally
-            dbOperator?.CloseConn()
-            dbOperator.Dispose()
-            da.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           If Not newItem.Success Then Return newItem

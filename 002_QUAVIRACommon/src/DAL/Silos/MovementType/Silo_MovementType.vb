@@ -68,9 +68,9 @@ Namespace DAL.Silos.MovementType
           newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovementType)
           newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovementType)
 
-          Dim dbOperator As New Framework.Connection
+          Dim conn As New Framework.Connection
           Dim cmd As System.Data.SqlClient.SqlCommand
-          Dim da As New SqlClient.SqlDataAdapter
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
           Dim startTicks As Long = Date.Now.Ticks
 
@@ -79,10 +79,10 @@ Namespace DAL.Silos.MovementType
           Try
             Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-            If Not dbOperator.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbOperator.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
             cmd = New SqlClient.SqlCommand With {
-                    .Connection = dbOperator.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = System.Data.CommandType.StoredProcedure,
                     .CommandTimeout = newItem.QueryTimeout,
                     .CommandText = newItem.ProcName
@@ -90,10 +90,10 @@ Namespace DAL.Silos.MovementType
 
             cmd.Parameters.AddRange(newItem.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             Dim rowCount As Integer = dt.Rows.Count
@@ -118,9 +118,9 @@ Namespace DAL.Silos.MovementType
           Catch ex As Exception
             newItem.Finalise(webUserName, startTicks, exception:=ex)
           Finally
-            dbOperator?.CloseConn()
-            dbOperator.Dispose()
-            da.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed load returns here, before the max-rows handler is invoked.
@@ -150,17 +150,17 @@ Namespace DAL.Silos.MovementType
 
     Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
       Get
-        Dim pList As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
 
-        Return pList
+        Return parameters
       End Get
     End Property
 
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim pList As New List(Of SqlClient.SqlParameter)
-        pList.AddRange(SQLParameters)
-        Return pList
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

@@ -97,9 +97,9 @@ Public Class API
                 cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_BrokingStock)
                 cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_BrokingStock)
 
-                Dim db As New Connection()
+                Dim conn As New Connection()
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
 
                 MasterData = New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
@@ -109,21 +109,21 @@ Public Class API
 
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(db.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     cmd = New SqlCommand() With {
-                        .Connection = db.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = cacheResult.QueryTimeout,
                         .CommandText = cacheResult.ProcName
                     }
 
                     cmd.Parameters.AddRange(cacheResult.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' BeginLoadData turns off notifications, index upkeep and constraints during
                     ' the fill, and EndLoadData turns them back on.
                     MasterData.BeginLoadData()
-                    da.Fill(MasterData)
+                    adapter.Fill(MasterData)
                     MasterData.EndLoadData()
 
 
@@ -146,9 +146,9 @@ Public Class API
                 Catch ex As Exception
                     cacheResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If db IsNot Nothing Then db.CloseConn()
-                    db.Dispose()
-                    da.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed result is returned as it stands, without filtering.
                 If Not cacheResult.Success Then

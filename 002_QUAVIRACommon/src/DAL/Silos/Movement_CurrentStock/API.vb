@@ -177,9 +177,9 @@ Public Class API
           .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock)
           .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock)
 
-          Dim dbconn As New Connection
+          Dim conn As New Connection
           Dim cmd As SqlCommand
-          Dim da As New SqlDataAdapter
+          Dim adapter As New SqlDataAdapter
           Dim dt As New DataTable
           ' Start tick count. Finalise receives it to time the call.
           Dim startTicks As Long = DateTime.Now.Ticks
@@ -193,24 +193,24 @@ Public Class API
 
             ' Raising an exception sends a connection failure through the general catch, so the
             ' result carries the error.
-            If Not dbconn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(dbconn.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
             ' The timeout is read per fetch, so a changed setting applies to the next database
             ' call.
-            cmd = New SqlCommand With {.Connection = dbconn.Conn,
+            cmd = New SqlCommand With {.Connection = conn.Conn,
                                        .CommandType = CommandType.StoredProcedure,
                                        .CommandTimeout = details.QueryTimeout,
                                        .CommandText = details.ProcName}
 
             cmd.Parameters.AddRange(.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             ' Suspends notifications and constraint checks while rows load.
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             'Work out if number of rows is max rows
@@ -241,9 +241,9 @@ Public Class API
             .Finalise(webUserName, startTicks, Nothing, ex)
           Finally
             ' Runs on failure too, so the connection is always released.
-            dbconn?.CloseConn()
-            dbconn.Dispose()
-            da.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try 'Finally
 
           'Return early if the call failed

@@ -62,8 +62,8 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
           cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock_Editor)
 
           Dim conn As New Framework.Connection
-          Dim sqlCN As SqlClient.SqlCommand
-          Dim da As New SqlClient.SqlDataAdapter
+          Dim cmd As SqlClient.SqlCommand
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
           Dim startTicks As Long = Date.Now.Ticks
@@ -76,16 +76,16 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
             ' error.
             If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
 
-            sqlCN = New SqlClient.SqlCommand
-            sqlCN.Connection = conn.Conn
-            sqlCN.CommandType = CommandType.StoredProcedure
-            sqlCN.CommandTimeout = cacheItemToReturn.QueryTimeout
-            sqlCN.CommandText = cacheItemToReturn.ProcName
-            sqlCN.Parameters.AddRange(cacheItemToReturn.SQLParameters.ToArray)
-            da.SelectCommand = sqlCN
+            cmd = New SqlClient.SqlCommand
+            cmd.Connection = conn.Conn
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.CommandTimeout = cacheItemToReturn.QueryTimeout
+            cmd.CommandText = cacheItemToReturn.ProcName
+            cmd.Parameters.AddRange(cacheItemToReturn.SQLParameters.ToArray)
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
             ' With MaxRows 1000 and 1200 rows returned, the first 1000 are kept and the item is
             ' flagged. If MaxRows is 0, an empty table with the same columns is kept.
@@ -105,7 +105,7 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
           Finally
             conn?.CloseConn()
             conn.Dispose()
-            da.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed load returns without the max-rows notice; the outer Finally still hides the
@@ -143,11 +143,11 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
 
 		Public ReadOnly Property SQLParameters as List(of SqlClient.SqlParameter)
 			Get
-				Dim params AS new List(of SQLClient.SqlParameter)
+				Dim parameters AS new List(of SQLClient.SqlParameter)
 
-				params.Add(DAL.Helpers.ParameterHelper.CreateParameter("CurrentStockID", SqlDbType.Int, ParameterDirection.Input, CurrentStockID))
+				parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("CurrentStockID", SqlDbType.Int, ParameterDirection.Input, CurrentStockID))
 
-				return params
+				return parameters
 			End Get
 		End Property
 
@@ -156,11 +156,11 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
 		''' </summary>
 		Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
 			Get
-				Dim params As new List(Of SqlClient.SqlParameter)
+				Dim parameters As new List(Of SqlClient.SqlParameter)
 
-				params.AddRange(SQLParameters)
+				parameters.AddRange(SQLParameters)
 
-				return params
+				return parameters
 			End Get
 		End Property
 

@@ -116,8 +116,8 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
           cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_DiscontinuationStock)
 
           Dim conn As New Framework.Connection
-          Dim sqlCN As SqlClient.SqlCommand
-          Dim da As New SqlClient.SqlDataAdapter
+          Dim cmd As SqlClient.SqlCommand
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
           Dim startTicks As Long = Date.Now.Ticks
@@ -127,16 +127,16 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
             RENNONOR.ShowDALHourGlass?.Invoke()
             If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
 
-            sqlCN = New SqlClient.SqlCommand
-            sqlCN.Connection = conn.Conn
-            sqlCN.CommandType = CommandType.StoredProcedure
-            sqlCN.CommandTimeout = cacheItemToReturn.QueryTimeout
-            sqlCN.CommandText = cacheItemToReturn.ProcName
-            sqlCN.Parameters.AddRange(cacheItemToReturn.SQLParameters.ToArray)
-            da.SelectCommand = sqlCN
+            cmd = New SqlClient.SqlCommand
+            cmd.Connection = conn.Conn
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.CommandTimeout = cacheItemToReturn.QueryTimeout
+            cmd.CommandText = cacheItemToReturn.ProcName
+            cmd.Parameters.AddRange(cacheItemToReturn.SQLParameters.ToArray)
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
             ' Rows beyond MaxRows are dropped and the item is flagged. A MaxRows of 0 keeps
             ' an empty table with the same columns.
@@ -156,7 +156,7 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
           Finally
             conn?.CloseConn()
             conn.Dispose()
-            da.Dispose()
+            adapter.Dispose()
           End Try
 
           If cacheItemToReturn.Success = False Then Return cacheItemToReturn

@@ -79,7 +79,7 @@ Public Class API
         result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_LocationStockList)
         result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_LocationStockList)
 
-        Using conn As New Framework.Connection, da As New SqlClient.SqlDataAdapter
+        Using conn As New Framework.Connection, adapter As New SqlClient.SqlDataAdapter
           Dim cmd As SqlClient.SqlCommand
           Dim dt As New DataTable
 
@@ -104,9 +104,9 @@ Public Class API
             cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
             '' Execute query.
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' Trim the number of rows to the maximum specified, otherwise the system could run out of memory!
@@ -165,11 +165,11 @@ Public Class CacheItem
 
   Public Overloads ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim result As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
-      result.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
+      parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
 
-      Return result
+      Return parameters
     End Get
   End Property
 
@@ -178,11 +178,11 @@ Public Class CacheItem
   ''' </summary>
   Public Overloads ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim result As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
-      result.AddRange(SQLParameters)
+      parameters.AddRange(SQLParameters)
 
-      Return result
+      Return parameters
     End Get
   End Property
 

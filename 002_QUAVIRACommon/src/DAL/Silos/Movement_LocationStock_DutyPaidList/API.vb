@@ -175,7 +175,7 @@ Public Class API
         result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_LocationStock_DutyPaidList)
         result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_LocationStock_DutyPaidList)
 
-        Using conn As New Framework.Connection, da As New SqlClient.SqlDataAdapter
+        Using conn As New Framework.Connection, adapter As New SqlClient.SqlDataAdapter
           Dim cmd As SqlClient.SqlCommand
           Dim dt As New DataTable
 
@@ -200,9 +200,9 @@ Public Class API
             cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
             '' Execute query.
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' Trim the number of rows to the maximum specified, otherwise the system could run out of memory!

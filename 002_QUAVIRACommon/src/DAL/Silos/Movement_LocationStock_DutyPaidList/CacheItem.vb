@@ -83,48 +83,48 @@ Public Class CacheItem
         Get
             ' A new list of new SqlParameter objects is built on each access. A SqlParameter can
             ' belong to only one command's collection, so each command needs its own set.
-            Dim Params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             ' The parameter name is the property name through NameOf. Renaming a property changes
             ' the name sent to the stored procedure.
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.DBSearchText), SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.DBSearchText), SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
 
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.ColourID), SqlDbType.Int, ParameterDirection.Input, Me.ColourID))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.ColourID), SqlDbType.Int, ParameterDirection.Input, Me.ColourID))
 
             ' Booleans are never null, so every flag always reaches the procedure as 0 or 1.
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.HasStock), SqlDbType.Bit, ParameterDirection.Input, Me.HasStock))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.IsActive), SqlDbType.Bit, ParameterDirection.Input, Me.IsActive))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.IsAgency), SqlDbType.Bit, ParameterDirection.Input, Me.IsAgency))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.IsAgencyOrVindies), SqlDbType.Bit, ParameterDirection.Input, Me.IsAgencyOrVindies))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.IsBiodynamic), SqlDbType.Bit, ParameterDirection.Input, Me.IsBiodynamic))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.IsFineWine), SqlDbType.Bit, ParameterDirection.Input, Me.IsFineWine))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.IsNotAgencyAndNotVindies), SqlDbType.Bit, ParameterDirection.Input, Me.IsNotAgencyAndNotVindies))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.IsOrganic), SqlDbType.Bit, ParameterDirection.Input, Me.IsOrganic))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.IsSparkling), SqlDbType.Bit, ParameterDirection.Input, Me.IsSparkling))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.IsVegan), SqlDbType.Bit, ParameterDirection.Input, Me.IsVegan))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.IsVegetarian), SqlDbType.Bit, ParameterDirection.Input, Me.IsVegetarian))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.IsVindies), SqlDbType.Bit, ParameterDirection.Input, Me.IsVindies))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.LocationID), SqlDbType.Int, ParameterDirection.Input, Me.LocationID))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductCategoryID), SqlDbType.Int, ParameterDirection.Input, Me.ProductCategoryID))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductID), SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductSubCategoryID), SqlDbType.Int, ParameterDirection.Input, Me.ProductSubCategoryID))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductTagID), SqlDbType.Int, ParameterDirection.Input, Me.ProductTagID))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductTypeID), SqlDbType.Int, ParameterDirection.Input, Me.ProductTypeID))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductVarietyID), SqlDbType.Int, ParameterDirection.Input, Me.ProductVarietyID))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.RegionID), SqlDbType.Int, ParameterDirection.Input, Me.RegionID))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.SupplierID), SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
-            Params.Add(ParameterHelper.CreateParameter(NameOf(Me.ProducerID), SqlDbType.Int, ParameterDirection.Input, Me.ProducerID))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.HasStock), SqlDbType.Bit, ParameterDirection.Input, Me.HasStock))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.IsActive), SqlDbType.Bit, ParameterDirection.Input, Me.IsActive))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.IsAgency), SqlDbType.Bit, ParameterDirection.Input, Me.IsAgency))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.IsAgencyOrVindies), SqlDbType.Bit, ParameterDirection.Input, Me.IsAgencyOrVindies))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.IsBiodynamic), SqlDbType.Bit, ParameterDirection.Input, Me.IsBiodynamic))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.IsFineWine), SqlDbType.Bit, ParameterDirection.Input, Me.IsFineWine))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.IsNotAgencyAndNotVindies), SqlDbType.Bit, ParameterDirection.Input, Me.IsNotAgencyAndNotVindies))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.IsOrganic), SqlDbType.Bit, ParameterDirection.Input, Me.IsOrganic))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.IsSparkling), SqlDbType.Bit, ParameterDirection.Input, Me.IsSparkling))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.IsVegan), SqlDbType.Bit, ParameterDirection.Input, Me.IsVegan))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.IsVegetarian), SqlDbType.Bit, ParameterDirection.Input, Me.IsVegetarian))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.IsVindies), SqlDbType.Bit, ParameterDirection.Input, Me.IsVindies))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.LocationID), SqlDbType.Int, ParameterDirection.Input, Me.LocationID))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductCategoryID), SqlDbType.Int, ParameterDirection.Input, Me.ProductCategoryID))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductID), SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductSubCategoryID), SqlDbType.Int, ParameterDirection.Input, Me.ProductSubCategoryID))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductTagID), SqlDbType.Int, ParameterDirection.Input, Me.ProductTagID))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductTypeID), SqlDbType.Int, ParameterDirection.Input, Me.ProductTypeID))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.ProductVarietyID), SqlDbType.Int, ParameterDirection.Input, Me.ProductVarietyID))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.RegionID), SqlDbType.Int, ParameterDirection.Input, Me.RegionID))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.SupplierID), SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
+            parameters.Add(ParameterHelper.CreateParameter(NameOf(Me.ProducerID), SqlDbType.Int, ParameterDirection.Input, Me.ProducerID))
 
 
-            Return Params
+            Return parameters
         End Get
     End Property
 
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim Params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             ' This holds the same parameters as SQLParameters, built again on each access.
-            Params.AddRange(Me.SQLParameters)
-            Return Params
+            parameters.AddRange(Me.SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -42,7 +42,7 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
     ''' </summary>
     Public Function Execute(Optional ByVal Notes As String = Nothing, Optional ByVal PurchaseOrderLineID As Integer? = Nothing, Optional ByVal ReturnQty As Decimal? = Nothing, Optional ByVal ReturnStockLocationID As Integer? = Nothing, Optional ByVal RotationNo As String = Nothing) As ProcResult
 
-      Dim presult As ProcResult
+      Dim result As ProcResult
       Dim parameters As New List(Of SqlParameter)
       Dim webUserName As String = Nothing
 
@@ -58,7 +58,7 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
         parameters.Add(Helpers.ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
 
         'create a proc result
-        presult = New ProcResult() With {.ProcName = "usp_ProcessMovement_PurchaseStockReturn", .RootName = "Movement_PurchaseStockReturn", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
+        result = New ProcResult() With {.ProcName = "usp_ProcessMovement_PurchaseStockReturn", .RootName = "Movement_PurchaseStockReturn", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 
         RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -79,7 +79,7 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PurchaseStockReturn)
 
-          cmd.CommandText = presult.ProcName
+          cmd.CommandText = result.ProcName
 
           'add the parameters to the params collection
           cmd.Parameters.AddRange(parameters.ToArray)
@@ -90,16 +90,16 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
           'execute the command
           cmd.ExecuteNonQuery()
 
-          presult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
-          presult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
         Catch ex As Exception
-          presult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
         Finally
-          presult.Information = _infoMessage
+          result.Information = _infoMessage
           ' Connection is still Nothing if opening failed, and RemoveHandler would then throw.
           If cmd.Connection IsNot Nothing Then
             RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -123,7 +123,7 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
       End Try
 
       'return the proc result
-      Return presult
+      Return result
 
     End Function
 

@@ -276,11 +276,11 @@ Public Class API
                 dbCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_RetailStock)
 
                 ' Open the database connection
-                Dim dbAccess As Connection = New Connection
+                Dim conn As Connection = New Connection
                 ' Create the stored procedure command
-                Dim sqlComm As SqlClient.SqlCommand
+                Dim cmd As SqlClient.SqlCommand
                 ' Create the stored procedure reader/adapter
-                Dim sqlAdapt As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dbData As New Data.DataTable
                 Dim startTicks As Long = DateTime.Now.Ticks
                 ' Build expected stored procedure parameters list
@@ -291,31 +291,31 @@ Public Class API
 
                     QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If dbAccess.OpenConn(_appDbCredentials.Server,
+                    If conn.OpenConn(_appDbCredentials.Server,
                             _appDbCredentials.Database,
                             _appDbCredentials.UserName,
                             _appDbCredentials.Password) = False Then
-                        Throw New Exception(dbAccess.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     ' Build the stored procedure command
-                    sqlComm = New SqlClient.SqlCommand With {
-                        .Connection = dbAccess.Conn,
+                    cmd = New SqlClient.SqlCommand With {
+                        .Connection = conn.Conn,
                         .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = dbCacheItem.QueryTimeout, .CommandText = dbCacheItem.ProcName
                     }
 
                     ' Built from the same constructor arguments that the cache match compares, so
                     ' cached data always reflects those filters.
-                    sqlComm.Parameters.AddRange(dbCacheItem.SQLParameters.ToArray())
+                    cmd.Parameters.AddRange(dbCacheItem.SQLParameters.ToArray())
 
-                    sqlAdapt.SelectCommand = sqlComm
+                    adapter.SelectCommand = cmd
 
                     ' BeginLoadData suspends notifications, index upkeep and constraints during
                     ' Fill. EndLoadData turns them back on and can throw if a constraint fails,
                     ' which the handlers below record.
                     dbData.BeginLoadData()
                     ' Execute the stored procedure  
-                    sqlAdapt.Fill(dbData)
+                    adapter.Fill(dbData)
                     dbData.EndLoadData()
 
                     Dim actualRows As Integer = dbData.Rows.Count
@@ -341,11 +341,11 @@ Public Class API
                 Catch ex As Exception
                     dbCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If dbAccess IsNot Nothing Then
-                        dbAccess.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    dbAccess.Dispose()
-                    sqlAdapt.Dispose()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed fetch is returned as is, without ApplyLinq and without the max-rows

@@ -90,8 +90,8 @@ Namespace DAL.Silos.Movement_SaleStockDispatch
 					End If
 
 					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-				Catch ex2 As SqlClient.SqlException
-					result.Finalise(webUserName, startTicks, Nothing, Nothing, ex2, False)
+				Catch sqlEx As SqlClient.SqlException
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 				Catch ex As Exception
 					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally

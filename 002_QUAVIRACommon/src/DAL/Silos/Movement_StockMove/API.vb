@@ -58,7 +58,7 @@ Public Class API
 			Parameters.Add(Helpers.ParameterHelper.CreateParameter("ToStockLocationID", SqlDbType.Int, ParameterDirection.Input, ToStockLocationID))
 
 			'Set the return object...
-			Dim retObject As New ProcResult With { _
+			Dim result As New ProcResult With { _
 				.ProcName = "usp_ProcessMovement_StockMove", _
 				.RootName = "Movement_StockMove", _
 				.Parameters = Parameters, _
@@ -89,7 +89,7 @@ Public Class API
 				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
 				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockMove)
-				cmd.CommandText = retObject.ProcName
+				cmd.CommandText = result.ProcName
 
 				'Add the parameter collection...
 				cmd.Parameters.AddRange(Parameters.ToArray())
@@ -105,28 +105,28 @@ Public Class API
 				'GET THE OUTPUT PARAMETER VALUE(S)...
 				If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
 					' A NULL output becomes Nothing instead of failing the conversion to Integer?.
-					retObject.ReturnValue = Nothing
+					result.ReturnValue = Nothing
 				Else
-					retObject.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
+					result.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
 				End If
 
 				'Finalise the result...
-				retObject.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
 
 				'Finalise the result with any error...
-				retObject.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
 			Catch ex As Exception
 
 				'Finalise the result with any error...
-				retObject.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 			Finally
 
 				'Set the proc info message...
-				retObject.Information = _infoMessage
+				result.Information = _infoMessage
 
 				'Remove the info message delegate (if we have a connection)
 				If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -142,7 +142,7 @@ Public Class API
 
 			' Also reached after a failure in the inner block, so callers must check the result
 			' for errors. A failure while building the parameters still throws.
-			Return retObject
+			Return result
 
 		Finally
 

@@ -55,7 +55,7 @@ Public Class API
 			Parameters.Add(Helpers.ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
 
 			'Set the return object...
-			Dim retObject As New ProcResult With { _
+			Dim result As New ProcResult With { _
 				.ProcName = "usp_ProcessMovement_StockScrap", _
 				.RootName = "Movement_StockScrap", _
 				.Parameters = Parameters, _
@@ -86,7 +86,7 @@ Public Class API
 				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
 				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockScrap)
-				cmd.CommandText = retObject.ProcName
+				cmd.CommandText = result.ProcName
 
 				'Add the parameter collection...
 				cmd.Parameters.AddRange(Parameters.ToArray())
@@ -102,28 +102,28 @@ Public Class API
 				'GET THE OUTPUT PARAMETER VALUE(S)...
 				If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
 					' A NULL output is returned as Nothing.
-					retObject.ReturnValue = Nothing
+					result.ReturnValue = Nothing
 				Else
-					retObject.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
+					result.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
 				End If
 
 				'Finalise the result...
-				retObject.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
 
 				'Finalise the result with any error...
-				retObject.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
 			Catch ex As Exception
 
 				'Finalise the result with any error...
-				retObject.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 			Finally
 
 				'Set the proc info message...
-				retObject.Information = _infoMessage
+				result.Information = _infoMessage
 
 				'Remove the info message delegate (if we have a connection)
 				If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -139,7 +139,7 @@ Public Class API
 
 			' Returned after failures in the inner block too, so callers must check the result. An
 			' exception while building the parameters still escapes.
-			Return retObject
+			Return result
 
 		Finally
 

@@ -117,7 +117,7 @@ Public Class API
 
                 Dim Conn As New Connection
                 Dim Cmd As SqlCommand
-                Dim SDA As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim DT As New DataTable
 
                 ' Start time in ticks, passed to Finalise for timing.
@@ -139,12 +139,12 @@ Public Class API
                     }
 
                     Cmd.Parameters.AddRange(NewCache.SQLParameters.ToArray())
-                    SDA.SelectCommand = Cmd
+                    adapter.SelectCommand = Cmd
 
                     ' Suspends notifications and constraint checks while the adapter fills the
                     ' table.
                     DT.BeginLoadData()
-                    SDA.Fill(DT)
+                    adapter.Fill(DT)
                     DT.EndLoadData()
 
                     Dim NewMaxRows As Integer = DT.Rows.Count
@@ -171,7 +171,7 @@ Public Class API
                 Finally
                     If Conn IsNot Nothing Then Conn.CloseConn()
                     Conn.Dispose()
-                    SDA.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' On failure, the item is returned with its error details and without the

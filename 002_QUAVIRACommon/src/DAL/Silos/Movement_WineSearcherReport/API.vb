@@ -139,7 +139,7 @@ Public Class API
                     'Create & open a database connection.
                     Dim conn = New Framework.Connection()
                     'Create the SQL Statement & Data Adapter.
-                    Dim cmd As SqlClient.SqlCommand, adp = New SqlClient.SqlDataAdapter()
+                    Dim cmd As SqlClient.SqlCommand, adapter = New SqlClient.SqlDataAdapter()
                     'Create a new data table.
                     Dim dt = New DataTable()
                     'Set up the AuditLog object for execution timing stats.
@@ -156,10 +156,10 @@ Public Class API
                         'Build the SQL Statement & Data Adapter.
                         cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = ci.QueryTimeout, .CommandText = ci.ProcName}
                         cmd.Parameters.AddRange(ci.SQLParameters.ToArray())
-                        adp.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         'Fill the Data Table.
                         dt.BeginLoadData()
-                        adp.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         Dim tableRows = dt.Rows.Count
                         Dim setting = ci.MaxRows
@@ -184,7 +184,7 @@ Public Class API
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
-                        adp.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' Failed results return unfiltered.
                     If Not ci.Success Then Return ci

@@ -41,23 +41,23 @@ Namespace DAL.Silos.Movement_WineSearcherReport
         ''' </summary>
         Public ReadOnly Property SQLParameters As Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
             Get
-                Dim sqlParameterList As New List(Of System.Data.SqlClient.SqlParameter)
-                sqlParameterList.Add(ParameterHelper.CreateParameter("HasNoSellingPrice", SqlDbType.Bit, ParameterDirection.Input, Me.HasNoSellingPrice))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("HasSellingPrice", SqlDbType.Bit, ParameterDirection.Input, Me.HasSellingPrice))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, Me.IsBiodynamic))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, Me.IsFineWine))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, Me.IsOrganic))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, Me.IsSparkling))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, Me.LocationID))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, Me.ProducerID))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductCategoryID))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductSubCategoryID))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ProductTypeID))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, Me.StockTypeID))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegan))
-                sqlParameterList.Add(ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegetarian))
-                Return sqlParameterList
+                Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter("HasNoSellingPrice", SqlDbType.Bit, ParameterDirection.Input, Me.HasNoSellingPrice))
+                parameters.Add(ParameterHelper.CreateParameter("HasSellingPrice", SqlDbType.Bit, ParameterDirection.Input, Me.HasSellingPrice))
+                parameters.Add(ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, Me.IsBiodynamic))
+                parameters.Add(ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, Me.IsFineWine))
+                parameters.Add(ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, Me.IsOrganic))
+                parameters.Add(ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, Me.IsSparkling))
+                parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, Me.LocationID))
+                parameters.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, Me.ProducerID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductCategoryID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductSubCategoryID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ProductTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, Me.StockTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegan))
+                parameters.Add(ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegetarian))
+                Return parameters
             End Get
         End Property
 
@@ -67,9 +67,9 @@ Namespace DAL.Silos.Movement_WineSearcherReport
         ''' </summary>
         Public ReadOnly Property LinqParameters As Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
             Get
-                Dim params As New List(Of System.Data.SqlClient.SqlParameter)
-                params.AddRange(Me.SQLParameters)
-                Return params
+                Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)
+                parameters.AddRange(Me.SQLParameters)
+                Return parameters
             End Get
         End Property
 

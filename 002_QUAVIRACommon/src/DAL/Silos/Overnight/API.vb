@@ -40,14 +40,14 @@ Namespace DAL.Silos.Overnight
 
 
       Public Function Execute() As ProcResult
-         Dim a_ProcResult As ProcResult
+         Dim result As ProcResult
          Dim parameters As New List(Of SqlParameter)
 
          Dim webUserName As String = Nothing
 
          RENNONOR.LastActivityDateTime = DateTime.Now
          Try
-            a_ProcResult = New ProcResult With {.ProcName = "usp_System_ProcessOvernight", .RootName = "Overnight", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
+            result = New ProcResult With {.ProcName = "usp_System_ProcessOvernight", .RootName = "Overnight", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -67,7 +67,7 @@ Namespace DAL.Silos.Overnight
                cmd.Connection = conn.Conn
                cmd.CommandType = CommandType.StoredProcedure
                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessOvernight)
-               cmd.CommandText = a_ProcResult.ProcName
+               cmd.CommandText = result.ProcName
                cmd.Parameters.AddRange(parameters.ToArray())
 
                ' The handler is attached before ExecuteNonQuery so that messages raised during the
@@ -77,17 +77,17 @@ Namespace DAL.Silos.Overnight
                ' Run the proc
                cmd.ExecuteNonQuery()
 
-               a_ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+               result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch e As SqlClient.SqlException
                ' SqlException must be caught before Exception, or the general handler would take
                ' it. Server errors go in the fifth Finalise argument and other errors in the
                ' fourth.
-               a_ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, e, False)
+               result.Finalise(webUserName, startTicks, Nothing, Nothing, e, False)
             Catch e As Exception
-               a_ProcResult.Finalise(webUserName, startTicks, Nothing, e, Nothing, False)
+               result.Finalise(webUserName, startTicks, Nothing, e, Nothing, False)
             Finally
                ' Store any InfoMessage(s) before we unhook the method
-               a_ProcResult.Information = _infoMessage
+               result.Information = _infoMessage
 
                ' Connection is still Nothing when OpenConn fails, so the handler is removed only
                ' when one was attached.
@@ -102,7 +102,7 @@ Namespace DAL.Silos.Overnight
                conn.Dispose()
             End Try
 
-            Return a_ProcResult
+            Return result
          Finally
             RENNONOR.HideDALHourGlass?.Invoke()
          End Try

@@ -92,7 +92,7 @@ Public Class API
                 requestCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPaymentMethod)
                 Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim dataAdapter As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim responseDataTable As New DataTable
                 Dim startTicks As Long = DateTime.Now.Ticks
                 requestCacheItem.Parameters = requestCacheItem.SQLParameters
@@ -108,10 +108,10 @@ Public Class API
                                                          .CommandTimeout = requestCacheItem.QueryTimeout,
                                                          .CommandText = requestCacheItem.ProcName}
                     cmd.Parameters.AddRange(requestCacheItem.SQLParameters.ToArray)
-                    dataAdapter.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' Load mode suspends notifications and constraint checks while Fill adds rows.
                     responseDataTable.BeginLoadData()
-                    dataAdapter.Fill(responseDataTable)
+                    adapter.Fill(responseDataTable)
                     responseDataTable.EndLoadData()
                     Dim rowCount As Integer = responseDataTable.Rows.Count
 
@@ -134,18 +134,18 @@ Public Class API
                                               Nothing,
                                               False)
 
-                Catch thisException As SqlClient.SqlException
+                Catch sqlEx As SqlClient.SqlException
                     requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               Nothing,
-                                              thisException,
+                                              sqlEx,
                                               False)
-                Catch logicException As Exception
+                Catch ex As Exception
                     requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
-                                              logicException,
+                                              ex,
                                               Nothing,
                                               False)
                 Finally
@@ -153,7 +153,7 @@ Public Class API
                     ' either way.
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    dataAdapter.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed fetch is returned unfiltered. The outer Finally still runs.

@@ -19,11 +19,11 @@ Public Class CacheItem
         Get
             ' Named input parameters for usp_GetPaymentMethod. Renaming one changes which
             ' procedure parameter receives the value.
-            Dim p As New List(Of SqlClient.SqlParameter)
-            p.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsInsertable", SqlDbType.Bit, ParameterDirection.Input, IsInsertable))
-            p.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNonVoucher", SqlDbType.Bit, ParameterDirection.Input, IsNonVoucher))
-            p.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsProcess", SqlDbType.Bit, ParameterDirection.Input, IsProcess))
-            Return p
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsInsertable", SqlDbType.Bit, ParameterDirection.Input, IsInsertable))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNonVoucher", SqlDbType.Bit, ParameterDirection.Input, IsNonVoucher))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsProcess", SqlDbType.Bit, ParameterDirection.Input, IsProcess))
+            Return parameters
         End Get
     End Property
 
@@ -31,9 +31,9 @@ Public Class CacheItem
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
             ' Always the same three entries as SQLParameters, so the count is never zero.
-            Dim sqlParams As New List(Of SqlClient.SqlParameter)
-            sqlParams.AddRange(SQLParameters)
-            Return sqlParams
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 
@@ -91,8 +91,8 @@ Public Class CacheItem
                               If(Not requestCacheItem.IsProcess OrElse (requestCacheItem.IsProcess AndAlso row.Field(Of Boolean)(Fields.ISPROCESS)), True, False)
                         Select row
                 query = query.ToList()
-            Catch logicException As Exception
-                Throw New Exception("Linq filtering exception for PaymentMethod", logicException)
+            Catch ex As Exception
+                Throw New Exception("Linq filtering exception for PaymentMethod", ex)
             End Try
 
             ' CopyToDataTable throws on an empty sequence, so an empty result becomes a Clone:

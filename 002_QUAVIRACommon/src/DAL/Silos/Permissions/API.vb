@@ -78,7 +78,7 @@ Public Class API
                 requestCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetPermissions)
                 Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim dataAdapter As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim responseDataTable As New DataTable
                 Dim startTicks As Long = DateTime.Now.Ticks
                 requestCacheItem.Parameters = requestCacheItem.SQLParameters
@@ -94,9 +94,9 @@ Public Class API
                                                          .CommandTimeout = requestCacheItem.QueryTimeout,
                                                          .CommandText = requestCacheItem.ProcName}
                     cmd.Parameters.AddRange(requestCacheItem.SQLParameters.ToArray)
-                    dataAdapter.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     responseDataTable.BeginLoadData()
-                    dataAdapter.Fill(responseDataTable)
+                    adapter.Fill(responseDataTable)
                     responseDataTable.EndLoadData()
                     Dim rowCount As Integer = responseDataTable.Rows.Count
 
@@ -117,24 +117,24 @@ Public Class API
                                               Nothing,
                                               False)
 
-                Catch thisException As SqlClient.SqlException
+                Catch sqlEx As SqlClient.SqlException
                     requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               Nothing,
-                                              thisException,
+                                              sqlEx,
                                               False)
-                Catch logicException As Exception
+                Catch ex As Exception
                     requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
-                                              logicException,
+                                              ex,
                                               Nothing,
                                               False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    dataAdapter.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed fetch is returned unfiltered.

@@ -15,10 +15,10 @@ Public Class CacheItem
     ''' <returns>List of SQL parameters for a data request by the cached object.</returns>
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim p As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             ' Named input for usp_Permissions_GetPermissions.
-            p.Add(DAL.Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
-            Return p
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
+            Return parameters
         End Get
     End Property
 
@@ -26,9 +26,9 @@ Public Class CacheItem
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
             ' Always the same single entry as SQLParameters, so the count is never zero.
-            Dim sqlParams As New List(Of SqlClient.SqlParameter)
-            sqlParams.AddRange(SQLParameters)
-            Return sqlParams
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 
@@ -65,8 +65,8 @@ Public Class CacheItem
                         Where If(requestCacheItem.UserRoleID Is Nothing OrElse (requestCacheItem.UserRoleID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.USERROLEID) = requestCacheItem.UserRoleID), True, False)
                         Select row
                 query = query.ToList()
-            Catch logicException As Exception
-                Throw New Exception("Linq filtering exception for Permissions", logicException)
+            Catch ex As Exception
+                Throw New Exception("Linq filtering exception for Permissions", ex)
             End Try
 
             ' CopyToDataTable throws on an empty sequence, so an empty result becomes a Clone: the

@@ -98,7 +98,7 @@ Namespace DAL.Silos.PickList
                     '=========
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
                     ' Ticks at the start are passed to Finalise, which records the duration
                     ' against them.
@@ -114,11 +114,11 @@ Namespace DAL.Silos.PickList
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                         cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = itemCache.QueryTimeout, .CommandText = itemCache.ProcName}
                         cmd.Parameters.AddRange(itemCache.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' BeginLoadData suspends notifications and index upkeep while Fill loads
                         ' the rows. EndLoadData restores them.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
 
@@ -139,16 +139,16 @@ Namespace DAL.Silos.PickList
                         CacheItemList.Add(itemCache) 'Add all cache to cache list
                         itemCache.Finalise(webUserName, startTicks)
 
-                    Catch sex As SqlException
+                    Catch sqlEx As SqlException
                         ' SqlException must be caught before Exception so it reaches Finalise as
                         ' sqlEx.
-                        itemCache.Finalise(webUserName, startTicks, sqlException:=sex)
+                        itemCache.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                     Catch ex As Exception
                         itemCache.Finalise(webUserName, startTicks, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     'Successful? Return the result
@@ -222,8 +222,8 @@ Namespace DAL.Silos.PickList
 
                     ProcResult.Finalise(webUserName, startTicks)
 
-                Catch sex As SqlException
-                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sex)
+                Catch sqlEx As SqlException
+                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                 Catch ex As Exception
                     ProcResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
@@ -282,8 +282,8 @@ Namespace DAL.Silos.PickList
                     '===========================
                     ProcResult.Finalise(webUserName, startTicks)
 
-                Catch sex As SqlException
-                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sex)
+                Catch sqlEx As SqlException
+                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                 Catch ex As Exception
                     ProcResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
@@ -356,17 +356,17 @@ Namespace DAL.Silos.PickList
         ''' </summary>
         Public Overloads ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                params.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
+                Return parameters
             End Get
         End Property
 
         Public Overloads ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                params.AddRange(SQLParameters)
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -117,9 +117,9 @@ Public Class API
         NewItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPickListItem)
         NewItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPickListItem)
 
-        Dim w As New Connection
-        Dim sqlCmd As SqlCommand
-        Dim sda As New SqlDataAdapter
+        Dim conn As New Connection
+        Dim cmd As SqlCommand
+        Dim adapter As New SqlDataAdapter
         Dim dt As New DataTable
         Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -128,21 +128,21 @@ Public Class API
           RENNONOR.ShowDALHourGlass?.Invoke()
           ' A failed open is raised as an exception so it is reported through Finalise like any
           ' other error.
-          If Not w.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(w.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-          sqlCmd = New SqlCommand With {
-            .Connection = w.Conn,
+          cmd = New SqlCommand With {
+            .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = NewItem.QueryTimeout,
             .CommandText = NewItem.ProcName
           }
-          sqlCmd.Parameters.AddRange(NewItem.SQLParameters.ToArray)
+          cmd.Parameters.AddRange(NewItem.SQLParameters.ToArray)
 
-          sda.SelectCommand = sqlCmd
+          adapter.SelectCommand = cmd
 
           'load dt
           dt.BeginLoadData()
-          sda.Fill(dt)
+          adapter.Fill(dt)
           dt.EndLoadData()
           'done
           Dim rowCount As Integer = dt.Rows.Count
@@ -168,9 +168,9 @@ Public Class API
         Catch ex As Exception
           NewItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
-          w?.CloseConn()
-          w.Dispose()
-          sda.Dispose()
+          conn?.CloseConn()
+          conn.Dispose()
+          adapter.Dispose()
         End Try
 
         If Not NewItem.Success Then
@@ -201,64 +201,64 @@ Public Class API
 
     Public Function [Save](ActualItemQty As Decimal?, Notes As String, PickListItemID As Int32?) As ProcResult
 
-    Dim procParameterNames As New List(Of SqlClient.SqlParameter)
+    Dim parameters As New List(Of SqlClient.SqlParameter)
     Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
 
     Try
 
-      procParameterNames.Add(DAL.Helpers.ParameterHelper.CreateParameter("ActualItemQty", SqlDbType.Decimal, ParameterDirection.Input, ActualItemQty))
-      procParameterNames.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-      procParameterNames.Add(DAL.Helpers.ParameterHelper.CreateParameter("PickListItemID", SqlDbType.Int, ParameterDirection.InputOutput, PickListItemID))
+      parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ActualItemQty", SqlDbType.Decimal, ParameterDirection.Input, ActualItemQty))
+      parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+      parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PickListItemID", SqlDbType.Int, ParameterDirection.InputOutput, PickListItemID))
 
-      Dim saveResult As ProcResult = New ProcResult With {
+      Dim result As ProcResult = New ProcResult With {
         .ProcName = "usp_SavePickListItem",
         .RootName = "PickListItem",
-        .Parameters = procParameterNames,
+        .Parameters = parameters,
         .ProcType = Enums.ProcType.SAVE
       }
 
       ' The hourglass is shown inside the outer Try so its Finally always hides it.
       RENNONOR.ShowDALHourGlass?.Invoke()
-      Dim w As New Connection
-      Dim sqlCmd As SqlCommand
+      Dim conn As New Connection
+      Dim cmd As SqlCommand
       Dim startTicks As Long = DateTime.Now.Ticks
       Try
-        If Not w.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(w.ConnectionError)
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-        sqlCmd = New SqlCommand With {
-          .Connection = w.Conn,
+        cmd = New SqlCommand With {
+          .Connection = conn.Conn,
           .CommandType = CommandType.StoredProcedure,
           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePickListItem),
-          .CommandText = saveResult.ProcName
+          .CommandText = result.ProcName
         }
-        sqlCmd.Parameters.AddRange(procParameterNames.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
 
-        sqlCmd.ExecuteNonQuery()
+        cmd.ExecuteNonQuery()
 
         ' The lookup uses the "@" name, so it depends on CreateParameter naming the parameter that
         ' way. A DBNull output is treated as a failed save.
-        If sqlCmd.Parameters("@PickListItemID").Value Is DBNull.Value Then
+        If cmd.Parameters("@PickListItemID").Value Is DBNull.Value Then
           Throw New Exception("No value was returned for PickListItemID")
         End If
-        saveResult.ReturnValue = CType(sqlCmd.Parameters("@PickListItemID").Value, Int32?)
+        result.ReturnValue = CType(cmd.Parameters("@PickListItemID").Value, Int32?)
 
-        saveResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
       Catch ex As SqlException
-        saveResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
       Catch ex As Exception
-        saveResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
         ' This runs even when the save fails. It clears the list on RENNONOR.DataLayer.PickListItem,
         ' so later Get calls re-query.
         CacheExpiry.ExpireSaveRelatedCache()
-        w?.CloseConn()
-        w.Dispose()
+        conn?.CloseConn()
+        conn.Dispose()
       End Try
 
-      Return saveResult
+      Return result
     Finally
       RENNONOR.HideDALHourGlass?.Invoke()
     End Try

@@ -84,8 +84,8 @@ Namespace DAL.Silos.PickList_Confirm
                     '===========================
                     ProcResult.Finalise(webUserName, startTicks)
 
-                Catch sex As SqlException
-                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sex)
+                Catch sqlEx As SqlException
+                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                 Catch ex As Exception
                     ProcResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally

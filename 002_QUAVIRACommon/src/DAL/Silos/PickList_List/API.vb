@@ -101,7 +101,7 @@ Namespace DAL.Silos.PickList_List
 
                     Dim connection As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter, dt As New DataTable
+                    Dim adapter As New SqlDataAdapter, dt As New DataTable
 
                     'start execution timer here
                     Dim startTicks = DateTime.Now.Ticks
@@ -121,9 +121,9 @@ Namespace DAL.Silos.PickList_List
                             .CommandText = item.ProcName
                         }
                         cmd.Parameters.AddRange(item.SQLParameters.ToArray())
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         'check for maxrows condition
@@ -147,7 +147,7 @@ Namespace DAL.Silos.PickList_List
                     Finally
                         connection?.CloseConn()
                         connection.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' On failure the unfiltered item is returned as it is.
                     If Not item.Success Then Return item

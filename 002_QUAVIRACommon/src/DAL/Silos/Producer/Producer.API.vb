@@ -76,30 +76,30 @@ Public Class API
                 item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProducer)
 
                 'Get this item from the database
-                Dim cn1 As New Connection
-                Dim cmd1 As SqlCommand
-                Dim da1 As New SqlDataAdapter
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim dt1 As New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
                 item.Parameters = item.SQLParameters
 
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
-                    If Not cn1.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(cn1.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    cmd1 = New SqlCommand With {
-                               .Connection = cn1.Conn,
+                    cmd = New SqlCommand With {
+                               .Connection = conn.Conn,
                                .CommandType = CommandType.StoredProcedure,
                                .CommandTimeout = item.QueryTimeout,
                                .CommandText = item.ProcName
                            }
-                    cmd1.Parameters.AddRange(item.SQLParameters.ToArray)
-                    da1.SelectCommand = cmd1
+                    cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
 
                     dt1.BeginLoadData()
-                    da1.Fill(dt1)
+                    adapter.Fill(dt1)
                     dt1.EndLoadData()
 
                     'Check whether the DataTable satifies MaxRows
@@ -122,11 +122,11 @@ Public Class API
                 Catch ex As Exception
                     item.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
-                    If cn1 IsNot Nothing Then
-                        cn1.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    cn1.Dispose()
-                    da1.Dispose()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed lookup returns here and never reaches the max-rows handler.
                 If Not item.Success Then
@@ -160,7 +160,7 @@ Public Class API
             parameters.Add(Helpers.ParameterHelper.CreateParameter("ProducerName", SqlDbType.VarChar, ParameterDirection.Input, ProducerName))
             parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
 
-            Dim proc As New ProcResult With {.ProcName = "usp_SaveProducer", .RootName = "Producer", .Parameters = parameters, .ProcType = ProcType.SAVE}
+            Dim result As New ProcResult With {.ProcName = "usp_SaveProducer", .RootName = "Producer", .Parameters = parameters, .ProcType = ProcType.SAVE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
@@ -176,7 +176,7 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProducer),
-                    .CommandText = proc.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -185,20 +185,20 @@ Public Class API
                 If cmd.Parameters("@ProducerID").Value Is DBNull.Value Then
                     Throw New Exception("No value was returned for ProducerID")
                 Else
-                    proc.ReturnValue = CType(cmd.Parameters("@ProducerID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@ProducerID").Value, Integer?)
                 End If
-                proc.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
             Catch sqlex As SqlException
-                proc.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex)
             Catch ex As Exception
-                proc.Finalise(webUserName, startTicks, Nothing, ex)
+                result.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' Runs in Finally, so related cached data is cleared even when the save fails.
                 CacheExpiry.ExpireSaveRelatedCache()
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
             End Try
-            Return proc
+            Return result
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try
@@ -214,7 +214,7 @@ Public Class API
         Try
             parameters.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
 
-            Dim proc As New ProcResult With {.ProcName = "usp_DeleteProducer", .RootName = "Producer", .Parameters = parameters, .ProcType = ProcType.DELETE}
+            Dim result As New ProcResult With {.ProcName = "usp_DeleteProducer", .RootName = "Producer", .Parameters = parameters, .ProcType = ProcType.DELETE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
@@ -230,23 +230,23 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProducer),
-                    .CommandText = proc.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
-                proc.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
             Catch sqlex As SqlException
-                proc.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex)
             Catch ex As Exception
-                proc.Finalise(webUserName, startTicks, Nothing, ex)
+                result.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' Runs in Finally, so related cached data is cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
             End Try
-            Return proc
+            Return result
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try

@@ -13,17 +13,17 @@ Namespace DAL.Silos.Producer
     ''' </summary>
     Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
       Get
-        Dim oSqlParameters As New List(Of SqlClient.SqlParameter)
-        oSqlParameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
-        Return oSqlParameters
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
+        Return parameters
       End Get
     End Property
 
     Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
       Get
-        Dim oSqlParameters As New List(Of SqlClient.SqlParameter)
-        oSqlParameters.AddRange(SQLParameters)
-        Return oSqlParameters
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

@@ -64,10 +64,10 @@ Namespace DAL.Silos.Producer_List
           oCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProducer_List)
           oCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProducer_List)
 
-          Dim oConnection As New Connection()
-          Dim oSqlAdaptor As New SqlClient.SqlDataAdapter
+          Dim conn As New Connection()
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim oDT As New DataTable
-          Dim oSqlCommand As SqlClient.SqlCommand
+          Dim cmd As SqlClient.SqlCommand
           Dim startTicks As Long = DateTime.Now.Ticks
 
           oCacheItem.Parameters = oCacheItem.SQLParameters
@@ -77,20 +77,20 @@ Namespace DAL.Silos.Producer_List
 
             ' OpenConn reports failure by its return value; throwing routes that failure into the
             ' Finalise handlers below.
-            If Not oConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(oConnection.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-            oSqlCommand = New SqlClient.SqlCommand
-            With oSqlCommand
-              .Connection = oConnection.Conn
+            cmd = New SqlClient.SqlCommand
+            With cmd
+              .Connection = conn.Conn
               .CommandType = CommandType.StoredProcedure
               .CommandTimeout = oCacheItem.QueryTimeout
               .CommandText = oCacheItem.ProcName
               .Parameters.AddRange(oCacheItem.SQLParameters.ToArray)
             End With
 
-            oSqlAdaptor.SelectCommand = oSqlCommand
+            adapter.SelectCommand = cmd
             oDT.BeginLoadData()
-            oSqlAdaptor.Fill(oDT)
+            adapter.Fill(oDT)
             oDT.EndLoadData()
 
             Dim RowCount As Integer = oDT.Rows.Count
@@ -106,16 +106,16 @@ Namespace DAL.Silos.Producer_List
             CacheItemList.Add(oCacheItem)
             oCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-          Catch sex As SqlClient.SqlException
-            oCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sex, False)
+          Catch sqlEx As SqlClient.SqlException
+            oCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
           Catch ex As Exception
             oCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
           Finally
-            oConnection?.CloseConn()
-            oConnection.Dispose()
-            oSqlAdaptor.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
           ' A failed load is returned without filtering and without the MaxRows event.
           If oCacheItem.Success = False Then Return oCacheItem

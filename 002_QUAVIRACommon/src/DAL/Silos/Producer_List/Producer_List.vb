@@ -14,18 +14,18 @@ Namespace DAL.Silos.Producer_List
 
     Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
       Get
-        Dim oSqlParameters As New List(Of SqlClient.SqlParameter)
-        oSqlParameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-        oSqlParameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-        Return oSqlParameters
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+        Return parameters
       End Get
     End Property
 
     Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
       Get
-        Dim oSqlParameters As New List(Of SqlClient.SqlParameter)
-        oSqlParameters.AddRange(SQLParameters)
-        Return oSqlParameters
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

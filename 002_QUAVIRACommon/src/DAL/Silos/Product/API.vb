@@ -70,9 +70,9 @@ Public Class API
 				nci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct)
 				nci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct)
 
-				Dim dataLayerConn As New Connection
-				Dim sqlCmd As SqlCommand
-				Dim da As New SqlDataAdapter
+				Dim conn As New Connection
+				Dim cmd As SqlCommand
+				Dim adapter As New SqlDataAdapter
 				Dim dt As New DataTable
 				Dim startTicks As Long = Date.Now.Ticks
 
@@ -84,20 +84,20 @@ Public Class API
 
 					' A failed open is raised as an exception so that Finalise records the
 					' connection error on the result.
-					If Not dataLayerConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayerConn.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-					sqlCmd = New SqlCommand With {
-						.Connection = dataLayerConn.Conn,
+					cmd = New SqlCommand With {
+						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
 						.CommandTimeout = nci.QueryTimeout,
 						.CommandText = nci.ProcName
 						}
-					sqlCmd.Parameters.AddRange(nci.SQLParameters.ToArray)
+					cmd.Parameters.AddRange(nci.SQLParameters.ToArray)
 
-					da.SelectCommand = sqlCmd
+					adapter.SelectCommand = cmd
 
 					dt.BeginLoadData
-					da.Fill(dt)
+					adapter.Fill(dt)
 					dt.EndLoadData
 
 					Dim rowsReturned As Integer = dt.Rows.Count
@@ -123,9 +123,9 @@ Public Class API
 				Catch ex As Exception
 					nci.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
-					If dataLayerConn IsNot Nothing Then dataLayerConn.CloseConn()
-					dataLayerConn.Dispose()
-					da.Dispose()
+					If conn IsNot Nothing Then conn.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 
 				' Failures return before HandleDALIsMaxRows runs, and the outer Finally still
@@ -210,7 +210,7 @@ Public Class API
 			parameters.Add(ParameterHelper.CreateParameter("VATTypeID", SqlDbType.Int, ParameterDirection.Input, VATTypeID))
 			parameters.Add(ParameterHelper.CreateParameter("Vintage", SqlDbType.Int, ParameterDirection.Input, Vintage))
 
-			Dim _ProcResult As New ProcResult With {
+			Dim result As New ProcResult With {
 				.ProcName = "usp_SaveProduct",
 				.RootName = "Product",
 				.Parameters = parameters,
@@ -232,7 +232,7 @@ Public Class API
 					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct),
-					.CommandText = _ProcResult.ProcName
+					.CommandText = result.ProcName
 				}
 
 				cmd.Parameters.AddRange(parameters.ToArray)
@@ -244,16 +244,16 @@ Public Class API
 					' success without an ID.
 					Throw New Exception("No value was returned for ProductID")
 				Else
-					_ProcResult.ReturnValue = cmd.Parameters("@ProductID").Value
+					result.ReturnValue = cmd.Parameters("@ProductID").Value
 				End If
 
-				_ProcResult.Finalise(webUserName, startTicks, Nothing)
+				result.Finalise(webUserName, startTicks, Nothing)
 
 			Catch ex As SqlException
-				_ProcResult.Finalise(webUserName, startTicks, , , ex)
+				result.Finalise(webUserName, startTicks, , , ex)
 
 			Catch ex As Exception
-				_ProcResult.Finalise(webUserName, startTicks, , ex)
+				result.Finalise(webUserName, startTicks, , ex)
 
 			Finally
 				' Save-related cache is expired in Finally, so it runs even when the save fails.
@@ -264,7 +264,7 @@ Public Class API
 
 			End Try
 
-			Return _ProcResult
+			Return result
 
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()
@@ -286,7 +286,7 @@ Public Class API
 		Try
 			parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
 
-			Dim _ProcResult As New ProcResult With {
+			Dim result As New ProcResult With {
 				.ProcName = "usp_DeleteProduct",
 				.RootName = "Product",
 				.Parameters = parameters,
@@ -306,20 +306,20 @@ Public Class API
 					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProduct),
-					.CommandText = _ProcResult.ProcName
+					.CommandText = result.ProcName
 					}
 
 				cmd.Parameters.AddRange(parameters.ToArray)
 
 				cmd.ExecuteNonQuery()
 
-				_ProcResult.Finalise(webUserName, startTicks, Nothing)
+				result.Finalise(webUserName, startTicks, Nothing)
 
 			Catch ex As SqlException
-				_ProcResult.Finalise(webUserName, startTicks, , , ex)
+				result.Finalise(webUserName, startTicks, , , ex)
 
 			Catch ex As Exception
-				_ProcResult.Finalise(webUserName, startTicks, , ex)
+				result.Finalise(webUserName, startTicks, , ex)
 
 			Finally
 				' Delete-related cache is expired in Finally, so it runs even when the delete
@@ -331,7 +331,7 @@ Public Class API
 
 			End Try
 
-			Return _ProcResult
+			Return result
 
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()

@@ -17,9 +17,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
         Get
-            Dim params As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
-            params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, ProductID))
-            Return params
+            Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, ProductID))
+            Return parameters
         End Get
     End Property
 
@@ -29,9 +29,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
         Get
-            Dim params As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
-            params.AddRange(SQLParameters)
-            Return params
+            Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

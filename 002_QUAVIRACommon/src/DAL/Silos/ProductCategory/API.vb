@@ -98,7 +98,7 @@ Namespace DAL.Silos.ProductCategory
 
 					Dim conn As New Connection
 					Dim cmd As SqlCommand
-					Dim da As New SqlDataAdapter
+					Dim adapter As New SqlDataAdapter
 					Dim dt As New DataTable
 
 					Dim startTicks As Long = DateTime.Now.Ticks
@@ -123,10 +123,10 @@ Namespace DAL.Silos.ProductCategory
 
 						cmd.Parameters.AddRange(ci.SQLParameters.ToArray)
 
-						da.SelectCommand = cmd
+						adapter.SelectCommand = cmd
 
 						dt.BeginLoadData()
-						da.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 
 						Dim totRows As Integer = dt.Rows.Count
@@ -154,7 +154,7 @@ Namespace DAL.Silos.ProductCategory
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()
-						da.Dispose()
+						adapter.Dispose()
 					End Try
 
 					' A failed item goes back unfiltered and uncached, with its error recorded by

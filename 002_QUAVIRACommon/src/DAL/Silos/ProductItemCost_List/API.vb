@@ -80,7 +80,7 @@ Namespace DAL.Silos.ProductItemCost_List
 
                     Dim conn As Connection = New Connection
                     Dim cmd As SqlCommand
-                    Dim da As SqlDataAdapter = New SqlDataAdapter
+                    Dim adapter As SqlDataAdapter = New SqlDataAdapter
                     Dim dt As DataTable = New DataTable
                     Dim startTicks As Long = Date.Now.Ticks
 
@@ -110,12 +110,12 @@ Namespace DAL.Silos.ProductItemCost_List
                         ' A fresh set is needed because a SqlParameter can belong to only one
                         ' SqlParameterCollection.
                         cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
 
                         ' Suspends notifications, index upkeep and constraint checks while Fill
                         ' loads rows.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         Dim rowCount As Integer = dt.Rows.Count
@@ -142,7 +142,7 @@ Namespace DAL.Silos.ProductItemCost_List
                             conn.CloseConn()
                         End If
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed item is returned at once, uncached, and the max-rows handler is
                     ' skipped.

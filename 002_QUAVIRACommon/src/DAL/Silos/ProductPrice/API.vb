@@ -88,7 +88,7 @@ Public Class API
 
                 Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable()
 
                 Dim startTicks As Long = DateTime.Now.Ticks
@@ -106,11 +106,11 @@ Public Class API
                     .CommandText = CacheItem.ProcName
                 }
                     cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' BeginLoadData suspends notifications, index upkeep and constraint checks
                     ' during Fill, and EndLoadData restores them.
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     Dim rowCount As Integer = dt.Rows.Count
@@ -129,14 +129,14 @@ Public Class API
 
                     CacheItem.Finalise(webUserName, startTicks)
 
-                Catch se As SqlException
-                    CacheItem.Finalise(webUserName, startTicks, sqlException:=se)
+                Catch sqlEx As SqlException
+                    CacheItem.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                 Catch ex As Exception
                     CacheItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     conn?.CloseConn()
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed load returns here, without the max-rows handler.
                 If Not CacheItem.Success Then Return CacheItem
@@ -200,8 +200,8 @@ Public Class API
                     result.ReturnValue = cmd.Parameters("@ProductPriceID").Value
                 End If
                 result.Finalise(webUserName, StartTicks)
-            Catch se As SqlException
-                result.Finalise(webUserName, StartTicks, sqlException:=se)
+            Catch sqlEx As SqlException
+                result.Finalise(webUserName, StartTicks, sqlException:=sqlEx)
             Catch ex As Exception
                 result.Finalise(webUserName, StartTicks, exception:=ex)
             Finally
@@ -247,8 +247,8 @@ Public Class API
                 cmd.Parameters.AddRange(parameters.ToArray())
                 cmd.ExecuteNonQuery()
                 result.Finalise(webUserName, StartTicks)
-            Catch se As SqlException
-                result.Finalise(webUserName, StartTicks, sqlException:=se)
+            Catch sqlEx As SqlException
+                result.Finalise(webUserName, StartTicks, sqlException:=sqlEx)
             Catch ex As Exception
                 result.Finalise(webUserName, StartTicks, exception:=ex)
             Finally

@@ -35,7 +35,7 @@ Namespace DAL.Silos.ProductPriceImport
                               RowNo As Integer?,
                               ItemPrice As Decimal?,
                               ProductPriceID As Integer?) As Framework.ProcResult
-            Dim output As New Framework.ProcResult
+            Dim result As New Framework.ProcResult
             Dim parameters As New System.Collections.Generic.List(Of SqlParameter)
             Dim webUserName As String = Nothing
             ' Set before anything else, so a failed save still counts as activity.
@@ -49,7 +49,7 @@ Namespace DAL.Silos.ProductPriceImport
                 ' InputOutput, so the stored procedure can send back the id of the record it
                 ' saved.
                 parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductPriceID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductPriceID))
-                output = New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveProductPriceImport",
+                result = New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveProductPriceImport",
                                                                       .RootName = "ProductPriceImport",
                                                           .Parameters = parameters,
                                                           .ProcType = Constants.Enums.ProcType.SAVE}
@@ -66,7 +66,7 @@ Namespace DAL.Silos.ProductPriceImport
                     ' connection error in the result.
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password()) Then Throw New System.Exception(conn.ConnectionError)
 
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductPriceImport), .CommandText = output.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductPriceImport), .CommandText = result.ProcName}
 
                     cmd.Parameters.AddRange(parameters.ToArray())
                     cmd.ExecuteNonQuery()
@@ -74,15 +74,15 @@ Namespace DAL.Silos.ProductPriceImport
                     ' A NULL id is treated as a failed save. The thrown exception is caught below
                     ' and recorded, not passed to the caller.
                     If cmd.Parameters("@ProductPriceID").Value Is System.DBNull.Value Then Throw New System.Exception("No value was returned for ProductPriceID")
-                    output.ReturnValue = CType(cmd.Parameters("@ProductPriceID").Value, System.Nullable(Of Integer))
-                    output.Finalise(webUserName, startTicks)
+                    result.ReturnValue = CType(cmd.Parameters("@ProductPriceID").Value, System.Nullable(Of Integer))
+                    result.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
                     ' SqlException must stay ahead of the general Catch, because it goes into a
                     ' different Finalise argument.
-                    output.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As System.Exception
-                    output.Finalise(webUserName, startTicks, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' Runs in Finally, so the import caches are cleared even when the save failed.
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -90,7 +90,7 @@ Namespace DAL.Silos.ProductPriceImport
                     conn.Dispose()
                 End Try
 
-                Return output
+                Return result
 
             Finally
                 Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()

@@ -77,8 +77,8 @@ Public Class API
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
                 result.Finalise(webUserName, StartTicks)
-            Catch se As SqlException
-                result.Finalise(webUserName, StartTicks, sqlException:=se)
+            Catch sqlEx As SqlException
+                result.Finalise(webUserName, StartTicks, sqlException:=sqlEx)
             Catch ex As Exception
                 result.Finalise(webUserName, StartTicks, exception:=ex)
             Finally

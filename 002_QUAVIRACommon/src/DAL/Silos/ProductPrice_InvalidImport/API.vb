@@ -63,16 +63,16 @@ Namespace DAL.Silos.ProductPrice_InvalidImport
             .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductPrice_InvalidImport)
             .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice_InvalidImport)
           End With
-          Dim connx As New Connection, daap As New SqlDataAdapter, dtbl As New DataTable
+          Dim conn As New Connection, adapter As New SqlDataAdapter, dtbl As New DataTable
           Dim cmd As SqlCommand, startTicks As Long = Date.Now.Ticks
           cacheitem.Parameters = cacheitem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke
-            If Not connx.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connx.ConnectionError)
-            cmd = New SqlCommand() With {.Connection = connx.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheitem.QueryTimeout, .CommandText = cacheitem.ProcName}
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+            cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheitem.QueryTimeout, .CommandText = cacheitem.ProcName}
             cmd.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
-            daap.SelectCommand = cmd
-            dtbl.BeginLoadData() : daap.Fill(dtbl) : dtbl.EndLoadData()
+            adapter.SelectCommand = cmd
+            dtbl.BeginLoadData() : adapter.Fill(dtbl) : dtbl.EndLoadData()
             Dim rowcount = dtbl.Rows.Count
             ' A Nothing MaxRows leaves the table uncapped. Otherwise the rows beyond the cap are
             ' dropped and IsMaxRows is set.
@@ -89,7 +89,7 @@ Namespace DAL.Silos.ProductPrice_InvalidImport
           Catch ex As Exception
             cacheitem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            connx?.CloseConn : connx.Dispose : daap.Dispose
+            conn?.CloseConn : conn.Dispose : adapter.Dispose
           End Try
           ' Failures are returned before the max-rows handler runs.
           If Not cacheitem.Success Then Return cacheitem

@@ -145,18 +145,18 @@ Namespace DAL.Silos.ProductPrice_List
             .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductPrice_List)
             .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice_List)
           End With
-          Dim connx As New Connection, daap As New SqlDataAdapter, dtbl As New DataTable
+          Dim conn As New Connection, adapter As New SqlDataAdapter, dtbl As New DataTable
           Dim cmd As SqlCommand, startTicks As Long = Date.Now.Ticks
           cacheitem.Parameters = cacheitem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke
-            If Not connx.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connx.ConnectionError)
-            cmd = New SqlCommand() With {.Connection = connx.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheitem.QueryTimeout, .CommandText = cacheitem.ProcName}
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+            cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheitem.QueryTimeout, .CommandText = cacheitem.ProcName}
             cmd.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
-            daap.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             ' BeginLoadData suspends notifications and constraint checks while Fill loads the
             ' rows.
-            dtbl.BeginLoadData() : daap.Fill(dtbl) : dtbl.EndLoadData()
+            dtbl.BeginLoadData() : adapter.Fill(dtbl) : dtbl.EndLoadData()
             Dim rowcount = dtbl.Rows.Count
             ' MaxRows is nullable. When it is Nothing, the comparison is not True, so nothing is
             ' capped. Example: 5000 rows with a cap of 1000 keeps the first 1000 and flags the
@@ -178,7 +178,7 @@ Namespace DAL.Silos.ProductPrice_List
             cacheitem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             ' Closes the connection and disposes the adapter whether or not the fill succeeded.
-            connx?.CloseConn : connx.Dispose : daap.Dispose
+            conn?.CloseConn : conn.Dispose : adapter.Dispose
           End Try
           ' A failed item is returned without filtering or the max-rows handler.
           If Not cacheitem.Success Then Return cacheitem

@@ -172,7 +172,7 @@ Public Class API
                     Dim cmd As SqlClient.SqlCommand
                     ' Declared before the inner Try so the Finally can dispose it whether the load
                     ' succeeds or fails.
-                    Dim SQLAdapter As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
 
                     REM =====================================
@@ -230,7 +230,7 @@ Public Class API
                         REM EXECUTE PROCEDURE
                         REM =====================================
 
-                        SQLAdapter.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
 
                         REM =====================================
                         REM ADD THE DATA
@@ -240,7 +240,7 @@ Public Class API
                         ' BeginLoadData suspends notifications, index upkeep and constraint checks
                         ' during the fill. EndLoadData turns them back on and can raise a
                         ' ConstraintException, which the general Catch records.
-                        SQLAdapter.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         REM =====================================
@@ -304,7 +304,7 @@ Public Class API
                         ' The DataTable is not disposed here; on success it stays attached to the
                         ' cached item as MasterData.
                         conn.Dispose()
-                        SQLAdapter.Dispose()
+                        adapter.Dispose()
 
                     End Try
 

@@ -126,9 +126,9 @@ Namespace DAL.Silos.ProductSelection
                     cacheItemFromGet.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductSelection)
                     cacheItemFromGet.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductSelection)
 
-                    Dim dbConnection As New Connection
-                    Dim dbCommand As SqlCommand
-                    Dim dbDataAdapter As New SqlDataAdapter
+                    Dim conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim dbDataTable As New DataTable
 
                     ' track performance
@@ -142,19 +142,19 @@ Namespace DAL.Silos.ProductSelection
                         RENNONOR.ShowDALHourGlass?.Invoke()
 
                         ' open db connection
-                        If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then : Throw New Exception(dbConnection.ConnectionError) : End If
-                        dbCommand = New SqlCommand With {
-                            .Connection = dbConnection.Conn,
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then : Throw New Exception(conn.ConnectionError) : End If
+                        cmd = New SqlCommand With {
+                            .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = cacheItemFromGet.QueryTimeout,
                             .CommandText = cacheItemFromGet.ProcName
                         }
-                        dbCommand.Parameters.AddRange(cacheItemFromGet.SQLParameters.ToArray)
-                        dbDataAdapter.SelectCommand = dbCommand
+                        cmd.Parameters.AddRange(cacheItemFromGet.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
 
                         ' load and process results
                         dbDataTable.BeginLoadData()
-                        dbDataAdapter.Fill(dbDataTable)
+                        adapter.Fill(dbDataTable)
                         ' EndLoadData re-enables the constraints suspended by BeginLoadData and
                         ' throws if the filled rows violate them.
                         dbDataTable.EndLoadData()
@@ -185,10 +185,10 @@ Namespace DAL.Silos.ProductSelection
                         cacheItemFromGet.Finalise(webUserName, startTicks, , ex)
                     Finally
                         ' close the connection
-                        If dbConnection IsNot Nothing Then : dbConnection.CloseConn()
+                        If conn IsNot Nothing Then : conn.CloseConn()
                         End If
-                        dbConnection.Dispose()
-                        dbDataAdapter.Dispose()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     ' if the get was not successful, then return the Get with the Success <> true, LastException and ExceptionMessage values set
@@ -246,7 +246,7 @@ Namespace DAL.Silos.ProductSelection
                 parameters.Add(ParameterHelper.CreateParameter("ProductName", SqlDbType.VarChar, ParameterDirection.Input, ProductName))
                 parameters.Add(ParameterHelper.CreateParameter("ShortTastingNote", SqlDbType.VarChar, ParameterDirection.Input, ShortTastingNote))
 
-                Dim procResultToReturn As New ProcResult With {
+                Dim result As New ProcResult With {
                 .ProcName = "usp_SaveProductSelection",
                 .RootName = "ProductSelection",
                 .Parameters = parameters,
@@ -271,7 +271,7 @@ Namespace DAL.Silos.ProductSelection
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSelection),
-                    .CommandText = procResultToReturn.ProcName
+                    .CommandText = result.ProcName
                 }
 
                     cmd.Parameters.AddRange(parameters.ToArray)
@@ -285,16 +285,16 @@ Namespace DAL.Silos.ProductSelection
                         ' database errors.
                         Throw New Exception("No value was returned for ProductID")
                     Else
-                        procResultToReturn.ReturnValue = cmd.Parameters("@ProductID").Value
+                        result.ReturnValue = cmd.Parameters("@ProductID").Value
                     End If
 
                     ' finalise the procResult
-                    procResultToReturn.Finalise(webUserName, startTicks)
+                    result.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    procResultToReturn.Finalise(webUserName, startTicks, , , ex)
+                    result.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    procResultToReturn.Finalise(webUserName, startTicks, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' in all cases:
                     ' expire the relevant cache
@@ -308,7 +308,7 @@ Namespace DAL.Silos.ProductSelection
                 End Try
 
                 ' return the procResult
-                Return procResultToReturn
+                Return result
 
             Finally
                 ' hide the hourglass in the event of success or failure

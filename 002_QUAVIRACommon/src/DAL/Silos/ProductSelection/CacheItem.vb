@@ -13,21 +13,21 @@ Namespace DAL.Silos.ProductSelection
 #Region "Parameters"
 		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 			Get
-				Dim col As New List(Of SqlParameter)
-				col.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-				col.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-				col.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-				col.Add(ParameterHelper.CreateParameter("ChildProductID", SqlDbType.Int, ParameterDirection.Input, ChildProductID))
-				Return col
+				Dim parameters As New List(Of SqlParameter)
+				parameters.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+				parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+				parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+				parameters.Add(ParameterHelper.CreateParameter("ChildProductID", SqlDbType.Int, ParameterDirection.Input, ChildProductID))
+				Return parameters
 			End Get
 		End Property
 
 		Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 			Get
-				Dim col As New List(Of SqlParameter)
-				col.AddRange(Me.SQLParameters)
+				Dim parameters As New List(Of SqlParameter)
+				parameters.AddRange(Me.SQLParameters)
 
-				Return col
+				Return parameters
 			End Get
 		End Property
 

@@ -54,7 +54,7 @@ Partial Public Class API
                 REM -------------------------------------
                 REM =====================================
 
-                Dim _ProcResult As New ProcResult
+                Dim result As New ProcResult
 
                 parameters.Add(ParameterHelper.CreateParameter("ParentProductID", SqlDbType.Int, ParameterDirection.Input, ParentProductID))
                 ' Unlike Save, ProductID is input only, because nothing is read back from the
@@ -64,10 +64,10 @@ Partial Public Class API
                 REM =====================================
                 REM CREATE THE PROCRESULT
                 REM =====================================
-                _ProcResult.ProcName = "usp_DeleteProductSelectionItem"
-                _ProcResult.RootName = "ProductSelectionItem"
-                _ProcResult.Parameters = parameters
-                _ProcResult.ProcType = ProcType.DELETE
+                result.ProcName = "usp_DeleteProductSelectionItem"
+                result.RootName = "ProductSelectionItem"
+                result.Parameters = parameters
+                result.ProcType = ProcType.DELETE
 
                 REM =====================================
                 REM CALL THE STORED PROC
@@ -118,7 +118,7 @@ Partial Public Class API
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(23),
-                        .CommandText = _ProcResult.ProcName
+                        .CommandText = result.ProcName
                     }
 
                     REM =====================================
@@ -135,7 +135,7 @@ Partial Public Class API
 
                     ' Reached only when ExecuteNonQuery raised nothing; no result from the
                     ' procedure is checked.
-                    _ProcResult.Finalise(webUserName, startTicks)
+                    result.Finalise(webUserName, startTicks)
 
                 Catch sqlEx As SqlException
                     REM =====================================
@@ -144,7 +144,7 @@ Partial Public Class API
                     REM With a sql exception error
                     REM =====================================
 
-                    _ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
                 Catch ex As Exception
                     REM =====================================
@@ -153,7 +153,7 @@ Partial Public Class API
                     REM With a server error
                     REM =====================================
 
-                    _ProcResult.Finalise(webUserName, startTicks, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, ex)
 
                 Finally
 
@@ -171,7 +171,7 @@ Partial Public Class API
 
                 End Try
 
-                Return _ProcResult
+                Return result
 
             REM =====================================
             REM REMOVE THE HOUR GLASS AFTER THE DELETE

@@ -199,7 +199,7 @@ Namespace DAL.Silos.ProductSelectionItem
                     Dim cmd As SqlClient.SqlCommand
                     ' Declared before the inner Try so the Finally can dispose it whether the load
                     ' succeeds or fails.
-                    Dim SQLAdapter As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
 
                     REM =====================================
@@ -257,7 +257,7 @@ Namespace DAL.Silos.ProductSelectionItem
                         REM EXECUTE PROCEDURE
                         REM =====================================
 
-                        SQLAdapter.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
 
                         REM =====================================
                         REM ADD THE DATA
@@ -267,7 +267,7 @@ Namespace DAL.Silos.ProductSelectionItem
                         ' BeginLoadData suspends notifications, index upkeep and constraint checks
                         ' during the fill. EndLoadData turns them back on and can raise a
                         ' ConstraintException, which the general Catch records.
-                        SQLAdapter.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         REM =====================================
@@ -331,7 +331,7 @@ Namespace DAL.Silos.ProductSelectionItem
                         ' The DataTable is not disposed here; on success it stays attached to the
                         ' cached item as MasterData.
                         conn.Dispose()
-                        SQLAdapter.Dispose()
+                        adapter.Dispose()
 
                     End Try
 

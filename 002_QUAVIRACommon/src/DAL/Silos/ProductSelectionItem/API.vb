@@ -54,7 +54,7 @@ Partial Public Class API
                 REM -------------------------------------
                 REM =====================================
 
-                Dim _ProcResult As New ProcResult
+                Dim result As New ProcResult
 
                 parameters.Add(ParameterHelper.CreateParameter("ParentProductID", SqlDbType.Int, ParameterDirection.Input, ParentProductID))
                 ' InputOutput lets the procedure write ProductID back; it is read after
@@ -65,10 +65,10 @@ Partial Public Class API
                 REM =====================================
                 REM CREATE THE PROCRESULT
                 REM =====================================
-                _ProcResult.ProcName = "usp_SaveProductSelectionItem"
-                _ProcResult.RootName = "ProductSelectionItem"
-                _ProcResult.Parameters = parameters
-                _ProcResult.ProcType = ProcType.SAVE
+                result.ProcName = "usp_SaveProductSelectionItem"
+                result.RootName = "ProductSelectionItem"
+                result.Parameters = parameters
+                result.ProcType = ProcType.SAVE
 
                 REM =====================================
                 REM CALL THE STORED PROC
@@ -119,7 +119,7 @@ Partial Public Class API
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSelectionItem),
-                        .CommandText = _ProcResult.ProcName
+                        .CommandText = result.ProcName
                     }
 
                     REM =====================================
@@ -149,8 +149,8 @@ Partial Public Class API
 
                     ' Read by the name @ProductID. If cmd.Parameters holds no parameter under that
                     ' name, the lookup throws and the general Catch records it.
-                    _ProcResult.ReturnValue = cmd.Parameters("@ProductID").Value
-                    _ProcResult.Finalise(webUserName, startTicks)
+                    result.ReturnValue = cmd.Parameters("@ProductID").Value
+                    result.Finalise(webUserName, startTicks)
 
                 Catch sqlEx As SqlException
                     REM =====================================
@@ -159,7 +159,7 @@ Partial Public Class API
                     REM With a sql exception error
                     REM =====================================
 
-                    _ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
                 Catch ex As Exception
                     REM =====================================
@@ -168,7 +168,7 @@ Partial Public Class API
                     REM With a server error
                     REM =====================================
 
-                    _ProcResult.Finalise(webUserName, startTicks, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, ex)
 
                 Finally
 
@@ -186,7 +186,7 @@ Partial Public Class API
 
                 End Try
 
-                Return _ProcResult
+                Return result
 
             REM =====================================
             REM REMOVE THE HOUR GLASS AFTER THE SAVE

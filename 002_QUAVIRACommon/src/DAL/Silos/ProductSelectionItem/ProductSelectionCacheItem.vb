@@ -16,19 +16,19 @@ Namespace DAL.Silos.ProductSelectionItem
             Get
                 ' A fresh list and parameter are built on every access. A SqlParameter can belong
                 ' to only one SqlParameterCollection.
-                Dim params As New List(Of SqlParameter)
-                params.Add(ParameterHelper.CreateParameter("ParentProductID", SqlDbType.Int, ParameterDirection.Input, ParentProductID))
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter("ParentProductID", SqlDbType.Int, ParameterDirection.Input, ParentProductID))
+                Return parameters
             End Get
         End Property
 
         ' linq parameters
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
                 ' This holds the same parameter as SQLParameters, as new instances.
-                params.AddRange(SQLParameters)
-                Return params
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -94,7 +94,7 @@ Namespace DAL.Silos.ProductSubCategory
                     cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductSubCategory)
 
                     Dim conn As New DAL.Framework.Connection
-                    Dim command As SqlClient.SqlCommand
+                    Dim cmd As SqlClient.SqlCommand
                     Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
@@ -108,9 +108,9 @@ Namespace DAL.Silos.ProductSubCategory
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                             Throw New Exception(conn.ConnectionError)
                         Else
-                            command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
-                            command.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                            adapter.SelectCommand = command
+                            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+                            cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+                            adapter.SelectCommand = cmd
 
                             dt.BeginLoadData()
                             adapter.Fill(dt)

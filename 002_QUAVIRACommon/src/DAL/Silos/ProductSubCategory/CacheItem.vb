@@ -15,18 +15,18 @@ Public Class CacheItem
 
 	Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 		Get
-			Dim params As New List(Of SqlParameter)
-			params.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
-			params.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
-			Return params
+			Dim parameters As New List(Of SqlParameter)
+			parameters.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
+			Return parameters
 		End Get
 	End Property
 
 	Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 		Get
-			Dim params As New List(Of SqlParameter)
-			params.AddRange(SQLParameters)
-			Return params
+			Dim parameters As New List(Of SqlParameter)
+			parameters.AddRange(SQLParameters)
+			Return parameters
 		End Get
 	End Property
 

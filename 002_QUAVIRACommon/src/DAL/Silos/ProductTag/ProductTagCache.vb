@@ -95,7 +95,7 @@ Namespace DAL.Silos.ProductTag
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -122,9 +122,9 @@ Namespace DAL.Silos.ProductTag
                         cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
                         ' Execute procedure, fill data table
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         'Check if rows returned exceeds maximum allowed
@@ -155,7 +155,7 @@ Namespace DAL.Silos.ProductTag
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
 
-                        da.Dispose()
+                        adapter.Dispose()
 
                     End Try
 
@@ -405,7 +405,7 @@ Namespace DAL.Silos.ProductTag
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim p As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
                 '0. Check to ensure all mandatory parameters are supplied
                 'None
@@ -416,7 +416,7 @@ Namespace DAL.Silos.ProductTag
                 '2.Check max length of optional string parameters
                 'None
 
-                Return p
+                Return parameters
             End Get
         End Property
 
@@ -426,7 +426,7 @@ Namespace DAL.Silos.ProductTag
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
 
-                Dim p As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
                 '0. Check to ensure all mandatory parameters are supplied
                 'None
@@ -435,9 +435,9 @@ Namespace DAL.Silos.ProductTag
                 'None
 
                 'Add sql parameters
-                p.AddRange(SQLParameters)
+                parameters.AddRange(SQLParameters)
 
-                Return p
+                Return parameters
             End Get
         End Property
 #End Region

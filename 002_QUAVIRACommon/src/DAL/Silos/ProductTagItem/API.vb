@@ -91,10 +91,10 @@ Public Class API
 				defaultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductTagItem)
 				defaultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductTagItem)
 
-				Dim DataController As New Connection
+				Dim conn As New Connection
 
 				Dim cmd As SqlCommand
-				Dim da As New SqlDataAdapter
+				Dim adapter As New SqlDataAdapter
 				Dim dt As New DataTable
 
 				'Time the proc
@@ -109,18 +109,18 @@ Public Class API
 					RENNONOR.ShowDALHourGlass?.Invoke()
 
 					'Open the connection
-					If Not DataController.OpenConn(
+					If Not conn.OpenConn(
 							_appDbCredentials.Server,
 							_appDbCredentials.Database,
 							_appDbCredentials.UserName,
 							_appDbCredentials.Password
 						) Then
-						Throw New Exception(DataController.ConnectionError)
+						Throw New Exception(conn.ConnectionError)
 					End If
 
 					'Init the sql command and add the parameters
 					cmd = New SqlCommand
-					cmd.Connection = DataController.Conn
+					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
 					cmd.CommandTimeout = defaultItem.QueryTimeout
 					cmd.CommandText = defaultItem.ProcName
@@ -128,12 +128,12 @@ Public Class API
 
 					'Execute the command and place the results into a DataTable. If there are results
 					'then pick them up into the reader
-					da.SelectCommand = cmd
+					adapter.SelectCommand = cmd
 					' BeginLoadData suspends notifications, index upkeep and constraints during
 					' Fill. EndLoadData turns them back on and can throw if rows break a
 					' constraint.
 					dt.BeginLoadData()
-					da.Fill(dt)
+					adapter.Fill(dt)
 					dt.EndLoadData()
 
 					'Check for max rows and take only the top x rows
@@ -154,16 +154,16 @@ Public Class API
 					'Finalise proc result
 					defaultItem.Finalise(webUserName,startTicks,Nothing,Nothing,Nothing,False)
 
-				Catch sex As SqlException
+				Catch sqlEx As SqlException
 					' SqlException is caught first so it lands in its own argument of Finalise.
-					defaultItem.Finalise(webUserName,startTicks,Nothing,Nothing,sex,False)
+					defaultItem.Finalise(webUserName,startTicks,Nothing,Nothing,sqlEx,False)
 				Catch ex As Exception
 					defaultItem.Finalise(webUserName,startTicks,Nothing,ex,Nothing,False)
 				Finally
 					' Runs on success and on failure so the connection is always closed.
-					If DataController IsNot Nothing Then DataController.CloseConn()
-					DataController.Dispose()
-					da.Dispose()
+					If conn IsNot Nothing Then conn.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 
 				'If the proc failed return the result with the error log messages
@@ -261,8 +261,8 @@ Public Class API
 				End If
 
 				result.Finalise(webUserName,startTicks,Nothing,Nothing,Nothing,False)
-			Catch sex As SqlException
-				result.Finalise(webUserName,startTicks,Nothing,Nothing,sex,False)
+			Catch sqlEx As SqlException
+				result.Finalise(webUserName,startTicks,Nothing,Nothing,sqlEx,False)
 			Catch ex As Exception
 				result.Finalise(webUserName,startTicks,Nothing,ex,Nothing,False)
 			Finally
@@ -346,8 +346,8 @@ Public Class API
 				cmd.ExecuteNonQuery()
 
 				result.Finalise(webUserName,startTicks,Nothing,Nothing,Nothing,False)
-			Catch sex As SqlException
-				result.Finalise(webUserName,startTicks,Nothing,Nothing,sex,False)
+			Catch sqlEx As SqlException
+				result.Finalise(webUserName,startTicks,Nothing,Nothing,sqlEx,False)
 			Catch ex As Exception
 				result.Finalise(webUserName,startTicks,Nothing,ex,Nothing,False)
 			Finally

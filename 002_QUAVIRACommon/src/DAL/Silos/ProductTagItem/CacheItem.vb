@@ -16,17 +16,17 @@ Public Class CacheItem
 	''' </summary>
 	Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 		Get
-			Dim params As New List(Of SqlParameter)
-			params.Add(ParameterHelper.CreateParameter("ProductID",SqlDbType.Int,ParameterDirection.Input,ProductID))
-			Return params
+			Dim parameters As New List(Of SqlParameter)
+			parameters.Add(ParameterHelper.CreateParameter("ProductID",SqlDbType.Int,ParameterDirection.Input,ProductID))
+			Return parameters
 		End Get
 	End Property
 
 	Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 		Get
-			Dim params As New List(Of SqlParameter)
-			params.AddRange(SQLParameters)
-			Return params
+			Dim parameters As New List(Of SqlParameter)
+			parameters.AddRange(SQLParameters)
+			Return parameters
 		End Get
 	End Property
 

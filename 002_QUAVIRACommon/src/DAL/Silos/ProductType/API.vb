@@ -84,7 +84,7 @@ Namespace DAL.Silos.ProductType
                     item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductType)
                     item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductType)
 
-                    Dim conn As New Framework.Connection, sqlComm As SqlCommand, sqlDataAdapter As New SqlDataAdapter, dt As New DataTable
+                    Dim conn As New Framework.Connection, cmd As SqlCommand, sqlDataAdapter As New SqlDataAdapter, dt As New DataTable
                     Dim startTicks As Long = Date.Now.Ticks
                     item.Parameters = item.SQLParameters
 
@@ -93,14 +93,14 @@ Namespace DAL.Silos.ProductType
                         RENNONOR.ShowDALHourGlass?.Invoke()
 
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                        sqlComm = New SqlCommand With {
+                        cmd = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = item.QueryTimeout,
                             .CommandText = item.ProcName
                         }
-                        sqlComm.Parameters.AddRange(item.SQLParameters.ToArray)
-                        sqlDataAdapter.SelectCommand = sqlComm
+                        cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+                        sqlDataAdapter.SelectCommand = cmd
 
                         '' fill datatable
                         dt.BeginLoadData()
@@ -163,49 +163,49 @@ Namespace DAL.Silos.ProductType
         ''' </summary>
         Public Function [Save](DefaultClientBatchSize As Integer?, DefaultDeliveryLeadTime As Integer?, DefaultSupplierBatchSize As Integer?, IsStockItem As Boolean, ProductTypeID As Integer?, ProductTypeName As String, SortOrder As Integer?) As ProcResult
 
-            Dim myParameters As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
 
-                myParameters.Add(ParameterHelper.CreateParameter("DefaultClientBatchSize", SqlDbType.Int, ParameterDirection.Input, DefaultClientBatchSize))
-                myParameters.Add(ParameterHelper.CreateParameter("DefaultDeliveryLeadTime", SqlDbType.Int, ParameterDirection.Input, DefaultDeliveryLeadTime))
-                myParameters.Add(ParameterHelper.CreateParameter("DefaultSupplierBatchSize", SqlDbType.Int, ParameterDirection.Input, DefaultSupplierBatchSize))
-                myParameters.Add(ParameterHelper.CreateParameter("IsStockItem", SqlDbType.Bit, ParameterDirection.Input, IsStockItem))
+                parameters.Add(ParameterHelper.CreateParameter("DefaultClientBatchSize", SqlDbType.Int, ParameterDirection.Input, DefaultClientBatchSize))
+                parameters.Add(ParameterHelper.CreateParameter("DefaultDeliveryLeadTime", SqlDbType.Int, ParameterDirection.Input, DefaultDeliveryLeadTime))
+                parameters.Add(ParameterHelper.CreateParameter("DefaultSupplierBatchSize", SqlDbType.Int, ParameterDirection.Input, DefaultSupplierBatchSize))
+                parameters.Add(ParameterHelper.CreateParameter("IsStockItem", SqlDbType.Bit, ParameterDirection.Input, IsStockItem))
                 ' This is InputOutput so the procedure can hand back the ID of the saved row.
-                myParameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.InputOutput, ProductTypeID))
-                myParameters.Add(ParameterHelper.CreateParameter("ProductTypeName", SqlDbType.VarChar, ParameterDirection.Input, ProductTypeName))
-                myParameters.Add(ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.InputOutput, ProductTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTypeName", SqlDbType.VarChar, ParameterDirection.Input, ProductTypeName))
+                parameters.Add(ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
 
                 Dim procResult As New ProcResult With {
                     .ProcName = "usp_SaveProductType",
                     .RootName = "ProductType",
-                    .Parameters = myParameters,
+                    .Parameters = parameters,
                     .ProcType = Enums.ProcType.SAVE
                 }
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim conn As New Framework.Connection, sqlComm As SqlCommand, startTicks As Long = Date.Now.Ticks
+                Dim conn As New Framework.Connection, cmd As SqlCommand, startTicks As Long = Date.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    sqlComm = New SqlCommand With {
+                    cmd = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductType),
                             .CommandText = procResult.ProcName
                         }
-                    sqlComm.Parameters.AddRange(myParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    sqlComm.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     ' This must match the name CreateParameter gave the parameter. A DBNull output
                     ' goes to the general Exception handler and marks the result as failed.
-                    If sqlComm.Parameters("@ProductTypeID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@ProductTypeID").Value Is DBNull.Value Then
                         Throw New Exception("No value was returned for ProductTypeID")
                     Else
-                        procResult.ReturnValue = DirectCast(sqlComm.Parameters("@ProductTypeID").Value, Integer?)
+                        procResult.ReturnValue = DirectCast(cmd.Parameters("@ProductTypeID").Value, Integer?)
                     End If
 
                     procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
@@ -240,35 +240,35 @@ Namespace DAL.Silos.ProductType
         ''' </summary>
         Public Function [Delete](ProductTypeID As Integer?) As ProcResult
 
-            Dim myParameters As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
 
-                myParameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
 
                 Dim procResult As New ProcResult With {
                     .ProcName = "usp_DeleteProductType",
                     .RootName = "ProductType",
-                    .Parameters = myParameters,
+                    .Parameters = parameters,
                     .ProcType = Enums.ProcType.DELETE
                 }
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim conn As New Framework.Connection, sqlComm As SqlCommand, startTicks As Long = Date.Now.Ticks
+                Dim conn As New Framework.Connection, cmd As SqlCommand, startTicks As Long = Date.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    sqlComm = New SqlCommand With {
+                    cmd = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductType),
                             .CommandText = procResult.ProcName
                         }
-                    sqlComm.Parameters.AddRange(myParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    sqlComm.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 

@@ -14,9 +14,9 @@ Public Class CacheItem
 
   Public Overloads ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim params As New List(Of SqlClient.SqlParameter)
-      params.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
-      Return params
+      Dim parameters As New List(Of SqlClient.SqlParameter)
+      parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+      Return parameters
     End Get
   End Property
 
@@ -26,9 +26,9 @@ Public Class CacheItem
   ''' </summary>
   Public Overloads ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim params As New List(Of SqlClient.SqlParameter)
-      params.AddRange(SQLParameters)
-      Return params
+      Dim parameters As New List(Of SqlClient.SqlParameter)
+      parameters.AddRange(SQLParameters)
+      Return parameters
     End Get
   End Property
 

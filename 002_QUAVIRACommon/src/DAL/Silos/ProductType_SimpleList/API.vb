@@ -97,7 +97,7 @@ Public Class API
         Dim Conn As New QUAVIRA.Common.DAL.Framework.Connection
 
         Dim Cmd As SqlClient.SqlCommand
-        Dim sda As New SqlClient.SqlDataAdapter
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim DT As New DataTable
 
         'Performance monitoring
@@ -116,9 +116,9 @@ Public Class API
           Cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
           'run command
-          sda.SelectCommand = Cmd
+          adapter.SelectCommand = Cmd
           DT.BeginLoadData()
-          sda.Fill(DT)
+          adapter.Fill(DT)
           DT.EndLoadData()
 
           ''handle maximum row restriction
@@ -155,7 +155,7 @@ Public Class API
           If Conn IsNot Nothing Then Conn.CloseConn()
           ' There is no Using block here, so the connection is disposed explicitly after closing.
           Conn.Dispose()
-          sda.Dispose()
+          adapter.Dispose()
 
         End Try
 

@@ -17,9 +17,9 @@ Public Class CacheItem
 
   Public Overloads ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim params As New List(Of SqlClient.SqlParameter)
-      params.Add(ParameterHelper.CreateParameter("IsNotSelection", SqlDbType.Bit, ParameterDirection.Input, IsNotSelection))
-      Return params
+      Dim parameters As New List(Of SqlClient.SqlParameter)
+      parameters.Add(ParameterHelper.CreateParameter("IsNotSelection", SqlDbType.Bit, ParameterDirection.Input, IsNotSelection))
+      Return parameters
     End Get
   End Property
 
@@ -28,9 +28,9 @@ Public Class CacheItem
   ''' </summary>
   Public Overloads ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim params As New List(Of SqlClient.SqlParameter)
-      params.AddRange(SQLParameters)
-      Return params
+      Dim parameters As New List(Of SqlClient.SqlParameter)
+      parameters.AddRange(SQLParameters)
+      Return parameters
     End Get
   End Property
 

@@ -63,7 +63,7 @@ Public Class API
                 objCacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductVariety)
                 objCacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductVariety)
 
-                Dim objConn As New Connection
+                Dim conn As New Connection
                 Dim cmd As SqlCommand
                 Dim Adapter As New SqlDataAdapter
                 Dim dt As New DataTable
@@ -73,11 +73,11 @@ Public Class API
 
                 Try
                     ShowDALHourGlass?.Invoke()
-                    If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(objConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
                     cmd = New SqlCommand With {
-                        .Connection = objConn.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = objCacheItem.QueryTimeout,
                         .CommandText = objCacheItem.ProcName
@@ -101,8 +101,8 @@ Public Class API
                 Catch ex As Exception
                     objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
-                    If objConn IsNot Nothing Then objConn.CloseConn()
-                    objConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                     Adapter.Dispose()
                 End Try
 
@@ -133,7 +133,7 @@ Public Class API
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, VarietyID))
 
-            Dim objResult As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_SaveProductVariety",
                 .RootName = "ProductVariety",
                 .Parameters = parameters,
@@ -152,7 +152,7 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductVariety),
-                    .CommandText = objResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
@@ -160,13 +160,13 @@ Public Class API
                 If cmd.Parameters("@ProductID").Value Is System.DBNull.Value Then
                     Throw New Exception("No value was returned for ProductID")
                 Else
-                    objResult.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
                 End If
-                objResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
 
@@ -174,7 +174,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return objResult
+            Return result
         Finally
             HideDALHourGlass?.Invoke()
         End Try
@@ -194,7 +194,7 @@ Public Class API
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, VarietyID))
 
-            Dim objResult As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_DeleteProductVariety",
                 .RootName = "ProductVariety",
                 .Parameters = parameters,
@@ -213,15 +213,15 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductVariety),
-                    .CommandText = objResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
-                objResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireDeleteRelatedCache()
 
@@ -229,7 +229,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return objResult
+            Return result
         Finally
             HideDALHourGlass?.Invoke()
         End Try

@@ -38,7 +38,7 @@ Public Class API
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductURL", System.Data.SqlDbType.VarChar, System.Data.ParameterDirection.Input, ProductURL))
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CanBeBottled", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, CanBeBottled))
 
-            Dim results_ As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveProduct_Additional", .RootName = "Product_Additional", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
+            Dim result As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveProduct_Additional", .RootName = "Product_Additional", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
 
             ' The outer Try/Finally hides the hourglass on every path once it is shown. The
             ' ?.Invoke calls do nothing when no handler is set.
@@ -54,18 +54,18 @@ Public Class API
                 If Not (conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then
                     Throw New System.Exception(conn.ConnectionError)
                 End If
-                cmd = New System.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Additional), .CommandText = results_.ProcName}
+                cmd = New System.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Additional), .CommandText = result.ProcName}
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' The name "@ProductID" must match the name the helper gave the parameter. A
                 ' DBNull here counts as a failed save.
                 If cmd.Parameters("@ProductID").Value Is DBNull.Value Then Throw New System.Exception("No value was returned for ProductID")
-                results_.ReturnValue = DirectCast(cmd.Parameters("@ProductID").Value, Integer?)
-                results_.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-            Catch sqlE_ As System.Data.SqlClient.SqlException
-                results_.Finalise(webUserName, startTicks, Nothing, Nothing, sqlE_, False)
-            Catch e_ As System.Exception
-                results_.Finalise(webUserName, startTicks, Nothing, e_, Nothing, False)
+                result.ReturnValue = DirectCast(cmd.Parameters("@ProductID").Value, Integer?)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+            Catch sqlEx As System.Data.SqlClient.SqlException
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
+            Catch ex As System.Exception
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs on success and on failure, so related cache entries expire even when the
                 ' save did not complete.
@@ -73,7 +73,7 @@ Public Class API
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
             End Try
-            Return results_
+            Return result
         Finally
             QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try

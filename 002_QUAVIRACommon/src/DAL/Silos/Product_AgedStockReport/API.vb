@@ -169,9 +169,9 @@ Public Class API
 				result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_AgedStockReport)
 				result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_AgedStockReport)
 
-				Dim cn As New Framework.Connection
+				Dim conn As New Framework.Connection
 				Dim cmd As SqlCommand
-				Dim ap As New SqlDataAdapter
+				Dim adapter As New SqlDataAdapter
 				Dim dt As New DataTable
 				Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -180,20 +180,20 @@ Public Class API
 				Try
 					ShowDALHourGlass?.Invoke()
 
-					If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
 					cmd = New SqlCommand With {
-						.Connection = cn.Conn,
+						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
 						.CommandTimeout = result.QueryTimeout,
 						.CommandText = result.ProcName
 					}
 					cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
-					ap.SelectCommand = cmd
+					adapter.SelectCommand = cmd
 
 					dt.BeginLoadData()
-					ap.Fill(dt)
+					adapter.Fill(dt)
 					dt.EndLoadData()
 					Dim rowCount As Integer = dt.Rows.Count
 
@@ -215,9 +215,9 @@ Public Class API
 				Catch ex As Exception
 					result.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
-					cn?.CloseConn()
-					cn.Dispose()
-					ap.Dispose()
+					conn?.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 
 				' A failed load is returned as is, without filtering.

@@ -147,10 +147,10 @@ Namespace DAL.Silos.Product_ByClientID
                         tempCacheItem.Finalise(webUserName, startTicks, , , , False)
 
 
-                    Catch ex0 As SqlClient.SqlException
+                    Catch sqlEx As SqlClient.SqlException
                         ' Errors go to Finalise instead of propagating, so the caller gets the
                         ' item back rather than an exception.
-                        tempCacheItem.Finalise(webUserName, startTicks, , , ex0, False)
+                        tempCacheItem.Finalise(webUserName, startTicks, , , sqlEx, False)
                     Catch ex As Exception
                         tempCacheItem.Finalise(webUserName, startTicks, , ex, , False)
                     Finally

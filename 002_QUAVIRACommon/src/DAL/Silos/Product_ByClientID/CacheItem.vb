@@ -9,10 +9,10 @@ Namespace DAL.Silos.Product_ByClientID
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim currentParameters As New List(Of SqlClient.SqlParameter)
-        currentParameters.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-        currentParameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-        Return currentParameters
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+        Return parameters
       End Get
     End Property
 
@@ -22,9 +22,9 @@ Namespace DAL.Silos.Product_ByClientID
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim currentParameters As New List(Of SqlClient.SqlParameter)
-        currentParameters.AddRange(SQLParameters)
-        Return currentParameters
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

@@ -62,9 +62,9 @@ Namespace DAL.Silos.Product_BySalesOrder
             .MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_BySalesOrder)
           End With
 
-          Dim dbConn As New DAL.Framework.Connection
-          Dim command As SqlClient.SqlCommand
-          Dim dataAdapter As New SqlClient.SqlDataAdapter
+          Dim conn As New DAL.Framework.Connection
+          Dim cmd As SqlClient.SqlCommand
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dataTable As New DataTable
           Dim startTicks As Long = Date.Now.Ticks
 
@@ -74,22 +74,22 @@ Namespace DAL.Silos.Product_BySalesOrder
           Try
             Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             'Open database connection
-            If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) _
-              Then Throw New Exception(dbConn.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) _
+              Then Throw New Exception(conn.ConnectionError)
 
-            command = New SqlClient.SqlCommand With {
-              .Connection = dbConn.Conn,
+            cmd = New SqlClient.SqlCommand With {
+              .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
               .CommandTimeout = result.QueryTimeout,
               .CommandText = result.ProcName}
 
-            command.Parameters.AddRange(result.SQLParameters.ToArray)
+            cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
-            dataAdapter.SelectCommand = command
+            adapter.SelectCommand = cmd
 
             'Captain! Load the bloody data.
             dataTable.BeginLoadData()
-            dataAdapter.Fill(dataTable)
+            adapter.Fill(dataTable)
             dataTable.EndLoadData()
             ' For example, with MaxRows 500 and 620 rows returned, the first 500 are kept and
             ' IsMaxRows is set. With MaxRows 0, any non-empty result keeps an empty table
@@ -108,9 +108,9 @@ Namespace DAL.Silos.Product_BySalesOrder
           Catch ex As Exception
             result.Finalise(webUserName, startTicks, exception:=ex)
           Finally
-            If dbConn IsNot Nothing Then dbConn.CloseConn()
-            dbConn.Dispose()
-            dataAdapter.Dispose()
+            If conn IsNot Nothing Then conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           'Any exceptions so return.
@@ -140,18 +140,18 @@ Namespace DAL.Silos.Product_BySalesOrder
 
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim currentParameters As New List(Of SqlClient.SqlParameter)
-        currentParameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-        currentParameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
-        Return currentParameters
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
+        Return parameters
       End Get
     End Property
 
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim currentParameters As New List(Of SqlClient.SqlParameter)
-        currentParameters.AddRange(SQLParameters)
-        Return currentParameters
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

@@ -188,7 +188,7 @@ Public Class API
         item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_FlagList)
         item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_FlagList)
 
-        Using cn As New Connection, da As New SqlDataAdapter
+        Using conn As New Connection, adapter As New SqlDataAdapter
           Dim cmd As SqlCommand
           Dim dt As New DataTable
 
@@ -204,17 +204,17 @@ Public Class API
 
             ' This exception is handled by the general catch below, and the connection is still
             ' closed in Finally.
-            If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
             ' Initialise the SqlCommand.
-            cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure,
+            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = item.QueryTimeout, .CommandText = item.ProcName}
             cmd.Parameters.AddRange(item.SQLParameters.ToArray())
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             ' Make the DataTable load data as efficiently as possible (this helps with very large DataTables).
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             Dim TotalRows As Integer = dt.Rows.Count
@@ -243,7 +243,7 @@ Public Class API
 
           Finally
 
-            cn.CloseConn()
+            conn.CloseConn()
           End Try
 
         End Using

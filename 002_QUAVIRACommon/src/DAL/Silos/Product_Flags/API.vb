@@ -35,7 +35,7 @@ Namespace DAL.Silos.Product_Flags
       ''' </summary>
       Public Function Save(ByVal IsAgency As Boolean, ByVal IsBiodynamic As Boolean, ByVal IsFineWine As Boolean, ByVal IsOrganic As Boolean, ByVal IsSparkling As Boolean, ByVal IsVegan As Boolean, ByVal IsVegetarian As Boolean, ByVal IsVindies As Boolean, ByVal ProductID As System.Nullable(Of Integer), ByVal IsPending As Boolean) As ProcResult
 
-         Dim procR As ProcResult
+         Dim result As ProcResult
 
          'Make the parameter list
          Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)
@@ -60,7 +60,7 @@ Namespace DAL.Silos.Product_Flags
             parameters.Add(ParameterHelper.CreateParameter("ProductID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductID))
             parameters.Add(ParameterHelper.CreateParameter("IsPending", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsPending))
 
-            procR = New ProcResult() With {.ProcName = "usp_SaveProduct_Flags", .RootName = "Product_Flags", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
+            result = New ProcResult() With {.ProcName = "usp_SaveProduct_Flags", .RootName = "Product_Flags", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
 
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -74,13 +74,13 @@ Namespace DAL.Silos.Product_Flags
 
                'Open the connection
                If Not Connection.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then
-                  ' Thrown so the general catch records the connection error in procR like any
+                  ' Thrown so the general catch records the connection error in result like any
                   ' other failure.
                   Throw New Exception(Connection.ConnectionError)
                End If
 
                'Create a command object to run the stored proc
-               cmd = New System.Data.SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Flags), .CommandText = procR.ProcName}
+               cmd = New System.Data.SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Flags), .CommandText = result.ProcName}
                cmd.Parameters.AddRange(parameters.ToArray)
 
                'Run the proc
@@ -91,16 +91,16 @@ Namespace DAL.Silos.Product_Flags
                If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
                   Throw New Exception("No value was returned for ProductID")
                Else
-                  procR.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
+                  result.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
                End If
 
-               procR.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+               result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-            Catch dbex As System.Data.SqlClient.SqlException
+            Catch sqlEx As System.Data.SqlClient.SqlException
                ' Database errors go to Finalise in a separate argument from other exceptions.
-               procR.Finalise(webUserName, startTicks, Nothing, Nothing, dbex, False)
+               result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-               procR.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+               result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                'Only use one finally or other code will be run first (ie. popup exception messages)
                CacheExpiry.ExpireSaveRelatedCache()
@@ -108,7 +108,7 @@ Namespace DAL.Silos.Product_Flags
                Connection.Dispose()
             End Try
 
-            Return procR
+            Return result
 
          Finally
             ' Runs even when building the parameters throws before the hourglass was shown. Errors

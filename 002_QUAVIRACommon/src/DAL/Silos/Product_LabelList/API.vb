@@ -63,7 +63,7 @@ Public Class API
 
           Dim conn As New Connection()
           Dim cmd As SqlClient.SqlCommand
-          Dim adaptor As New SqlClient.SqlDataAdapter
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
           Dim startTicks As Long = Date.Now.Ticks
@@ -84,10 +84,10 @@ Public Class API
             }
 
             cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            adaptor.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            adaptor.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' With MaxRows 500 and 650 rows returned, the first 500 are kept and IsMaxRows is set.
@@ -108,7 +108,7 @@ Public Class API
           Finally
             conn?.CloseConn()
             conn.Dispose()
-            adaptor.Dispose()
+            adapter.Dispose()
           End Try
 
           ' On failure the item is returned at once and the row-limit handler is skipped.
@@ -144,9 +144,9 @@ Public Class API
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
 
       Get
-        Dim result As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
 
-        Return result
+        Return parameters
 
       End Get
 
@@ -155,11 +155,11 @@ Public Class API
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
 
       Get
-        Dim result As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
 
-        result.AddRange(SQLParameters)
+        parameters.AddRange(SQLParameters)
 
-        Return result
+        Return parameters
 
       End Get
 

@@ -184,7 +184,7 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
 
           Dim conn As New Connection()
           Dim cmd As SqlClient.SqlCommand
-          Dim adaptor As New SqlClient.SqlDataAdapter
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
           Dim startTicks As Long = Date.Now.Ticks
@@ -205,10 +205,10 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
             }
 
             cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            adaptor.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            adaptor.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' With MaxRows 500 and 650 rows returned, the first 500 are kept and IsMaxRows is set.
@@ -230,7 +230,7 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
           Finally
             conn?.CloseConn()
             conn.Dispose()
-            adaptor.Dispose()
+            adapter.Dispose()
           End Try
 
           ' On failure the item is returned at once, without ApplyLinq or the row-limit handler.

@@ -53,41 +53,41 @@ Namespace DAL.Silos.Product_List
 		''' </summary>
 		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 			Get
-				Dim oParams As New List(Of SqlParameter)
-				oParams.Add(ParameterHelper.CreateParameter("AddedDateFrom", SqlDbType.Date, ParameterDirection.Input, AddedDateFrom))
-				oParams.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-				oParams.Add(ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
-				oParams.Add(ParameterHelper.CreateParameter("ExciseCodeID", SqlDbType.Int, ParameterDirection.Input, ExciseCodeID))
-				oParams.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-				oParams.Add(ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, IsBiodynamic))
-				oParams.Add(ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, IsFineWine))
-				oParams.Add(ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, IsOrganic))
-				oParams.Add(ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, IsSparkling))
-				oParams.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
-				oParams.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
-				oParams.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
-				oParams.Add(ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.Input, ProductTagID))
-				oParams.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
-				oParams.Add(ParameterHelper.CreateParameter("ProductVarietyID", SqlDbType.Int, ParameterDirection.Input, ProductVarietyID))
-				oParams.Add(ParameterHelper.CreateParameter("SearchRegionID", SqlDbType.Int, ParameterDirection.Input, SearchRegionID))
-				oParams.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-				oParams.Add(ParameterHelper.CreateParameter("Vintage", SqlDbType.Int, ParameterDirection.Input, Vintage))
-				oParams.Add(ParameterHelper.CreateParameter("IsAgency", SqlDbType.Bit, ParameterDirection.Input, IsAgency))
-				oParams.Add(ParameterHelper.CreateParameter("IsPending", SqlDbType.Bit, ParameterDirection.Input, IsPending))
-				oParams.Add(ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, IsVegan))
-				oParams.Add(ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, IsVegetarian))
-				oParams.Add(ParameterHelper.CreateParameter("IsVindies", SqlDbType.Bit, ParameterDirection.Input, IsVindies))
-				oParams.Add(ParameterHelper.CreateParameter("IsWebAlways", SqlDbType.Bit, ParameterDirection.Input, IsWebAlways))
-				oParams.Add(ParameterHelper.CreateParameter("IsWebIfStock", SqlDbType.Bit, ParameterDirection.Input, IsWebIfStock))
-				oParams.Add(ParameterHelper.CreateParameter("IsAgencyOrVindies", SqlDbType.Bit, ParameterDirection.Input, IsAgencyOrVindies))
-				oParams.Add(ParameterHelper.CreateParameter("IsNotAgencyAndNotVindies", SqlDbType.Bit, ParameterDirection.Input, IsNotAgencyAndNotVindies))
-				oParams.Add(ParameterHelper.CreateParameter("IsWebBonded", SqlDbType.Bit, ParameterDirection.Input, IsWebBonded))
-				oParams.Add(ParameterHelper.CreateParameter("IsWebDutyPaid", SqlDbType.Bit, ParameterDirection.Input, IsWebDutyPaid))
-				oParams.Add(ParameterHelper.CreateParameter("IsUserProduct", SqlDbType.Bit, ParameterDirection.Input, IsUserProduct))
-				oParams.Add(ParameterHelper.CreateParameter("MaxProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MaxProductStrength))
-				oParams.Add(ParameterHelper.CreateParameter("MinProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MinProductStrength))
+				Dim parameters As New List(Of SqlParameter)
+				parameters.Add(ParameterHelper.CreateParameter("AddedDateFrom", SqlDbType.Date, ParameterDirection.Input, AddedDateFrom))
+				parameters.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+				parameters.Add(ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
+				parameters.Add(ParameterHelper.CreateParameter("ExciseCodeID", SqlDbType.Int, ParameterDirection.Input, ExciseCodeID))
+				parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+				parameters.Add(ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, IsBiodynamic))
+				parameters.Add(ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, IsFineWine))
+				parameters.Add(ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, IsOrganic))
+				parameters.Add(ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, IsSparkling))
+				parameters.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
+				parameters.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
+				parameters.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
+				parameters.Add(ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.Input, ProductTagID))
+				parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+				parameters.Add(ParameterHelper.CreateParameter("ProductVarietyID", SqlDbType.Int, ParameterDirection.Input, ProductVarietyID))
+				parameters.Add(ParameterHelper.CreateParameter("SearchRegionID", SqlDbType.Int, ParameterDirection.Input, SearchRegionID))
+				parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+				parameters.Add(ParameterHelper.CreateParameter("Vintage", SqlDbType.Int, ParameterDirection.Input, Vintage))
+				parameters.Add(ParameterHelper.CreateParameter("IsAgency", SqlDbType.Bit, ParameterDirection.Input, IsAgency))
+				parameters.Add(ParameterHelper.CreateParameter("IsPending", SqlDbType.Bit, ParameterDirection.Input, IsPending))
+				parameters.Add(ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, IsVegan))
+				parameters.Add(ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, IsVegetarian))
+				parameters.Add(ParameterHelper.CreateParameter("IsVindies", SqlDbType.Bit, ParameterDirection.Input, IsVindies))
+				parameters.Add(ParameterHelper.CreateParameter("IsWebAlways", SqlDbType.Bit, ParameterDirection.Input, IsWebAlways))
+				parameters.Add(ParameterHelper.CreateParameter("IsWebIfStock", SqlDbType.Bit, ParameterDirection.Input, IsWebIfStock))
+				parameters.Add(ParameterHelper.CreateParameter("IsAgencyOrVindies", SqlDbType.Bit, ParameterDirection.Input, IsAgencyOrVindies))
+				parameters.Add(ParameterHelper.CreateParameter("IsNotAgencyAndNotVindies", SqlDbType.Bit, ParameterDirection.Input, IsNotAgencyAndNotVindies))
+				parameters.Add(ParameterHelper.CreateParameter("IsWebBonded", SqlDbType.Bit, ParameterDirection.Input, IsWebBonded))
+				parameters.Add(ParameterHelper.CreateParameter("IsWebDutyPaid", SqlDbType.Bit, ParameterDirection.Input, IsWebDutyPaid))
+				parameters.Add(ParameterHelper.CreateParameter("IsUserProduct", SqlDbType.Bit, ParameterDirection.Input, IsUserProduct))
+				parameters.Add(ParameterHelper.CreateParameter("MaxProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MaxProductStrength))
+				parameters.Add(ParameterHelper.CreateParameter("MinProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MinProductStrength))
 
-				Return oParams
+				Return parameters
 			End Get
 		End Property
 		''' <summary>
@@ -96,9 +96,9 @@ Namespace DAL.Silos.Product_List
 		''' </summary>
 		Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
 			Get
-				Dim oParams As New List(Of SqlParameter)
-				oParams.AddRange(SQLParameters)
-				Return oParams
+				Dim parameters As New List(Of SqlParameter)
+				parameters.AddRange(SQLParameters)
+				Return parameters
 			End Get
 		End Property
 #End Region

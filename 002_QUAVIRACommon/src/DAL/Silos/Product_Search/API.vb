@@ -174,7 +174,7 @@ Namespace DAL.Silos.Product_Search
 
                     Dim Conn As New Framework.Connection
                     Dim Cmd As SqlClient.SqlCommand
-                    Dim DataAdapter As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim DataTable As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
                     NewCacheItem.Parameters = NewCacheItem.SQLParameters
@@ -193,11 +193,11 @@ Namespace DAL.Silos.Product_Search
                                 .CommandText = NewCacheItem.ProcName
                             }
                         Cmd.Parameters.AddRange(NewCacheItem.SQLParameters.ToArray)
-                        DataAdapter.SelectCommand = Cmd
+                        adapter.SelectCommand = Cmd
                         ' This suspends notifications, index upkeep and constraints while the rows
                         ' load.
                         DataTable.BeginLoadData()
-                        DataAdapter.Fill(DataTable)
+                        adapter.Fill(DataTable)
                         DataTable.EndLoadData()
 
                         Dim RecCount As Integer = DataTable.Rows.Count
@@ -229,7 +229,7 @@ Namespace DAL.Silos.Product_Search
                     Finally
                         If Conn IsNot Nothing Then Conn.CloseConn()
                         Conn.Dispose()
-                        DataAdapter.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     ' A failed item is returned without ApplyLinq filtering.

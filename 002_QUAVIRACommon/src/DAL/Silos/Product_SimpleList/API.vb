@@ -98,9 +98,9 @@ Public Class API
                 cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_SimpleList)
                 cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_SimpleList)
 
-                Dim cn = New Connection
+                Dim conn = New Connection
                 Dim cmd As SqlCommand
-                Dim da = New SqlDataAdapter
+                Dim adapter = New SqlDataAdapter
                 Dim dt = New DataTable
                 Dim startTicks As Long = DateTime.Now.Ticks
                 cacheEntry.Parameters = cacheEntry.SQLParameters
@@ -108,22 +108,22 @@ Public Class API
 
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(cn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     cmd = New SqlCommand With {
-                        .Connection = cn.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = cacheEntry.QueryTimeout,
                         .CommandText = cacheEntry.ProcName
                     }
                     cmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray())
 
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
 
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     Dim count As Integer = dt.Rows.Count
@@ -147,9 +147,9 @@ Public Class API
                 Catch ex As Exception
                     cacheEntry.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If cn IsNot Nothing Then cn.CloseConn()
-                    cn.Dispose()
-                    da.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed load is returned unfiltered and without data, for the caller to read

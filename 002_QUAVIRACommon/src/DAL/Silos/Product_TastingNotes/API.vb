@@ -71,7 +71,7 @@ Public Class API
             parameters.Add(ParameterHelper.CreateParameter("IsWebIfStock", SqlDbType.Bit, ParameterDirection.Input, IsWebIfStock))
             ' Built before connecting, so a failed save still returns a result carrying the
             ' procedure name and parameters.
-            Dim ret = New ProcResult With {
+            Dim result = New ProcResult With {
                 .ProcName = "usp_SaveProduct_TastingNotes",
                 .RootName = "Product_TastingNotes",
                 .Parameters = parameters,
@@ -92,7 +92,7 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_TastingNotes),
-                    .CommandText = ret.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray())
                 cmd.ExecuteNonQuery()
@@ -101,13 +101,13 @@ Public Class API
                 If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
                     Throw New Exception("No value was returned for ProductID")
                 End If
-                ret.ReturnValue = DirectCast(cmd.Parameters("@ProductID").Value, Integer?)
+                result.ReturnValue = DirectCast(cmd.Parameters("@ProductID").Value, Integer?)
 
-                ret.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
-                ret.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                ret.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs in Finally, so related caches are expired whether or not the save
                 ' succeeded.
@@ -117,7 +117,7 @@ Public Class API
             End Try
             ' Always returned, so callers check its outcome rather than catching exceptions from
             ' the command.
-            Return ret
+            Return result
         Finally
             ' Hides the hourglass even when building the parameters throws.
             RENNONOR.HideDALHourGlass?.Invoke()

@@ -95,7 +95,7 @@ Public Class API
         ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder)
         ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder)
 
-        Dim cn As New DAL.Framework.Connection, cmd As Data.SqlClient.SqlCommand
+        Dim conn As New DAL.Framework.Connection, cmd As Data.SqlClient.SqlCommand
         Dim da As New Data.SqlClient.SqlDataAdapter, dt As New Data.DataTable
         Dim startTicks As Int64 = DateTime.Now.Ticks
 
@@ -104,9 +104,9 @@ Public Class API
           RENNONOR.ShowDALHourGlass?.Invoke()
           ' A failed open becomes a general exception, so it is recorded through Finalise like any
           ' other failure.
-          If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
           cmd = New Data.SqlClient.SqlCommand With {
-            .Connection = cn.Conn,
+            .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = ci.QueryTimeout,
             .CommandText = ci.ProcName}
@@ -138,8 +138,8 @@ Public Class API
           ci.Finalise(webUserName, startTicks, exception:=ex)
 
         Finally
-          cn?.CloseConn()
-          cn.Dispose()
+          conn?.CloseConn()
+          conn.Dispose()
           da.Dispose()
 
         End Try
@@ -206,7 +206,7 @@ Public Class API
       pp.Add(CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
       pp.Add(CreateParameter("SupplierNote", SqlDbType.VarChar, ParameterDirection.Input, SupplierNote))
 
-      Dim pr As New DAL.Framework.ProcResult With {
+      Dim result As New DAL.Framework.ProcResult With {
         .ProcName = "usp_SavePurchaseOrder",
         .RootName = "PurchaseOrder",
         .Parameters = pp,
@@ -224,7 +224,7 @@ Public Class API
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePurchaseOrder),
-            .CommandText = pr.ProcName
+            .CommandText = result.ProcName
           }
         cmd.Parameters.AddRange(pp.ToArray)
 
@@ -233,15 +233,15 @@ Public Class API
         If cmd.Parameters("@PurchaseOrderID").Value Is DBNull.Value Then
           Throw New Exception("No value was returned for PurchaseOrderID")
         Else
-          pr.ReturnValue = DirectCast(cmd.Parameters("@PurchaseOrderID").Value, Int32?)
+          result.ReturnValue = DirectCast(cmd.Parameters("@PurchaseOrderID").Value, Int32?)
         End If
-        pr.Finalise(webUserName, startTicks)
+        result.Finalise(webUserName, startTicks)
 
       Catch sqlEx As Data.SqlClient.SqlException
-        pr.Finalise(webUserName, startTicks, sqlException:=sqlEx)
+        result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
 
       Catch ex As Exception
-        pr.Finalise(webUserName, startTicks, exception:=ex)
+        result.Finalise(webUserName, startTicks, exception:=ex)
 
       Finally
         ' In Finally, so related caches are expired whether the save succeeded or failed.
@@ -251,7 +251,7 @@ Public Class API
 
       End Try
 
-      Return pr
+      Return result
 
     Finally
 

@@ -86,9 +86,9 @@ Public Class API
 				ci.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
 				ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
 				ci.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
-				Dim dbConnection As New QUAVIRA.Common.DAL.Framework.Connection
+				Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
 				Dim cmd As SqlCommand
-				Dim dataAdapter As New SqlDataAdapter
+				Dim adapter As New SqlDataAdapter
 				Dim dt As New DataTable
 				Dim startTicks As Long = Now.Ticks
 				ci.Parameters = ci.SQLParameters
@@ -97,20 +97,20 @@ Public Class API
 
 					' OpenConn reports failure by returning False. Throwing here sends the
 					' connection error through the general catch into Finalise.
-					If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						Throw New Exception(dbConnection.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New Exception(conn.ConnectionError)
 					End If
 
 					cmd = New SqlCommand() With {
-						.Connection = dbConnection.Conn,
+						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
 						.CommandTimeout = ci.QueryTimeout,
 						.CommandText = ci.ProcName
 					}
 					cmd.Parameters.AddRange(ci.SQLParameters.ToArray())
-					dataAdapter.SelectCommand = cmd
+					adapter.SelectCommand = cmd
 					dt.BeginLoadData()
-					dataAdapter.Fill(dt)
+					adapter.Fill(dt)
 					dt.EndLoadData()
 
 					Dim dtRowCount As Integer = dt.Rows.Count
@@ -136,9 +136,9 @@ Public Class API
 				Catch ex As Exception
 					ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					dbConnection?.CloseConn()
-					dbConnection.Dispose()
-					dataAdapter.Dispose()
+					conn?.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 
 				End Try
 
@@ -189,7 +189,7 @@ Public Class API
 			parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
 			parameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
 
-			Dim pr As New ProcResult With {
+			Dim result As New ProcResult With {
 				.ProcName = "usp_SavePurchaseOrderCreditLine",
 				.RootName = "PurchaseOrderCreditLine",
 				.Parameters = parameters,
@@ -209,21 +209,21 @@ Public Class API
 					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePurchaseOrderCreditLine),
-					.CommandText = pr.ProcName
+					.CommandText = result.ProcName
 				}
 				cmd.Parameters.AddRange(parameters.ToArray())
 				cmd.ExecuteNonQuery()
 
 				' A missing ID counts as a failed save and is recorded through the general catch.
 				If cmd.Parameters("@PurchaseOrderCreditLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderCreditLineID")
-				pr.ReturnValue = CType(cmd.Parameters("@PurchaseOrderCreditLineID").Value, Integer?)
+				result.ReturnValue = CType(cmd.Parameters("@PurchaseOrderCreditLineID").Value, Integer?)
 
-				pr.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlException
-				pr.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				pr.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Runs whether the save succeeded or failed, so related caches are cleared even
 				' after an error.
@@ -232,7 +232,7 @@ Public Class API
 				conn.Dispose()
 			End Try
 
-			Return pr
+			Return result
 		Finally
 			HideDALHourGlass?.Invoke
 		End Try
@@ -250,7 +250,7 @@ Public Class API
 
 			parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderCreditLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderCreditLineID))
 
-			Dim pr As New ProcResult With {
+			Dim result As New ProcResult With {
 				.ProcName = "usp_DeletePurchaseOrderCreditLine",
 				.RootName = "PurchaseOrderCreditLine",
 				.Parameters = parameters,
@@ -270,17 +270,17 @@ Public Class API
 					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeletePurchaseOrderCreditLine),
-					.CommandText = pr.ProcName
+					.CommandText = result.ProcName
 				}
 				cmd.Parameters.AddRange(parameters.ToArray())
 				cmd.ExecuteNonQuery()
 
-				pr.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlException
-				pr.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				pr.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Runs whether the delete succeeded or failed, so related caches are cleared even
 				' after an error.
@@ -289,7 +289,7 @@ Public Class API
 				conn.Dispose()
 			End Try
 
-			Return pr
+			Return result
 		Finally
 			HideDALHourGlass?.Invoke
 		End Try

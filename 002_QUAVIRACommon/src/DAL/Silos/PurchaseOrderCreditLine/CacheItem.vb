@@ -11,10 +11,10 @@ Public Class CacheItem
 
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim params = New List(Of SqlClient.SqlParameter)
-            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderCreditLineID", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderCreditLineID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderID))
-            Return params
+            Dim parameters = New List(Of SqlClient.SqlParameter)
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderCreditLineID", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderCreditLineID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderID))
+            Return parameters
         End Get
     End Property
 
@@ -24,9 +24,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim params = New List(Of SqlClient.SqlParameter)
-            params.AddRange(Me.SQLParameters)
-            Return params
+            Dim parameters = New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(Me.SQLParameters)
+            Return parameters
         End Get
     End Property
 

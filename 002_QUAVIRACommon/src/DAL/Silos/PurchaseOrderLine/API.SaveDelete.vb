@@ -22,7 +22,7 @@ Partial Public Class API
     ) As Framework.ProcResult
 
         ' define procedure
-        Dim proc As New Framework.ProcResult
+        Dim result As New Framework.ProcResult
         ' Errors while opening, executing or reading the ID come back in the ProcResult through
         ' Finalise. An exception while building parameters escapes to the caller.
         Dim parameters As New List(Of SqlClient.SqlParameter)
@@ -49,10 +49,10 @@ Partial Public Class API
             parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
 
             ' set procedure attributes
-            proc.ProcName = "usp_SavePurchaseOrderLine"
-            proc.ProcType = Constants.Enums.ProcType.SAVE
-            proc.Parameters = parameters
-            proc.RootName = "PurchaseOrderLine"
+            result.ProcName = "usp_SavePurchaseOrderLine"
+            result.ProcType = Constants.Enums.ProcType.SAVE
+            result.Parameters = parameters
+            result.RootName = "PurchaseOrderLine"
 
             ' show hour glass
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -69,7 +69,7 @@ Partial Public Class API
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                 ' create stored procedure command
-                cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(318), .CommandText = proc.ProcName}
+                cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(318), .CommandText = result.ProcName}
 
                 ' add parameters
                 cmd.Parameters.AddRange(parameters.ToArray)
@@ -81,17 +81,17 @@ Partial Public Class API
                 If cmd.Parameters("@PurchaseOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderLineID")
                 ' ReturnValue holds the saved line's ID. A DBNull here is reported as a failure
                 ' even though the procedure has already run.
-                proc.ReturnValue = cmd.Parameters("@PurchaseOrderLineID").Value
+                result.ReturnValue = cmd.Parameters("@PurchaseOrderLineID").Value
 
                 ' finalise dal
-                proc.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
 
             Catch sqlEx As SqlClient.SqlException
                 ' finalise dal
-                proc.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
             Catch ex As Exception
                 ' finalise dal
-                proc.Finalise(webUserName, startTicks, Nothing, ex)
+                result.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' This sits in Finally, so related cache entries are expired whether or not the
                 ' save succeeded, and before the connection closes.
@@ -102,7 +102,7 @@ Partial Public Class API
             End Try
 
             ' Returned on success and failure alike; callers read the outcome from proc.
-            Return proc
+            Return result
 
         Finally
 
@@ -121,7 +121,7 @@ Partial Public Class API
     ) As Framework.ProcResult
 
         ' define procedure
-        Dim proc As New Framework.ProcResult
+        Dim result As New Framework.ProcResult
         ' Same flow as Save, but with no output parameter and no ReturnValue.
         Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
@@ -134,10 +134,10 @@ Partial Public Class API
             parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
 
             ' set procedure attributes
-            proc.ProcName = "usp_DeletePurchaseOrderLine"
-            proc.ProcType = Constants.Enums.ProcType.DELETE
-            proc.Parameters = parameters
-            proc.RootName = "PurchaseOrderLine"
+            result.ProcName = "usp_DeletePurchaseOrderLine"
+            result.ProcType = Constants.Enums.ProcType.DELETE
+            result.Parameters = parameters
+            result.RootName = "PurchaseOrderLine"
 
             ' show hour glass
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -153,7 +153,7 @@ Partial Public Class API
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                 ' create stored procedure command
-                cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(30), .CommandText = proc.ProcName}
+                cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(30), .CommandText = result.ProcName}
 
                 ' add parameters
                 cmd.Parameters.AddRange(parameters.ToArray)
@@ -162,14 +162,14 @@ Partial Public Class API
                 cmd.ExecuteNonQuery()
 
                 ' finalise dal
-                proc.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
 
             Catch sqlEx As SqlClient.SqlException
                 ' finalise dal
-                proc.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
             Catch ex As Exception
                 ' finalise dal
-                proc.Finalise(webUserName, startTicks, Nothing, ex)
+                result.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' Related cache entries are expired even when the delete failed.
                 CacheExpiry.ExpireDeleteRelatedCache()
@@ -178,7 +178,7 @@ Partial Public Class API
                 conn.Dispose()
             End Try
 
-            Return proc
+            Return result
 
         Finally
 

@@ -101,8 +101,8 @@ Partial Public Class API
 
                 ' define infrastructure
                 Dim conn As New Framework.Connection
-                Dim sqlCmd As SqlClient.SqlCommand
-                Dim dataAdapter As New SqlClient.SqlDataAdapter
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim data As New DataTable
                 ' Taken before the connection opens, so the logged duration includes connect time.
                 Dim startTicks As Long = DateTime.Now.Ticks
@@ -121,17 +121,17 @@ Partial Public Class API
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     ' create stored procedure command
-                    sqlCmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = CacheItem.QueryTimeout, .CommandText = CacheItem.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = CacheItem.QueryTimeout, .CommandText = CacheItem.ProcName}
 
                     ' add parameters
-                    sqlCmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                    cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
 
                     ' execute query
-                    dataAdapter.SelectCommand = sqlCmd
+                    adapter.SelectCommand = cmd
                     ' Suspends notifications, index upkeep and constraint checks while Fill loads
                     ' the rows.
                     data.BeginLoadData()
-                    dataAdapter.Fill(data)
+                    adapter.Fill(data)
                     data.EndLoadData()
 
                     ' handle IsMaxRows
@@ -162,7 +162,7 @@ Partial Public Class API
                     ' close connection
                     If Not conn Is Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    dataAdapter.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' An exception before CacheItemList.Add leaves the item out of the cache, so the

@@ -24,11 +24,11 @@ Namespace DAL.Silos.PurchaseOrderLine
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim rlist As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                rlist.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+                parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
 
-                Return rlist
+                Return parameters
             End Get
         End Property
 
@@ -38,11 +38,11 @@ Namespace DAL.Silos.PurchaseOrderLine
 
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim rlist As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                rlist.AddRange(SQLParameters)
+                parameters.AddRange(SQLParameters)
 
-                Return rlist
+                Return parameters
             End Get
         End Property
 

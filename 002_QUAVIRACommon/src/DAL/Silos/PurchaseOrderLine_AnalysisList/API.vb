@@ -92,10 +92,10 @@ Public Class API
 
 
 
-                    Dim dbconnection as new connection()
+                    Dim conn as new connection()
 
                     Dim cmd As SqlClient.SqlCommand
-                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
 
                     Dim startTicks = DateTime.Now.Ticks
@@ -106,19 +106,19 @@ Public Class API
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
 
-                        If Not dbconnection.OpenConn(_appDbCredentials.Server,
+                        If Not conn.OpenConn(_appDbCredentials.Server,
                                                   _appDbCredentials.Database,
                                                  _appDbCredentials.UserName,
                                                      _appDbCredentials.Password) Then
-                            Throw New Exception(dbconnection.ConnectionError)
+                            Throw New Exception(conn.ConnectionError)
                         End If
-                        cmd = New SqlClient.SqlCommand With {.Connection = dbconnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItemInstance.QueryTimeout}
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItemInstance.QueryTimeout}
                         cmd.CommandText = cacheItemInstance.ProcName
                         cmd.Parameters.AddRange(cacheItemInstance.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
 
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         Dim rowCount = dt.Rows.Count
@@ -142,9 +142,9 @@ Public Class API
                     Catch ex As Exception
                         cacheItemInstance.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
-                        If dbconnection IsNot Nothing Then dbconnection.CloseConn()
-                        dbconnection.Dispose
-                        da.Dispose
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose
+                        adapter.Dispose
                     End Try
 
                     ' On failure the unfiltered item is returned with the error passed to

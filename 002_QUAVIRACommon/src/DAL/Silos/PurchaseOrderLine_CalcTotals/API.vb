@@ -86,12 +86,12 @@ Public Class API
         'finalise the result
         result.Finalise(webUserName, startTicks)
 
-      Catch ex_OR As System.Data.SqlClient.SqlException
+      Catch sqlEx As System.Data.SqlClient.SqlException
         ' Both catch paths still fall through to the Finally, so messages are attached and caches
         ' expired even when the procedure fails part-way.
-        result.Finalise(webUserName, startTicks, sqlException:=ex_OR)
-      Catch ex_SY As Exception
-        result.Finalise(webUserName, startTicks, exception:=ex_SY)
+        result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
+      Catch ex As Exception
+        result.Finalise(webUserName, startTicks, exception:=ex)
       Finally
 
         'just before we leave set the information property

@@ -89,20 +89,20 @@ AndAlso item.DeliveryToDate.ExactMatch(DeliveryToDate) Then
         result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryCheckInList)
         result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryCheckInList)
         result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryCheckInList)
-        Dim _let As New Framework.Connection
-        Dim sqlCmd As SqlClient.SqlCommand
-        Dim ad As New SqlClient.SqlDataAdapter
+        Dim conn As New Framework.Connection
+        Dim cmd As SqlClient.SqlCommand
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As New System.Data.DataTable
         Dim startTicks As Long = System.DateTime.Now.Ticks
         result.Parameters = result.SQLParameters
         Try
           RENNONOR.ShowDALHourGlass?.Invoke
-          If Not _let.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New System.Exception(_let.ConnectionError)
-          sqlCmd = New SqlClient.SqlCommand With {.Connection = _let.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
-          sqlCmd.Parameters.AddRange(result.SQLParameters.ToArray)
-          ad.SelectCommand = sqlCmd
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New System.Exception(conn.ConnectionError)
+          cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+          cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+          adapter.SelectCommand = cmd
           dt.BeginLoadData()
-          ad.Fill(dt)
+          adapter.Fill(dt)
           dt.EndLoadData()
 
           'check if we have more rows than max
@@ -123,16 +123,16 @@ AndAlso item.DeliveryToDate.ExactMatch(DeliveryToDate) Then
           'finalise the result
           result.Finalise(webUserName, startTicks)
 
-        Catch ex_OR As SqlClient.SqlException
+        Catch sqlEx As SqlClient.SqlException
           ' Failed queries are finalised but never reach the cache, so the next call queries
           ' again.
-          result.Finalise(webUserName, startTicks, sqlException:=ex_OR)
-        Catch ex_SY As Exception
-          result.Finalise(webUserName, startTicks, exception:=ex_SY)
+          result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
+        Catch ex As Exception
+          result.Finalise(webUserName, startTicks, exception:=ex)
         Finally
-          If _let IsNot Nothing Then _let.CloseConn()
-          _let.Dispose()
-          ad.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
+          adapter.Dispose()
         End Try
 
         If Not result.Success Then Return result

@@ -84,7 +84,7 @@ Public Class API
 				resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryList)
 
 				Dim connection As New Connection
-				Dim command As SqlCommand
+				Dim cmd As SqlCommand
 				Dim adapter As New SqlDataAdapter
 				Dim dataTable As New DataTable
 				Dim startTicks As Long = Now.Ticks
@@ -97,14 +97,14 @@ Public Class API
 							Throw New Exception(connection.ConnectionError)
 						End If
 
-						command = New SqlCommand With {
+						cmd = New SqlCommand With {
 							.Connection = connection.Conn,
 							.CommandType = CommandType.StoredProcedure,
 							.CommandTimeout = resultItem.QueryTimeout,
 							.CommandText = resultItem.ProcName
 						}
-						command.Parameters.AddRange(resultItem.SQLParameters.ToArray)
-						adapter.SelectCommand = command
+						cmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
+						adapter.SelectCommand = cmd
 
 						dataTable.BeginLoadData()
 						adapter.Fill(dataTable)

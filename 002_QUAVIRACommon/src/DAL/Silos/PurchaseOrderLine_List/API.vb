@@ -82,8 +82,8 @@ Namespace DAL.Silos.PurchaseOrderLine_List
                     outputItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_List)
                     outputItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_List)
 
-                    Dim _DBConnection As New QUAVIRA.Common.DAL.Framework.Connection
-                    Dim command As SqlCommand
+                    Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+                    Dim cmd As SqlCommand
                     Dim adapter As New SqlDataAdapter
                     Dim MasterData As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
@@ -92,10 +92,10 @@ Namespace DAL.Silos.PurchaseOrderLine_List
                         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
 
-                        If _DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            command = New SqlCommand() With {.Connection = _DBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = outputItem.QueryTimeout, .CommandText = outputItem.ProcName}
-                            command.Parameters.AddRange(outputItem.SQLParameters.ToArray)
-                            adapter.SelectCommand = command
+                        If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = outputItem.QueryTimeout, .CommandText = outputItem.ProcName}
+                            cmd.Parameters.AddRange(outputItem.SQLParameters.ToArray)
+                            adapter.SelectCommand = cmd
 
 
                             MasterData.BeginLoadData()
@@ -116,7 +116,7 @@ Namespace DAL.Silos.PurchaseOrderLine_List
                         Else
                             ' Raised so that the general catch below records ConnectionError
                             ' through Finalise.
-                            Throw (New System.Exception(_DBConnection.ConnectionError))
+                            Throw (New System.Exception(conn.ConnectionError))
                         End If
 
                     Catch ex As SqlException
@@ -127,8 +127,8 @@ Namespace DAL.Silos.PurchaseOrderLine_List
                         outputItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                     Finally
-                        If _DBConnection IsNot Nothing Then _DBConnection.CloseConn()
-                        _DBConnection.Dispose()
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
                         adapter.Dispose()
                     End Try
                     ' A failed load returns here and skips the max-rows handler; the outer Finally

@@ -34,9 +34,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Dim returnList As New List(Of SqlParameter)
-            returnList.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
-            Return returnList
+            Dim parameters As New List(Of SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+            Return parameters
         End Get
     End Property
 
@@ -45,11 +45,11 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim returnList As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
-            returnList.AddRange(SQLParameters())
+            parameters.AddRange(SQLParameters())
 
-            Return returnList
+            Return parameters
         End Get
     End Property
 

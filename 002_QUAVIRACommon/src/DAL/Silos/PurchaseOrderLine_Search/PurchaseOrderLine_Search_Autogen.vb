@@ -18,13 +18,13 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
           As List(Of SqlParameter)
 
             Get
-                Dim pL As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                pL.Add(Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-                pL.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
-                pL.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
-                pL.Add(Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-                Return pL
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+                Return parameters
 
             End Get
 
@@ -33,9 +33,9 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
     Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
 
       Get
-        Dim pL As New List(Of SqlParameter)
-        pL.AddRange(SQLParameters)
-        Return pL
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
 
     End Property

@@ -111,8 +111,8 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
           cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_StockReturnList)
           cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_StockReturnList)
 
-          Dim sqlConn As New Framework.Connection
-          Dim DA As New SqlDataAdapter
+          Dim conn As New Framework.Connection
+          Dim adapter As New SqlDataAdapter
           Dim DT As New DataTable
           Dim startTicks As Long = Date.Now.Ticks
           cacheEntry.Parameters = cacheEntry.SQLParameters
@@ -121,23 +121,23 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
 
             ' Any connection failure becomes an exception and goes through the general Catch
             ' below.
-            If Not sqlConn.OpenConn(_appDbCredentials.Server,
+            If Not conn.OpenConn(_appDbCredentials.Server,
                                     _appDbCredentials.Database,
                                     _appDbCredentials.UserName,
                                     _appDbCredentials.Password) Then
 
-              Throw New Exception(sqlConn.ConnectionError)
+              Throw New Exception(conn.ConnectionError)
             End If
 
-            Dim c As New SqlCommand With {.Connection = sqlConn.Conn,
+            Dim cmd As New SqlCommand With {.Connection = conn.Conn,
                                         .CommandType = CommandType.StoredProcedure,
                                         .CommandTimeout = cacheEntry.QueryTimeout,
                                         .CommandText = cacheEntry.ProcName}
-            c.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
-            DA.SelectCommand = c
+            cmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
+            adapter.SelectCommand = cmd
 
             DT.BeginLoadData()
-            DA.Fill(DT)
+            adapter.Fill(DT)
             DT.EndLoadData()
             Dim rowCount = DT.Rows.Count
             ' Example: MaxRows 500 and 620 rows returned keeps the first 500 and sets IsMaxRows.
@@ -158,11 +158,11 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
           Catch ex As Exception
             cacheEntry.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            If sqlConn IsNot Nothing Then
-              sqlConn.CloseConn()
+            If conn IsNot Nothing Then
+              conn.CloseConn()
             End If
-            sqlConn.Dispose()
-            DA.Dispose()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed fetch skips the max-rows handler and the filtering.
@@ -209,13 +209,13 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
           As List(Of SqlParameter)
 
             Get
-                Dim pL As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                pL.Add(Helpers.ParameterHelper.CreateParameter("OrderFromDate", SqlDbType.Date, ParameterDirection.Input, OrderFromDate))
-                pL.Add(Helpers.ParameterHelper.CreateParameter("OrderToDate", SqlDbType.Date, ParameterDirection.Input, OrderToDate))
-                pL.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo))
-                pL.Add(Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-                Return pL
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("OrderFromDate", SqlDbType.Date, ParameterDirection.Input, OrderFromDate))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("OrderToDate", SqlDbType.Date, ParameterDirection.Input, OrderToDate))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+                Return parameters
 
             End Get
 
@@ -224,9 +224,9 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
         Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
 
             Get
-                Dim pL As New List(Of SqlParameter)
-                pL.AddRange(SQLParameters)
-                Return pL
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
 
         End Property

@@ -91,16 +91,16 @@ Public Class API
         ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderStatus)
         ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderStatus)
 
-        Dim cn As New DAL.Framework.Connection, cmd As Data.SqlClient.SqlCommand
+        Dim conn As New DAL.Framework.Connection, cmd As Data.SqlClient.SqlCommand
         Dim da As New Data.SqlClient.SqlDataAdapter, dt As New Data.DataTable
         Dim startTicks As Int64 = DateTime.Now.Ticks
 
         ci.Parameters = ci.SQLParameters
         Try
           RENNONOR.ShowDALHourGlass?.Invoke()
-          If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
           cmd = New Data.SqlClient.SqlCommand With {
-            .Connection = cn.Conn,
+            .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = ci.QueryTimeout,
             .CommandText = ci.ProcName}
@@ -133,8 +133,8 @@ Public Class API
           ci.Finalise(webUserName, startTicks, exception:=ex)
 
         Finally
-          cn?.CloseConn()
-          cn.Dispose()
+          conn?.CloseConn()
+          conn.Dispose()
           da.Dispose()
 
         End Try

@@ -38,9 +38,9 @@ Public Class API
         
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
-            Dim _procResult As New Framework.ProcResult
+            Dim result As New Framework.ProcResult
 
-            With _procResult
+            With result
 
                 .ProcName = "usp_ProcessPurchaseOrder_Cancel"
                 .RootName = "PurchaseOrder_Cancel"
@@ -106,7 +106,7 @@ Public Class API
 
                 End Try
             
-                Return _procResult
+                Return result
 
             End With
         

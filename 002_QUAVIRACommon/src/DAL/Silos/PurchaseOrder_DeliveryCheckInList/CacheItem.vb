@@ -31,21 +31,21 @@ Public Class CacheItem
 
 	Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
 		Get
-			Dim params = New List(Of SqlClient.SqlParameter)
-			params.Add(ParameterHelper.CreateParameter("DeliveryFromDate", SqlDbType.Date, ParameterDirection.Input, DeliveryFromDate))
-			params.Add(ParameterHelper.CreateParameter("DeliveryToDate", SqlDbType.Date, ParameterDirection.Input, DeliveryToDate))
-			params.Add(ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
-			params.Add(ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo))
-			params.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-			Return params
+			Dim parameters = New List(Of SqlClient.SqlParameter)
+			parameters.Add(ParameterHelper.CreateParameter("DeliveryFromDate", SqlDbType.Date, ParameterDirection.Input, DeliveryFromDate))
+			parameters.Add(ParameterHelper.CreateParameter("DeliveryToDate", SqlDbType.Date, ParameterDirection.Input, DeliveryToDate))
+			parameters.Add(ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
+			parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo))
+			parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+			Return parameters
 		End Get
 	End Property
 
 	Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
 		Get
-			Dim params = New List(Of SqlClient.SqlParameter)
-			params.AddRange(Me.SQLParameters)
-			Return params
+			Dim parameters = New List(Of SqlClient.SqlParameter)
+			parameters.AddRange(Me.SQLParameters)
+			Return parameters
 		End Get
 	End Property
 

@@ -163,9 +163,9 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
                     newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_DeliveryCheckInList)
 
                     ' Get the requested data from the database
-                    Using sqlConn As New Connection
-                        Dim command As SqlCommand
-                        Dim dataAdapter As New SqlDataAdapter
+                    Using conn As New Connection
+                        Dim cmd As SqlCommand
+                        Dim adapter As New SqlDataAdapter
                         Dim dt As New DataTable
                         ' Taken before the connection opens, so the interval given to Finalise
                         ' includes connecting as well as the query.
@@ -176,15 +176,15 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
                             RENNONOR.ShowDALHourGlass?.Invoke()
                             ' A failed open is turned into an exception so that the catch below
                             ' records it, rather than letting it leave Get.
-                            If Not sqlConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(sqlConn.ConnectionError)
-                            command = New SqlCommand With {.Connection = sqlConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = newCacheItem.QueryTimeout, .CommandText = newCacheItem.ProcName}
-                            command.Parameters.AddRange(newCacheItem.SQLParameters.ToArray)
-                            dataAdapter.SelectCommand = command
+                            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = newCacheItem.QueryTimeout, .CommandText = newCacheItem.ProcName}
+                            cmd.Parameters.AddRange(newCacheItem.SQLParameters.ToArray)
+                            adapter.SelectCommand = cmd
                             ' Suspends index maintenance and constraint checks during Fill.
                             ' EndLoadData re-checks them and can throw, which the general catch
                             ' records.
                             dt.BeginLoadData()
-                            dataAdapter.Fill(dt)
+                            adapter.Fill(dt)
                             dt.EndLoadData()
 
                             ' Have we hit the maximum set ?
@@ -221,8 +221,8 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
                             newCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                         Finally
                             ' Runs whether or not the fill succeeded.
-                            sqlConn.CloseConn()
-                            dataAdapter.Dispose()
+                            conn.CloseConn()
+                            adapter.Dispose()
                         End Try
 
 

@@ -91,7 +91,7 @@ Public Class API
 
                 'Using the DB
                 Dim conn As New Connection
-                Dim iAdapt As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim iTable As New DataTable
                 ' Start time of the query, handed to Finalise.
                 Dim startTicks = DateTime.Now.Ticks
@@ -108,19 +108,19 @@ Public Class API
                             Throw New Exception(conn.ConnectionError)
                         End If
 
-                        Dim icmd As New SqlClient.SqlCommand
-                        icmd.Connection = conn.Conn
-                        icmd.CommandType = CommandType.StoredProcedure
-                        icmd.CommandTimeout = r.QueryTimeout
-                        icmd.CommandText = r.ProcName
+                        Dim cmd As New SqlClient.SqlCommand
+                        cmd.Connection = conn.Conn
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.CommandTimeout = r.QueryTimeout
+                        cmd.CommandText = r.ProcName
 
                         'Add the parameters
-                        icmd.Parameters.AddRange(r.SQLParameters.ToArray)
-                        iAdapt.SelectCommand = icmd
+                        cmd.Parameters.AddRange(r.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
 
                         'And get the data
                         iTable.BeginLoadData()
-                        iAdapt.Fill(iTable)
+                        adapter.Fill(iTable)
                         iTable.EndLoadData()
 
                         'Maximum number of rows exceeded
@@ -143,7 +143,7 @@ Public Class API
                 Finally
                     conn?.CloseConn()
                     conn.Dispose()
-                    iAdapt.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed result skips the max-rows handler and ApplyLinq.

@@ -16,19 +16,19 @@ Namespace DAL.Silos.PurchaseOrder_GRNIAnalysisList
 
 		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 			Get
-				Dim _SQLParameters As New List(Of SqlParameter)
-				_SQLParameters.Add(CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, Me.CurrencyID))
-				_SQLParameters.Add(CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
-				_SQLParameters.Add(CreateParameter("OrderFromDate", SqlDbType.Date, ParameterDirection.Input, Me.OrderFromDate))
-				Return _SQLParameters
+				Dim parameters As New List(Of SqlParameter)
+				parameters.Add(CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, Me.CurrencyID))
+				parameters.Add(CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
+				parameters.Add(CreateParameter("OrderFromDate", SqlDbType.Date, ParameterDirection.Input, Me.OrderFromDate))
+				Return parameters
 			End Get
 		End Property
 
 		Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 			Get
-				Dim _LinqParameters As New List(Of SqlParameter)
-        _LinqParameters.AddRange(Me.SQLParameters)
-        Return _LinqParameters
+				Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(Me.SQLParameters)
+        Return parameters
 			End Get
 		End Property
 

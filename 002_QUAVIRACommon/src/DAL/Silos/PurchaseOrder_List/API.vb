@@ -137,7 +137,7 @@ Namespace DAL.Silos.PurchaseOrder_List
 
           Dim Connection As New Connection
           Dim SQLCommand As SqlCommand
-          Dim SQLAdapter As New SqlDataAdapter
+          Dim adapter As New SqlDataAdapter
           Dim MSMasterData As New DataTable
           Dim StartTicks = Date.Now.Ticks
 
@@ -161,11 +161,11 @@ Namespace DAL.Silos.PurchaseOrder_List
               SQLCommand.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
 
               ' Fill the DataTable with the filtered DBTables(0) data
-              SQLAdapter.SelectCommand = SQLCommand
+              adapter.SelectCommand = SQLCommand
               ' BeginLoadData suspends notifications, index upkeep and constraints while Fill
               ' runs; EndLoadData restores them.
               MSMasterData.BeginLoadData()
-              SQLAdapter.Fill(MSMasterData)
+              adapter.Fill(MSMasterData)
               MSMasterData.EndLoadData()
               Dim DTRowCount = MSMasterData.Rows.Count
               ' MaxRows Nothing means no cap. For example, with MaxRows 500 and 620 rows returned,
@@ -187,7 +187,7 @@ Namespace DAL.Silos.PurchaseOrder_List
           Finally
             Connection?.CloseConn()
             Connection.Dispose()
-            SQLAdapter.Dispose()
+            adapter.Dispose()
           End Try
 
           ' No point continuing

@@ -32,29 +32,29 @@ Namespace DAL.Silos.PurchaseOrder_List
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
                 ' SqlDbType.Date holds no time of day, so any time part of the four date bounds is
                 ' dropped.
-                params.Add(ParameterHelper.CreateParameter("DeliveryFromDate", SqlDbType.Date, ParameterDirection.Input, DeliveryFromDate))
-                params.Add(ParameterHelper.CreateParameter("DeliveryToDate", SqlDbType.Date, ParameterDirection.Input, DeliveryToDate))
-                params.Add(ParameterHelper.CreateParameter("OrderFromDate", SqlDbType.Date, ParameterDirection.Input, OrderFromDate))
-                params.Add(ParameterHelper.CreateParameter("OrderToDate", SqlDbType.Date, ParameterDirection.Input, OrderToDate))
-                params.Add(ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
-                params.Add(ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
-                params.Add(ParameterHelper.CreateParameter("PurchaseByUID", SqlDbType.Int, ParameterDirection.Input, PurchaseByUID))
-                params.Add(ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo))
-                params.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-                params.Add(ParameterHelper.CreateParameter("FilterOrderStatusID", SqlDbType.Int, ParameterDirection.Input, FilterOrderStatusID))
-                params.Add(ParameterHelper.CreateParameter("RelatedSalesOrderNo", SqlDbType.Int, ParameterDirection.Input, RelatedSalesOrderNo))
-                params.Add(ParameterHelper.CreateParameter("RelatedPurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderNo))
-                params.Add(ParameterHelper.CreateParameter("RelatedPurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderLineID))
-                params.Add(ParameterHelper.CreateParameter("FilterStockTypeID", SqlDbType.Int, ParameterDirection.Input, FilterStockTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryFromDate", SqlDbType.Date, ParameterDirection.Input, DeliveryFromDate))
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryToDate", SqlDbType.Date, ParameterDirection.Input, DeliveryToDate))
+                parameters.Add(ParameterHelper.CreateParameter("OrderFromDate", SqlDbType.Date, ParameterDirection.Input, OrderFromDate))
+                parameters.Add(ParameterHelper.CreateParameter("OrderToDate", SqlDbType.Date, ParameterDirection.Input, OrderToDate))
+                parameters.Add(ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
+                parameters.Add(ParameterHelper.CreateParameter("PurchaseByUID", SqlDbType.Int, ParameterDirection.Input, PurchaseByUID))
+                parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo))
+                parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+                parameters.Add(ParameterHelper.CreateParameter("FilterOrderStatusID", SqlDbType.Int, ParameterDirection.Input, FilterOrderStatusID))
+                parameters.Add(ParameterHelper.CreateParameter("RelatedSalesOrderNo", SqlDbType.Int, ParameterDirection.Input, RelatedSalesOrderNo))
+                parameters.Add(ParameterHelper.CreateParameter("RelatedPurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderNo))
+                parameters.Add(ParameterHelper.CreateParameter("RelatedPurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderLineID))
+                parameters.Add(ParameterHelper.CreateParameter("FilterStockTypeID", SqlDbType.Int, ParameterDirection.Input, FilterStockTypeID))
                 ' IsDeliveryCheckIn is not nullable, so it is always sent, as 0 or 1. Its default
                 ' is False.
-                params.Add(ParameterHelper.CreateParameter("IsDeliveryCheckIn", SqlDbType.Bit, ParameterDirection.Input, IsDeliveryCheckIn))
+                parameters.Add(ParameterHelper.CreateParameter("IsDeliveryCheckIn", SqlDbType.Bit, ParameterDirection.Input, IsDeliveryCheckIn))
 
-                Return params
+                Return parameters
 
             End Get
         End Property
@@ -65,9 +65,9 @@ Namespace DAL.Silos.PurchaseOrder_List
         ''' </summary>
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                params.AddRange(SQLParameters)
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -32,7 +32,7 @@ Public Class API
             ' initialise the parameters
             parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
-            Dim res = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_MarkAsSent", .RootName = "PurchaseOrder_MarkAsSent", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
+            Dim result = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_MarkAsSent", .RootName = "PurchaseOrder_MarkAsSent", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
             ShowDALHourGlass?.Invoke()
 
             ' open a connection ... don't use a transaction as SPs will create their own
@@ -49,23 +49,23 @@ Public Class API
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_MarkAsSent)
-                cmd.CommandText = res.ProcName
+                cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray)
 
                 ' Collects the informational messages the procedure raises. They are returned in
-                ' res.Information.
+                ' result.Information.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
-                res.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
 
             Catch ex As SqlClient.SqlException
-                res.Finalise(webUserName, startTicks, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                res.Finalise(webUserName, startTicks, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' Set in Finally so that messages raised before a failure are still returned.
-                res.Information = _infoMessage
+                result.Information = _infoMessage
                 ' cmd.Connection is still Nothing when OpenConn failed, in which case no handler
                 ' was ever added.
                 If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -73,7 +73,7 @@ Public Class API
                 conn?.CloseConn()
                 conn.Dispose()
             End Try
-            Return res
+            Return result
         Finally
             ' The outer Finally hides the hourglass even if building the parameters throws.
             HideDALHourGlass?.Invoke()

@@ -34,7 +34,7 @@ Public Class API
             parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
             parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
 
-            Dim res = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_OurDutyOnlyPurchase", .RootName = "PurchaseOrder_OurDutyOnlyPurchase", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
+            Dim result = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_OurDutyOnlyPurchase", .RootName = "PurchaseOrder_OurDutyOnlyPurchase", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
             ShowDALHourGlass?.Invoke()
 
             ' open a connection ... don't use a transaction as SPs will create their own
@@ -49,7 +49,7 @@ Public Class API
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_OurDutyOnlyPurchase)
-                cmd.CommandText = res.ProcName
+                cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray)
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -58,23 +58,23 @@ Public Class API
                 ' A DBNull output is mapped to Nothing explicitly, because casting DBNull.Value to
                 ' Integer? throws InvalidCastException.
                 If cmd.Parameters("@NewPurchaseOrderID").Value Is DBNull.Value Then
-                    res.ReturnValue = CType(Nothing, Integer?)
+                    result.ReturnValue = CType(Nothing, Integer?)
                 Else
-                    res.ReturnValue = CType(cmd.Parameters("@NewPurchaseOrderID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@NewPurchaseOrderID").Value, Integer?)
                 End If
                 ' When any step above throws, ReturnValue is never set, so a failed result carries
                 ' no new order id.
-                res.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
 
             Catch ex As SqlClient.SqlException
                 ' SqlException must stay ahead of the general Exception handler, which would
                 ' otherwise catch it first.
-                res.Finalise(webUserName, startTicks, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                res.Finalise(webUserName, startTicks, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' Set in Finally so that messages raised before a failure are still returned.
-                res.Information = _infoMessage
+                result.Information = _infoMessage
                 ' cmd.Connection is still Nothing when OpenConn failed, so no handler was added in
                 ' that case.
                 If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -83,7 +83,7 @@ Public Class API
                 conn?.CloseConn()
                 conn.Dispose()
             End Try
-            Return res
+            Return result
         Finally
             ' The outer Finally hides the hourglass even if building the parameters throws.
             HideDALHourGlass?.Invoke()

@@ -29,7 +29,7 @@ Public Class API
     '**************************************************
     Public Function Execute(Optional PurchaseOrderID As System.Nullable(Of System.Int32) = Nothing) As Framework.ProcResult
 
-        Dim returnValue As Framework.ProcResult
+        Dim result As Framework.ProcResult
 
         Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
@@ -43,7 +43,7 @@ Public Class API
             parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
             '### Instantiate the ProcResult class to hold & track results of calling the DB (after the call is made)
-            returnValue = New Framework.ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_ReOpen", .RootName = "PurchaseOrder_ReOpen", .Parameters = parameters, .ProcType = ProcType.PROCESS}
+            result = New Framework.ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_ReOpen", .RootName = "PurchaseOrder_ReOpen", .Parameters = parameters, .ProcType = ProcType.PROCESS}
 
             ' It is shown inside the outer Try so the outer Finally always hides it, whatever
             ' fails below.
@@ -67,7 +67,7 @@ Public Class API
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_ReOpen)
-                cmd.CommandText = returnValue.ProcName
+                cmd.CommandText = result.ProcName
 
                 cmd.Parameters.AddRange(parameters.ToArray)
 
@@ -80,23 +80,23 @@ Public Class API
 
                 '### If no failure in the query executing, we get to this point. 
                 '### Notify the user that the query completed and that we have some results to work with
-                returnValue.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlException
 
                 ' Errors are recorded, not rethrown, so callers must inspect the returned
                 ' ProcResult to detect failure.
-                returnValue.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
             Catch ex As Exception
 
-                returnValue.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
             Finally
 
                 ' Information is set on every path, so messages raised before an error are kept
                 ' with the failed result.
-                returnValue.Information = _infoMessage
+                result.Information = _infoMessage
                 ' Detach so this instance's handler is not called by the connection after the call
                 ' ends.
                 If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -112,7 +112,7 @@ Public Class API
 
             ' The Return sits inside the outer Try, so the hourglass is hidden after the result is
             ' built.
-            Return returnValue
+            Return result
 
         Finally
 

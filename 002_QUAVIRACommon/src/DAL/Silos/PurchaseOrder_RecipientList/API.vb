@@ -92,7 +92,7 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
                     lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
                     lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
                     lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
-                    Dim lConnection As New Framework.Connection
+                    Dim conn As New Framework.Connection
                     Dim lSqlCommand As Data.SqlClient.SqlCommand
                     Dim lSqlDataAdapter As New Data.SqlClient.SqlDataAdapter
                     Dim lDataTable As New DataTable
@@ -105,11 +105,11 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
                         REM Open connection, create and execute SQL
                         RENNONOR.ShowDALHourGlass?.Invoke()
 
-                        If Not lConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(lConnection.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
                         lSqlCommand = New Data.SqlClient.SqlCommand With {
-                            .Connection = lConnection.Conn,
+                            .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = lCacheItem.QueryTimeout,
                             .CommandText = lCacheItem.ProcName
@@ -134,17 +134,17 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
 
                         lCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-                    Catch tSqlException As SqlClient.SqlException
-                        lCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, tSqlException, False)
+                    Catch sqlEx As SqlClient.SqlException
+                        lCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                         ' Exit Try falls through to the Success check below instead of returning
                         ' from inside the handler.
                         Exit Try
-                    Catch tException As Exception
-                        lCacheItem.Finalise(webUserName, startTicks, Nothing, tException, Nothing, False)
+                    Catch ex As Exception
+                        lCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                         Exit Try
                     Finally
-                        lConnection?.CloseConn()
-                        lConnection.Dispose()
+                        conn?.CloseConn()
+                        conn.Dispose()
                         lSqlDataAdapter.Dispose()
                     End Try
 
@@ -183,17 +183,17 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
 
         Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim lSQLParameters As New List(Of SqlClient.SqlParameter)
-                lSQLParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
-                Return lSQLParameters
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim lLinqParameters As New List(Of SqlClient.SqlParameter)
-                lLinqParameters.AddRange(SQLParameters)
-                Return lLinqParameters
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

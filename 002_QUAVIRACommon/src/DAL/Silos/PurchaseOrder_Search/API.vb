@@ -86,7 +86,7 @@ Namespace DAL.Silos.PurchaseOrder_Search
 
                     ' Create the database connection
                     Dim conn As New Framework.Connection
-                    Dim sqlCmd As SqlCommand
+                    Dim cmd As SqlCommand
                     Dim adapter As New SqlDataAdapter
                     Dim sqlDt As New DataTable
                     ' Start time in ticks, handed to Finalise along with the outcome.
@@ -105,19 +105,19 @@ Namespace DAL.Silos.PurchaseOrder_Search
                         End If
 
                         ' Set up the command object used to run the stored procedure
-                        sqlCmd = New SqlCommand
-                        sqlCmd.Connection = conn.Conn
-                        sqlCmd.CommandType = CommandType.StoredProcedure
-                        sqlCmd.CommandTimeout = results.QueryTimeout
+                        cmd = New SqlCommand
+                        cmd.Connection = conn.Conn
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.CommandTimeout = results.QueryTimeout
 
                         ' Set up the stored procedure name
-                        sqlCmd.CommandText = results.ProcName
+                        cmd.CommandText = results.ProcName
 
                         ' Add the parameters produced by the Stored Proc Tool
-                        sqlCmd.Parameters.AddRange(results.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(results.SQLParameters.ToArray)
 
                         ' Issue the stored proc and put the results in a DataTable
-                        adapter.SelectCommand = sqlCmd
+                        adapter.SelectCommand = cmd
                         ' BeginLoadData suspends notifications, index upkeep and constraint checks
                         ' while Fill loads rows; EndLoadData turns them back on.
                         sqlDt.BeginLoadData()
@@ -141,9 +141,9 @@ Namespace DAL.Silos.PurchaseOrder_Search
                         ' Process done
                         results.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-                    Catch exSql As System.Data.SqlClient.SqlException
+                    Catch sqlEx As System.Data.SqlClient.SqlException
                         ' SQL errors
-                        results.Finalise(webUserName, startTicks, Nothing, Nothing, exSql, False)
+                        results.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                     Catch ex As Exception
                         ' Other errors
                         results.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)

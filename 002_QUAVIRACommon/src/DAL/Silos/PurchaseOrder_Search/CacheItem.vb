@@ -21,11 +21,11 @@ Namespace DAL.Silos.PurchaseOrder_Search
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim l As List(Of SqlParameter) = New List(Of SqlParameter)
-                l.Add(CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
-                l.Add(CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderID))
-                l.Add(CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
-                Return l
+                Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
+                parameters.Add(CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
+                parameters.Add(CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, Me.PurchaseOrderID))
+                parameters.Add(CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
+                Return parameters
             End Get
         End Property
 
@@ -35,9 +35,9 @@ Namespace DAL.Silos.PurchaseOrder_Search
         ''' </summary>
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim l As List(Of SqlParameter) = New List(Of SqlParameter)
-                l.AddRange(Me.SQLParameters)
-                Return l
+                Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
+                parameters.AddRange(Me.SQLParameters)
+                Return parameters
             End Get
         End Property
 #End Region

@@ -37,7 +37,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
 
             Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
-            Dim results As ProcResult
+            Dim result As ProcResult
 
             RENNONOR.LastActivityDateTime = Date.Now()
             Try
@@ -46,7 +46,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                 parameters.Add(CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
                 ' Create the return object and add the parameters
-                results = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_SetAsPending", .RootName = "PurchaseOrder_SetAsPending", .Parameters = parameters, .ProcType = ProcType.PROCESS}
+                result = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_SetAsPending", .RootName = "PurchaseOrder_SetAsPending", .Parameters = parameters, .ProcType = ProcType.PROCESS}
 
                 ' Code to handle a lengthy process
                 RENNONOR.ShowDALHourGlass?.Invoke()
@@ -73,7 +73,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_SetAsPending)
 
                         ' Set up the stored procedure name
-                        .CommandText = results.ProcName
+                        .CommandText = result.ProcName
 
                         ' Add the parameters produced by the Stored Proc Tool
                         .Parameters.AddRange(parameters.ToArray)
@@ -86,18 +86,18 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                     End With
 
                     ' Process done
-                    results.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-                Catch exSql As System.Data.SqlClient.SqlException
+                Catch sqlEx As System.Data.SqlClient.SqlException
                     ' SQL errors
-                    results.Finalise(webUserName, startTicks, Nothing, Nothing, exSql, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
                     ' Other errors
-                    results.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' Pass back any info messages from the server
-                    results.Information = _infoMessage
+                    result.Information = _infoMessage
                     ' Connection is still Nothing if opening failed before it was assigned.
                     ' Detaching stops later messages on that connection from reaching this
                     ' instance.
@@ -116,7 +116,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                 End Try
                 ' End of Processing the Db Query
 
-                Return results
+                Return result
             Finally
 
                 ' Always restore the cursor

@@ -124,9 +124,9 @@ Public Class API
                 cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_StockReturnList)
 
 
-                Dim dbConnection As New Connection
+                Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim da As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
 
                 Dim tbl As New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
@@ -141,24 +141,24 @@ Public Class API
                     'Open Database Connection
                     '------------------------------------------------------------------------------------------------------------------------
 
-                    If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
 
                     '------------------------------------------------------------------------------------------------------------------------
                     '   Initialise SQLCommand
                     '------------------------------------------------------------------------------------------------------------------------
-                    cmd = New SqlClient.SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
                     cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
                     '------------------------------------------------------------------------------------------------------------------------
                     '   Populates the DataTable With the data returns from the stored procedure
                     '------------------------------------------------------------------------------------------------------------------------
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' Fill runs with notifications, index upkeep and constraints suspended.
                     ' EndLoadData turns them back on and throws on a violation, which lands in the
                     ' general Catch.
                     tbl.BeginLoadData()
-                    da.Fill(tbl)
+                    adapter.Fill(tbl)
                     tbl.EndLoadData()
 
                     '------------------------------------------------------------------------------------------------------------------------
@@ -186,9 +186,9 @@ Public Class API
                     cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' This runs on success and on failure, so the connection is closed either way.
-                    If Not dbConnection Is Nothing Then dbConnection.CloseConn()
-                    dbConnection.Dispose()
-                    da.Dispose()
+                    If Not conn Is Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed item is returned as is, skipping ApplyLinq and the max-rows handler.

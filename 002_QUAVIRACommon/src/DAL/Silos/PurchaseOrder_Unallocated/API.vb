@@ -74,9 +74,9 @@ Public Class API
                 result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Unallocated)
                 result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Unallocated)
                 REM Instantiate base DB Objects
-                Dim c As New Connection
+                Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
                 result.Parameters = result.SQLParameters
@@ -84,16 +84,16 @@ Public Class API
                     REM Show hour glass
                     RENNONOR.ShowDALHourGlass?.Invoke()
                     REM Open the Connection (using passed credentials and connection string)
-                    If Not c.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(c.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     REM Initialise the command using the connection and set the procedure
-                    cmd = New SqlCommand With {.Connection = c.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
                     REM Add the Parameters to the command
                     cmd.Parameters.AddRange(result.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' BeginLoadData suspends notifications, index upkeep and constraints while
                     ' Fill loads; EndLoadData restores them.
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
                     REM Cap the data at max rows
                     If dt.Rows.Count > result.MaxRows Then
@@ -106,14 +106,14 @@ Public Class API
                     CacheItemList.Add(result)
                     REM Finalise the data object
                     result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-                Catch exSQL As SqlException
-                    result.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL, False)
+                Catch sqlEx As SqlException
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
                     result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If Not c Is Nothing Then c.CloseConn()
-                    c.Dispose()
-                    da.Dispose()
+                    If Not conn Is Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed item is returned uncached and skips the max-rows handler.
                 If Not result.Success Then Return result

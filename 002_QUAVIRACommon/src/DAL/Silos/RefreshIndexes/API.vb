@@ -82,8 +82,8 @@ Public Class API
                 cmd.ExecuteNonQuery()
                 REM Finalise the data object
                 result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-            Catch exSQL As SqlException
-                result.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL, False)
+            Catch sqlEx As SqlException
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
                 result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally

@@ -59,9 +59,9 @@ Namespace DAL.Silos.Region
 
           'finalise the result
           result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-        Catch sqlX As SqlClient.SqlException
+        Catch sqlEx As SqlClient.SqlException
           'finalise the result
-          result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlX, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
           'finalise the result
           result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)

@@ -110,9 +110,9 @@ Namespace DAL.Silos.Region
           selectedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetRegion)
 
           'procedure can run
-          Dim cnnDB As New Framework.Connection
-          Dim cmdDB As SqlClient.SqlCommand
-          Dim adpDB As New SqlClient.SqlDataAdapter
+          Dim conn As New Framework.Connection
+          Dim cmd As SqlClient.SqlCommand
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dtDB As New DataTable
           Dim startTicks As Int64 = Date.Now.Ticks
 
@@ -123,22 +123,22 @@ Namespace DAL.Silos.Region
             ' Shown only when fetching from the server; the outer Finally hides it on every path,
             ' including cache hits.
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If Not cnnDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(cnnDB.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
             'setup DB command
-            cmdDB = New Sqlclient.SqlCommand With {.Connection = cnnDB.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = selectedItem.QueryTimeout, .CommandText = selectedItem.ProcName}
-            cmdDB.Parameters.AddRange(selectedItem.SQLParameters.ToArray)
+            cmd = New Sqlclient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = selectedItem.QueryTimeout, .CommandText = selectedItem.ProcName}
+            cmd.Parameters.AddRange(selectedItem.SQLParameters.ToArray)
 
             'setup DB adapter
-            adpDB.SelectCommand() = cmdDB
+            adapter.SelectCommand() = cmd
 
             'load datatable
             dtDB.BeginLoadData()
             ' Fill runs between BeginLoadData and EndLoadData, which suspend notifications, index
             ' maintenance and constraints while rows load.
-            adpDB.Fill(dtDB)
+            adapter.Fill(dtDB)
             dtDB.EndLoadData()
 
             'trim table of max return rows
@@ -160,18 +160,18 @@ Namespace DAL.Silos.Region
 
             'finalise the result
             selectedItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-          Catch sqlX As SqlClient.SqlException
+          Catch sqlEx As SqlClient.SqlException
             'finalise the result
-            selectedItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlX, False)
+            selectedItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
             'finalise the result
             selectedItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             'tidy connections/data
-            If Not cnnDB Is Nothing Then cnnDB.CloseConn()
-            cnnDB.Dispose()
+            If Not conn Is Nothing Then conn.CloseConn()
+            conn.Dispose()
 
-            adpDB.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed fetch returns before filtering and before the max-rows callback.

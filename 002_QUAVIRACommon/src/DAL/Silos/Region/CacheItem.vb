@@ -32,15 +32,15 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim params As New List(Of SqlClient.SqlParameter)
-            params.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-            params.Add(ParameterHelper.CreateParameter("ParentRegionID", SqlDbType.Int, ParameterDirection.Input, ParentRegionID))
-            params.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
-            params.Add(ParameterHelper.CreateParameter("ContinentRegionID", SqlDbType.Int, ParameterDirection.Input, ContinentRegionID))
-            params.Add(ParameterHelper.CreateParameter("CountryRegionID", SqlDbType.Int, ParameterDirection.Input, CountryRegionID))
-            params.Add(ParameterHelper.CreateParameter("RegionRegionID", SqlDbType.Int, ParameterDirection.Input, RegionRegionID))
-            params.Add(ParameterHelper.CreateParameter("SubRegionRegionID", SqlDbType.Int, ParameterDirection.Input, SubRegionRegionID))
-            Return params
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+            parameters.Add(ParameterHelper.CreateParameter("ParentRegionID", SqlDbType.Int, ParameterDirection.Input, ParentRegionID))
+            parameters.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
+            parameters.Add(ParameterHelper.CreateParameter("ContinentRegionID", SqlDbType.Int, ParameterDirection.Input, ContinentRegionID))
+            parameters.Add(ParameterHelper.CreateParameter("CountryRegionID", SqlDbType.Int, ParameterDirection.Input, CountryRegionID))
+            parameters.Add(ParameterHelper.CreateParameter("RegionRegionID", SqlDbType.Int, ParameterDirection.Input, RegionRegionID))
+            parameters.Add(ParameterHelper.CreateParameter("SubRegionRegionID", SqlDbType.Int, ParameterDirection.Input, SubRegionRegionID))
+            Return parameters
         End Get
     End Property
 
@@ -50,9 +50,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim params As New List(Of SqlClient.SqlParameter)
-            params.AddRange(SQLParameters)
-            Return params
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -127,8 +127,8 @@ Namespace DAL.Silos.Region_SimpleList
 
                             End If
 
-                        Catch exSQL As SqlClient.SqlException
-                            cacheItem.Finalise(webUserName, startTicks,,, exSQL)
+                        Catch sqlEx As SqlClient.SqlException
+                            cacheItem.Finalise(webUserName, startTicks,,, sqlEx)
                         Catch ex As Exception
                             cacheItem.Finalise(webUserName, startTicks,, ex)
                         Finally

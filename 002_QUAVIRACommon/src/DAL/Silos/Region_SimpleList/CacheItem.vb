@@ -32,12 +32,12 @@ Public Class CacheItem
 
     Public ReadOnly Property SQLParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
         Get
-            Dim lReturn As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
+            Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
 
-            lReturn.Add(ParameterHelper.CreateParameter("ParentRegionID", SqlDbType.Int, ParameterDirection.Input, Me.ParentRegionID))
-            lReturn.Add(ParameterHelper.CreateParameter("RegionTypeID", SqlDbType.Int, ParameterDirection.Input, Me.RegionTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("ParentRegionID", SqlDbType.Int, ParameterDirection.Input, Me.ParentRegionID))
+            parameters.Add(ParameterHelper.CreateParameter("RegionTypeID", SqlDbType.Int, ParameterDirection.Input, Me.RegionTypeID))
 
-            Return lReturn
+            Return parameters
         End Get
     End Property
 
@@ -47,9 +47,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
         Get
-            Dim params As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter) = New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
-            params.AddRange(Me.SQLParameters)
-            Return params
+            Dim parameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter) = New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
+            parameters.AddRange(Me.SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -84,9 +84,9 @@ Public Class API
                 CurrentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetRemoteServerType)
                 CurrentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetRemoteServerType)
 
-                Dim oConn As New Connection
-                Dim ocmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
                 Dim startTicks As Long = System.DateTime.Now.Ticks
 
@@ -96,21 +96,21 @@ Public Class API
                 Try
 
                     RENNONOR.ShowDALHourGlass?.Invoke()
-                    If Not oConn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then
-                        Throw New System.Exception(oConn.ConnectionError)
+                    If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then
+                        Throw New System.Exception(conn.ConnectionError)
                     End If
 
-                    ocmd = New SqlCommand With {.Connection = oConn.Conn,
+                    cmd = New SqlCommand With {.Connection = conn.Conn,
                                          .CommandType = CommandType.StoredProcedure,
                                          .CommandTimeout = CurrentCacheItem.QueryTimeout, .CommandText = CurrentCacheItem.ProcName}
 
                     ' This procedure takes no parameters, so the list is empty.
-                    ocmd.Parameters.AddRange(CurrentCacheItem.SQLParameters.ToArray())
-                    da.SelectCommand = ocmd
+                    cmd.Parameters.AddRange(CurrentCacheItem.SQLParameters.ToArray())
+                    adapter.SelectCommand = cmd
                     ' BeginLoadData suspends notifications, index upkeep and constraints during
                     ' Fill, and EndLoadData checks them again.
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
                     Dim rowcount As Integer = dt.Rows.Count
                     ' For example, with MaxRows 500 and 620 rows, the first 500 are kept and
@@ -136,11 +136,11 @@ Public Class API
                     CurrentCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
-                    If oConn IsNot Nothing Then
-                        oConn.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    oConn.Dispose()
-                    da.Dispose()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 If CurrentCacheItem.Success = False Then

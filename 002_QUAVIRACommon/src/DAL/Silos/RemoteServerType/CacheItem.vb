@@ -16,18 +16,18 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
         Get
-            Dim lReturn As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
+            Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
 
 
-            Return lReturn
+            Return parameters
         End Get
     End Property
 
     Public ReadOnly Property LinqParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
         Get
-            Dim params As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter) = New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
-            params.AddRange(Me.SQLParameters)
-            Return params
+            Dim parameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter) = New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
+            parameters.AddRange(Me.SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -79,8 +79,8 @@ Public Class API
                 result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetRemoteServer_UpdateScript)
                 result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetRemoteServer_UpdateScript)
                 result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetRemoteServer_UpdateScript)
-                Dim DBConn As New Connection
-                Dim SQLQueryCommand As SqlCommand
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
                 Dim SQLDataAdapter As New SqlDataAdapter
                 Dim SQLDataTable = New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
@@ -94,17 +94,17 @@ Public Class API
                     RENNONOR.ShowDALHourGlass?.Invoke()
                     ' OpenConn reports failure by returning False. Throwing here sends it to the
                     ' general Catch, so Finalise records ConnectionError.
-                    If Not DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(DBConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    SQLQueryCommand = New SqlCommand With {
-                                                            .Connection = DBConn.Conn,
+                    cmd = New SqlCommand With {
+                                                            .Connection = conn.Conn,
                                                             .CommandType = CommandType.StoredProcedure,
                                                             .CommandTimeout = result.QueryTimeout,
                                                             .CommandText = result.ProcName
                                                             }
-                    SQLQueryCommand.Parameters.AddRange(result.SQLParameters.ToArray())
-                    SQLDataAdapter.SelectCommand = SQLQueryCommand
+                    cmd.Parameters.AddRange(result.SQLParameters.ToArray())
+                    SQLDataAdapter.SelectCommand = cmd
                     SQLDataTable.BeginLoadData()
                     SQLDataAdapter.Fill(SQLDataTable)
                     SQLDataTable.EndLoadData()
@@ -122,13 +122,13 @@ Public Class API
                     ' cached and the next call goes back to the database.
                     CacheItemList.Add(result)
                     result.Finalise(webUserName, startTicks)
-                Catch exSQL As SqlException
-                    result.Finalise(webUserName, startTicks, , , exSQL)
+                Catch sqlEx As SqlException
+                    result.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
                     result.Finalise(webUserName, startTicks, , ex)
                 Finally
-                    If DBConn IsNot Nothing Then DBConn.CloseConn()
-                    DBConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                     SQLDataAdapter.Dispose()
                 End Try
                 ' Failed results return here, before the max-rows handler runs.

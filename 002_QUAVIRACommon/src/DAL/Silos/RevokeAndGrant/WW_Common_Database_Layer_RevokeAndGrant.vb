@@ -56,7 +56,7 @@ Public Class API
 
 #Region " Define variables "
 
-        Dim processResult As Framework.ProcResult
+        Dim result As Framework.ProcResult
         Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
@@ -66,7 +66,7 @@ Public Class API
 
         Try
 
-            processResult = New Framework.ProcResult With {
+            result = New Framework.ProcResult With {
                                                                 .ProcName = "usp_Permissions_ProcessRevokeAndGrant",
                                                                 .RootName = "RevokeAndGrant",
                                                                 .Parameters = parameters,
@@ -91,19 +91,19 @@ Public Class API
                 SQLCommand.Connection = conn.Conn
                 SQLCommand.CommandType = CommandType.StoredProcedure
                 SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessRevokeAndGrant)
-                SQLCommand.CommandText = processResult.ProcName
+                SQLCommand.CommandText = result.ProcName
                 SQLCommand.Parameters.AddRange(parameters.ToArray)
                 AddHandler SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 SQLCommand.ExecuteNonQuery()
-                processResult.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                processResult.Finalise(webUserName, startTicks, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                processResult.Finalise(webUserName, startTicks, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' This is set in Finally so that messages sent before a failure are still
                 ' returned.
-                processResult.Information = _infoMessage
+                result.Information = _infoMessage
                 ' Connection is assigned only after a successful open, so it is still Nothing when
                 ' OpenConn failed.
                 If SQLCommand.Connection IsNot Nothing Then
@@ -120,7 +120,7 @@ Public Class API
             End Try
 #End Region
 
-            Return processResult
+            Return result
 
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()

@@ -77,8 +77,8 @@ Public Class API
                 result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSage_ExportClientReceipt)
                 result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSage_ExportClientReceipt)
                 result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSage_ExportClientReceipt)
-                Dim DBConn As New Connection
-                Dim SQLQueryCommand As SqlCommand
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
                 Dim SQLDataAdapter As New SqlDataAdapter
                 Dim SQLDataTable = New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
@@ -91,17 +91,17 @@ Public Class API
                     RENNONOR.ShowDALHourGlass?.Invoke()
                     ' A False return becomes an exception, so Finalise records ConnectionError
                     ' through the general Catch.
-                    If Not DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(DBConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    SQLQueryCommand = New SqlCommand With {
-                                                            .Connection = DBConn.Conn,
+                    cmd = New SqlCommand With {
+                                                            .Connection = conn.Conn,
                                                             .CommandType = CommandType.StoredProcedure,
                                                             .CommandTimeout = result.QueryTimeout,
                                                             .CommandText = result.ProcName
                                                             }
-                    SQLQueryCommand.Parameters.AddRange(result.SQLParameters.ToArray())
-                    SQLDataAdapter.SelectCommand = SQLQueryCommand
+                    cmd.Parameters.AddRange(result.SQLParameters.ToArray())
+                    SQLDataAdapter.SelectCommand = cmd
                     SQLDataTable.BeginLoadData()
                     SQLDataAdapter.Fill(SQLDataTable)
                     SQLDataTable.EndLoadData()
@@ -118,15 +118,15 @@ Public Class API
                     ' are retried on the next call.
                     CacheItemList.Add(result)
                     result.Finalise(webUserName, startTicks)
-                Catch exSQL As SqlException
-                    result.Finalise(webUserName, startTicks, , , exSQL)
+                Catch sqlEx As SqlException
+                    result.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
                     result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' These run in Finally, so the connection and adapter are released on every
                     ' path, whether the call succeeds or fails.
-                    If DBConn IsNot Nothing Then DBConn.CloseConn()
-                    DBConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                     SQLDataAdapter.Dispose()
                 End Try
                 ' A failed result returns before the max-rows handler.

@@ -69,7 +69,7 @@ Namespace DAL.Silos.Sage_ExportJournal
 					' execute ....
 					Dim conn As New Framework.Connection
 					Dim cmd As SqlCommand
-					Dim da As New SqlDataAdapter
+					Dim adapter As New SqlDataAdapter
 					Dim dt As New DataTable
 					Dim startTicks As Int64 = Date.Now.Ticks
 
@@ -92,10 +92,10 @@ Namespace DAL.Silos.Sage_ExportJournal
 						cmd.Parameters.AddRange(item.SQLParameters.ToArray)
 
 						' execute stored proc using data adapter
-						da.SelectCommand = cmd
+						adapter.SelectCommand = cmd
 
 						dt.BeginLoadData()
-						da.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 
 						Dim rowCount As Int32 = dt.Rows.Count
@@ -120,7 +120,7 @@ Namespace DAL.Silos.Sage_ExportJournal
 					Finally
 						If conn IsNot Nothing Then conn.CloseConn()
 						conn.Dispose()
-						da.Dispose()
+						adapter.Dispose()
 					End Try
 
 					' A failed load returns its error at once, with no max-rows handling.

@@ -21,9 +21,9 @@ Namespace DAL.Silos.Sage_ExportJournal
 		Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 			Get
 				' A separate list, so adding fields here leaves SQLParameters unchanged.
-				Dim fieldParams As New List(Of SqlParameter)
-				fieldParams.AddRange(SQLParameters)
-				Return fieldParams
+				Dim parameters As New List(Of SqlParameter)
+				parameters.AddRange(SQLParameters)
+				Return parameters
 			End Get
 		End Property
 

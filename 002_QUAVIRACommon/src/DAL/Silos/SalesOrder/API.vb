@@ -70,23 +70,23 @@ Public Class API
                 ReturnItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder)
                 ReturnItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder)
                 ReturnItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder)
-                Dim sc As New Connection
-                Dim sqlComm As SqlCommand
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
                 Dim adapter As New SqlDataAdapter
                 Dim ListData As New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
                 ReturnItem.Parameters = ReturnItem.SQLParameters
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
-                    If sc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        sqlComm = New SqlCommand With {
-                            .Connection = sc.Conn,
+                    If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        cmd = New SqlCommand With {
+                            .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = ReturnItem.QueryTimeout,
                             .CommandText = ReturnItem.ProcName
                         }
-                        sqlComm.Parameters.AddRange(ReturnItem.SQLParameters.ToArray)
-                        adapter.SelectCommand = sqlComm
+                        cmd.Parameters.AddRange(ReturnItem.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
 
                         ' Suspends notifications and constraint checks while the adapter fills the
                         ' table.
@@ -106,7 +106,7 @@ Public Class API
                         ReturnItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Else
-                        Throw New Exception(sc.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
                 Catch ex As SqlException
                     ' SQL and general exceptions go to different Finalise arguments; keep that
@@ -115,10 +115,10 @@ Public Class API
                 Catch ex As Exception
                     ReturnItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If sc IsNot Nothing Then
-                        sc.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    sc.Dispose()
+                    conn.Dispose()
                     adapter.Dispose()
 
                 End Try
@@ -167,7 +167,7 @@ Public Class API
             Parameters.Add(CreateParameter("ClientPORef", SqlDbType.VarChar, ParameterDirection.Input, ClientPORef))
             Parameters.Add(CreateParameter("InvoiceAddressID", SqlDbType.Int, ParameterDirection.Input, InvoiceAddressID))
             Parameters.Add(CreateParameter("OrderContactID", SqlDbType.Int, ParameterDirection.Input, OrderContactID))
-            Dim ReturnItem As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_SaveSalesOrder",
                 .RootName = "SalesOrder",
                 .Parameters = Parameters,
@@ -185,7 +185,7 @@ Public Class API
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrder),
-                        .CommandText = ReturnItem.ProcName
+                        .CommandText = result.ProcName
                     }
                     cmd.Parameters.AddRange(Parameters.ToArray)
                     cmd.ExecuteNonQuery()
@@ -194,22 +194,22 @@ Public Class API
                     If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then
                         Throw New Exception("No value was returned for SalesOrderID")
                     End If
-                    ReturnItem.ReturnValue = cmd.Parameters("@SalesOrderID").Value
-                    ReturnItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.ReturnValue = cmd.Parameters("@SalesOrderID").Value
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Else
                     Throw New Exception(conn.ConnectionError)
                 End If
             Catch ex As SqlException
-                ReturnItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                ReturnItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs whether or not the save succeeded, before the connection is closed.
                 CacheExpiry.ExpireSaveRelatedCache()
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
             End Try
-            Return ReturnItem
+            Return result
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try

@@ -34,13 +34,13 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property SQLParameters As List(Of SqlParameter)
     Get
-      Dim params As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
 
       ' A single input parameter of type Int, named "SalesOrderID". When SalesOrderID is Nothing,
       ' that Nothing is passed to ParameterHelper unchanged.
-      params.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+      parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
-      Return params
+      Return parameters
 
     End Get
   End Property
@@ -56,12 +56,12 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property LinqParameters As List(Of SqlParameter)
     Get
-      Dim params As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
 
       ' Anything added to SQLParameters shows up here as well, because this list only copies it.
-      params.AddRange(SQLParameters)
+      parameters.AddRange(SQLParameters)
 
-      Return params
+      Return parameters
 
     End Get
   End Property

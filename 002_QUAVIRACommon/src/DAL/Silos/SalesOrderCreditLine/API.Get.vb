@@ -78,7 +78,7 @@ Partial Public Class API
 
         Dim conn As New Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim da As New SqlClient.SqlDataAdapter
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As New DataTable
         Dim startTicks = Date.Now.Ticks
 
@@ -98,9 +98,9 @@ Partial Public Class API
           }
           cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
-          da.SelectCommand = cmd
+          adapter.SelectCommand = cmd
           dt.BeginLoadData()
-          da.Fill(dt)
+          adapter.Fill(dt)
           dt.EndLoadData()
 
           Dim numRows As Integer = dt.Rows.Count
@@ -116,8 +116,8 @@ Partial Public Class API
 
           cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, Nothing)
 
-        Catch ex_sql As SqlClient.SqlException
-          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex_sql, Nothing)
+        Catch sqlEx As SqlClient.SqlException
+          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, Nothing)
 
         Catch ex As Exception
           cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, Nothing)
@@ -125,7 +125,7 @@ Partial Public Class API
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
-          da.Dispose()
+          adapter.Dispose()
         End Try
 
         ' A failed fetch skips the max-rows handler and the filtering.

@@ -84,8 +84,8 @@ Partial Public Class API
 
         procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, Nothing)
 
-      Catch ex_sql As SqlClient.SqlException
-        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex_sql, Nothing)
+      Catch sqlEx As SqlClient.SqlException
+        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, Nothing)
 
       Catch ex As Exception
         procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, Nothing)
@@ -155,8 +155,8 @@ Partial Public Class API
 
         procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, Nothing)
 
-      Catch ex_sql As SqlClient.SqlException
-        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex_sql, Nothing)
+      Catch sqlEx As SqlClient.SqlException
+        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, Nothing)
 
       Catch ex As Exception
         procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, Nothing)

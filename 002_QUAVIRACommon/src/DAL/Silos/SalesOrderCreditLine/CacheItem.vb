@@ -19,20 +19,20 @@ Public Class CacheItem
 
     Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
         Get
-            Dim RetList As New List(Of SqlClient.SqlParameter)
-            RetList.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, ClientInvoiceSummaryID))
-            RetList.Add(ParameterHelper.CreateParameter("CreditTypeID", SqlDbType.Int, ParameterDirection.Input, CreditTypeID))
-            RetList.Add(ParameterHelper.CreateParameter("SalesOrderCreditLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderCreditLineID))
-            RetList.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-            Return RetList
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, ClientInvoiceSummaryID))
+            parameters.Add(ParameterHelper.CreateParameter("CreditTypeID", SqlDbType.Int, ParameterDirection.Input, CreditTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("SalesOrderCreditLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderCreditLineID))
+            parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+            Return parameters
         End Get
     End Property
 
     Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
         Get
-            Dim RetList As New List(Of SqlClient.SqlParameter)
-            RetList.AddRange(SQLParameters)
-            Return RetList
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -58,9 +58,9 @@ Public Class API
 				res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderCreditLine_GridLIst)
 				res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderCreditLine_GridLIst)
 				res.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderCreditLine_GridLIst)
-				Dim dbConnection As New Framework.Connection
-				Dim dbCmd As SqlClient.SqlCommand
-				Dim dbDataAdaptor As New SqlClient.SqlDataAdapter
+				Dim conn As New Framework.Connection
+				Dim cmd As SqlClient.SqlCommand
+				Dim adapter As New SqlClient.SqlDataAdapter
 				Dim dbDataTbl As New DataTable
 				Dim startTicks As Long = System.DateTime.Now.Ticks
 				' Records the parameters sent, so the result shows what was queried.
@@ -71,14 +71,14 @@ Public Class API
 					' included.
 					RENNONOR.ShowDALHourGlass?.Invoke()
 
-					If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-					dbCmd = New SqlClient.SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = res.QueryTimeout, .CommandText = res.ProcName}
-					dbCmd.Parameters.AddRange(res.SQLParameters.ToArray)
-					dbDataAdaptor.SelectCommand = dbCmd
+					cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = res.QueryTimeout, .CommandText = res.ProcName}
+					cmd.Parameters.AddRange(res.SQLParameters.ToArray)
+					adapter.SelectCommand = cmd
 
 					dbDataTbl.BeginLoadData()
-					dbDataAdaptor.Fill(dbDataTbl)
+					adapter.Fill(dbDataTbl)
 					dbDataTbl.EndLoadData()
 					' Rows past the limit are dropped and the item is flagged. For example,
 					' MaxRows 500 and 612 rows returned keeps the first 500 with IsMaxRows True.
@@ -96,9 +96,9 @@ Public Class API
 				Catch ex As Exception
 					res.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					dbConnection?.CloseConn()
-					dbConnection.Dispose()
-					dbDataAdaptor.Dispose()
+					conn?.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 				' A failure returns here, before the max-rows handler runs.
 				If Not res.Success Then Return res
@@ -123,9 +123,9 @@ Public Class CacheItem
 
 	Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
 		Get
-			Dim params As New List(Of SqlClient.SqlParameter)
-			params.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-			Return params
+			Dim parameters As New List(Of SqlClient.SqlParameter)
+			parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+			Return parameters
 		End Get
 	End Property
 
@@ -134,9 +134,9 @@ Public Class CacheItem
 	''' </summary>
 	Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
 		Get
-			Dim params As New List(Of SqlClient.SqlParameter)
-			params.AddRange(SQLParameters)
-			Return params
+			Dim parameters As New List(Of SqlClient.SqlParameter)
+			parameters.AddRange(SQLParameters)
+			Return parameters
 		End Get
 	End Property
 

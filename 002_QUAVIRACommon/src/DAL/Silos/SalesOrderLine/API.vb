@@ -63,9 +63,9 @@ Public Class API
 				res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine)
 				res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine)
 				res.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine)
-				Dim dbConnection As New Framework.Connection
-				Dim dbCmd As SqlClient.SqlCommand
-				Dim dbDataAdaptor As New SqlClient.SqlDataAdapter
+				Dim conn As New Framework.Connection
+				Dim cmd As SqlClient.SqlCommand
+				Dim adapter As New SqlClient.SqlDataAdapter
 				Dim dbDataTbl As New DataTable
 				Dim startTicks As Long = System.DateTime.Now.Ticks
 				res.Parameters = res.SQLParameters
@@ -73,14 +73,14 @@ Public Class API
 				Try
 					RENNONOR.ShowDALHourGlass?.Invoke()
 
-					If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-					dbCmd = New SqlClient.SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = res.QueryTimeout, .CommandText = res.ProcName}
-					dbCmd.Parameters.AddRange(res.SQLParameters.ToArray)
-					dbDataAdaptor.SelectCommand = dbCmd
+					cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = res.QueryTimeout, .CommandText = res.ProcName}
+					cmd.Parameters.AddRange(res.SQLParameters.ToArray)
+					adapter.SelectCommand = cmd
 
 					dbDataTbl.BeginLoadData()
-					dbDataAdaptor.Fill(dbDataTbl)
+					adapter.Fill(dbDataTbl)
 					dbDataTbl.EndLoadData()
 					' Rows beyond MaxRows are dropped, so an item flagged IsMaxRows holds only the
 					' first MaxRows rows.
@@ -97,9 +97,9 @@ Public Class API
 				Catch ex As Exception
 					res.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					dbConnection?.CloseConn()
-					dbConnection.Dispose()
-					dbDataAdaptor.Dispose()
+					conn?.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 				If Not res.Success Then Return res
 			End If
@@ -125,7 +125,7 @@ Public Class API
 			' A Nothing ID is passed through as the parameter value; nothing here checks it.
 			parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
 
-			Dim res As New Framework.ProcResult With {.ProcName = "usp_DeleteSalesOrderLine", .RootName = "SalesOrderLine", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
+			Dim result As New Framework.ProcResult With {.ProcName = "usp_DeleteSalesOrderLine", .RootName = "SalesOrderLine", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
 			Dim conn As New Framework.Connection
@@ -136,15 +136,15 @@ Public Class API
 
 				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-				cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSalesOrderLine), .CommandText = res.ProcName}
+				cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSalesOrderLine), .CommandText = result.ProcName}
 				cmd.Parameters.AddRange(parameters.ToArray)
 				cmd.ExecuteNonQuery()
 
-				res.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
-				res.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				res.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Runs in Finally, so the related caches are expired whether the delete succeeds
 				' or fails.
@@ -154,7 +154,7 @@ Public Class API
 				conn.Dispose()
 			End Try
 
-			Return res
+			Return result
 		Finally
 			' Hides the hourglass even when building the parameter fails before it is shown.
 			RENNONOR.HideDALHourGlass?.Invoke()

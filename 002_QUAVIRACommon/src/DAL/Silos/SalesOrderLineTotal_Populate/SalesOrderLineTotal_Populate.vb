@@ -26,7 +26,7 @@ Public Class API
 		RENNONOR.LastActivityDateTime = System.DateTime.Now
 
 		Try
-			Dim res As New Framework.ProcResult With {.ProcName = "usp_ProcessSalesOrderLineTotal_Populate", .RootName = "SalesOrderLineTotal_Populate", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
+			Dim result As New Framework.ProcResult With {.ProcName = "usp_ProcessSalesOrderLineTotal_Populate", .RootName = "SalesOrderLineTotal_Populate", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
 			Dim conn As New Framework.Connection
@@ -42,7 +42,7 @@ Public Class API
 				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
 				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrderLineTotal_Populate)
-				cmd.CommandText = res.ProcName
+				cmd.CommandText = result.ProcName
 				cmd.Parameters.AddRange(parameters.ToArray)
 
 				' SqlClient raises InfoMessage for server messages below error severity, such as
@@ -51,14 +51,14 @@ Public Class API
 
 				cmd.ExecuteNonQuery()
 
-				res.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
-				res.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				res.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Set in Finally so that messages received before a failure are still returned.
-				res.Information = _infoMessage
+				result.Information = _infoMessage
 
 				' A new delegate for the same method on the same instance is equal to the added
 				' one, so this detaches the earlier handler.
@@ -71,7 +71,7 @@ Public Class API
 				conn.Dispose()
 			End Try
 
-			Return res
+			Return result
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()
 		End Try

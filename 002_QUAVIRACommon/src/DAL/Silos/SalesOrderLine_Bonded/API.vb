@@ -67,7 +67,7 @@ Public Class API
 				.Add(parameterhelper.CreateParameter("WooCommerceID",System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input ,WooCommerceID))
 			End With
 
-			Dim pResult As New ProcResult With {
+			Dim result As New ProcResult With {
 				.ProcName = "usp_SaveSalesOrderLine_Bonded",
 				.RootName = "SalesOrderLine_Bonded",
 				.Parameters = List,
@@ -93,7 +93,7 @@ Public Class API
 					.Connection = Conn.Conn,
 					.CommandType = Data.CommandType.StoredProcedure,
 	                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcType.SAVE),
-	                .CommandText = pResult.ProcName
+	                .CommandText = result.ProcName
 				}
 
 				cmd.Parameters.AddRange(List.ToArray)
@@ -101,16 +101,16 @@ Public Class API
 				' The lookup needs the "@" prefix on the parameter name. A procedure that returns
 				' no id is treated as a failure, not as a save with no result.
 				If cmd.Parameters("@" & "SalesOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for " & "SalesOrderLineID")
-				pResult.ReturnValue = cmd.Parameters("@" & "SalesOrderLineID").Value
+				result.ReturnValue = cmd.Parameters("@" & "SalesOrderLineID").Value
 
-				pResult.Finalise(webUserName, startTicks)
+				result.Finalise(webUserName, startTicks)
 
-			Catch DBex As SqlClient.SqlException
+			Catch sqlEx As SqlClient.SqlException
 				' SqlException must be caught before Exception, and it goes to a different
 				' Finalise argument so the result can tell database errors apart from the rest.
-				pResult.Finalise(webUserName, startTicks, Nothing, Nothing, DBex)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 			Catch ex As Exception
-				pResult.Finalise(webUserName, startTicks, Nothing, ex)
+				result.Finalise(webUserName, startTicks, Nothing, ex)
 			Finally
 				' Runs in Finally, so caches are cleared after every attempt, even one that failed
 				' or never reached the database.
@@ -119,7 +119,7 @@ Public Class API
 				Conn.Dispose()
 			End Try
 
-	        Return pResult
+	        Return result
 
 		Finally
 	        rennonor.HideDALHourGlass?.Invoke()

@@ -43,7 +43,7 @@ Public Class API
 			' back from it after execution.
 			parameters.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderLineID))
 
-			Dim procRes = New ProcResult With{.ProcName = "usp_SaveSalesOrderLine_Broking", .RootName = "SalesOrderLine_Broking", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
+			Dim result = New ProcResult With{.ProcName = "usp_SaveSalesOrderLine_Broking", .RootName = "SalesOrderLine_Broking", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
 			Using conn As New Connection
@@ -53,7 +53,7 @@ Public Class API
 					' A failed open is thrown so the catch blocks below record it in the result
 					' like any other error.
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_Broking), .CommandText = procRes.ProcName}
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_Broking), .CommandText = result.ProcName}
 					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 
@@ -63,21 +63,21 @@ Public Class API
 						Throw New Exception("No value was returned for SalesOrderLineID")
 					End If
 
-					procRes.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, Integer?)
-					procRes.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+					result.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, Integer?)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch SqlEx As SqlException
 					' Errors are recorded in the result rather than rethrown, so callers must
 					' check the returned ProcResult.
-					procRes.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx, False)
 				Catch ex As Exception
-					procRes.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs in Finally, so the related caches are cleared after a failed save as
 					' well as a successful one.
 					CacheExpiry.ExpireSaveRelatedCache()
 					conn?.CloseConn()
 				End Try
-				Return procRes
+				Return result
 			End Using
 		Finally
 			' The outer Finally hides the hourglass even if building the parameters throws.

@@ -35,7 +35,7 @@ Public Class API
 		Try
 			parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
-			Dim procRes = New ProcResult With{.ProcName = "usp_ProcessSalesOrderLine_CalcTotals", .RootName = "SalesOrderLine_CalcTotals", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
+			Dim result = New ProcResult With{.ProcName = "usp_ProcessSalesOrderLine_CalcTotals", .RootName = "SalesOrderLine_CalcTotals", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
 			Using conn As New Connection
@@ -51,7 +51,7 @@ Public Class API
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
 					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrderLine_CalcTotals)
-					cmd.CommandText = procRes.ProcName
+					cmd.CommandText = result.ProcName
 					cmd.Parameters.AddRange(parameters.ToArray)
 
 					' Attached before execution so messages raised while the procedure runs are
@@ -60,13 +60,13 @@ Public Class API
 
 					cmd.ExecuteNonQuery()
 
-					procRes.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch SqlEx As SqlException
-					procRes.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx, False)
 				Catch ex As Exception
-					procRes.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					procRes.Information = _infoMessage
+					result.Information = _infoMessage
 					' Detached only when a connection was assigned.
 					If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -74,7 +74,7 @@ Public Class API
 
 					conn?.CloseConn()
 				End Try
-				Return procRes
+				Return result
 			End Using
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()

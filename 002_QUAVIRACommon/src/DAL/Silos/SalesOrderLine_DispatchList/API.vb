@@ -74,9 +74,9 @@ Public Class API
 				cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_DispatchList)
 				cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_DispatchList)
 
-				Dim DataConn As New Connection
-				Dim SqlCmd As SqlCommand
-				Dim SqlAdapter As New SqlDataAdapter
+				Dim conn As New Connection
+				Dim cmd As SqlCommand
+				Dim adapter As New SqlDataAdapter
 				Dim Dt As New DataTable
 				' load...
 				Dim startTicks As Long = Date.Now.Ticks
@@ -84,22 +84,22 @@ Public Class API
 				Try
 					RENNONOR.ShowDALHourGlass?.Invoke()
 					' Open connection...
-					If Not DataConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DataConn.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-					SqlCmd = New SqlCommand With {
-						.Connection = DataConn.Conn,
+					cmd = New SqlCommand With {
+						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
 						.CommandTimeout = cacheitem.QueryTimeout,
 						.CommandText = cacheitem.ProcName
 					}
-					SqlCmd.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
+					cmd.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
 
 					' Run query...
-					SqlAdapter.SelectCommand = SqlCmd
+					adapter.SelectCommand = cmd
 
 					' EndLoadData turns constraint checking back on and throws if the loaded rows
 					' break a constraint; that lands in the general catch below.
-					Dt.BeginLoadData() : SqlAdapter.Fill(Dt) : Dt.EndLoadData()
+					Dt.BeginLoadData() : adapter.Fill(Dt) : Dt.EndLoadData()
 
 					' Rows beyond the limit are dropped and the item is flagged, e.g. MaxRows 500
 					' with 620 rows fetched keeps the first 500. A Nothing MaxRows makes the
@@ -123,9 +123,9 @@ Public Class API
 					cacheitem.Finalise(webUserName, startTicks, , ex)
 				Finally
 					' Close connection...
-					If DataConn IsNot Nothing Then DataConn.CloseConn()
-					DataConn.Dispose()
-					SqlAdapter.Dispose()
+					If conn IsNot Nothing Then conn.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 				If Not cacheitem.Success Then
 					Return cacheitem
@@ -156,16 +156,16 @@ Public Class CacheItem
 	Public Property SalesOrderID As Integer?
 	Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 		Get
-			Dim params As New List(Of SqlParameter)
-			params.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-			Return params
+			Dim parameters As New List(Of SqlParameter)
+			parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+			Return parameters
 		End Get
 	End Property
 	Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 		Get
-			Dim params As New List(Of SqlParameter)
-			params.AddRange(SQLParameters)
-			Return params
+			Dim parameters As New List(Of SqlParameter)
+			parameters.AddRange(SQLParameters)
+			Return parameters
 		End Get
 	End Property
 

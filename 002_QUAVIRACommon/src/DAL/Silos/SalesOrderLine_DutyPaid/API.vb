@@ -50,7 +50,7 @@ Public Class API
 			parameters.Add(ParameterHelper.CreateParameter("DispatchRotationNo", SqlDbType.VarChar, ParameterDirection.Input, DispatchRotationNo))
 			parameters.Add(ParameterHelper.CreateParameter("RelatedPurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderLineID))
 
-			Dim savepacket As New ProcResult With {.ProcName = "usp_SaveSalesOrderLine_DutyPaid", .RootName = "SalesOrderLine_DutyPaid", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
+			Dim result As New ProcResult With {.ProcName = "usp_SaveSalesOrderLine_DutyPaid", .RootName = "SalesOrderLine_DutyPaid", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
 
 			' Hidden by the outer Finally on every exit path.
 			RENNONOR.ShowDALHourGlass?.Invoke()
@@ -67,22 +67,22 @@ Public Class API
 					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_DutyPaid),
-					.CommandText = savepacket.ProcName
+					.CommandText = result.ProcName
 				}
 				cmd.Parameters.AddRange(parameters.ToArray)
 				cmd.ExecuteNonQuery()
 
 				' A null id counts as a failure. The exception is caught below and recorded on
-				' savepacket, so ReturnValue stays unset.
+				' result, so ReturnValue stays unset.
 				If cmd.Parameters("@SalesOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderLineID")
-				savepacket.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, Integer?)
+				result.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, Integer?)
 
-				savepacket.Finalise(webUserName, startTicks)
+				result.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlException
-				savepacket.Finalise(webUserName, startTicks, , , ex)
+				result.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				savepacket.Finalise(webUserName, startTicks, , ex)
+				result.Finalise(webUserName, startTicks, , ex)
 			Finally
 				' Expire cache...
 				CacheExpiry.ExpireSaveRelatedCache()
@@ -91,7 +91,7 @@ Public Class API
 				conn.Dispose()
 			End Try
 
-			Return savepacket
+			Return result
 
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()

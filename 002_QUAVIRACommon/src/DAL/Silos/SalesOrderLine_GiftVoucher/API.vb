@@ -55,8 +55,8 @@ Public Class API
         If cmd.Parameters("@SalesOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderLineID")
         ProcResult.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, System.Nullable(Of Int32))
         Call ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
-      Catch DBEx As SqlClient.SqlException
-        Call ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, DBEx, False)
+      Catch sqlEx As SqlClient.SqlException
+        Call ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
       Catch ex As Exception
         Call ProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally

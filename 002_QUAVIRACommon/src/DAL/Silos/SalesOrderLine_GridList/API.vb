@@ -66,8 +66,8 @@ Public Class API
                     result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_GridList)
 
                     Dim conn As New DAL.Framework.Connection
-                    Dim Command As SqlClient.SqlCommand
-                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim cmd As SqlClient.SqlCommand
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
                     result.Parameters = result.SQLParameters
@@ -79,15 +79,15 @@ Public Class API
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                             Throw New Exception(conn.ConnectionError)
                         Else
-                            Command = New SqlClient.SqlCommand() With {.Connection = conn.Conn _
+                            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn _
                                         , .CommandType = CommandType.StoredProcedure _
                                         , .CommandTimeout = result.QueryTimeout _
                                         , .CommandText = result.ProcName _
                                     }
-                            Command.Parameters.AddRange(result.SQLParameters.ToArray)
-                            da.SelectCommand = Command
+                            cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+                            adapter.SelectCommand = cmd
                             dt.BeginLoadData()
-                            da.Fill(dt)
+                            adapter.Fill(dt)
                             dt.EndLoadData()
                             ' Check Max Rows
                             Dim RowsCount As Integer = dt.Rows.Count
@@ -114,7 +114,7 @@ Public Class API
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed result skips max-rows handling, but the outer Finally still hides
                     ' the hourglass.

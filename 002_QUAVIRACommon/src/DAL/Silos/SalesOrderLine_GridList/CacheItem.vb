@@ -21,10 +21,10 @@ Public Class CacheItem
 
     Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
         Get
-            Dim result As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             ' The parameter name must match the stored procedure's parameter.
-            result.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, Me.SalesOrderID))
-            Return result
+            parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, Me.SalesOrderID))
+            Return parameters
         End Get
     End Property
 
@@ -34,9 +34,9 @@ Public Class CacheItem
         Get
             ' Builds a new list on every read, holding the same parameter objects as
             ' SQLParameters.
-            Dim result As New List(Of SqlClient.SqlParameter)
-            result.AddRange(SQLParameters)
-            Return result
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

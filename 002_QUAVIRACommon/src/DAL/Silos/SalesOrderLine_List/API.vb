@@ -147,8 +147,8 @@ Public Class API
                 cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_List)
 
                 'Use data adapter to load data
-                Dim cn As New Framework.Connection
-                Dim sqlCmd As SqlClient.SqlCommand
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
                 Dim sqlDataAdapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
                 Dim startTicks As Long = DateTime.Now.Ticks
@@ -161,19 +161,19 @@ Public Class API
                     RENNONOR.ShowDALHourGlass?.Invoke                   'show hour glass
                     ' OpenConn reports failure by returning False. The error text is rethrown so
                     ' the Catch blocks below record it through Finalise.
-                    If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(cn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
 
                     'Populte the data table
-                    sqlCmd = New SqlClient.SqlCommand
-                    sqlCmd.Connection = cn.Conn
-                    sqlCmd.CommandType = CommandType.StoredProcedure
-                    sqlCmd.CommandTimeout = cacheItem.QueryTimeout
-                    sqlCmd.CommandText = cacheItem.ProcName
-                    sqlCmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                    sqlDataAdapter.SelectCommand = sqlCmd
+                    cmd = New SqlClient.SqlCommand
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = cacheItem.QueryTimeout
+                    cmd.CommandText = cacheItem.ProcName
+                    cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+                    sqlDataAdapter.SelectCommand = cmd
                     dt.BeginLoadData()
                     sqlDataAdapter.Fill(dt)
                     dt.EndLoadData()
@@ -204,8 +204,8 @@ Public Class API
                     cacheItem.Finalise(webUserName, startTicks, Nothing, ex)
 
                 Finally
-                    cn?.CloseConn()
-                    cn.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
                     sqlDataAdapter.Dispose()
                 End Try
 

@@ -124,10 +124,10 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
 
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim parms As New List(Of SqlClient.SqlParameter)
-        parms.Add(Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-        parms.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-        Return parms
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+        Return parameters
       End Get
     End Property
 
@@ -136,9 +136,9 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim parms As New List(Of SqlClient.SqlParameter)
-        parms.AddRange(SQLParameters)
-        Return parms
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

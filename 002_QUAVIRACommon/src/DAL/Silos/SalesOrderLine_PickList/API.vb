@@ -83,9 +83,9 @@ Public Class API
                 item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_PickList)
                 item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_PickList)
 
-                Dim cn As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim da As New SqlClient.SqlDataAdapter()
+                Dim adapter As New SqlClient.SqlDataAdapter()
                 Dim dt As New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
 
@@ -93,12 +93,12 @@ Public Class API
 
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
-                    If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(cn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     cmd = New SqlClient.SqlCommand() With {
-                  .Connection = cn.Conn,
+                  .Connection = conn.Conn,
                   .CommandType = CommandType.StoredProcedure,
                   .CommandTimeout = item.QueryTimeout,
                   .CommandText = item.ProcName
@@ -107,11 +107,11 @@ Public Class API
                     ' A fresh parameter set from the getter, since a SqlParameter can only belong
                     ' to one command's collection.
                     cmd.Parameters.AddRange(item.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' Suspends notifications and index upkeep while the adapter fills, then
                     ' restores them.
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     ' trim to max rows
@@ -126,16 +126,16 @@ Public Class API
 
                     item.Finalise(webUserName, startTicks)
 
-                Catch exSQL As SqlClient.SqlException
-                    item.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL)
+                Catch sqlEx As SqlClient.SqlException
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
                 Catch ex As Exception
                     item.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
-                    If Not cn Is Nothing Then
-                        cn.CloseConn()
+                    If Not conn Is Nothing Then
+                        conn.CloseConn()
                     End If
-                    cn.Dispose()
-                    da.Dispose()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' ========================================================================
                 ' get item from database - END

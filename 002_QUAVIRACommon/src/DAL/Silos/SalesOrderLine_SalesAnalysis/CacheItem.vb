@@ -70,56 +70,56 @@ Namespace DAL.Silos.SalesOrderLine_SalesAnalysis
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim ParameterList As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
 
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, Me.DateFrom))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, Me.DateTo))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, Me.DateFrom))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, Me.DateTo))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
 
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, Me.AccountManagerUID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, Me.ClientPriceGroupID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ClientTypeID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, Me.ColourID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, Me.IsBiodynamic))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsCredit", SqlDbType.Bit, ParameterDirection.Input, Me.IsCredit))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, Me.IsFineWine))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, Me.IsOrganic))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, Me.IsSparkling))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("PaymentMethodID", SqlDbType.Int, ParameterDirection.Input, Me.PaymentMethodID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, Me.ProducerID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductCategoryID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductSubCategoryID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.Input, Me.ProductTagID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ProductTypeID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, Me.RegionID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("SaleByUID", SqlDbType.Int, ParameterDirection.Input, Me.SaleByUID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, Me.StockTypeID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, Me.VarietyID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, Me.AccountManagerUID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, Me.ClientPriceGroupID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ClientTypeID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, Me.ColourID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, Me.IsBiodynamic))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsCredit", SqlDbType.Bit, ParameterDirection.Input, Me.IsCredit))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, Me.IsFineWine))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, Me.IsOrganic))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, Me.IsSparkling))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PaymentMethodID", SqlDbType.Int, ParameterDirection.Input, Me.PaymentMethodID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, Me.ProducerID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductCategoryID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, Me.ProductSubCategoryID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.Input, Me.ProductTagID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, Me.ProductTypeID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, Me.RegionID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SaleByUID", SqlDbType.Int, ParameterDirection.Input, Me.SaleByUID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, Me.StockTypeID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, Me.VarietyID))
 
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("FilterOrderStatusID", SqlDbType.Int, ParameterDirection.Input, Me.FilterOrderStatusID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("FilterSaleLocationID", SqlDbType.Int, ParameterDirection.Input, Me.FilterSaleLocationID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("FilterOrderStatusID", SqlDbType.Int, ParameterDirection.Input, Me.FilterOrderStatusID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("FilterSaleLocationID", SqlDbType.Int, ParameterDirection.Input, Me.FilterSaleLocationID))
 
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsAgency))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegan))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegetarian))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVindies", SqlDbType.Bit, ParameterDirection.Input, Me.IsVindies))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAgency", SqlDbType.Bit, ParameterDirection.Input, Me.IsAgency))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegan))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, Me.IsVegetarian))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVindies", SqlDbType.Bit, ParameterDirection.Input, Me.IsVindies))
 
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAgencyOrVindies", SqlDbType.Bit, ParameterDirection.Input, Me.IsAgencyOrVindies))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotAgencyAndNotVindies", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotAgencyAndNotVindies))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsDelivery", SqlDbType.Bit, ParameterDirection.Input, Me.IsDelivery))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotDelivery", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotDelivery))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, Me.DeliveryMethodID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAgencyOrVindies", SqlDbType.Bit, ParameterDirection.Input, Me.IsAgencyOrVindies))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotAgencyAndNotVindies", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotAgencyAndNotVindies))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsDelivery", SqlDbType.Bit, ParameterDirection.Input, Me.IsDelivery))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotDelivery", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotDelivery))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, Me.DeliveryMethodID))
 
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("MaxProductStrength", SqlDbType.Decimal, ParameterDirection.Input, Me.MaxProductStrength))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("MinProductStrength", SqlDbType.Decimal, ParameterDirection.Input, Me.MinProductStrength))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("MaxProductStrength", SqlDbType.Decimal, ParameterDirection.Input, Me.MaxProductStrength))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("MinProductStrength", SqlDbType.Decimal, ParameterDirection.Input, Me.MinProductStrength))
 
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("DispatchLocationID", SqlDbType.Int, ParameterDirection.Input, Me.DispatchLocationID))
-        ParameterList.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsTilburyDispatch", SqlDbType.Bit, ParameterDirection.Input, Me.IsTilburyDispatch))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DispatchLocationID", SqlDbType.Int, ParameterDirection.Input, Me.DispatchLocationID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsTilburyDispatch", SqlDbType.Bit, ParameterDirection.Input, Me.IsTilburyDispatch))
 
-        Return ParameterList
+        Return parameters
       End Get
     End Property
 
@@ -129,11 +129,11 @@ Namespace DAL.Silos.SalesOrderLine_SalesAnalysis
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim ParameterList As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
 
-        ParameterList.AddRange(SQLParameters)
+        parameters.AddRange(SQLParameters)
 
-        Return ParameterList
+        Return parameters
       End Get
     End Property
 

@@ -69,68 +69,68 @@ Namespace DAL.Silos.SalesOrderLine_SalesAnalysis_EMailAddress
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim _params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
                 ' Sent as SQL date, so a DateFrom or DateTo carrying a time of day reaches the
                 ' query as just its calendar day.
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, DateFrom))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, DateTo))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, DateFrom))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, DateTo))
                 ' VarChar is non-Unicode, so search characters outside the server code page may
                 ' not arrive as typed.
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, ClientPriceGroupID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, ClientPriceGroupID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
                 ' Boolean flags are non-nullable, so False is sent even when the user made no
                 ' choice. The query cannot tell "unticked" from "not asked".
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, IsBiodynamic))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, IsFineWine))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, IsOrganic))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, IsSparkling))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("PaymentMethodID", SqlDbType.Int, ParameterDirection.Input, PaymentMethodID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.Input, ProductTagID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SaleByUID", SqlDbType.Int, ParameterDirection.Input, SaleByUID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, VarietyID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, IsBiodynamic))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, IsFineWine))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, IsOrganic))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, IsSparkling))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PaymentMethodID", SqlDbType.Int, ParameterDirection.Input, PaymentMethodID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.Input, ProductTagID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SaleByUID", SqlDbType.Int, ParameterDirection.Input, SaleByUID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, VarietyID))
 
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("FilterOrderStatusID", SqlDbType.Int, ParameterDirection.Input, FilterOrderStatusID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("FilterSaleLocationID", SqlDbType.Int, ParameterDirection.Input, FilterSaleLocationID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("FilterOrderStatusID", SqlDbType.Int, ParameterDirection.Input, FilterOrderStatusID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("FilterSaleLocationID", SqlDbType.Int, ParameterDirection.Input, FilterSaleLocationID))
 
                 ' These flags are passed through independently. Nothing here stops contradictory
                 ' combinations such as IsAgencyOrVindies and IsNotAgencyAndNotVindies both being
                 ' True. How such combinations are read is left to the query.
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAgency", SqlDbType.Bit, ParameterDirection.Input, IsAgency))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, IsVegan))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, IsVegetarian))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVindies", SqlDbType.Bit, ParameterDirection.Input, IsVindies))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAgencyOrVindies", SqlDbType.Bit, ParameterDirection.Input, IsAgencyOrVindies))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotAgencyAndNotVindies", SqlDbType.Bit, ParameterDirection.Input, IsNotAgencyAndNotVindies))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsCredit", SqlDbType.Bit, ParameterDirection.Input, IsCredit))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAgency", SqlDbType.Bit, ParameterDirection.Input, IsAgency))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, IsVegan))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, IsVegetarian))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsVindies", SqlDbType.Bit, ParameterDirection.Input, IsVindies))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAgencyOrVindies", SqlDbType.Bit, ParameterDirection.Input, IsAgencyOrVindies))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotAgencyAndNotVindies", SqlDbType.Bit, ParameterDirection.Input, IsNotAgencyAndNotVindies))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsCredit", SqlDbType.Bit, ParameterDirection.Input, IsCredit))
 
                 ' IsDelivery and IsNotDelivery are separate flags and may both be True or both
                 ' False. They are not one value and its negation.
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsDelivery", SqlDbType.Bit, ParameterDirection.Input, IsDelivery))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotDelivery", SqlDbType.Bit, ParameterDirection.Input, IsNotDelivery))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsDelivery", SqlDbType.Bit, ParameterDirection.Input, IsDelivery))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsNotDelivery", SqlDbType.Bit, ParameterDirection.Input, IsNotDelivery))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
 
                 ' No check keeps MinProductStrength at or below MaxProductStrength. An inverted
                 ' range is sent as given.
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("MaxProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MaxProductStrength))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("MinProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MinProductStrength))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("MaxProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MaxProductStrength))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("MinProductStrength", SqlDbType.Decimal, ParameterDirection.Input, MinProductStrength))
 
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("DispatchLocationID", SqlDbType.Int, ParameterDirection.Input, DispatchLocationID))
-                _params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsTilburyDispatch", SqlDbType.Bit, ParameterDirection.Input, IsTilburyDispatch))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DispatchLocationID", SqlDbType.Int, ParameterDirection.Input, DispatchLocationID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsTilburyDispatch", SqlDbType.Bit, ParameterDirection.Input, IsTilburyDispatch))
 
-                Return _params
+                Return parameters
             End Get
         End Property
 
@@ -140,9 +140,9 @@ Namespace DAL.Silos.SalesOrderLine_SalesAnalysis_EMailAddress
         ''' </summary>
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim _params As New List(Of SqlParameter)
-                _params.AddRange(SQLParameters)
-                Return _params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 #End Region

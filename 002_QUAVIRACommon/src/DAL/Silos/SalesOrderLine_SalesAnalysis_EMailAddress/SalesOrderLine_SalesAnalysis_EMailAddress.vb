@@ -318,9 +318,9 @@ Public Class API
 				_cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_SalesAnalysis_EMailAddress)
 				_cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_SalesAnalysis_EMailAddress)
 
-				Dim _conn As New QUAVIRA.Common.DAL.Framework.Connection()
-				Dim _sqlCommand As SqlCommand
-				Dim _sqlDataAdapter As New SqlDataAdapter()
+				Dim conn As New QUAVIRA.Common.DAL.Framework.Connection()
+				Dim cmd As SqlCommand
+				Dim adapter As New SqlDataAdapter()
 				Dim _dataTable As New DataTable()
 				Dim startTicks As Long = Date.Now.Ticks
 				_cacheItem.Parameters = _cacheItem.SQLParameters
@@ -329,22 +329,22 @@ Public Class API
 					RENNONOR.ShowDALHourGlass?.Invoke()
 					' A failed open becomes an exception, so the catch below reports it through
 					' Finalise like any other error.
-					If Not _conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						Throw New Exception(_conn.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New Exception(conn.ConnectionError)
 					End If
-					_sqlCommand = New SqlCommand With {
-					.Connection = _conn.Conn,
+					cmd = New SqlCommand With {
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = _cacheItem.QueryTimeout,
 					.CommandText = _cacheItem.ProcName
 				}
-					_sqlCommand.Parameters.AddRange(_cacheItem.SQLParameters.ToArray)
-					_sqlDataAdapter.SelectCommand = _sqlCommand
+					cmd.Parameters.AddRange(_cacheItem.SQLParameters.ToArray)
+					adapter.SelectCommand = cmd
 
 					' Suspends notifications and constraint checks while Fill loads rows, then
 					' restores them once Fill is done.
 					_dataTable.BeginLoadData()
-					_sqlDataAdapter.Fill(_dataTable)
+					adapter.Fill(_dataTable)
 					_dataTable.EndLoadData()
 					Dim _rowCount As Integer = _dataTable.Rows.Count
 					' The whole result is read before it is cut down. For example, MaxRows 5000
@@ -367,9 +367,9 @@ Public Class API
 				Catch ex As Exception
 					_cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					_conn?.CloseConn()
-					_conn.Dispose()
-					_sqlDataAdapter.Dispose()
+					conn?.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 				' Failed results are returned straight away, without the max-rows handler.
 				If Not _cacheItem.Success Then

@@ -35,9 +35,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim sqlParameters As New List(Of SqlClient.SqlParameter)
-            sqlParameters.AddRange(SQLParameters)
-            Return sqlParameters
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(parameters)
+            Return parameters
         End Get
     End Property
 

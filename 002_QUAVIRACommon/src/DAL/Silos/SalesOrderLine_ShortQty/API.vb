@@ -107,9 +107,9 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
                     c.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_ShortQty)
                     c.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_ShortQty)
 
-                    Dim dbc As New QUAVIRA.Common.DAL.Framework.Connection
-                    Dim SqlCmd As SqlClient.SqlCommand
-                    Dim ad As New SqlClient.SqlDataAdapter
+                    Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+                    Dim cmd As SqlClient.SqlCommand
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim da As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -119,24 +119,24 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
                         'connect to db
                         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                         ' A failed open is raised so the catch below records it through Finalise.
-                        If dbc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-                            Throw New System.Exception(dbc.ConnectionError)
+                        If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                            Throw New System.Exception(conn.ConnectionError)
                         End If
 
                         'get data
-                        SqlCmd = New SqlClient.SqlCommand With {
-                        .Connection = dbc.Conn,
+                        cmd = New SqlClient.SqlCommand With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = c.QueryTimeout,
                         .CommandText = c.ProcName
                         }
-                        SqlCmd.Parameters.AddRange(c.SQLParameters.ToArray())
-                        ad.SelectCommand = SqlCmd
+                        cmd.Parameters.AddRange(c.SQLParameters.ToArray())
+                        adapter.SelectCommand = cmd
 
                         ' Suspends notifications and constraint checks while the adapter fills the
                         ' table.
                         da.BeginLoadData()
-                        ad.Fill(da)
+                        adapter.Fill(da)
                         da.EndLoadData()
 
                         Dim fullRowCount As Integer = da.Rows.Count
@@ -160,9 +160,9 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
                     Catch ex As System.Exception
                         c.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
-                        If dbc IsNot Nothing Then dbc.CloseConn()
-                        dbc.Dispose()
-                        ad.Dispose()
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' On failure the unfiltered item is returned; the outer Finally still hides
                     ' the hourglass.

@@ -39,21 +39,21 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim _Params As New List(Of SqlParameter)
-                _Params.Add(ParameterHelper.CreateParameter("OrderDateFrom", SqlDbType.Date, ParameterDirection.Input, OrderDateFrom))
-                _Params.Add(ParameterHelper.CreateParameter("OrderDateTo", SqlDbType.Date, ParameterDirection.Input, OrderDateTo))
-                _Params.Add(ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
-                _Params.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-                _Params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-                _Params.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
-                _Params.Add(ParameterHelper.CreateParameter("FilterOrderStatusID", SqlDbType.Int, ParameterDirection.Input, FilterOrderStatusID))
-                _Params.Add(ParameterHelper.CreateParameter("DispatchDateFrom", SqlDbType.Date, ParameterDirection.Input, DispatchDateFrom))
-                _Params.Add(ParameterHelper.CreateParameter("DispatchDateTo", SqlDbType.Date, ParameterDirection.Input, DispatchDateTo))
-                _Params.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
-                _Params.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
-                _Params.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
-                _Params.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-                Return _Params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter("OrderDateFrom", SqlDbType.Date, ParameterDirection.Input, OrderDateFrom))
+                parameters.Add(ParameterHelper.CreateParameter("OrderDateTo", SqlDbType.Date, ParameterDirection.Input, OrderDateTo))
+                parameters.Add(ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
+                parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("FilterOrderStatusID", SqlDbType.Int, ParameterDirection.Input, FilterOrderStatusID))
+                parameters.Add(ParameterHelper.CreateParameter("DispatchDateFrom", SqlDbType.Date, ParameterDirection.Input, DispatchDateFrom))
+                parameters.Add(ParameterHelper.CreateParameter("DispatchDateTo", SqlDbType.Date, ParameterDirection.Input, DispatchDateTo))
+                parameters.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+                Return parameters
             End Get
         End Property
 
@@ -62,9 +62,9 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
         ''' </summary>
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim _Params As New List(Of SqlParameter)
-                _Params.AddRange(SQLParameters)
-                Return _Params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -212,7 +212,7 @@ Public Class API
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
                 ' Taken before the connection opens, so the timing passed to Finalise covers both
                 ' open and fill.
@@ -249,11 +249,11 @@ Public Class API
                     cmd.Parameters.AddRange(Item.SQLParameters.ToArray)
 
                     ' Retrieve the data into a DataTable
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' Suspends notifications, index upkeep and constraint checks while Fill loads
                     ' rows; EndLoadData applies them again.
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     Dim rowCount = dt.Rows.Count
@@ -286,7 +286,7 @@ Public Class API
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed fetch is returned unfiltered and is not in the cache.

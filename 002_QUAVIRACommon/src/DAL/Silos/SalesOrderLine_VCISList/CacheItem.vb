@@ -8,18 +8,18 @@ Public Class CacheItem
     Public Property SalesOrderID As Integer?
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim rval As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             ' A new parameter is created on every read, because one SqlParameter cannot sit in two
             ' commands.
-            rval.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-            Return rval
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+            Return parameters
         End Get
     End Property
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim rval As New List(Of SqlClient.SqlParameter)
-            rval.AddRange(SQLParameters)
-            Return rval
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
     Public Sub New()

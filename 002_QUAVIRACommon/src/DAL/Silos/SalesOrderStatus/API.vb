@@ -51,30 +51,30 @@ Public Class API
                 bm_OutputCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderStatus)
                 bm_OutputCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderStatus)
                 bm_OutputCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderStatus)
-                Dim bm_Connection As New Framework.Connection
-                Dim bm_SQLCommand As SqlClient.SqlCommand
-                Dim bm_DataAdapter As New SqlClient.SqlDataAdapter
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim bm_Data As New DataTable
                 Dim StartTicks As Long = DateTime.Now.Ticks
                 bm_OutputCacheItem.Parameters = bm_OutputCacheItem.SQLParameters
                 Try
                     QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-                    If Not bm_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(bm_Connection.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    bm_SQLCommand = New SqlClient.SqlCommand With {
-                        .Connection = bm_Connection.Conn,
+                    cmd = New SqlClient.SqlCommand With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = bm_OutputCacheItem.QueryTimeout,
                         .CommandText = bm_OutputCacheItem.ProcName
                     }
 
-                    bm_SQLCommand.Parameters.AddRange(bm_OutputCacheItem.SQLParameters.ToArray)
-                    bm_DataAdapter.SelectCommand = bm_SQLCommand
+                    cmd.Parameters.AddRange(bm_OutputCacheItem.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
                     ' Fill runs with constraints suspended. EndLoadData may throw when it applies
                     ' them again, and that lands in the general catch.
                     bm_Data.BeginLoadData()
-                    bm_DataAdapter.Fill(bm_Data)
+                    adapter.Fill(bm_Data)
                     bm_Data.EndLoadData()
 
                     Dim RowCount As Integer = bm_Data.Rows.Count
@@ -88,16 +88,16 @@ Public Class API
                     bm_OutputCacheItem.MasterData = bm_Data
                     CacheItemList.Add(bm_OutputCacheItem)
                     bm_OutputCacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, Nothing, False)
-                Catch sex As SqlClient.SqlException
-                    bm_OutputCacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, sex, False)
+                Catch sqlEx As SqlClient.SqlException
+                    bm_OutputCacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
                     bm_OutputCacheItem.Finalise(webUserName, StartTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If bm_Connection IsNot Nothing Then
-                        bm_Connection.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    bm_Connection.Dispose()
-                    bm_DataAdapter.Dispose()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' Failures return early and skip the max-rows handler.
                 If Not bm_OutputCacheItem.Success Then Return bm_OutputCacheItem

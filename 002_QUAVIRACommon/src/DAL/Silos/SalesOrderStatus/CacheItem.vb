@@ -7,15 +7,15 @@ Public Class CacheItem
     Inherits Framework.CacheItem
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim rval As New List(Of SqlClient.SqlParameter)
-            Return rval
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            Return parameters
         End Get
     End Property
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim rval As New List(Of SqlClient.SqlParameter)
-            rval.AddRange(SQLParameters)
-            Return rval
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
     Public Sub New()

@@ -56,7 +56,7 @@ Public Class API
             ))
 
 
-            Dim proc As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_ProcessSalesOrder_Cancel",
                 .RootName = "SalesOrder_Cancel",
                 .Parameters = parameters,
@@ -84,26 +84,26 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_Cancel)
 
-                cmd.CommandText = proc.ProcName
+                cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray)
 
                 ' Attached before execution so server messages raised during the run are
                 ' collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
-                proc.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
 
             Catch ex As SqlClient.SqlException
 
-                proc.Finalise(webUserName, startTicks, sqlException:=ex)
+                result.Finalise(webUserName, startTicks, sqlException:=ex)
 
             Catch ex As Exception
 
-                proc.Finalise(webUserName, startTicks, exception:=ex)
+                result.Finalise(webUserName, startTicks, exception:=ex)
 
             Finally
                 ' Set in Finally so messages gathered before a failure are still returned.
-                proc.Information = _infoMessage
+                result.Information = _infoMessage
                 ' Connection is still Nothing here when the open failed before it was assigned.
                 If cmd.Connection IsNot Nothing Then
                     RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -117,7 +117,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return proc
+            Return result
         Finally
             ' this should only kick off if hideDALHourGlass isn't ''Nothing''
             RENNONOR.HideDALHourGlass?.Invoke()

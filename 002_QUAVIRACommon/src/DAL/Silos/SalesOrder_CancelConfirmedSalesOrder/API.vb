@@ -46,7 +46,7 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
             Try
                 parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
-                Dim PR As New ProcResult _
+                Dim result As New ProcResult _
         With {
             .ProcName = "usp_ProcessSalesOrder_CancelConfirmedSalesOrder",
             .RootName = "SalesOrder_CancelConfirmedSalesOrder",
@@ -74,7 +74,7 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_CancelConfirmedSalesOrder)
-                    cmd.CommandText = PR.ProcName
+                    cmd.CommandText = result.ProcName
 
                     cmd.Parameters.AddRange(parameters.ToArray)
 
@@ -84,16 +84,16 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
 
                     cmd.ExecuteNonQuery()
 
-                    PR.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    PR.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    PR.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Set in Finally so server messages come back on failure as well as on
                     ' success.
-                    PR.Information = _infoMessage
+                    result.Information = _infoMessage
                     If cmd.Connection IsNot Nothing Then
                         ' Detached so later messages on the same connection are not appended to
                         ' this buffer.
@@ -110,7 +110,7 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
 
                 End Try
 
-                Return PR
+                Return result
             Finally
                 ' The hourglass is hidden even if building the parameters throws.
                 RENNONOR.HideDALHourGlass?.Invoke()

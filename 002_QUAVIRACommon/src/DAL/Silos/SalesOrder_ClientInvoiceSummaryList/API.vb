@@ -94,9 +94,9 @@ Public Class API
         currentCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryList)
 
         ' load data from database
-        Dim appConnection As New QUAVIRA.Common.DAL.Framework.Connection
-        Dim command As SqlCommand
-        Dim dataAdapter As New SqlDataAdapter
+        Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+        Dim cmd As SqlCommand
+        Dim adapter As New SqlDataAdapter
         Dim MasterDataTable As New DataTable
         Dim startTicks As Long = Date.Now.Ticks
 
@@ -105,21 +105,21 @@ Public Class API
         Try
           QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
           ' A failed open becomes an exception so the general Catch reports it through Finalise.
-          If Not appConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(appConnection.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
 
-          command = New SqlCommand With {
-            .Connection = appConnection.Conn,
+          cmd = New SqlCommand With {
+            .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = currentCacheItem.QueryTimeout,
             .CommandText = currentCacheItem.ProcName
           }
-          command.Parameters.AddRange(currentCacheItem.SQLParameters.ToArray)
+          cmd.Parameters.AddRange(currentCacheItem.SQLParameters.ToArray)
 
-          dataAdapter.SelectCommand = command
+          adapter.SelectCommand = cmd
           MasterDataTable.BeginLoadData()
-          dataAdapter.Fill(MasterDataTable)
+          adapter.Fill(MasterDataTable)
           MasterDataTable.EndLoadData()
 
           Dim RowCount As Integer = MasterDataTable.Rows.Count
@@ -135,17 +135,17 @@ Public Class API
           CacheItemList.Add(currentCacheItem)
           currentCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-        Catch odbcEx As SqlException
-          currentCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, odbcEx, False)
+        Catch sqlEx As SqlException
+          currentCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
         Catch ex As Exception
           currentCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
         Finally
           ' Runs on every path, so the connection is closed even when the fill fails.
-          If appConnection IsNot Nothing Then appConnection.CloseConn()
-          appConnection.Dispose()
-          dataAdapter.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
+          adapter.Dispose()
 
         End Try
 

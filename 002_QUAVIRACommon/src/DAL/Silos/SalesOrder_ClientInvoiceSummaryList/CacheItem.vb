@@ -24,13 +24,13 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryList
     ''' </summary>
     Public ReadOnly Property SQLParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
       Get
-        Dim sqlParams As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
-        sqlParams.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
-        sqlParams.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, Me.ClientInvoiceSummaryID))
-        sqlParams.Add(ParameterHelper.CreateParameter("HasInvoiceSummary", SqlDbType.Bit, ParameterDirection.Input, Me.HasInvoiceSummary))
-        sqlParams.Add(ParameterHelper.CreateParameter("SaleByUID", SqlDbType.Int, ParameterDirection.Input, Me.SaleByUID))
-        sqlParams.Add(ParameterHelper.CreateParameter("SalesOrderNo", SqlDbType.Int, ParameterDirection.Input, Me.SalesOrderNo))
-        Return sqlParams
+        Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
+        parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, Me.ClientID))
+        parameters.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, Me.ClientInvoiceSummaryID))
+        parameters.Add(ParameterHelper.CreateParameter("HasInvoiceSummary", SqlDbType.Bit, ParameterDirection.Input, Me.HasInvoiceSummary))
+        parameters.Add(ParameterHelper.CreateParameter("SaleByUID", SqlDbType.Int, ParameterDirection.Input, Me.SaleByUID))
+        parameters.Add(ParameterHelper.CreateParameter("SalesOrderNo", SqlDbType.Int, ParameterDirection.Input, Me.SalesOrderNo))
+        Return parameters
       End Get
     End Property
 
@@ -39,9 +39,9 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryList
     ''' </summary>
     Public ReadOnly Property LinqParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
       Get
-        Dim sqlParams As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
-        sqlParams.AddRange(Me.SQLParameters)
-        Return sqlParams
+        Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
+        parameters.AddRange(Me.SQLParameters)
+        Return parameters
       End Get
     End Property
 

@@ -70,30 +70,30 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
           resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryReport)
           resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryReport)
           resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryReport)
-          Dim dal As New Connection
-          Dim sqlCmd As SqlCommand
-          Dim sqlDA As New SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlCommand
+          Dim adapter As New SqlDataAdapter
           Dim sqlDT As New DataTable
 
           Dim startTicks As Long = System.DateTime.Now.Ticks
           resultItem.Parameters = resultItem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If Not dal.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then
-              Throw New System.Exception(dal.ConnectionError)
+            If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then
+              Throw New System.Exception(conn.ConnectionError)
             End If
 
-            sqlCmd = New SqlCommand
-            sqlCmd.Connection = dal.Conn
-            sqlCmd.CommandType = CommandType.StoredProcedure
-            sqlCmd.CommandTimeout = resultItem.QueryTimeout
-            sqlCmd.CommandText = resultItem.ProcName
+            cmd = New SqlCommand
+            cmd.Connection = conn.Conn
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.CommandTimeout = resultItem.QueryTimeout
+            cmd.CommandText = resultItem.ProcName
 
-            sqlCmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
+            cmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
 
-            sqlDA.SelectCommand = sqlCmd
+            adapter.SelectCommand = cmd
             sqlDT.BeginLoadData()
-            sqlDA.Fill(sqlDT)
+            adapter.Fill(sqlDT)
             sqlDT.EndLoadData()
 
             Dim totalRowsReturned As Integer = sqlDT.Rows.Count
@@ -115,11 +115,11 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
           Catch ex As System.Exception
             resultItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            If dal IsNot Nothing Then
-              dal.CloseConn()
+            If conn IsNot Nothing Then
+              conn.CloseConn()
             End If
-            dal.Dispose()
-            sqlDA.Dispose()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
           ' On failure the item is returned without calling the max-rows handler.
           If Not resultItem.Success Then
@@ -155,17 +155,17 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
 
     ReadOnly Property SQLParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
       Get
-        Dim sqlParams As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
-        sqlParams.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, Me.ClientInvoiceSummaryID))
-        Return sqlParams
+        Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
+        parameters.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, Me.ClientInvoiceSummaryID))
+        Return parameters
       End Get
     End Property
 
     ReadOnly Property LinqParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
       Get
-        Dim sqlParams As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
-        sqlParams.AddRange(Me.SQLParameters)
-        Return sqlParams
+        Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
+        parameters.AddRange(Me.SQLParameters)
+        Return parameters
       End Get
     End Property
 

@@ -46,56 +46,56 @@ Public Class API
 		ByVal OverrideDeliveryCost As Decimal?,
 		ByVal DeliveryAddressID As Integer?
 	) As ProcResult
-		Dim pr As ProcResult
-		Dim params As New List(Of SqlClient.SqlParameter)
+		Dim result As ProcResult
+		Dim parameters As New List(Of SqlClient.SqlParameter)
 		Dim webUserName As String = Nothing
 		' Set before any work is done, so a failed save still counts as activity.
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
 		Try
 
-			params.Add(ParameterHelper.CreateParameter("DeliveryContactID", SqlDbType.Int, ParameterDirection.Input, DeliveryContactID))
-			params.Add(ParameterHelper.CreateParameter("GiftMsg", SqlDbType.VarChar, ParameterDirection.Input, GiftMsg))
-			params.Add(ParameterHelper.CreateParameter("PersonalMsg", SqlDbType.VarChar, ParameterDirection.Input, PersonalMsg))
-			params.Add(ParameterHelper.CreateParameter("PickListMsg", SqlDbType.VarChar, ParameterDirection.Input, PickListMsg))
+			parameters.Add(ParameterHelper.CreateParameter("DeliveryContactID", SqlDbType.Int, ParameterDirection.Input, DeliveryContactID))
+			parameters.Add(ParameterHelper.CreateParameter("GiftMsg", SqlDbType.VarChar, ParameterDirection.Input, GiftMsg))
+			parameters.Add(ParameterHelper.CreateParameter("PersonalMsg", SqlDbType.VarChar, ParameterDirection.Input, PersonalMsg))
+			parameters.Add(ParameterHelper.CreateParameter("PickListMsg", SqlDbType.VarChar, ParameterDirection.Input, PickListMsg))
 			' InputOutput, so the value the procedure leaves here replaces the one passed in.
-			params.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
-			params.Add(ParameterHelper.CreateParameter("ScheduledDispatchDate", SqlDbType.Date, ParameterDirection.Input, ScheduledDispatchDate))
-			params.Add(ParameterHelper.CreateParameter("DeliveryFirstName", SqlDbType.VarChar, ParameterDirection.Input, DeliveryFirstName))
-			params.Add(ParameterHelper.CreateParameter("DeliveryLastName", SqlDbType.VarChar, ParameterDirection.Input, DeliveryLastName))
-			params.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
-			params.Add(ParameterHelper.CreateParameter("OverrideDeliveryCost", SqlDbType.Money, ParameterDirection.Input, OverrideDeliveryCost))
-			params.Add(ParameterHelper.CreateParameter("DeliveryAddressID", SqlDbType.Int, ParameterDirection.Input, DeliveryAddressID))
+			parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
+			parameters.Add(ParameterHelper.CreateParameter("ScheduledDispatchDate", SqlDbType.Date, ParameterDirection.Input, ScheduledDispatchDate))
+			parameters.Add(ParameterHelper.CreateParameter("DeliveryFirstName", SqlDbType.VarChar, ParameterDirection.Input, DeliveryFirstName))
+			parameters.Add(ParameterHelper.CreateParameter("DeliveryLastName", SqlDbType.VarChar, ParameterDirection.Input, DeliveryLastName))
+			parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
+			parameters.Add(ParameterHelper.CreateParameter("OverrideDeliveryCost", SqlDbType.Money, ParameterDirection.Input, OverrideDeliveryCost))
+			parameters.Add(ParameterHelper.CreateParameter("DeliveryAddressID", SqlDbType.Int, ParameterDirection.Input, DeliveryAddressID))
 
-			pr = New ProcResult
-			pr.ProcName = "usp_SaveSalesOrder_Delivery"
-			pr.RootName = "SalesOrder_Delivery"
-			pr.Parameters = params
-			pr.ProcType = ProcType.SAVE
+			result = New ProcResult
+			result.ProcName = "usp_SaveSalesOrder_Delivery"
+			result.RootName = "SalesOrder_Delivery"
+			result.Parameters = parameters
+			result.ProcType = ProcType.SAVE
 
 			QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 			Using conn As New Framework.Connection
 
-				Dim comm As SqlClient.SqlCommand
+				Dim cmd As SqlClient.SqlCommand
 				' Start time in ticks, handed to Finalise with the outcome.
 				Dim startTicks As Long = Date.Now.Ticks
 
 				Try
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-					comm = New System.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrder_Delivery), .CommandText = pr.ProcName}
-					comm.Parameters.AddRange(params.ToArray)
-					comm.ExecuteNonQuery()
+					cmd = New System.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrder_Delivery), .CommandText = result.ProcName}
+					cmd.Parameters.AddRange(parameters.ToArray)
+					cmd.ExecuteNonQuery()
 
 					' A null order number after execution counts as a failure and reaches Finalise
 					' through the general catch.
-					If comm.Parameters("@SalesOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderID")
-					pr.ReturnValue = CType(comm.Parameters("@SalesOrderID").Value, Integer?)
+					If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderID")
+					result.ReturnValue = CType(cmd.Parameters("@SalesOrderID").Value, Integer?)
 
-					pr.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch sqlEx As SqlClient.SqlException
-					pr.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 				Catch ex As Exception
-					pr.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs on success and failure alike, even when the connection never opened, so
 					' the caches are cleared after every attempt.
@@ -103,7 +103,7 @@ Public Class API
 					conn?.CloseConn()
 				End Try
 			End Using
-			Return pr
+			Return result
 		Finally
 			' Pairs with the hourglass shown above on every exit path. A null delegate is skipped.
 			QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()

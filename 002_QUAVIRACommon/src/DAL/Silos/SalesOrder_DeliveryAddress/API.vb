@@ -93,8 +93,8 @@ Public Class API
 
                 procResult.Finalise(webUserName, startTicks)
 
-            Catch ex1 As SqlClient.SqlException
-                procResult.Finalise(webUserName, startTicks, , , ex1)
+            Catch sqlEx As SqlClient.SqlException
+                procResult.Finalise(webUserName, startTicks, , , sqlEx)
             Catch ex As Exception
                 procResult.Finalise(webUserName, startTicks, , ex)
             Finally

@@ -28,25 +28,25 @@ Public Property DeliveryMethodID As Integer?
 ''' </summary>
 Public ReadOnly Property SQLParameters As List(Of SqlParameter)
     Get
-        Dim l As New List(Of SqlParameter)
-        l.Add(ParameterHelper.CreateParameter("ScheduledFromDate", SqlDbType.Date, ParameterDirection.Input, ScheduledFromDate))
-        l.Add(ParameterHelper.CreateParameter("ScheduledToDate", SqlDbType.Date, ParameterDirection.Input, ScheduledToDate))
-        l.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-        l.Add(ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
-        l.Add(ParameterHelper.CreateParameter("DispatchLocationID", SqlDbType.Int, ParameterDirection.Input, DispatchLocationID))
-        l.Add(ParameterHelper.CreateParameter("IsDispatchCheckout", SqlDbType.Bit, ParameterDirection.Input, IsDispatchCheckout))
-        l.Add(ParameterHelper.CreateParameter("SalesOrderNo", SqlDbType.Int, ParameterDirection.Input, SalesOrderNo))
-        l.Add(ParameterHelper.CreateParameter("FilterSaleLocationID", SqlDbType.Int, ParameterDirection.Input, FilterSaleLocationID))
-        l.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
-        Return l
+        Dim parameters As New List(Of SqlParameter)
+        parameters.Add(ParameterHelper.CreateParameter("ScheduledFromDate", SqlDbType.Date, ParameterDirection.Input, ScheduledFromDate))
+        parameters.Add(ParameterHelper.CreateParameter("ScheduledToDate", SqlDbType.Date, ParameterDirection.Input, ScheduledToDate))
+        parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+        parameters.Add(ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
+        parameters.Add(ParameterHelper.CreateParameter("DispatchLocationID", SqlDbType.Int, ParameterDirection.Input, DispatchLocationID))
+        parameters.Add(ParameterHelper.CreateParameter("IsDispatchCheckout", SqlDbType.Bit, ParameterDirection.Input, IsDispatchCheckout))
+        parameters.Add(ParameterHelper.CreateParameter("SalesOrderNo", SqlDbType.Int, ParameterDirection.Input, SalesOrderNo))
+        parameters.Add(ParameterHelper.CreateParameter("FilterSaleLocationID", SqlDbType.Int, ParameterDirection.Input, FilterSaleLocationID))
+        parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
+        Return parameters
     End Get
 End Property
 
 Public ReadOnly Property LinqParameters As List(Of SqlParameter)
     Get
-        Dim l As New List(Of SqlParameter)
-        l.AddRange(SQLParameters)
-        Return l
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
     End Get
 End Property
 

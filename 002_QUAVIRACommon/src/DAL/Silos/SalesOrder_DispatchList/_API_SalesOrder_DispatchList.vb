@@ -144,9 +144,9 @@ Namespace DAL.Silos.SalesOrder_DispatchList
           item.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_DispatchList)
           item.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_DispatchList)
 
-          Dim sqlServerConnection As New Connection
-          Dim sqlCommand1 As SqlClient.SqlCommand
-          Dim masterDataAdapter As New SqlClient.SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlClient.SqlCommand
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim resultTable As New DataTable
           Dim startTicks As Long = Date.Now.Ticks
 
@@ -154,21 +154,21 @@ Namespace DAL.Silos.SalesOrder_DispatchList
           Try
             ShowDALHourGlass?.Invoke()
 
-            If Not sqlServerConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(sqlServerConnection.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
-            sqlCommand1 = New SqlClient.SqlCommand With {
-                      .Connection = sqlServerConnection.Conn,
+            cmd = New SqlClient.SqlCommand With {
+                      .Connection = conn.Conn,
                       .CommandType = CommandType.StoredProcedure,
                       .CommandTimeout = item.QueryTimeout,
                       .CommandText = item.ProcName
                   }
 
-            sqlCommand1.Parameters.AddRange(item.SQLParameters.ToArray)
-            masterDataAdapter.SelectCommand = sqlCommand1
+            cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+            adapter.SelectCommand = cmd
             resultTable.BeginLoadData()
-            masterDataAdapter.Fill(resultTable)
+            adapter.Fill(resultTable)
             resultTable.EndLoadData()
 
             Dim retrievedRows As Integer = resultTable.Rows.Count
@@ -191,11 +191,11 @@ Namespace DAL.Silos.SalesOrder_DispatchList
           Catch exc As Exception
             item.Finalise(webUserName, startTicks, Nothing, exc, Nothing, False)
           Finally
-            If sqlServerConnection IsNot Nothing Then
-              sqlServerConnection.CloseConn()
+            If conn IsNot Nothing Then
+              conn.CloseConn()
             End If
-            sqlServerConnection.Dispose()
-            masterDataAdapter.Dispose()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed item is returned as it stands, without ApplyLinq.

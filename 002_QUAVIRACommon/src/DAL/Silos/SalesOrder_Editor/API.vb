@@ -77,7 +77,7 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
             cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_Editor)
             cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_Editor)
             cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_Editor)
-            Dim Cn As New Connection, Cmd As SqlCommand, Da As New SqlDataAdapter, Dt As New DataTable
+            Dim conn As New Connection, Cmd As SqlCommand, adapter As New SqlDataAdapter, Dt As New DataTable
             ' Taken before the connection opens, so the timing passed to Finalise includes connect
             ' time.
             Dim startTicks As Long = Date.Now.Ticks
@@ -85,16 +85,16 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
             Try
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                If Not Cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Cn.ConnectionError)
-                Cmd = New SqlCommand With {.Connection = Cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                Cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
                 ' SQLParameters builds new SqlParameter objects on every read, because one already
                 ' held in cacheItem.Parameters cannot join a second collection.
                 Cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                Da.SelectCommand = Cmd
+                adapter.SelectCommand = Cmd
                 ' Suspends notifications, index upkeep and constraint checks while the table
                 ' fills.
                 Dt.BeginLoadData()
-                Da.Fill(Dt)
+                adapter.Fill(Dt)
                 Dt.EndLoadData()
                 'get the max row and remove the extra rows add the realised data to the master data
                 If Dt.Rows.Count > cacheItem.MaxRows Then
@@ -112,8 +112,8 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
             Catch ex As Exception
                 cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
-                Cn?.CloseConn() : Cn?.Dispose()
-                Da?.Dispose()
+                conn?.CloseConn() : conn?.Dispose()
+                adapter?.Dispose()
             End Try
             If Not cacheItem.Success Then Return cacheItem
         End If

@@ -16,9 +16,9 @@ Public Property SalesOrderID As Integer?
 ''' </summary>
 Public ReadOnly Property SQLParameters As List(Of SqlParameter)
     Get
-        Dim l As New List(Of SqlParameter)
-        l.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-        Return l
+        Dim parameters As New List(Of SqlParameter)
+        parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+        Return parameters
     End Get
 End Property
 
@@ -27,9 +27,9 @@ End Property
 ''' </summary>
 Public ReadOnly Property LinqParameters As List(Of SqlParameter)
     Get
-        Dim l As New List(Of SqlParameter)
-        l.AddRange(SQLParameters)
-        Return l
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
     End Get
 End Property
 

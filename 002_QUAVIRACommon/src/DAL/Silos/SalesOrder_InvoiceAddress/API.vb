@@ -41,7 +41,7 @@ Public Class API
         Dim webUserName As String = Nothing
         Dim parameters = New List(Of SqlParameter)
         Dim procName As String = Nothing
-        Dim rtn As New ProcResult
+        Dim result As New ProcResult
         Dim startTicks As Long
 
         ' Stamped before any work is done, so a failed save still counts as activity.
@@ -61,10 +61,10 @@ Public Class API
 
             procName = "usp_SaveSalesOrder_InvoiceAddress"
 
-            rtn.ProcName = procName
-            rtn.RootName = "SalesOrder_InvoiceAddress"
-            rtn.Parameters = parameters
-            rtn.ProcType = Constants.Enums.ProcType.SAVE
+            result.ProcName = procName
+            result.RootName = "SalesOrder_InvoiceAddress"
+            result.Parameters = parameters
+            result.ProcType = Constants.Enums.ProcType.SAVE
 
             Global.QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -80,7 +80,7 @@ Public Class API
                 cmd.Connection = conn.Conn
                 cmd.CommandType = System.Data.CommandType.StoredProcedure
                 cmd.CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrder_InvoiceAddress)
-                cmd.CommandText = rtn.ProcName
+                cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
@@ -90,17 +90,17 @@ Public Class API
                 If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then
                     Throw New Exception("No value was returned for SalesOrderID")
                 Else
-                    rtn.ReturnValue = cmd.Parameters("@SalesOrderID").Value
+                    result.ReturnValue = cmd.Parameters("@SalesOrderID").Value
                 End If
 
-                rtn.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As System.Data.SqlClient.SqlException
                 ' SQL errors go in a different Finalise argument from other exceptions, so the two
                 ' kinds can be told apart in the result.
-                rtn.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                rtn.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs on failure too, so the related caches are emptied even when nothing was
                 ' saved.
@@ -109,7 +109,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return rtn
+            Return result
         Finally
             Global.QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try

@@ -76,22 +76,22 @@ Public Function [Get](
 			DALCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_List)
 			DALCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_List)
 			DALCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_List)
-			Dim DBCON As Connection = New Connection
-			Dim SQLCmd As SqlCommand
-			Dim SQLAdp As New SqlDataAdapter
+			Dim conn As Connection = New Connection
+			Dim cmd As SqlCommand
+			Dim adapter As New SqlDataAdapter
 			Dim DT As New DataTable
 			Dim startTicks As Long = DateTime.Now.Ticks
 			DALCache.Parameters = DALCache.SQLParameters
 			Try
 				RENNONOR.ShowDALHourGlass?.Invoke()
-				If Not DBCon.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DBCon.ConnectionError)
-					SQLCmd = New SqlCommand With {.Connection = DBCon.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DALCache.QueryTimeout, .CommandText = DALCache.ProcName}
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DALCache.QueryTimeout, .CommandText = DALCache.ProcName}
 					' The getter builds new SqlParameter objects on each call, and a SqlParameter
 					' cannot belong to two parameter collections.
-					SQLCmd.Parameters.AddRange(DALCache.SQLParameters.ToArray)
-					SQLAdp.SelectCommand = SQLCmd
+					cmd.Parameters.AddRange(DALCache.SQLParameters.ToArray)
+					adapter.SelectCommand = cmd
 					DT.BeginLoadData()
-					SQLAdp.Fill(DT)
+					adapter.Fill(DT)
 					DT.EndLoadData()
 					Dim rowCount As Integer = DT.Rows.Count
 					' When MaxRows is Nothing this comparison is not True, so nothing is cut.
@@ -110,9 +110,9 @@ Public Function [Get](
 			Catch ex As Exception
 				DALCache.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
-				If DBCon IsNot Nothing Then DBCon.CloseConn()
-				DBCon.Dispose()
-				SQLAdp.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
+				adapter.Dispose()
 			End Try
 			' A failed call returns unfiltered, without the max-rows handler.
 			If Not DALCache.Success Then Return DALCache

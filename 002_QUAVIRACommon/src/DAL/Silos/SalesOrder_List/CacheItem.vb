@@ -32,28 +32,28 @@ Public Class CacheItem
    ''' </summary>
    Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Dim _params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
-            _params.Add(ParameterHelper.CreateParameter("DispatchFromDate", SqlDbType.Date, ParameterDirection.Input, DispatchFromDate))
-            _params.Add(ParameterHelper.CreateParameter("DispatchToDate", SqlDbType.Date, ParameterDirection.Input, DispatchToDate))
-            _params.Add(ParameterHelper.CreateParameter("OrderFromDate", SqlDbType.Date, ParameterDirection.Input, OrderFromDate))
-            _params.Add(ParameterHelper.CreateParameter("OrderToDate", SqlDbType.Date, ParameterDirection.Input, OrderToDate))
-            _params.Add(ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
-            _params.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-            _params.Add(ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
-            _params.Add(ParameterHelper.CreateParameter("IsNotFullyDispatched", SqlDbType.Bit, ParameterDirection.Input, IsNotFullyDispatched))
-            _params.Add(ParameterHelper.CreateParameter("IsUnPaid", SqlDbType.Bit, ParameterDirection.Input, IsUnPaid))
-            _params.Add(ParameterHelper.CreateParameter("PaymentMethodID", SqlDbType.Int, ParameterDirection.Input, PaymentMethodID))
-            _params.Add(ParameterHelper.CreateParameter("SaleByUID", SqlDbType.Int, ParameterDirection.Input, SaleByUID))
-            _params.Add(ParameterHelper.CreateParameter("SalesOrderNo", SqlDbType.Int, ParameterDirection.Input, SalesOrderNo))
-            _params.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
-            _params.Add(ParameterHelper.CreateParameter("FilterOrderStatusID", SqlDbType.Int, ParameterDirection.Input, FilterOrderStatusID))
-            _params.Add(ParameterHelper.CreateParameter("FilterSaleLocationID", SqlDbType.Int, ParameterDirection.Input, FilterSaleLocationID))
-            _params.Add(ParameterHelper.CreateParameter("IsTilburyDispatch", SqlDbType.Bit, ParameterDirection.Input, IsTilburyDispatch))
-            _params.Add(ParameterHelper.CreateParameter("WooCommerceNo", SqlDbType.Int, ParameterDirection.Input, WooCommerceNo))
-            _params.Add(ParameterHelper.CreateParameter("ClientPORef", SqlDbType.VarChar, ParameterDirection.Input, ClientPORef))
+            parameters.Add(ParameterHelper.CreateParameter("DispatchFromDate", SqlDbType.Date, ParameterDirection.Input, DispatchFromDate))
+            parameters.Add(ParameterHelper.CreateParameter("DispatchToDate", SqlDbType.Date, ParameterDirection.Input, DispatchToDate))
+            parameters.Add(ParameterHelper.CreateParameter("OrderFromDate", SqlDbType.Date, ParameterDirection.Input, OrderFromDate))
+            parameters.Add(ParameterHelper.CreateParameter("OrderToDate", SqlDbType.Date, ParameterDirection.Input, OrderToDate))
+            parameters.Add(ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
+            parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            parameters.Add(ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("IsNotFullyDispatched", SqlDbType.Bit, ParameterDirection.Input, IsNotFullyDispatched))
+            parameters.Add(ParameterHelper.CreateParameter("IsUnPaid", SqlDbType.Bit, ParameterDirection.Input, IsUnPaid))
+            parameters.Add(ParameterHelper.CreateParameter("PaymentMethodID", SqlDbType.Int, ParameterDirection.Input, PaymentMethodID))
+            parameters.Add(ParameterHelper.CreateParameter("SaleByUID", SqlDbType.Int, ParameterDirection.Input, SaleByUID))
+            parameters.Add(ParameterHelper.CreateParameter("SalesOrderNo", SqlDbType.Int, ParameterDirection.Input, SalesOrderNo))
+            parameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("FilterOrderStatusID", SqlDbType.Int, ParameterDirection.Input, FilterOrderStatusID))
+            parameters.Add(ParameterHelper.CreateParameter("FilterSaleLocationID", SqlDbType.Int, ParameterDirection.Input, FilterSaleLocationID))
+            parameters.Add(ParameterHelper.CreateParameter("IsTilburyDispatch", SqlDbType.Bit, ParameterDirection.Input, IsTilburyDispatch))
+            parameters.Add(ParameterHelper.CreateParameter("WooCommerceNo", SqlDbType.Int, ParameterDirection.Input, WooCommerceNo))
+            parameters.Add(ParameterHelper.CreateParameter("ClientPORef", SqlDbType.VarChar, ParameterDirection.Input, ClientPORef))
 
-            Return _params
+            Return parameters
         End Get
     End Property
 
@@ -63,9 +63,9 @@ Public Class CacheItem
    ''' </summary>
    Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim _params As New List(Of SqlParameter)
-            _params.AddRange(SQLParameters)
-            Return _params
+            Dim parameters As New List(Of SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -74,7 +74,7 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
         Dim conn As New Connection
 
         Dim cmd As SqlCommand
-        Dim da As New SqlDataAdapter
+        Dim adapter As New SqlDataAdapter
 
         Dim resultsTable As New DataTable
 
@@ -100,9 +100,9 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
 
             cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             resultsTable.BeginLoadData()
-            da.Fill(resultsTable)
+            adapter.Fill(resultsTable)
             resultsTable.EndLoadData()
 
             ' For example, with MaxRows 1000 and 1200 rows fetched, the first 1000 rows are kept
@@ -128,7 +128,7 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
                 conn.CloseConn()
             End If
             conn.Dispose()
-            da.Dispose()
+            adapter.Dispose()
         End Try
         ' A failed fetch returns here and skips the max-rows handler.
         If Not cacheItem.Success Then

@@ -62,7 +62,7 @@ Public Function [Get]() As CacheItem
         Dim conn As New Connection
 
         Dim cmd As SqlCommand
-        Dim da As New SqlDataAdapter
+        Dim adapter As New SqlDataAdapter
 
         Dim resultsTable As New DataTable
 
@@ -88,9 +88,9 @@ Public Function [Get]() As CacheItem
 
             cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             resultsTable.BeginLoadData()
-            da.Fill(resultsTable)
+            adapter.Fill(resultsTable)
             resultsTable.EndLoadData()
 
             ' Rows beyond MaxRows are cut. If MaxRows is 0 and any rows come back, an empty table
@@ -115,7 +115,7 @@ Public Function [Get]() As CacheItem
                 conn.CloseConn()
             End If
             conn.Dispose()
-            da.Dispose()
+            adapter.Dispose()
         End Try
         ' A failed fetch returns without being cached and skips the max-rows handler.
         If Not cacheItem.Success Then

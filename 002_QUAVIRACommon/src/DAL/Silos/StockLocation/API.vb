@@ -96,9 +96,9 @@ Namespace DAL.Silos.StockLocation
           ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockLocation)
           ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockLocation)
           ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockLocation)
-          Dim cn As New QUAVIRA.Common.DAL.Framework.Connection
+          Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
           Dim cmd As SqlClient.SqlCommand
-          Dim sqlDA As New SqlClient.SqlDataAdapter
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
           Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -109,20 +109,20 @@ Namespace DAL.Silos.StockLocation
 
               RENNONOR.ShowDALHourGlass?.Invoke()
 
-              If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                Throw New Exception(cn.ConnectionError)
+              If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                Throw New Exception(conn.ConnectionError)
               End If
 
               cmd = New SqlClient.SqlCommand()
-              cmd.Connection = cn.Conn
+              cmd.Connection = conn.Conn
               cmd.CommandType = CommandType.StoredProcedure
               cmd.CommandTimeout = ci.QueryTimeout
               cmd.CommandText = ci.ProcName
               cmd.Parameters.AddRange(ci.SQLParameters.ToArray())
 
-              sqlDA.SelectCommand = cmd
+              adapter.SelectCommand = cmd
               dt.BeginLoadData()
-              sqlDA.Fill(dt)
+              adapter.Fill(dt)
               dt.EndLoadData()
 
               'data set caps for speed. If we need to know if there is more
@@ -146,19 +146,19 @@ Namespace DAL.Silos.StockLocation
               'finalise
               ci.Finalise(webUserName, startTicks)
 
-            Catch pSqlEx As SqlClient.SqlException
+            Catch sqlEx As SqlClient.SqlException
               ' Errors are recorded on the cache item rather than thrown. Callers must check
               ' Success. A failed fetch is never added to the cache.
-              ci.Finalise(webUserName, startTicks, sqlException:=pSqlEx)
+              ci.Finalise(webUserName, startTicks, sqlException:=sqlEx)
             Catch ex As Exception
               ci.Finalise(webUserName, startTicks, exception:=ex)
             End Try
           Finally
             ' Runs whether or not the connection opened, so close and dispose happen on every
             ' path.
-            If cn IsNot Nothing Then cn.CloseConn()
-            cn.Dispose()
-            sqlDA.Dispose()
+            If conn IsNot Nothing Then conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           'do not process if unsuccessful
@@ -205,11 +205,11 @@ Namespace DAL.Silos.StockLocation
         parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationName", SqlDbType.VarChar, ParameterDirection.Input, StockLocationName))
 
         'create result object
-        Dim apcr As New ProcResult
-        apcr.ProcName = "usp_SaveStockLocation"
-        apcr.RootName = "StockLocation"
-        apcr.Parameters = parameters
-        apcr.ProcType = Constants.Enums.ProcType.SAVE
+        Dim result As New ProcResult
+        result.ProcName = "usp_SaveStockLocation"
+        result.RootName = "StockLocation"
+        result.Parameters = parameters
+        result.ProcType = Constants.Enums.ProcType.SAVE
 
         'execute query
         'create connection object
@@ -230,7 +230,7 @@ Namespace DAL.Silos.StockLocation
             cmd.Connection = conn.Conn
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockLocation)
-            cmd.CommandText = apcr.ProcName
+            cmd.CommandText = result.ProcName
             cmd.Parameters.AddRange(parameters.ToArray())
 
             'execute command
@@ -241,14 +241,14 @@ Namespace DAL.Silos.StockLocation
             If cmd.Parameters("@StockLocationID").Value Is DBNull.Value Then Throw New Exception("No value was returned for StockLocationID")
             ' The saved StockLocationID comes back through the InputOutput parameter. A DBNull
             ' there is treated as a failed save.
-            apcr.ReturnValue = cmd.Parameters("@StockLocationID").Value
+            result.ReturnValue = cmd.Parameters("@StockLocationID").Value
 
-            apcr.Finalise(webUserName, startTicks)
+            result.Finalise(webUserName, startTicks)
 
           Catch sqlEx As SqlClient.SqlException
-            apcr.Finalise(webUserName, startTicks, sqlException:=sqlEx)
+            result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
           Catch ex As Exception
-            apcr.Finalise(webUserName, startTicks, exception:=ex)
+            result.Finalise(webUserName, startTicks, exception:=ex)
           End Try
         Finally
           ' Related cache is expired whether or not the save succeeded, and before the connection
@@ -259,7 +259,7 @@ Namespace DAL.Silos.StockLocation
         End Try
 
         'return our save data object
-        Return apcr
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()
@@ -286,11 +286,11 @@ Namespace DAL.Silos.StockLocation
         parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
 
         'create result object
-        Dim apcr As New ProcResult
-        apcr.ProcName = "usp_DeleteStockLocation"
-        apcr.RootName = "StockLocation"
-        apcr.Parameters = parameters
-        apcr.ProcType = Constants.Enums.ProcType.DELETE
+        Dim result As New ProcResult
+        result.ProcName = "usp_DeleteStockLocation"
+        result.RootName = "StockLocation"
+        result.Parameters = parameters
+        result.ProcType = Constants.Enums.ProcType.DELETE
 
         'execute query
         'create connection object
@@ -311,18 +311,18 @@ Namespace DAL.Silos.StockLocation
             cmd.Connection = conn.Conn
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockLocation)
-            cmd.CommandText = apcr.ProcName
+            cmd.CommandText = result.ProcName
             cmd.Parameters.AddRange(parameters.ToArray())
 
             'execute command
             cmd.ExecuteNonQuery()
 
-            apcr.Finalise(webUserName, startTicks)
+            result.Finalise(webUserName, startTicks)
 
           Catch sqlEx As SqlClient.SqlException
-            apcr.Finalise(webUserName, startTicks, sqlException:=sqlEx)
+            result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
           Catch ex As Exception
-            apcr.Finalise(webUserName, startTicks, exception:=ex)
+            result.Finalise(webUserName, startTicks, exception:=ex)
           End Try
         Finally
           ' Related cache is expired whether or not the delete succeeded.
@@ -332,7 +332,7 @@ Namespace DAL.Silos.StockLocation
         End Try
 
         'return our delete data object
-        Return apcr
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()

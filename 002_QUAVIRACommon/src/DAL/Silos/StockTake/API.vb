@@ -94,8 +94,8 @@ Namespace DAL.Silos.StockTake
 
 					Dim conn As New Connection
 
-					Dim sqlComm As SqlCommand
-					Dim da As New SqlDataAdapter
+					Dim cmd As SqlCommand
+					Dim adapter As New SqlDataAdapter
 					Dim dt As New DataTable
 
 					Dim startTicks As Long = Date.Now.Ticks
@@ -111,8 +111,8 @@ Namespace DAL.Silos.StockTake
 						End If
 
 						'Setup command object 
-						sqlComm = New SqlCommand
-						With sqlComm
+						cmd = New SqlCommand
+						With cmd
 							.Connection = conn.Conn
 							.CommandType = CommandType.StoredProcedure
 							.CommandTimeout = ciStockTake.QueryTimeout
@@ -121,13 +121,13 @@ Namespace DAL.Silos.StockTake
 						' SQLParameters builds new SqlParameter objects on each read, so these are
 						' not the ones stored in Parameters. A SqlParameter can belong to only one
 						' collection.
-						sqlComm.Parameters.AddRange(ciStockTake.SQLParameters.ToArray)
+						cmd.Parameters.AddRange(ciStockTake.SQLParameters.ToArray)
 						'Get everything all the data into a data table
-						da.SelectCommand = sqlComm
+						adapter.SelectCommand = cmd
 						' Suspends notifications, index upkeep and constraint checks while Fill
 						' loads; they are applied once at EndLoadData.
 						dt.BeginLoadData()
-						da.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 
 						'Check to see if we reached the max rows or not
@@ -156,8 +156,8 @@ Namespace DAL.Silos.StockTake
 					Finally
 						conn?.CloseConn
 						conn.Dispose
-						'should always dispose of the da object
-						da.Dispose
+						'should always dispose of the adapter object
+						adapter.Dispose
 					End Try
 
 					If Not ciStockTake.Success Then

@@ -20,17 +20,17 @@ Namespace DAL.Silos.StockTake
 		''' </summary>
 		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 			Get
-				Dim params As New List(Of SqlParameter)
-				params.Add(ParameterHelper.CreateParameter("StocktakeID", SqlDbType.Int, ParameterDirection.Input, StocktakeID))
-				Return params
+				Dim parameters As New List(Of SqlParameter)
+				parameters.Add(ParameterHelper.CreateParameter("StocktakeID", SqlDbType.Int, ParameterDirection.Input, StocktakeID))
+				Return parameters
 			End Get
 		End Property
 
 		Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
 			Get
-				Dim params As New List(Of SqlParameter)
-				params.AddRange(SQLParameters)
-				Return params
+				Dim parameters As New List(Of SqlParameter)
+				parameters.AddRange(SQLParameters)
+				Return parameters
 			End Get
 		End Property
 #End Region

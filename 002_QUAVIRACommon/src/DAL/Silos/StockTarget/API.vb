@@ -76,7 +76,7 @@ Public Class API
 
             Dim conn As New Connection
             Dim cmd As SqlCommand
-            Dim da As New SqlDataAdapter
+            Dim adapter As New SqlDataAdapter
             Dim dt As New DataTable
             Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -96,10 +96,10 @@ Public Class API
             cmd.CommandTimeout = cacheItem.QueryTimeout
             cmd.CommandText = cacheItem.ProcName
             cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
             ' Rows beyond MaxRows are dropped and the item is flagged, e.g. MaxRows 500 with 620
             ' rows returned keeps the first 500. With MaxRows 0, Take gives no rows and
@@ -121,7 +121,7 @@ Public Class API
         Finally
             conn.CloseConn()
             conn.Dispose()
-            da.Dispose()
+            adapter.Dispose()
         End Try
 
             ' Failures return here, before the max-rows handler runs.

@@ -16,9 +16,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Dim _r As New List(Of SqlParameter)
-            _r.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTargetID", SqlDbType.Int, ParameterDirection.Input, StockTargetID))
-            Return _r
+            Dim parameters As New List(Of SqlParameter)
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTargetID", SqlDbType.Int, ParameterDirection.Input, StockTargetID))
+            Return parameters
         End Get
     End Property
 
@@ -27,10 +27,10 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim _r As New List(Of SqlParameter)
-            _r.AddRange(SQLParameters)
+            Dim parameters As New List(Of SqlParameter)
+            parameters.AddRange(SQLParameters)
 
-            Return _r
+            Return parameters
         End Get
     End Property
 

@@ -79,9 +79,9 @@ Public Class API
                 cacheitem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockTarget_List)
                 cacheitem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockTarget_List)
                 cacheitem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockTarget_List)
-                Dim dbConn As New QUAVIRA.Common.DAL.Framework.Connection
-                Dim dbCommand As System.Data.SqlClient.SqlCommand
-                Dim dbAdaptor As New System.Data.SqlClient.SqlDataAdapter
+                Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+                Dim cmd As System.Data.SqlClient.SqlCommand
+                Dim adapter As New System.Data.SqlClient.SqlDataAdapter
                 Dim dbResults As New DataTable
                 Dim startTicks As Long = DateTime.Now.Ticks
                 cacheitem.Parameters = cacheitem.SQLParameters
@@ -90,22 +90,22 @@ Public Class API
                     QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                     'Connect to server and populate data
-                    If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.[Database], _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.[Database], _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' Caught by the general handler below and recorded as a failure.
-                        Throw New Exception(dbConn.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     'Execute stored proc
-                    dbCommand = New System.Data.SqlClient.SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheitem.QueryTimeout, .CommandText = cacheItem.ProcName}
+                    cmd = New System.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheitem.QueryTimeout, .CommandText = cacheItem.ProcName}
 
                     'Add parameters to SQL command object
-                    dbCommand.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
+                    cmd.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
 
                     'Return results using SQL adaptor
-                    dbAdaptor.SelectCommand = dbCommand
+                    adapter.SelectCommand = cmd
                     ' Suspends notifications and constraint checks while the adapter loads rows.
                     dbResults.BeginLoadData()
-                    dbAdaptor.Fill(dbResults)
+                    adapter.Fill(dbResults)
                     dbResults.EndLoadData()
                     ' For example, MaxRows 500 and 750 rows returned keeps the first 500 and flags
                     ' the item. When MaxRows is Nothing, the comparison is not True, so nothing is
@@ -132,11 +132,11 @@ Public Class API
                     cacheitem.Finalise(webUserName, startTicks, , ex)
                 Finally
                     'Release db object
-                    If dbConn IsNot Nothing Then
-                        dbConn.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    dbConn.Dispose()
-                    dbAdaptor.Dispose()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed item is returned unfiltered. The outer Finally still hides the
                 ' hourglass.

@@ -93,7 +93,7 @@ Public Class API
 
         Dim conn = New Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim dadapter = New SqlClient.SqlDataAdapter
+        Dim adapter = New SqlClient.SqlDataAdapter
         Dim dtable = New DataTable
         Dim startTicks As Long = Date.Now.Ticks()
 
@@ -111,11 +111,11 @@ Public Class API
           cmd.Parameters.AddRange(item.SQLParameters.ToArray)
 
           ' execute the query
-          dadapter.SelectCommand = cmd
+          adapter.SelectCommand = cmd
 
           ' ok go and fill the master table
           dtable.BeginLoadData()
-          dadapter.Fill(dtable)
+          adapter.Fill(dtable)
           dtable.EndLoadData()
           ' The full result is fetched, then cut. Example: MaxRows 500 and 620 rows keeps the
           ' first 500 and marks the item as truncated.
@@ -129,16 +129,16 @@ Public Class API
           CacheItemList.Add(item)
           item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-        Catch ex1 As SqlClient.SqlException
-          item.Finalise(webUserName, startTicks, Nothing, Nothing, ex1, False)
-        Catch ex2 As Exception
-          item.Finalise(webUserName, startTicks, Nothing, ex2, Nothing, False)
+        Catch sqlEx As SqlClient.SqlException
+          item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
+        Catch ex As Exception
+          item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           If conn IsNot Nothing Then
             conn.CloseConn()
           End If
           conn.Dispose()
-          dadapter.Dispose()
+          adapter.Dispose()
         End Try
 
         ' On failure the item is returned as it is, without in-memory filtering.

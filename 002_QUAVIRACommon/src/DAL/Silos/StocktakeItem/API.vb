@@ -75,23 +75,23 @@ Namespace DAL.Silos.StocktakeItem
                     iItemResult.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStocktakeItem)
                     iItemResult.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeItem)
                     iItemResult.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeItem)
-                    Dim dbConn As New Framework.Connection
-                    Dim sqlcmd As SqlClient.SqlCommand
-                    Dim sqlAdapter As New SqlClient.SqlDataAdapter
+                    Dim conn As New Framework.Connection
+                    Dim cmd As SqlClient.SqlCommand
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dtblResult As New DataTable
                     ' Start time in ticks, handed to Finalise to time the call.
                     Dim msecsBeforeCall As Long = Date.Now.Ticks
                     iItemResult.Parameters = iItemResult.SQLParameters
                     Try
                         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-                        If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(dbConn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
-                        sqlcmd = New SqlClient.SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = iItemResult.QueryTimeout, .CommandText = iItemResult.ProcName}
-                        sqlcmd.Parameters.AddRange(iItemResult.SQLParameters.ToArray)
-                        sqlAdapter.SelectCommand = sqlcmd
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = iItemResult.QueryTimeout, .CommandText = iItemResult.ProcName}
+                        cmd.Parameters.AddRange(iItemResult.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
                         dtblResult.BeginLoadData()
-                        sqlAdapter.Fill(dtblResult)
+                        adapter.Fill(dtblResult)
                         dtblResult.EndLoadData()
                         ' Flag this item if the query limit would be exceeded
                         If dtblResult.Rows.Count > iItemResult.MaxRows Then
@@ -111,11 +111,11 @@ Namespace DAL.Silos.StocktakeItem
                     Catch ex As Exception
                         iItemResult.Finalise(webUserName, New Long?(msecsBeforeCall), , ex)
                     Finally
-                        If dbConn IsNot Nothing Then
-                            dbConn.CloseConn()
+                        If conn IsNot Nothing Then
+                            conn.CloseConn()
                         End If
-                        dbConn.Dispose()
-                        sqlAdapter.Dispose()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed fetch returns here with Success False and skips the max-rows
                     ' handler. The outer Finally still hides the hourglass.
@@ -141,7 +141,7 @@ Namespace DAL.Silos.StocktakeItem
         ''' </summary>
         Public Function Save(ByVal ActualItemQty As Decimal?, ByVal ProductID As Integer?, ByVal StockLocationID As Integer?, ByVal StockTakeID As Integer?, ByVal StockTakeItemID As Integer?) As Framework.ProcResult
             Dim parameters As New List(Of SqlClient.SqlParameter)
-            Dim iResult As Framework.ProcResult
+            Dim result As Framework.ProcResult
             ' Flag this for the logging object
             Dim webUserName As String = Nothing
 
@@ -155,7 +155,7 @@ Namespace DAL.Silos.StocktakeItem
                 ' InputOutput so the procedure can write the id back. It is read below as
                 ' "@StockTakeItemID", so the two names must stay in step.
                 parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTakeItemID", SqlDbType.Int, ParameterDirection.InputOutput, StockTakeItemID))
-                iResult = New QUAVIRA.Common.DAL.Framework.ProcResult With {
+                result = New QUAVIRA.Common.DAL.Framework.ProcResult With {
                     .ProcName = "usp_SaveStocktakeItem",
                     .RootName = "StocktakeItem",
                     .Parameters = parameters,
@@ -169,7 +169,7 @@ Namespace DAL.Silos.StocktakeItem
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(conn.ConnectionError)
                     End If
-                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStocktakeItem), .CommandText = iResult.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStocktakeItem), .CommandText = result.ProcName}
                     cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
                     ' Read output params here.... specifically the Return Value if required
@@ -178,12 +178,12 @@ Namespace DAL.Silos.StocktakeItem
                         ' instead of letting it reach the caller.
                         Throw New Exception("No value was returned for " & "StockTakeItemID")
                     End If
-                    iResult.ReturnValue = cmd.Parameters("@StockTakeItemID").Value
-                    iResult.Finalise(webUserName, New Long?(msecsBeforeCall))
+                    result.ReturnValue = cmd.Parameters("@StockTakeItemID").Value
+                    result.Finalise(webUserName, New Long?(msecsBeforeCall))
                 Catch sqlEx As SqlClient.SqlException
-                    iResult.Finalise(webUserName, New Long?(msecsBeforeCall), , , sqlEx)
+                    result.Finalise(webUserName, New Long?(msecsBeforeCall), , , sqlEx)
                 Catch ex As Exception
-                    iResult.Finalise(webUserName, New Long?(msecsBeforeCall), , ex)
+                    result.Finalise(webUserName, New Long?(msecsBeforeCall), , ex)
                 Finally
                     ' We need to expire cache here if we reach this point.
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -192,7 +192,7 @@ Namespace DAL.Silos.StocktakeItem
                     End If
                     conn.Dispose()
                 End Try
-                Return iResult
+                Return result
             Finally
                 QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
@@ -230,17 +230,17 @@ Namespace DAL.Silos.StocktakeItem
 
         Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim colParams As New List(Of SqlClient.SqlParameter)
-                colParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StocktakeItemID", SqlDbType.Int, ParameterDirection.Input, StocktakeItemID))
-                Return colParams
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StocktakeItemID", SqlDbType.Int, ParameterDirection.Input, StocktakeItemID))
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim colParams As New List(Of SqlClient.SqlParameter)
-                colParams.AddRange(SQLParameters)
-                Return colParams
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -112,7 +112,7 @@ Namespace DAL.Silos.StocktakeItem_InvalidCorrectionList
                     ' ----------------------------------------------------------------
                     ' execute direct SQL query to get the data rows
                     ' ----------------------------------------------------------------
-                    Using conn As New DAL.Framework.Connection, da As New SqlDataAdapter
+                    Using conn As New DAL.Framework.Connection, adapter As New SqlDataAdapter
                         Dim dt As New DataTable
                         ' Holds Ticks (100-nanosecond units), not milliseconds, and Finalise
                         ' receives it as the start time.
@@ -140,10 +140,10 @@ Namespace DAL.Silos.StocktakeItem_InvalidCorrectionList
                                         }
                                 cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
-                                da.SelectCommand = cmd
+                                adapter.SelectCommand = cmd
 
                                 dt.BeginLoadData()
-                                da.Fill(dt)
+                                adapter.Fill(dt)
                                 dt.EndLoadData()
 
                                 Dim resultRowsReturned As Integer = dt.Rows.Count

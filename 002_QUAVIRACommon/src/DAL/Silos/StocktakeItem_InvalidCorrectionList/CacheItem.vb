@@ -20,18 +20,18 @@ Namespace DAL.Silos.StocktakeItem_InvalidCorrectionList
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim result As New List(Of SqlParameter)
-                result.Add(CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-                result.Add(CreateParameter("StocktakeID", SqlDbType.Int, ParameterDirection.Input, StocktakeID))
-                Return result
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(CreateParameter("StocktakeID", SqlDbType.Int, ParameterDirection.Input, StocktakeID))
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim result As New List(Of SqlParameter)
-                result.AddRange(SQLParameters)
-                Return result
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

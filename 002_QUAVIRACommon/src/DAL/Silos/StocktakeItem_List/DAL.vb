@@ -27,15 +27,15 @@ Namespace DAL.Silos.StocktakeItem_List
     ''' </summary>
     ReadOnly Property SQLParameters As List(Of SqlParameter)
       Get
-        Dim d As New List(Of SqlParameter)
-        d.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-        d.Add(ParameterHelper.CreateParameter("CountByUID", SqlDbType.Int, ParameterDirection.Input, CountByUID))
-        d.Add(ParameterHelper.CreateParameter("IsNotAsPlanned", SqlDbType.Bit, ParameterDirection.Input, IsNotAsPlanned))
-        d.Add(ParameterHelper.CreateParameter("IsNotEmptyLocation", SqlDbType.Bit, ParameterDirection.Input, IsNotEmptyLocation))
-        d.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-        d.Add(ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
-        d.Add(ParameterHelper.CreateParameter("StocktakeID", SqlDbType.Int, ParameterDirection.Input, StocktakeID))
-        Return d
+        Dim parameters As New List(Of SqlParameter)
+        parameters.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+        parameters.Add(ParameterHelper.CreateParameter("CountByUID", SqlDbType.Int, ParameterDirection.Input, CountByUID))
+        parameters.Add(ParameterHelper.CreateParameter("IsNotAsPlanned", SqlDbType.Bit, ParameterDirection.Input, IsNotAsPlanned))
+        parameters.Add(ParameterHelper.CreateParameter("IsNotEmptyLocation", SqlDbType.Bit, ParameterDirection.Input, IsNotEmptyLocation))
+        parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+        parameters.Add(ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
+        parameters.Add(ParameterHelper.CreateParameter("StocktakeID", SqlDbType.Int, ParameterDirection.Input, StocktakeID))
+        Return parameters
       End Get
     End Property
 
@@ -44,9 +44,9 @@ Namespace DAL.Silos.StocktakeItem_List
     ''' </summary>
     ReadOnly Property LinqParameters As List(Of SqlParameter)
       Get
-        Dim d As New List(Of SqlParameter)
-        d.AddRange(SQLParameters)
-        Return d
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

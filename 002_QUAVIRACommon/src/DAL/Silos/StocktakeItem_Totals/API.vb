@@ -87,9 +87,9 @@ Namespace DAL.Silos.StocktakeItem_Totals
           ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeItem_Totals)
           ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeItem_Totals)
 
-          Dim con As New DAL.Framework.Connection
+          Dim conn As New DAL.Framework.Connection
           Dim cmd As SqlClient.SqlCommand
-          Dim da As New SqlClient.SqlDataAdapter
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
           Dim startTicks As Long = DateTime.Now.Ticks
@@ -99,18 +99,18 @@ Namespace DAL.Silos.StocktakeItem_Totals
           Try
 
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If con.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
               cmd = New SqlClient.SqlCommand With {
-                .Connection = con.Conn,
+                .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
                 .CommandTimeout = ci.QueryTimeout,
                 .CommandText = ci.ProcName
               }
               cmd.Parameters.AddRange(ci.SQLParameters.ToArray) ' Add the parameter list to the query
 
-              da.SelectCommand = cmd
+              adapter.SelectCommand = cmd
               dt.BeginLoadData()
-              da.Fill(dt)
+              adapter.Fill(dt)
               dt.EndLoadData()
 
               Dim r As Integer = dt.Rows.Count
@@ -128,7 +128,7 @@ Namespace DAL.Silos.StocktakeItem_Totals
 
               ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False) '1)
             Else
-              Throw New Exception(con.ConnectionError)
+              Throw New Exception(conn.ConnectionError)
             End If
 
           Catch ex As SqlException
@@ -139,9 +139,9 @@ Namespace DAL.Silos.StocktakeItem_Totals
             ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False) '3)
 
           Finally
-            If con IsNot Nothing Then con.CloseConn()
-            con.Dispose()
-            da.Dispose()
+            If conn IsNot Nothing Then conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
 
           End Try
 

@@ -60,24 +60,24 @@ Public Class API
 				result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeType)
 				result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeType)
 
-				Dim dalConnection As New QUAVIRA.Common.DAL.Framework.Connection
-				Dim queryCommand As System.Data.SqlClient.SqlCommand
-				Dim sqlDataAdaptor As New System.Data.SqlClient.SqlDataAdapter
+				Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+				Dim cmd As System.Data.SqlClient.SqlCommand
+				Dim adapter As New System.Data.SqlClient.SqlDataAdapter
 				Dim queryTable As New Data.DataTable
 				Dim startTicks As Long = Date.Now.Ticks
 				result.Parameters = result.SQLParameters
 				Try
 					QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-					If Not dalConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						Throw New System.Exception(dalConnection.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New System.Exception(conn.ConnectionError)
 					End If
 
-					queryCommand = New System.Data.SqlClient.SqlCommand With {.Connection = dalConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
-					queryCommand.Parameters.AddRange(result.SQLParameters.ToArray)
+					cmd = New System.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+					cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
-					sqlDataAdaptor.SelectCommand = queryCommand
+					adapter.SelectCommand = cmd
 					queryTable.BeginLoadData()
-					sqlDataAdaptor.Fill(queryTable)
+					adapter.Fill(queryTable)
 					queryTable.EndLoadData()
 
 					Dim rowsCount As Integer = queryTable.Rows.Count
@@ -99,9 +99,9 @@ Public Class API
 				Catch ex As System.Exception
 					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					If dalConnection IsNot Nothing Then dalConnection.CloseConn()
-					dalConnection.Dispose()
-					sqlDataAdaptor.Dispose()
+					If conn IsNot Nothing Then conn.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 
 				' Failed results return before the max-rows handler. The outer Finally still hides

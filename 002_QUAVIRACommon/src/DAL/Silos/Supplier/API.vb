@@ -76,8 +76,8 @@ Public Class API
                 cacheItemToLoad.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplier)
 
                 Dim conn As New Framework.Connection
-                Dim SQLComm As SqlCommand = Nothing
-                Dim SQLDA As New SqlDataAdapter
+                Dim cmd As SqlCommand = Nothing
+                Dim adapter As New SqlDataAdapter
                 Dim tmpDataTable As New DataTable
                 Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -92,17 +92,17 @@ Public Class API
                         Throw New Exception(conn.ConnectionError)
                     End If
 
-                    SQLComm = New SqlCommand With {
+                    cmd = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = cacheItemToLoad.QueryTimeout,
                         .CommandText = cacheItemToLoad.ProcName
                     }
-                    SQLComm.Parameters.AddRange(cacheItemToLoad.SQLParameters.ToArray())
-                    SQLDA.SelectCommand = SQLComm
+                    cmd.Parameters.AddRange(cacheItemToLoad.SQLParameters.ToArray())
+                    adapter.SelectCommand = cmd
 
                     tmpDataTable.BeginLoadData()
-                    SQLDA.Fill(tmpDataTable)
+                    adapter.Fill(tmpDataTable)
                     tmpDataTable.EndLoadData()
 
                     ' The query returns every row and the cap is applied afterwards. With MaxRows
@@ -129,7 +129,7 @@ Public Class API
                         conn.CloseConn()
                     End If
                     conn.Dispose()
-                    SQLDA.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed load returns here without the max-rows warning.

@@ -98,7 +98,7 @@ Namespace DAL.Silos.SupplierInvoice
                 result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoice)
                 Dim conn As New Connection(),
                     cmd As SqlCommand,
-                    da As New SqlDataAdapter,
+                    adapter As New SqlDataAdapter,
                     dt As New DataTable,
                     queryStart As Long = Date.Now.Ticks
                 result.Parameters = result.SQLParameters
@@ -110,11 +110,11 @@ Namespace DAL.Silos.SupplierInvoice
                                                .CommandTimeout = result.QueryTimeout,
                                                .CommandText = result.ProcName}
                         cmd.Parameters.AddRange(result.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' BeginLoadData suspends notifications, index upkeep and constraint checks
                         ' while Fill runs; EndLoadData restores them.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         ' For example, with MaxRows 500 and 620 rows returned, the first 500 are
                         ' kept and IsMaxRows is set. Exactly 500 rows counts as complete.
@@ -146,7 +146,7 @@ Namespace DAL.Silos.SupplierInvoice
                         conn.CloseConn()
                     End If
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed result skips the max-rows handler and ApplyLinq and is returned as is.
                 If Not result.Success Then
@@ -180,7 +180,7 @@ Namespace DAL.Silos.SupplierInvoice
                 parameters.Add(ParameterHelper.CreateParameter("TotalExcVAT", SqlDbType.Money, ParameterDirection.Input, TotalExcVAT))
                 parameters.Add(ParameterHelper.CreateParameter("TotalIncVAT", SqlDbType.Money, ParameterDirection.Input, TotalIncVAT))
                 parameters.Add(ParameterHelper.CreateParameter("TotalVAT", SqlDbType.Money, ParameterDirection.Input, TotalVAT))
-                Dim pr As New ProcResult With {.ProcName = "usp_SaveSupplierInvoice",
+                Dim result As New ProcResult With {.ProcName = "usp_SaveSupplierInvoice",
                                            .RootName = "SupplierInvoice",
                                            .Parameters = parameters,
                                            .ProcType = [Constants].Enums.ProcType.SAVE}
@@ -193,33 +193,33 @@ Namespace DAL.Silos.SupplierInvoice
                         cmd = New SqlCommand With {.Connection = conn.Conn,
                                                .CommandType = CommandType.StoredProcedure,
                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierInvoice),
-                                               .CommandText = pr.ProcName}
+                                               .CommandText = result.ProcName}
                         cmd.Parameters.AddRange(parameters.ToArray)
                         cmd.ExecuteNonQuery()
                         ' The indexer throws when no parameter is named @InvoiceID, which ends in
                         ' the general Catch.
                         If cmd.Parameters("@InvoiceID").Value IsNot DBNull.Value Then
-                            pr.ReturnValue = cmd.Parameters("@InvoiceID").Value
+                            result.ReturnValue = cmd.Parameters("@InvoiceID").Value
                         Else
                             ' A save that returns no id counts as a failure, so a successful
                             ' result always carries ReturnValue.
                             Throw New Exception("No value was returned for InvoiceID")
                         End If
-                        pr.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
+                        result.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
                     Else
                         Throw New Exception(conn.ConnectionError)
                     End If
                 Catch ex As SqlException
-                    pr.Finalise(webUserName, queryStart, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, queryStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    pr.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs in Finally, so the related caches are cleared even when the save fails.
                     CacheExpiry.ExpireSaveRelatedCache()
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return pr
+                Return result
 
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke()
@@ -235,7 +235,7 @@ Namespace DAL.Silos.SupplierInvoice
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 parameters.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.Input, InvoiceID))
-                Dim pr As New ProcResult With {.ProcName = "usp_DeleteSupplierInvoice",
+                Dim result As New ProcResult With {.ProcName = "usp_DeleteSupplierInvoice",
                                            .RootName = "SupplierInvoice",
                                            .Parameters = parameters,
                                            .ProcType = [Constants].Enums.ProcType.DELETE}
@@ -248,17 +248,17 @@ Namespace DAL.Silos.SupplierInvoice
                         cmd = New SqlCommand With {.Connection = conn.Conn,
                                                .CommandType = CommandType.StoredProcedure,
                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierInvoice),
-                                               .CommandText = pr.ProcName}
+                                               .CommandText = result.ProcName}
                         cmd.Parameters.AddRange(parameters.ToArray)
                         cmd.ExecuteNonQuery()
-                        pr.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
+                        result.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
                     Else
                         Throw New Exception(conn.ConnectionError)
                     End If
                 Catch ex As SqlException
-                    pr.Finalise(webUserName, queryStart, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, queryStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    pr.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
                 Finally
                     ' Deleting clears more lists than saving, including the purchase order caches,
                     ' and does so even when the delete fails.
@@ -266,7 +266,7 @@ Namespace DAL.Silos.SupplierInvoice
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return pr
+                Return result
 
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke()

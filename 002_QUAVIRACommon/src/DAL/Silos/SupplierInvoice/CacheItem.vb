@@ -37,14 +37,14 @@ Public Class CacheItem
   ''' </summary>
   Public Overloads ReadOnly Property SQLParameters As List(Of SqlParameter)
     Get
-      Dim ls As List(Of SqlParameter) = New List(Of SqlParameter)()
-      ls.Add(ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, Me.DateFrom))
-      ls.Add(ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, Me.DateTo))
-      ls.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
-      ls.Add(ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, Me.CurrencyID))
-      ls.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.Input, Me.InvoiceID))
-      ls.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
-      Return ls
+      Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)()
+      parameters.Add(ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, Me.DateFrom))
+      parameters.Add(ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, Me.DateTo))
+      parameters.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
+      parameters.Add(ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, Me.CurrencyID))
+      parameters.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.Input, Me.InvoiceID))
+      parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
+      Return parameters
     End Get
   End Property
 
@@ -53,9 +53,9 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property LinqParameters As List(Of SqlParameter)
     Get
-      Dim ls As List(Of SqlParameter) = New List(Of SqlParameter)()
-      ls.AddRange(Me.SQLParameters)
-      Return ls
+      Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)()
+      parameters.AddRange(Me.SQLParameters)
+      Return parameters
     End Get
   End Property
 

@@ -90,7 +90,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoiceReconciliation)
 					Dim conn = New Connection()
 					Dim cmd As SqlCommand
-					Dim da As SqlDataAdapter = New SqlDataAdapter
+					Dim adapter As SqlDataAdapter = New SqlDataAdapter
 					Dim dt As DataTable = New DataTable
 					Dim startTicks = Date.Now.Ticks
 					' ci.Parameters and the command each get their own list, since one
@@ -103,9 +103,9 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 						If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 						cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = ci.QueryTimeout, .CommandText = ci.ProcName}
 						cmd.Parameters.AddRange(ci.SQLParameters.ToArray)
-						da.SelectCommand = cmd
+						adapter.SelectCommand = cmd
 						dt.BeginLoadData()
-						da.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 						Dim rowCount As Integer = dt.Rows.Count
 						' For example, MaxRows 1000 with 1500 rows returned keeps the first 1000
@@ -126,7 +126,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					Finally
 						If Not conn Is Nothing Then conn.CloseConn()
 						conn.Dispose()
-						da.Dispose()
+						adapter.Dispose()
 					End Try
 
 					If Not ci.Success Then
@@ -164,7 +164,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("InvoiceID", System.Data.SqlDbType.Int, ParameterDirection.Input, InvoiceID))
 				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", System.Data.SqlDbType.Int, ParameterDirection.InputOutput, PurchaseOrderID))
 
-				Dim pr As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveSupplierInvoiceReconciliation", .RootName = "SupplierInvoiceReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
+				Dim result As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveSupplierInvoiceReconciliation", .RootName = "SupplierInvoiceReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
 
 				QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -175,17 +175,17 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 				Try
 
 					If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierInvoiceReconciliation), .CommandText = pr.ProcName}
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierInvoiceReconciliation), .CommandText = result.ProcName}
 					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 					If cmd.Parameters("@PurchaseOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderID")
-					pr.ReturnValue = CType(cmd.Parameters("@PurchaseOrderID").Value, Integer?)
-					pr.Finalise(webUserName, startTicks)
+					result.ReturnValue = CType(cmd.Parameters("@PurchaseOrderID").Value, Integer?)
+					result.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlException
-					pr.Finalise(webUserName, startTicks, , sqlException:=ex)
+					result.Finalise(webUserName, startTicks, , sqlException:=ex)
 				Catch ex As Exception
-					pr.Finalise(webUserName, startTicks, exception:=ex)
+					result.Finalise(webUserName, startTicks, exception:=ex)
 				Finally
 					' Runs in Finally, so the caches are cleared even when the save fails.
 					CacheExpiry.ExpireSaveRelatedCache()
@@ -193,7 +193,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					conn.Dispose()
 				End Try
 
-				Return pr
+				Return result
 
 			Finally
 
@@ -218,7 +218,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("InvoiceID", System.Data.SqlDbType.Int, ParameterDirection.Input, InvoiceID))
 				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", System.Data.SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
-				Dim pr As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_DeleteSupplierInvoiceReconciliation", .RootName = "SupplierInvoiceReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE}
+				Dim result As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_DeleteSupplierInvoiceReconciliation", .RootName = "SupplierInvoiceReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE}
 
 				QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -229,15 +229,15 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 				Try
 
 					If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierInvoiceReconciliation), .CommandText = pr.ProcName}
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierInvoiceReconciliation), .CommandText = result.ProcName}
 					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
-					pr.Finalise(webUserName, startTicks)
+					result.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlException
-					pr.Finalise(webUserName, startTicks, , , sqlException:=ex)
+					result.Finalise(webUserName, startTicks, , , sqlException:=ex)
 				Catch ex As Exception
-					pr.Finalise(webUserName, startTicks, , exception:=ex)
+					result.Finalise(webUserName, startTicks, , exception:=ex)
 				Finally
 					' Runs in Finally, so a failed delete also clears the caches.
 					CacheExpiry.ExpireDeleteRelatedCache()
@@ -245,7 +245,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					conn.Dispose()
 				End Try
 
-				Return pr
+				Return result
 
 			Finally
 

@@ -23,21 +23,21 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 		''' </summary>
 		Public ReadOnly Property SQLParameters As System.Collections.Generic.List(Of SqlClient.SqlParameter)
 			Get
-				Dim params = New System.Collections.Generic.List(Of SqlClient.SqlParameter)
-				params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DateFrom", System.Data.SqlDbType.Date, System.Data.ParameterDirection.Input, Me.DateFrom))
-				params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DateTo", System.Data.SqlDbType.Date, System.Data.ParameterDirection.Input, Me.DateTo))
-				params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, Me.PurchaseOrderID))
-				params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, Me.SupplierID))
+				Dim parameters = New System.Collections.Generic.List(Of SqlClient.SqlParameter)
+				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DateFrom", System.Data.SqlDbType.Date, System.Data.ParameterDirection.Input, Me.DateFrom))
+				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DateTo", System.Data.SqlDbType.Date, System.Data.ParameterDirection.Input, Me.DateTo))
+				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, Me.PurchaseOrderID))
+				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, Me.SupplierID))
 
-				Return params
+				Return parameters
 			End Get
 		End Property
 
 		Public ReadOnly Property LinqParameters As System.Collections.Generic.List(Of SqlClient.SqlParameter)
 			Get
-				Dim params = New System.Collections.Generic.List(Of SqlClient.SqlParameter)
-				params.AddRange(Me.SQLParameters)
-				Return params
+				Dim parameters = New System.Collections.Generic.List(Of SqlClient.SqlParameter)
+				parameters.AddRange(Me.SQLParameters)
+				Return parameters
 			End Get
 		End Property
 

@@ -76,7 +76,7 @@ Public Class API
         ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Balance)
         Dim conn As Connection = New Connection()
         Dim cmd As SqlCommand
-        Dim da As SqlDataAdapter = New SqlDataAdapter()
+        Dim adapter As SqlDataAdapter = New SqlDataAdapter()
         Dim dt As DataTable = New DataTable()
         Dim startTicks As Long = Date.Now.Ticks
         ci.Parameters = ci.SQLParameters
@@ -86,9 +86,9 @@ Public Class API
             If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
             cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = ci.QueryTimeout, .CommandText = ci.ProcName}
             cmd.Parameters.AddRange(ci.SQLParameters.ToArray())
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
             Dim rowCount As Integer = dt.Rows.Count
             ' Example: with MaxRows 500 and 620 rows returned, the first 500 are kept and
@@ -110,7 +110,7 @@ Public Class API
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
-          da.Dispose()
+          adapter.Dispose()
         End Try
         ' On failure the item is returned as is, without ApplyLinq.
         If Not ci.Success Then

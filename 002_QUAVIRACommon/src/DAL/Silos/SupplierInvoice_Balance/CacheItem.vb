@@ -25,16 +25,16 @@ Public Class CacheItem
   Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
     Get
       'Create parameters
-      Dim retv As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
 
-      retv.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
-      retv.Add(ParameterHelper.CreateParameter("IsNotReconcilled", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotReconcilled))
-      retv.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
-      retv.Add(ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierTypeID))
-      retv.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, Me.IsActive))
-      retv.Add(ParameterHelper.CreateParameter("LastUnallocatedPurchaseOrderDateFrom", SqlDbType.Date, ParameterDirection.Input, Me.LastUnallocatedPurchaseOrderDateFrom))
-      retv.Add(ParameterHelper.CreateParameter("LastUnallocatedPurchaseOrderDateTo", SqlDbType.Date, ParameterDirection.Input, Me.LastUnallocatedPurchaseOrderDateTo))
-      Return retv
+      parameters.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, Me.DBSearchText))
+      parameters.Add(ParameterHelper.CreateParameter("IsNotReconcilled", SqlDbType.Bit, ParameterDirection.Input, Me.IsNotReconcilled))
+      parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
+      parameters.Add(ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierTypeID))
+      parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, Me.IsActive))
+      parameters.Add(ParameterHelper.CreateParameter("LastUnallocatedPurchaseOrderDateFrom", SqlDbType.Date, ParameterDirection.Input, Me.LastUnallocatedPurchaseOrderDateFrom))
+      parameters.Add(ParameterHelper.CreateParameter("LastUnallocatedPurchaseOrderDateTo", SqlDbType.Date, ParameterDirection.Input, Me.LastUnallocatedPurchaseOrderDateTo))
+      Return parameters
     End Get
   End Property
 
@@ -43,12 +43,12 @@ Public Class CacheItem
   ''' </summary>
   Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
     Get
-      Dim retv As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
 
       'Add properties SQLParameters
-      retv.AddRange(Me.SQLParameters)
+      parameters.AddRange(Me.SQLParameters)
 
-      Return retv
+      Return parameters
     End Get
   End Property
 

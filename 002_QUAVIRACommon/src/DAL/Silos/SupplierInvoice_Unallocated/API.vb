@@ -90,9 +90,9 @@ Public Class API
         ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Unallocated)
         ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Unallocated)
 
-        Dim cnt As New Connection()
+        Dim conn As New Connection()
         Dim cmd As SqlCommand
-        Dim da As New SqlClient.SqlDataAdapter
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As Data.DataTable = New DataTable()
         Dim startTicks = DateTime.Now.Ticks
 
@@ -101,18 +101,18 @@ Public Class API
         Try
           Call RENNONOR.ShowDALHourGlass?.Invoke()
 
-          If Not cnt.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(cnt.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           Else
-            cmd = New SqlCommand() With {.Connection = cnt.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = ret.QueryTimeout, .CommandText = ret.ProcName}
+            cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = ret.QueryTimeout, .CommandText = ret.ProcName}
 
             'Add parameters as SqlParameters into the request body
             cmd.Parameters.AddRange(ret.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
 
@@ -144,11 +144,11 @@ Public Class API
           ret.Finalise(webUserName, startTicks, exception:=ex)
 
         Finally
-          If cnt IsNot Nothing Then
-            cnt.CloseConn()
+          If conn IsNot Nothing Then
+            conn.CloseConn()
           End If
-          cnt.Dispose()
-          da.Dispose()
+          conn.Dispose()
+          adapter.Dispose()
         End Try
 
         ' A failed load returns here, before the max-rows handler runs.

@@ -14,21 +14,21 @@ Public Class CacheItem
   Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
     Get
       'Create parameters
-      Dim retv As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
-      retv.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
-      Return retv
+      parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
+      Return parameters
     End Get
   End Property
 
   Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
     Get
-      Dim retv As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
       'Add properties SQLParameters
-      retv.AddRange(Me.SQLParameters)
+      parameters.AddRange(Me.SQLParameters)
 
-      Return retv
+      Return parameters
     End Get
   End Property
 

@@ -96,7 +96,7 @@ Namespace DAL.Silos.SupplierPrice
                     _Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice)
 
                     '' Load Data from source table:-
-                    Dim _Conn As New Connection, _Command As SqlClient.SqlCommand, _DataAdapter As New SqlClient.SqlDataAdapter, _DataTable As New Data.DataTable
+                    Dim conn As New Connection, cmd As SqlClient.SqlCommand, adapter As New SqlClient.SqlDataAdapter, _DataTable As New Data.DataTable
                     ' This is taken before the connection opens, so the timing passed to Finalise
                     ' includes connect time.
                     Dim startTicks As Long = DateTime.Now.Ticks
@@ -107,25 +107,25 @@ Namespace DAL.Silos.SupplierPrice
 
                     Try
                         If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
-                        If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(_Conn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
 
-                        _Command = New SqlClient.SqlCommand With {.Connection = _Conn.Conn _
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn _
                                                                   , .CommandType = CommandType.StoredProcedure _
                                                                   , .CommandTimeout = _Result.QueryTimeout _
                                                                   , .CommandText = _Result.ProcName _
                                                                   }
                         '' Add the Params:-
-                        _Command.Parameters.AddRange(_Result.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(_Result.SQLParameters.ToArray)
 
-                        _DataAdapter.SelectCommand = _Command
+                        adapter.SelectCommand = cmd
 
                         ' Constraint checks and index upkeep are suspended during Fill.
                         ' EndLoadData checks constraints again, and a violation lands in the
                         ' general Catch.
                         _DataTable.BeginLoadData()
-                        _DataAdapter.Fill(_DataTable)
+                        adapter.Fill(_DataTable)
                         _DataTable.EndLoadData()
 
                         '' Now Handle Max Rows here as usually the sql is split by ID separated by Union which is easier to sort and page...:-
@@ -157,10 +157,10 @@ Namespace DAL.Silos.SupplierPrice
                         _Result.Finalise(webUserName, startTicks, , ex)
                     Finally
                         '' Close the DB when we are done:-
-                        If _Conn IsNot Nothing Then _Conn.CloseConn()
-                        _Conn.Dispose()
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
                         ' The adapter is disposed even when the fill threw.
-                        _DataAdapter.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     '' Optionally Display any Error, catch by Calling routine via Return Object:-
@@ -197,8 +197,8 @@ Namespace DAL.Silos.SupplierPrice
             , ByVal SupplierQuoteID? As Integer _
             ) As ProcResult
 
-            ' _Result is assigned before the inner Try, so every Catch has an object to finalise.
-            Dim _Result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
+            ' result is assigned before the inner Try, so every Catch has an object to finalise.
+            Dim result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -211,7 +211,7 @@ Namespace DAL.Silos.SupplierPrice
                 parameters.Add(ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierPriceID))
                 parameters.Add(ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
 
-                _Result = New ProcResult() With {.ProcName = "usp_SaveSupplierPrice" _
+                result = New ProcResult() With {.ProcName = "usp_SaveSupplierPrice" _
                                                  , .RootName = "SupplierPrice" _
                                                  , .Parameters = parameters _
                                                  , .ProcType = Enums.ProcType.SAVE _
@@ -234,7 +234,7 @@ Namespace DAL.Silos.SupplierPrice
                     cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn _
                                                               , .CommandType = CommandType.StoredProcedure _
                                                               , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPrice) _
-                                                              , .CommandText = _Result.ProcName _
+                                                              , .CommandText = result.ProcName _
                                                               }
                     cmd.Parameters.AddRange(parameters.ToArray)
 
@@ -248,13 +248,13 @@ Namespace DAL.Silos.SupplierPrice
                     End If
                     ' The indexer finds the parameter only if it was created under the name
                     ' "@SupplierPriceID". Otherwise it throws and the save is reported as failed.
-                    _Result.ReturnValue = CType(cmd.Parameters("@SupplierPriceID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@SupplierPriceID").Value, Integer?)
 
-                    _Result.Finalise(webUserName, startTicks)
+                    result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(webUserName, startTicks, , , SQLEx)
+                    result.Finalise(webUserName, startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(webUserName, startTicks, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
 
                     '' Expire any supplierprice cache
@@ -266,7 +266,7 @@ Namespace DAL.Silos.SupplierPrice
                     conn.Dispose()
                 End Try
 
-                Return _Result
+                Return result
 
             Finally
                 If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()
@@ -278,14 +278,14 @@ Namespace DAL.Silos.SupplierPrice
             ByVal SupplierPriceID? As Integer
             ) As ProcResult
 
-            Dim _Result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
+            Dim result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
                 parameters.Add(ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.Input, SupplierPriceID))
 
-                _Result = New ProcResult() With {.ProcName = "usp_DeleteSupplierPrice" _
+                result = New ProcResult() With {.ProcName = "usp_DeleteSupplierPrice" _
                                                  , .RootName = "SupplierPrice" _
                                                  , .Parameters = parameters _
                                                  , .ProcType = Enums.ProcType.DELETE _
@@ -306,7 +306,7 @@ Namespace DAL.Silos.SupplierPrice
                     cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn _
                                                               , .CommandType = CommandType.StoredProcedure _
                                                               , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierPrice) _
-                                                              , .CommandText = _Result.ProcName _
+                                                              , .CommandText = result.ProcName _
                                                               }
                     cmd.Parameters.AddRange(parameters.ToArray)
 
@@ -314,11 +314,11 @@ Namespace DAL.Silos.SupplierPrice
                     ' error, not that a row was removed.
                     cmd.ExecuteNonQuery()
 
-                    _Result.Finalise(webUserName, startTicks)
+                    result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(webUserName, startTicks, , , SQLEx)
+                    result.Finalise(webUserName, startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(webUserName, startTicks, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' This runs on failure too, so caches are cleared whether or not the delete
                     ' took effect.
@@ -328,7 +328,7 @@ Namespace DAL.Silos.SupplierPrice
                     conn.Dispose()
                 End Try
 
-                Return _Result
+                Return result
 
             Finally
                 If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()

@@ -18,9 +18,9 @@ Namespace DAL.Silos.SupplierPrice
 
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlClient.SqlParameter)
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierPriceID))
-                Return params
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierPriceID))
+                Return parameters
             End Get
         End Property
 
@@ -29,9 +29,9 @@ Namespace DAL.Silos.SupplierPrice
         ''' </summary>
         Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim params As New List(Of SqlClient.SqlParameter)
-                params.AddRange(Me.SQLParameters)
-                Return params
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(Me.SQLParameters)
+                Return parameters
             End Get
         End Property
 

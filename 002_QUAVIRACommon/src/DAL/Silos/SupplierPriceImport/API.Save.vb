@@ -25,7 +25,7 @@ Partial Public Class API
             Parameters.Add(ParameterHelper.CreateParameter("ErrorMessage", SqlDbType.VarChar, ParameterDirection.Input, ErrorMessage))
             Parameters.Add(ParameterHelper.CreateParameter("RowNo", SqlDbType.Int, ParameterDirection.Input, RowNo))
 
-      Dim ret As New ProcResult() With {.ProcName = "usp_SaveSupplierPriceImport", .RootName = "SupplierPriceImport", .Parameters = Parameters, .ProcType = Enums.ProcType.SAVE}
+      Dim result As New ProcResult() With {.ProcName = "usp_SaveSupplierPriceImport", .RootName = "SupplierPriceImport", .Parameters = Parameters, .ProcType = Enums.ProcType.SAVE}
 
       Call RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -38,7 +38,7 @@ Partial Public Class API
         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
           Throw New Exception(conn.ConnectionError)
         Else
-          cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPriceImport), .CommandText = ret.ProcName}
+          cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPriceImport), .CommandText = result.ProcName}
 
           'Add parameters as SqlParameters into the request body
           cmd.Parameters.AddRange(Parameters.ToArray)
@@ -49,18 +49,18 @@ Partial Public Class API
           If cmd.Parameters("@SupplierPriceID").Value Is DBNull.Value Then
             Throw New Exception("No value was returned for SupplierPriceID")
           Else
-            ret.ReturnValue = DirectCast(cmd.Parameters("@SupplierPriceID").Value, Integer?)
+            result.ReturnValue = DirectCast(cmd.Parameters("@SupplierPriceID").Value, Integer?)
           End If
 
-                    ret.Finalise(webUserName, startTicks)
+                    result.Finalise(webUserName, startTicks)
                 End If
 
             Catch ex As SqlClient.SqlException
-                ret.Finalise(webUserName, startTicks, sqlException:=ex)
+                result.Finalise(webUserName, startTicks, sqlException:=ex)
 
             Catch ex As Exception
                 'Unhandled exception
-                ret.Finalise(webUserName, startTicks, exception:=ex)
+                result.Finalise(webUserName, startTicks, exception:=ex)
 
             Finally
                 'Expire related caches
@@ -73,7 +73,7 @@ Partial Public Class API
                 conn.Dispose()
             End Try
 
-      Return ret
+      Return result
     Finally
       Call RENNONOR.HideDALHourGlass?.Invoke()
     End Try

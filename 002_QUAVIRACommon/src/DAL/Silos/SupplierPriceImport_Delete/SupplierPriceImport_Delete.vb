@@ -40,12 +40,12 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
         Public Function Execute() As ProcResult
 
             ' The proc takes no parameters, so this list stays empty.
-            Dim _Result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
+            Dim result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                _Result = New ProcResult() With {.ProcName = "usp_ProcessSupplierPriceImport_Delete" _
+                result = New ProcResult() With {.ProcName = "usp_ProcessSupplierPriceImport_Delete" _
                                                  , .RootName = "SupplierPriceImport_Delete" _
                                                  , .Parameters = parameters _
                                                  , .ProcType = Enums.ProcType.PROCESS _
@@ -69,7 +69,7 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSupplierPriceImport_Delete)
-                    cmd.CommandText = _Result.ProcName
+                    cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' InfoMessage delivers PRINT output and low-severity messages, which
@@ -78,16 +78,16 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
 
                     cmd.ExecuteNonQuery()
 
-                    _Result.Finalise(webUserName, startTicks)
+                    result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(webUserName, startTicks, , , SQLEx)
+                    result.Finalise(webUserName, startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(webUserName, startTicks, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
 
                     ' This is set in Finally so messages printed before a failure are still
                     ' returned.
-                    _Result.Information = _infoMessage
+                    result.Information = _infoMessage
 
                     ' Connection is only set once the open succeeded. Detaching stops this
                     ' instance from collecting messages from later use of that connection.
@@ -100,7 +100,7 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
                     conn.Dispose()
                 End Try
 
-                Return _Result
+                Return result
 
             Finally
                 If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()

@@ -39,9 +39,9 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
         .RootDisplayName = "SupplierPrice_InvalidImport"
       }
       Dim webUserName As String = Nothing
-      Dim dataLayer As DAL.Framework.Connection
+      Dim conn As DAL.Framework.Connection
       Dim sqlCommand As SqlCommand
-      Dim sqlDataAdapater As SqlDataAdapter
+      Dim adapter As SqlDataAdapter
       Dim startTicks As Long
       Dim dt As DataTable
       RENNONOR.LastActivityDateTime = Date.Now
@@ -65,24 +65,24 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
           cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierPrice_InvalidImport)
           cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierPrice_InvalidImport)
           cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice_InvalidImport)
-          dataLayer = New DAL.Framework.Connection
-          sqlDataAdapater = New SqlClient.SqlDataAdapter
+          conn = New DAL.Framework.Connection
+          adapter = New SqlClient.SqlDataAdapter
           dt = New DataTable
           startTicks = Date.Now.Ticks
           cacheItem.Parameters = cacheItem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If Not dataLayer.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayer.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
             sqlCommand = New SqlClient.SqlCommand With {
-                            .Connection = dataLayer.Conn,
+                            .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = cacheItem.QueryTimeout,
                             .CommandText = cacheItem.ProcName
                           }
             sqlCommand.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            sqlDataAdapater.SelectCommand = sqlCommand
+            adapter.SelectCommand = sqlCommand
             dt.BeginLoadData()
-            sqlDataAdapater.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
             ' Rows beyond MaxRows are dropped and flagged. For example, 12,000 rows with MaxRows
             ' 10,000 keeps the first 10,000 and sets IsMaxRows.
@@ -100,9 +100,9 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
           Catch ex As Exception
             cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            dataLayer?.CloseConn()
-            dataLayer.Dispose()
-            sqlDataAdapater.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
           ' A failed load returns here, so the truncation notice is skipped, while the outer
           ' Finally still hides the busy indicator.

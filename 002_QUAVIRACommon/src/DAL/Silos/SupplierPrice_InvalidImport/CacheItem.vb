@@ -15,8 +15,8 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
       Get
-        Dim result As New List(Of SqlParameter)
-        Return result
+        Dim parameters As New List(Of SqlParameter)
+        Return parameters
       End Get
     End Property
 
@@ -29,9 +29,9 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
       Get
-        Dim result As New List(Of SqlParameter)
-        result.AddRange(SQLParameters)
-        Return result
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

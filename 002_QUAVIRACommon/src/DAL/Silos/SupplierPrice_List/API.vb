@@ -45,9 +45,9 @@ Namespace DAL.Silos.SupplierPrice_List
         .RootDisplayName = "SupplierPrice_List"
       }
       Dim webUserName As String = Nothing
-      Dim dataLayer As DAL.Framework.Connection
+      Dim conn As DAL.Framework.Connection
       Dim sqlCommand As SqlCommand
-      Dim sqlDataAdapater As SqlDataAdapter
+      Dim adapter As SqlDataAdapter
       Dim startTicks As Long
       Dim dt As DataTable
       RENNONOR.LastActivityDateTime = Date.Now
@@ -109,24 +109,24 @@ Namespace DAL.Silos.SupplierPrice_List
           cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierPrice_List)
           cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierPrice_List)
           cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice_List)
-          dataLayer = New DAL.Framework.Connection
-          sqlDataAdapater = New SqlClient.SqlDataAdapter
+          conn = New DAL.Framework.Connection
+          adapter = New SqlClient.SqlDataAdapter
           dt = New DataTable
           startTicks = Date.Now.Ticks
           cacheItem.Parameters = cacheItem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If Not dataLayer.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayer.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
             sqlCommand = New SqlClient.SqlCommand With {
-                          .Connection = dataLayer.Conn,
+                          .Connection = conn.Conn,
                           .CommandType = CommandType.StoredProcedure,
                           .CommandTimeout = cacheItem.QueryTimeout,
                           .CommandText = cacheItem.ProcName
                         }
             sqlCommand.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            sqlDataAdapater.SelectCommand = sqlCommand
+            adapter.SelectCommand = sqlCommand
             dt.BeginLoadData()
-            sqlDataAdapater.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
             ' Same cut as the first MaxRows rows; IsMaxRows later limits reuse to identical
             ' filters.
@@ -143,9 +143,9 @@ Namespace DAL.Silos.SupplierPrice_List
           Catch ex As Exception
             cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            dataLayer?.CloseConn()
-            dataLayer.Dispose()
-            sqlDataAdapater.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
           ' A failed load returns here, before truncation handling and ApplyLinq.
           If Not cacheItem.Success Then

@@ -79,7 +79,7 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                     ' Create the connection
                     Dim conn As New Connection
                     ' Create the dataadapter
-                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     ' Create the data table to hold the records
                     Dim dt As New DataTable
                     ' NB. BeginLoadData
@@ -102,10 +102,10 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                         ' Add the parameters if any
                         cmd.Parameters.AddRange(Item.SQLParameters.ToArray)
                         ' The command to extract the data
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' Fill the datatable
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         Dim resultsCount As Integer = dt.Rows.Count()
                         ' Example: with MaxRows 1000 and 1500 rows returned, the first 1000 are
@@ -129,7 +129,7 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                             conn.CloseConn()
                         End If
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed fetch returns here without filtering.
                     If Item.Success = False Then Return Item

@@ -77,7 +77,7 @@ Public Class API
                 ' Get new data
                 Dim conn As Connection = New Connection
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
                 ' Start time in ticks, passed to Finalise on every outcome.
                 Dim startTicks As Long = Date.Now.Ticks
@@ -102,11 +102,11 @@ Public Class API
                     cmd.Parameters.AddRange(ci.SQLParameters.ToArray)
 
                     ' Pass the command to the data adapter 
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
 
                     ' run the Fill command
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     ' Check for Max rows
@@ -142,7 +142,7 @@ Public Class API
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed load returns here, before the max-rows handler runs.

@@ -9,9 +9,9 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Dim params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
-            Return params
+            Return parameters
         End Get
     End Property
 
@@ -20,10 +20,10 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
-            params.AddRange(SQLParameters)
-            Return params
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

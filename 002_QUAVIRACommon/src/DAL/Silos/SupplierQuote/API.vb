@@ -158,7 +158,7 @@ Namespace DAL.Silos.SupplierQuote
                     Dim Cmd As SqlCommand
 
                     'Create a SqlDataAdapter object
-                    Dim SqlAdapter As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
 
                     'Create a DataTable to hold the returned reult set
                     Dim DT As DataTable = New DataTable
@@ -191,12 +191,12 @@ Namespace DAL.Silos.SupplierQuote
 
                         'Add the SqlCommand to the SqlAdapter - this helps speed any subsequent selects against the DataTable.
                         'Then fill the DataTable with the results from the table - without scanning for schema.
-                        SqlAdapter.SelectCommand = Cmd
+                        adapter.SelectCommand = Cmd
                         ' BeginLoadData suspends notifications, index upkeep and constraint checks
                         ' while the rows load. EndLoadData turns them back on and can throw, which
                         ' the general Exception catch below handles.
                         DT.BeginLoadData()
-                        SqlAdapter.Fill(DT)
+                        adapter.Fill(DT)
                         DT.EndLoadData()
                         ' When MaxRows is Nothing, the nullable comparison below yields Nothing,
                         ' which VB treats as False, so no cap applies. With MaxRows 500 and 620
@@ -244,7 +244,7 @@ Namespace DAL.Silos.SupplierQuote
 
                         'Dispose of the objects
                         Conn.Dispose()
-                        SqlAdapter.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     'Was there an error?
@@ -296,7 +296,7 @@ Namespace DAL.Silos.SupplierQuote
                 Parameters.Add(ParameterHelper.CreateParameter("SupplierQuoteName", SqlDbType.VarChar, ParameterDirection.Input, SupplierQuoteName))
 
                 'Create new ProcResult
-                Dim res As ProcResult = New ProcResult With {
+                Dim result As ProcResult = New ProcResult With {
                     .ProcName = "usp_SaveSupplierQuote",
                     .RootName = "SupplierQuote",
                     .Parameters = Parameters,
@@ -320,7 +320,7 @@ Namespace DAL.Silos.SupplierQuote
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierQuote),
-                        .CommandText = res.ProcName
+                        .CommandText = result.ProcName
                     }
 
                     'Add the parameters into the SqlCommand object
@@ -333,21 +333,21 @@ Namespace DAL.Silos.SupplierQuote
                     If Cmd.Parameters("@SupplierQuoteID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SupplierQuoteID")
 
                     'Set back the id in the returned ProcResult
-                    res.ReturnValue = DirectCast(Cmd.Parameters("@SupplierQuoteID").Value, Integer?)
+                    result.ReturnValue = DirectCast(Cmd.Parameters("@SupplierQuoteID").Value, Integer?)
 
                     'Finalise this result
-                    res.Finalise(webUserName,
+                    result.Finalise(webUserName,
                             startTimer:=StartTimeTicks)
 
                 Catch ex As SqlException
                     ' A SqlException goes into its own Finalise argument position, apart from a
                     ' general exception.
-                    res.Finalise(webUserName,
+                    result.Finalise(webUserName,
                             StartTimeTicks,
                             , ,
                             ex)
                 Catch ex As Exception
-                    res.Finalise(webUserName,
+                    result.Finalise(webUserName,
                             StartTimeTicks,
                             , ex)
                 Finally
@@ -362,9 +362,9 @@ Namespace DAL.Silos.SupplierQuote
                     Conn.Dispose()
                 End Try
 
-                ' Exceptions from the database call have already been absorbed into res, so
+                ' Exceptions from the database call have already been absorbed into result, so
                 ' callers must read the outcome from it rather than catch.
-                Return res
+                Return result
 
             Finally
 
@@ -394,7 +394,7 @@ Namespace DAL.Silos.SupplierQuote
                 Parameters.Add(ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
 
                 'Create new ProcResult without a CacheItem
-                Dim res As ProcResult = New ProcResult With {
+                Dim result As ProcResult = New ProcResult With {
                     .ProcName = "usp_DeleteSupplierQuote",
                     .RootName = "SupplierQuote",
                     .Parameters = Parameters,
@@ -419,7 +419,7 @@ Namespace DAL.Silos.SupplierQuote
                     Cmd = New SqlCommand With {.Connection = Conn.Conn,
                                                     .CommandType = CommandType.StoredProcedure,
                                                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierQuote),
-                                                    .CommandText = res.ProcName}
+                                                    .CommandText = result.ProcName}
                     'Add the parameters into the SqlCommand object
                     Cmd.Parameters.AddRange(Parameters.ToArray())
 
@@ -427,18 +427,18 @@ Namespace DAL.Silos.SupplierQuote
                     Cmd.ExecuteNonQuery()
 
                     'Finalise this result
-                    res.Finalise(webUserName,
+                    result.Finalise(webUserName,
                                 startTimer:=StartTimeTicks)
 
                 Catch ex As SqlException
                     ' A SqlException goes into its own Finalise argument position, apart from a
                     ' general exception.
-                    res.Finalise(webUserName,
+                    result.Finalise(webUserName,
                                 StartTimeTicks,
                                 , ,
                                 ex)
                 Catch ex As Exception
-                    res.Finalise(webUserName,
+                    result.Finalise(webUserName,
                                 StartTimeTicks,
                                 , ex)
                 Finally
@@ -453,9 +453,9 @@ Namespace DAL.Silos.SupplierQuote
                     Conn.Dispose()
                 End Try
 
-                ' Exceptions from the database call have already been absorbed into res, so
+                ' Exceptions from the database call have already been absorbed into result, so
                 ' callers must read the outcome from it rather than catch.
-                Return res
+                Return result
 
             Finally
 

@@ -58,7 +58,7 @@ Public Class API
                 Dim Conn As New Framework.Connection
 
                 Dim SqlCommand As SqlClient.SqlCommand
-                Dim SQLData As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim DT As New DataTable
                 Dim StartTicks As Long = Date.Now.Ticks
 
@@ -73,9 +73,9 @@ Public Class API
                                          .CommandTimeout = Result.QueryTimeout,
                                          .CommandText = Result.ProcName}
                     SqlCommand.Parameters.AddRange(Result.SQLParameters.ToArray)
-                    SQLData.SelectCommand = SqlCommand
+                    adapter.SelectCommand = SqlCommand
                     DT.BeginLoadData()
-                    SQLData.Fill(DT)
+                    adapter.Fill(DT)
                     DT.EndLoadData()
 
                     ' Example: MaxRows 500 and 650 rows returned keeps the first 500 and sets
@@ -91,8 +91,8 @@ Public Class API
                     ' on the next call.
                     CacheItemList.Add(Result)
                     Result.Finalise(webUserName, StartTicks)
-                Catch ex_ As SqlClient.SqlException
-                    Result.Finalise(webUserName, StartTicks, , , ex_)
+                Catch sqlEx As SqlClient.SqlException
+                    Result.Finalise(webUserName, StartTicks, , , sqlEx)
                 Catch ex As Exception
                     Result.Finalise(webUserName, StartTicks, , ex)
                 Finally
@@ -100,7 +100,7 @@ Public Class API
                     ' always released.
                     If Conn IsNot Nothing Then Conn.CloseConn()
                     Conn.Dispose()
-                    SQLData.Dispose()
+                    adapter.Dispose()
                 End Try
                 'If No Data Or Error Then Exit This Part
                 If Not Result.Success Then Return Result
@@ -153,8 +153,8 @@ Public Class API
 
                 Result.Finalise(webUserName, StartTicks)
 
-            Catch ex_ As SqlClient.SqlException
-                Result.Finalise(webUserName, StartTicks, , , ex_)
+            Catch sqlEx As SqlClient.SqlException
+                Result.Finalise(webUserName, StartTicks, , , sqlEx)
             Catch ex As Exception
                 Result.Finalise(webUserName, StartTicks, , ex)
             Finally
@@ -201,8 +201,8 @@ Public Class API
 
                 Result.Finalise(webUserName, StartTicks)
 
-            Catch ex_ As SqlClient.SqlException
-                Result.Finalise(webUserName, StartTicks, , , ex_)
+            Catch sqlEx As SqlClient.SqlException
+                Result.Finalise(webUserName, StartTicks, , , sqlEx)
             Catch ex As Exception
                 Result.Finalise(webUserName, StartTicks, , ex)
             Finally

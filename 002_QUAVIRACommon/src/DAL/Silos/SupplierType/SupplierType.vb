@@ -41,16 +41,16 @@ Public Class CacheItem : Inherits Framework.CacheItem
 
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-          Dim params As New List(Of SqlClient.SqlParameter)
-            Return params
+          Dim parameters As New List(Of SqlClient.SqlParameter)
+            Return parameters
         End Get
     End Property
     
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim params As New List(Of SqlClient.SqlParameter)
-            params.AddRange(SQLParameters)
-            Return params
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 

@@ -90,7 +90,7 @@ Namespace DAL.Silos.Supplier_List
 
           Dim conn As New Connection()
           Dim Cmd As SqlCommand
-          Dim da As New SqlDataAdapter()
+          Dim adapter As New SqlDataAdapter()
           Dim dt As New DataTable
           Dim startTicks As Long = DateTime.Now.Ticks
           cacheEntry.Parameters = cacheEntry.SQLParameters
@@ -113,10 +113,10 @@ Namespace DAL.Silos.Supplier_List
             ' by another command's collection cannot be added, so the list stored in Parameters is
             ' not passed here.
             Cmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
-            da.SelectCommand = Cmd
+            adapter.SelectCommand = Cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             Dim totalRowsFound As Integer = dt.Rows.Count
@@ -142,7 +142,7 @@ Namespace DAL.Silos.Supplier_List
               conn.CloseConn()
             End If
             conn.Dispose()
-            da.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed load returns the unfiltered entry with its error, skipping the max-rows

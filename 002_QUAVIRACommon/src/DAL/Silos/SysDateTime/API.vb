@@ -62,9 +62,9 @@ Public Class API
                 CacheData.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetSysDateTime)
 
 
-                Dim _Conn As New Connection
-                Dim _SqlCmd As SqlCommand
-                Dim _MasterSqlDA As New SqlDataAdapter
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim _MasterDT As New DataTable
 
                 ' Captured before connecting, so the time passed to Finalise includes the query.
@@ -78,22 +78,22 @@ Public Class API
 
                     ' A failed open becomes an ordinary Exception, which the general Catch
                     ' records.
-                    If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(_Conn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    _SqlCmd = New SqlCommand() With {
-                                    .Connection = _Conn.Conn,
+                    cmd = New SqlCommand() With {
+                                    .Connection = conn.Conn,
                                     .CommandType = CommandType.StoredProcedure,
                                     .CommandTimeout = CacheData.QueryTimeout,
                                     .CommandText = CacheData.ProcName
                                 }
-                    _SqlCmd.Parameters.AddRange(CacheData.SQLParameters.ToArray())
+                    cmd.Parameters.AddRange(CacheData.SQLParameters.ToArray())
 
-                    _MasterSqlDA.SelectCommand = _SqlCmd
+                    adapter.SelectCommand = cmd
 
                     _MasterDT.BeginLoadData()
-                    _MasterSqlDA.Fill(_MasterDT)
+                    adapter.Fill(_MasterDT)
                     _MasterDT.EndLoadData()
 
                     Dim rowCount = _MasterDT.Rows.Count
@@ -126,10 +126,10 @@ Public Class API
 
                 Finally
 
-                    If _Conn IsNot Nothing Then _Conn.CloseConn()
-                    _Conn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
 
-                    _MasterSqlDA.Dispose()
+                    adapter.Dispose()
 
                 End Try
 

@@ -11,10 +11,10 @@ Public Class CacheItem
         Get
 
             ' A new empty list is built on every read, so callers never share one instance.
-            Dim params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
 
-            Return params
+            Return parameters
 
         End Get
     End Property
@@ -23,11 +23,11 @@ Public Class CacheItem
         Get
 
             ' Copies the SQL parameters into a fresh list; currently always empty.
-            Dim params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
-            params.AddRange(SQLParameters())
+            parameters.AddRange(SQLParameters())
 
-            Return params
+            Return parameters
 
         End Get
     End Property

@@ -118,9 +118,9 @@ Namespace DAL.Silos.TillReconciliation
           ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTillReconciliation)
           ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTillReconciliation)
 
-          Dim l_Connection As New Connection
-          Dim l_SQLCommand As SqlCommand
-          Dim l_SQLDataAdapter As New SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlCommand
+          Dim adapter As New SqlDataAdapter
           Dim l_DataTable As New DataTable
 
           ' Taken after the settings lookups, so the time given to Finalise covers the connection
@@ -136,34 +136,34 @@ Namespace DAL.Silos.TillReconciliation
 
             ' Open the DB connection
 
-            If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                                          _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
               ' Raised inside the Try so a connection failure comes back as an unsuccessful
               ' result, not as an exception to the caller.
-              Throw New Exception(l_Connection.ConnectionError)
+              Throw New Exception(conn.ConnectionError)
 
             End If
 
 
             ' Prepare and call the procedure
 
-            l_SQLCommand = New SqlCommand With
+            cmd = New SqlCommand With
               {
-                .Connection = l_Connection.Conn,
+                .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
                 .CommandTimeout = ci.QueryTimeout,
                 .CommandText = ci.ProcName
               }
 
-            l_SQLCommand.Parameters.AddRange(ci.SQLParameters.ToArray)
+            cmd.Parameters.AddRange(ci.SQLParameters.ToArray)
 
-            l_SQLDataAdapter.SelectCommand = l_SQLCommand
+            adapter.SelectCommand = cmd
 
             ' BeginLoadData suspends notifications, index upkeep and constraints during Fill, and
             ' EndLoadData reapplies them.
             l_DataTable.BeginLoadData()
-            l_SQLDataAdapter.Fill(l_DataTable)
+            adapter.Fill(l_DataTable)
             l_DataTable.EndLoadData()
 
             ' Deal with returned rows
@@ -200,12 +200,12 @@ Namespace DAL.Silos.TillReconciliation
           Finally
 
             ' Close the DB connection and tidy up
-            If l_Connection IsNot Nothing Then
+            If conn IsNot Nothing Then
               ' Runs on every path, including connection and query failures.
-              l_Connection.CloseConn()
+              conn.CloseConn()
             End If
-            l_Connection.Dispose()
-            l_SQLDataAdapter.Dispose()
+            conn.Dispose()
+            adapter.Dispose()
 
           End Try
 
@@ -277,7 +277,7 @@ Namespace DAL.Silos.TillReconciliation
         ' InputOutput so the ID set by the procedure comes back in this parameter.
         parameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
 
-        Dim l_ProcResult As New ProcResult With {.ProcName = cl_ProcName,
+        Dim result As New ProcResult With {.ProcName = cl_ProcName,
                                                  .RootName = "TillReconciliation",
                                                  .Parameters = parameters,
                                                  .ProcType = ProcType.SAVE}
@@ -301,7 +301,7 @@ Namespace DAL.Silos.TillReconciliation
               .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTillReconciliation),
-              .CommandText = l_ProcResult.ProcName
+              .CommandText = result.ProcName
             }
 
           cmd.Parameters.AddRange(parameters.ToArray)
@@ -315,17 +315,17 @@ Namespace DAL.Silos.TillReconciliation
 
           Else
 
-            l_ProcResult.ReturnValue = cmd.Parameters("@TillReconciliationID").Value
+            result.ReturnValue = cmd.Parameters("@TillReconciliationID").Value
 
           End If
 
-          l_ProcResult.Finalise(webUserName, startTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          l_ProcResult.Finalise(webUserName, startTicks, , , ex)
+          result.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
-          l_ProcResult.Finalise(webUserName, startTicks, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
           ' In Finally, so a failed or timed-out save still forces the next Get and list load to
@@ -336,7 +336,7 @@ Namespace DAL.Silos.TillReconciliation
 
         End Try
 
-        Return l_ProcResult
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()
@@ -364,7 +364,7 @@ Namespace DAL.Silos.TillReconciliation
 
         parameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.Input, TillReconciliationID))
 
-        Dim l_ProcResult As New ProcResult With {.ProcName = cl_ProcName,
+        Dim result As New ProcResult With {.ProcName = cl_ProcName,
                                                  .RootName = "TillReconciliation",
                                                  .Parameters = parameters,
                                                  .ProcType = ProcType.DELETE}
@@ -388,19 +388,19 @@ Namespace DAL.Silos.TillReconciliation
               .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTillReconciliation),
-              .CommandText = l_ProcResult.ProcName
+              .CommandText = result.ProcName
             }
 
           cmd.Parameters.AddRange(parameters.ToArray)
           cmd.ExecuteNonQuery()
 
-          l_ProcResult.Finalise(webUserName, startTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          l_ProcResult.Finalise(webUserName, startTicks, , , ex)
+          result.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
-          l_ProcResult.Finalise(webUserName, startTicks, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
 
@@ -411,7 +411,7 @@ Namespace DAL.Silos.TillReconciliation
 
         End Try
 
-        Return l_ProcResult
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()

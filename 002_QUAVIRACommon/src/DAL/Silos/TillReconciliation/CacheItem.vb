@@ -18,9 +18,9 @@ Namespace DAL.Silos.TillReconciliation
     ''' </summary>
     Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
       Get
-        Dim l_SQLParameters As New List(Of SqlParameter)
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.Input, TillReconciliationID))
-        Return l_SQLParameters
+        Dim parameters As New List(Of SqlParameter)
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.Input, TillReconciliationID))
+        Return parameters
       End Get
     End Property
 #End Region
@@ -30,9 +30,9 @@ Namespace DAL.Silos.TillReconciliation
     ''' </summary>
     Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
       Get
-        Dim l_LinqParameters As New List(Of SqlParameter)
-        l_LinqParameters.AddRange(SQLParameters)
-        Return l_LinqParameters
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 #End Region

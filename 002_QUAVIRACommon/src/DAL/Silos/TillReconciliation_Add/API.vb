@@ -52,7 +52,7 @@ Namespace DAL.Silos.TillReconciliation_Add
         ' A NULL output here gives ReturnValue Nothing instead of a failure, unlike Save.
         parameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
 
-        Dim l_ProcResult As New ProcResult With {.ProcName = cl_ProcName,
+        Dim result As New ProcResult With {.ProcName = cl_ProcName,
                                                  .RootName = "TillReconciliation_Add",
                                                  .Parameters = parameters,
                                                  .ProcType = ProcType.PROCESS}
@@ -76,7 +76,7 @@ Namespace DAL.Silos.TillReconciliation_Add
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTillReconciliation_Add)
-          cmd.CommandText = l_ProcResult.ProcName
+          cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
 
           ' InfoMessage carries PRINT output and low-severity messages raised by the procedure,
@@ -87,26 +87,26 @@ Namespace DAL.Silos.TillReconciliation_Add
 
           If cmd.Parameters("@TillReconciliationID").Value Is DBNull.Value Then
 
-            l_ProcResult.ReturnValue = Nothing
+            result.ReturnValue = Nothing
 
           Else
 
-            l_ProcResult.ReturnValue = cmd.Parameters("@TillReconciliationID").Value
+            result.ReturnValue = cmd.Parameters("@TillReconciliationID").Value
 
           End If
 
-          l_ProcResult.Finalise(webUserName, startTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          l_ProcResult.Finalise(webUserName, startTicks, , , ex)
+          result.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
-          l_ProcResult.Finalise(webUserName, startTicks, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
 
           ' Set in Finally so messages sent before a failure still reach the caller.
-          l_ProcResult.Information = _infoMessage
+          result.Information = _infoMessage
 
           ' Disconnect the Proc_InfoMessage event handler
           If cmd.Connection IsNot Nothing Then
@@ -123,7 +123,7 @@ Namespace DAL.Silos.TillReconciliation_Add
 
         End Try
 
-        Return l_ProcResult
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()

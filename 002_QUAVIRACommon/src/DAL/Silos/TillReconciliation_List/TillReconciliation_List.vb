@@ -81,8 +81,8 @@ Namespace DAL.Silos.TillReconciliation_List
                     End With
 
                     Dim conn As New Framework.Connection
-                    Dim _sqlCommand As SqlCommand
-                    Dim _sqlAdapter As New SqlDataAdapter
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
                     Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -95,18 +95,18 @@ Namespace DAL.Silos.TillReconciliation_List
 
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                        _sqlCommand = New SqlCommand With {
+                        cmd = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = tmpCacheItem.QueryTimeout,
                             .CommandText = tmpCacheItem.ProcName
                         }
-                        _sqlCommand.Parameters.AddRange(tmpCacheItem.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(tmpCacheItem.SQLParameters.ToArray)
 
-                        _sqlAdapter.SelectCommand = _sqlCommand
+                        adapter.SelectCommand = cmd
 
                         dt.BeginLoadData()
-                        _sqlAdapter.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         'Check number of rows returned versus MaxRows
@@ -139,7 +139,7 @@ Namespace DAL.Silos.TillReconciliation_List
 
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        _sqlAdapter.Dispose()
+                        adapter.Dispose()
 
                     End Try
 
@@ -178,20 +178,20 @@ Namespace DAL.Silos.TillReconciliation_List
 
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim result As New List(Of SqlParameter)
-                result.Add(DAL.Helpers.ParameterHelper.CreateParameter("ReconciliationDateFrom", SqlDbType.Date, ParameterDirection.Input, ReconciliationDateFrom))
-                result.Add(DAL.Helpers.ParameterHelper.CreateParameter("ReconciliationDateTo", SqlDbType.Date, ParameterDirection.Input, ReconciliationDateTo))
-                result.Add(DAL.Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ReconciliationDateFrom", SqlDbType.Date, ParameterDirection.Input, ReconciliationDateFrom))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ReconciliationDateTo", SqlDbType.Date, ParameterDirection.Input, ReconciliationDateTo))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
 
-                Return result
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim result As New List(Of SqlParameter)
-                result.AddRange(SQLParameters)
-                Return result
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -61,7 +61,7 @@ Public Class API
                 objCacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTitle)
                 objCacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTitle)
 
-                Dim objConn As New Connection
+                Dim conn As New Connection
                 Dim cmd As SqlCommand
                 Dim Adapter As New SqlDataAdapter
                 Dim dt As New DataTable
@@ -71,11 +71,11 @@ Public Class API
 
                 Try
                     ShowDALHourGlass?.Invoke()
-                    If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(objConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
                     cmd = New SqlCommand With {
-                        .Connection = objConn.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = objCacheItem.QueryTimeout,
                         .CommandText = objCacheItem.ProcName
@@ -99,8 +99,8 @@ Public Class API
                 Catch ex As Exception
                     objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
-                    If objConn IsNot Nothing Then objConn.CloseConn()
-                    objConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                     Adapter.Dispose()
                 End Try
 
@@ -127,7 +127,7 @@ Public Class API
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleID", SqlDbType.Int, ParameterDirection.InputOutput, TitleID))
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleName", SqlDbType.VarChar, ParameterDirection.Input, TitleName))
 
-            Dim objSaveResult As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_SaveTitle",
                 .RootName = "Title",
                 .Parameters = parameters,
@@ -147,20 +147,20 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTitle),
-                    .CommandText = objSaveResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 If cmd.Parameters("@TitleID").Value Is System.DBNull.Value Then
                     Throw New Exception("No value was returned for TitleID")
                 Else
-                    objSaveResult.ReturnValue = CType(cmd.Parameters("@TitleID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@TitleID").Value, Integer?)
                 End If
-                objSaveResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objSaveResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objSaveResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
 
@@ -168,7 +168,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return objSaveResult
+            Return result
         Finally
             HideDALHourGlass?.Invoke()
         End Try
@@ -185,8 +185,8 @@ Public Class API
             'build params
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleID", SqlDbType.Int, ParameterDirection.Input, TitleID))
 
-            'build objDeleteResult
-            Dim objDeleteResult As New ProcResult With {
+            'build result
+            Dim result As New ProcResult With {
                 .ProcName = "usp_DeleteTitle",
                 .RootName = "Title",
                 .Parameters = parameters,
@@ -205,15 +205,15 @@ Public Class API
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTitle),
-                    .CommandText = objDeleteResult.ProcName
+                    .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
-                objDeleteResult.Finalise(webUserName, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objDeleteResult.Finalise(webUserName, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objDeleteResult.Finalise(webUserName, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireDeleteRelatedCache()
 
@@ -221,7 +221,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return objDeleteResult
+            Return result
 
         Finally
             HideDALHourGlass?.Invoke()

@@ -12,15 +12,15 @@ Public Class CacheItem
 	''' </summary>
 	Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
 		Get
-			Dim result As New List(Of SqlClient.SqlParameter)
-			Return result
+			Dim parameters As New List(Of SqlClient.SqlParameter)
+			Return parameters
 		End Get
 	End Property
 	Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
 		Get
-			Dim result As New List(Of SqlClient.SqlParameter)
-			result.AddRange(SQLParameters)
-			Return result
+			Dim parameters As New List(Of SqlClient.SqlParameter)
+			parameters.AddRange(SQLParameters)
+			Return parameters
 		End Get
 	End Property
 #End Region

@@ -41,9 +41,9 @@ Namespace DAL.Silos.TrafficLight
 					newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetTrafficLight)
 					newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetTrafficLight)
 					newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetTrafficLight)
-					Dim APIConn As New Connection
-					Dim APICommand As SqlCommand
-					Dim APIDataAdapter As New SqlDataAdapter
+					Dim conn As New Connection
+					Dim cmd As SqlCommand
+					Dim adapter As New SqlDataAdapter
 					Dim DT As New DataTable
 					Dim startTicks = Date.Now.Ticks
 					newItem.Parameters = newItem.SQLParameters
@@ -53,16 +53,16 @@ Namespace DAL.Silos.TrafficLight
 						RENNONOR.ShowDALHourGlass?.Invoke()
 						' A failed open becomes an exception, so it reaches Finalise like any
 						' other error.
-						If APIConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-							Throw New Exception(APIConn.ConnectionError)
+						If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+							Throw New Exception(conn.ConnectionError)
 						End If
-						APICommand = New SqlCommand With {.Connection = APIConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = newItem.QueryTimeout, .CommandText = newItem.ProcName}
+						cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = newItem.QueryTimeout, .CommandText = newItem.ProcName}
 						' For this cache SQLParameters is always empty, so the procedure takes no
 						' arguments.
-						APICommand.Parameters.AddRange(newItem.SQLParameters.ToArray)
-						APIDataAdapter.SelectCommand = APICommand
+						cmd.Parameters.AddRange(newItem.SQLParameters.ToArray)
+						adapter.SelectCommand = cmd
 						DT.BeginLoadData()
-						APIDataAdapter.Fill(DT)
+						adapter.Fill(DT)
 						DT.EndLoadData()
 						Dim totalRows As Integer = DT.Rows.Count
 						' For example, MaxRows 500 with 620 rows returned keeps the first 500 and
@@ -82,9 +82,9 @@ Namespace DAL.Silos.TrafficLight
 					Catch ex As Exception
 						newItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 					Finally
-						If APIConn IsNot Nothing Then APIConn.CloseConn()
-						APIConn.Dispose()
-						APIDataAdapter.Dispose()
+						If conn IsNot Nothing Then conn.CloseConn()
+						conn.Dispose()
+						adapter.Dispose()
 					End Try
 					' On failure the item is returned unfiltered; callers must check Success.
 					If newItem.Success = False Then
@@ -108,17 +108,17 @@ Namespace DAL.Silos.TrafficLight
 		Inherits QUAVIRA.Common.DAL.Framework.CacheItem
 		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 			Get
-				Dim sqlParams As New List(Of SqlParameter)
-				Return sqlParams
+				Dim parameters As New List(Of SqlParameter)
+				Return parameters
 			End Get
 		End Property
 		Public Property TrafficLightID As Integer?
 		Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 			Get
-				Dim sqlParams As New List(Of SqlParameter)
-				sqlParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("TrafficLightID", SqlDbType.Int, ParameterDirection.Input, TrafficLightID))
-				sqlParams.AddRange(SQLParameters)
-				Return sqlParams
+				Dim parameters As New List(Of SqlParameter)
+				parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("TrafficLightID", SqlDbType.Int, ParameterDirection.Input, TrafficLightID))
+				parameters.AddRange(SQLParameters)
+				Return parameters
 			End Get
 		End Property
 		''' <summary>

@@ -48,9 +48,9 @@ Namespace DAL.Silos.TwoFactorDevice
 					newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetTwoFactorDevice)
 					newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetTwoFactorDevice)
 					newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetTwoFactorDevice)
-					Dim APIConn As New Connection
-					Dim APICommand As SqlCommand
-					Dim APIDataAdapter As New SqlDataAdapter
+					Dim conn As New Connection
+					Dim cmd As SqlCommand
+					Dim adapter As New SqlDataAdapter
 					Dim DT As New DataTable
 					Dim startTicks = Date.Now.Ticks
 					' Each SQLParameters call builds new SqlParameter objects. A parameter can
@@ -59,14 +59,14 @@ Namespace DAL.Silos.TwoFactorDevice
 					newItem.Parameters = newItem.SQLParameters
 					Try
 						RENNONOR.ShowDALHourGlass?.Invoke()
-						If APIConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-							Throw New Exception(APIConn.ConnectionError)
+						If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+							Throw New Exception(conn.ConnectionError)
 						End If
-						APICommand = New SqlCommand With {.Connection = APIConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = newItem.QueryTimeout, .CommandText = newItem.ProcName}
-						APICommand.Parameters.AddRange(newItem.SQLParameters.ToArray)
-						APIDataAdapter.SelectCommand = APICommand
+						cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = newItem.QueryTimeout, .CommandText = newItem.ProcName}
+						cmd.Parameters.AddRange(newItem.SQLParameters.ToArray)
+						adapter.SelectCommand = cmd
 						DT.BeginLoadData()
-						APIDataAdapter.Fill(DT)
+						adapter.Fill(DT)
 						DT.EndLoadData()
 						Dim totalRows As Integer = DT.Rows.Count
 						' For example, MaxRows 50 with 80 rows keeps 50 and sets IsMaxRows.
@@ -85,9 +85,9 @@ Namespace DAL.Silos.TwoFactorDevice
 					Catch ex As Exception
 						newItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 					Finally
-						If APIConn IsNot Nothing Then APIConn.CloseConn()
-						APIConn.Dispose()
-						APIDataAdapter.Dispose()
+						If conn IsNot Nothing Then conn.CloseConn()
+						conn.Dispose()
+						adapter.Dispose()
 					End Try
 					If newItem.Success = False Then
 						Return newItem
@@ -112,17 +112,17 @@ Namespace DAL.Silos.TwoFactorDevice
 		Public Property DeviceName As String
 		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 			Get
-				Dim sqlParams As New List(Of SqlParameter)
-				sqlParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
-				sqlParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeviceName", SqlDbType.VarChar, ParameterDirection.Input, DeviceName))
-				Return sqlParams
+				Dim parameters As New List(Of SqlParameter)
+				parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
+				parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeviceName", SqlDbType.VarChar, ParameterDirection.Input, DeviceName))
+				Return parameters
 			End Get
 		End Property
 		Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 			Get
-				Dim sqlParams As New List(Of SqlParameter)
-				sqlParams.AddRange(SQLParameters)
-				Return sqlParams
+				Dim parameters As New List(Of SqlParameter)
+				parameters.AddRange(SQLParameters)
+				Return parameters
 			End Get
 		End Property
 		Public Sub New()

@@ -110,7 +110,7 @@ Public Class API
 #End Region 'Set DAL-Related Cache Item Properties
 
         Using conn As New Framework.Connection
-          Dim sqlCmd As SqlClient.SqlCommand
+          Dim cmd As SqlClient.SqlCommand
           Dim sqlDataAdapter As New SqlClient.SqlDataAdapter
           Dim dtResult As New DataTable
           Dim startTicks As Long = Date.Now.Ticks
@@ -130,14 +130,14 @@ Public Class API
                              _appDbCredentials.UserName,
                              _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
 
-            sqlCmd = New SqlClient.SqlCommand With {
+            cmd = New SqlClient.SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
                 .CommandTimeout = cacheItem.QueryTimeout,
                 .CommandText = cacheItem.ProcName
             }
-            sqlCmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            sqlDataAdapter.SelectCommand = sqlCmd
+            cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+            sqlDataAdapter.SelectCommand = cmd
             dtResult.BeginLoadData()
             sqlDataAdapter.Fill(dtResult)
             dtResult.EndLoadData()

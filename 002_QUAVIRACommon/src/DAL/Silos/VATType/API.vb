@@ -62,10 +62,10 @@ Public Class API
                 'Set the Query Row Limit for safety
                 lookforcacheitem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVATType)
 
-                Dim sqlConnectionWrapper As New Framework.Connection
+                Dim conn As New Framework.Connection
 
-                Dim sqlcmd As SqlClient.SqlCommand
-                Dim sqlAdaptor As New SqlClient.SqlDataAdapter
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
 
                 Dim dtFetched As New DataTable()
 
@@ -78,19 +78,19 @@ Public Class API
                     QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                     ' A failed open is turned into an exception so it reaches the catches and is
                     ' recorded by Finalise.
-                    If Not sqlConnectionWrapper.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(sqlConnectionWrapper.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    sqlcmd = New SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = lookforcacheitem.QueryTimeout, .CommandText = lookforcacheitem.ProcName}
-                    sqlcmd.Parameters.AddRange(lookforcacheitem.SQLParameters.ToArray)
+                    cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = lookforcacheitem.QueryTimeout, .CommandText = lookforcacheitem.ProcName}
+                    cmd.Parameters.AddRange(lookforcacheitem.SQLParameters.ToArray)
 
 
-                    sqlAdaptor.SelectCommand = sqlcmd
+                    adapter.SelectCommand = cmd
                     ' Notifications, index upkeep and constraints are suspended while Fill loads
                     ' rows.
                     dtFetched.BeginLoadData()
-                    sqlAdaptor.Fill(dtFetched)
+                    adapter.Fill(dtFetched)
                     dtFetched.EndLoadData()
                     Dim rowCount As Integer = dtFetched.Rows.Count
 
@@ -120,9 +120,9 @@ Public Class API
                     lookforcacheitem.Finalise(webUserName, startTicks, , ex)
 
                 Finally
-                    sqlConnectionWrapper?.CloseConn()
-                    sqlConnectionWrapper.Dispose()
-                    sqlAdaptor.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed item returns here, before the row-limit handler.
                 If Not lookforcacheitem.Success Then

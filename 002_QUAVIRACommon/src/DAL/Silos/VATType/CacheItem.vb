@@ -12,11 +12,11 @@ Public Class CacheItem
   Public ReadOnly Property SQLParameters As List(Of SqlParameter)
     Get
       ' Always empty, and each read builds a new list.
-      Dim ls As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
 
       '  Not used, VATType.usp_GetVATType does not have any parameters.
 
-      Return ls
+      Return parameters
 
     End Get
   End Property
@@ -29,9 +29,9 @@ Public Class CacheItem
   Public ReadOnly Property LinqParameters As List(Of SqlParameter)
     Get
       ' Copied from SQLParameters, so it is empty too.
-      Dim l As New List(Of SqlParameter)
-      l.AddRange(SQLParameters)
-      Return l
+      Dim parameters As New List(Of SqlParameter)
+      parameters.AddRange(SQLParameters)
+      Return parameters
     End Get
   End Property
 

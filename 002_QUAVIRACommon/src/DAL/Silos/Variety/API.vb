@@ -70,7 +70,7 @@ Public Class API
                 newCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVariety)
                 newCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVariety)
 
-                Dim SqlConn As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim SqlCommand As SqlClient.SqlCommand
                 Dim SqlDataAdapter As New SqlClient.SqlDataAdapter
                 Dim SqlDataTable As New DataTable
@@ -86,13 +86,13 @@ Public Class API
                     ' Shown only on the database path. The outer Finally hides it on every call.
                     If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
-                    If Not SqlConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(SqlConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     SqlCommand = New SqlClient.SqlCommand
                     With SqlCommand
-                        .Connection = SqlConn.Conn
+                        .Connection = conn.Conn
                         .CommandType = System.Data.CommandType.StoredProcedure
                         .CommandTimeout = newCacheItem.QueryTimeout
                         .CommandText = newCacheItem.ProcName
@@ -128,8 +128,8 @@ Public Class API
                 Catch ex As Exception
                     newCacheItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
-                    SqlConn.CloseConn()
-                    SqlConn.Dispose()
+                    conn.CloseConn()
+                    conn.Dispose()
                     SqlDataAdapter.Dispose()
                 End Try
 
@@ -162,7 +162,7 @@ Public Class API
 
         Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
-        Dim item As Framework.ProcResult
+        Dim result As Framework.ProcResult
         Dim startTicks As Long
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
@@ -174,7 +174,7 @@ Public Class API
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyName", Data.SqlDbType.VarChar, Data.ParameterDirection.Input, VarietyName))
 
 
-            item = New Framework.ProcResult With {.ProcName = "usp_SaveVariety",
+            result = New Framework.ProcResult With {.ProcName = "usp_SaveVariety",
                    .RootName = "Variety",
                    .Parameters = parameters,
                    .ProcType = DAL.Constants.Enums.ProcType.SAVE}
@@ -197,7 +197,7 @@ Public Class API
                     .Connection = conn.Conn
                     .CommandType = System.Data.CommandType.StoredProcedure
                     .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVariety)
-                    .CommandText = item.ProcName
+                    .CommandText = result.ProcName
 
                     .Parameters.AddRange(parameters.ToArray)
                     .ExecuteNonQuery()
@@ -207,16 +207,16 @@ Public Class API
                         Throw New Exception("No value was returned for VarietyID")
                     End If
 
-                    item.ReturnValue = .Parameters("@VarietyID").Value
+                    result.ReturnValue = .Parameters("@VarietyID").Value
                 End With
 
-                item.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
 
 
             Catch sqlEx As SqlException
-                item.Finalise(webUserName, startTicks, sqlException:=sqlEx)
+                result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
             Catch ex As Exception
-                item.Finalise(webUserName, startTicks, exception:=ex)
+                result.Finalise(webUserName, startTicks, exception:=ex)
             Finally
                 ' Runs in Finally, so the caches are cleared whether or not the save succeeded.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -225,7 +225,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return item
+            Return result
 
         Finally
             If QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass.Invoke()
@@ -238,7 +238,7 @@ Public Class API
 
         Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
-        Dim item As Framework.ProcResult
+        Dim result As Framework.ProcResult
         Dim startTicks As Long
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
@@ -246,7 +246,7 @@ Public Class API
         Try
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", Data.SqlDbType.Int, Data.ParameterDirection.Input, VarietyID))
 
-            item = New Framework.ProcResult With {.ProcName = "usp_DeleteVariety",
+            result = New Framework.ProcResult With {.ProcName = "usp_DeleteVariety",
                    .RootName = "Variety",
                    .Parameters = parameters,
                    .ProcType = DAL.Constants.Enums.ProcType.DELETE}
@@ -269,20 +269,20 @@ Public Class API
                     .Connection = conn.Conn
                     .CommandType = System.Data.CommandType.StoredProcedure
                     .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVariety)
-                    .CommandText = item.ProcName
+                    .CommandText = result.ProcName
 
                     .Parameters.AddRange(parameters.ToArray)
                     .ExecuteNonQuery()
 
                 End With
 
-                item.Finalise(webUserName, startTicks)
+                result.Finalise(webUserName, startTicks)
 
 
             Catch sqlEx As SqlException
-                item.Finalise(webUserName, startTicks, sqlException:=sqlEx)
+                result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
             Catch ex As Exception
-                item.Finalise(webUserName, startTicks, exception:=ex)
+                result.Finalise(webUserName, startTicks, exception:=ex)
             Finally
                 ' Runs in Finally, so the caches are cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
@@ -291,7 +291,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return item
+            Return result
 
         Finally
             If QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass.Invoke()

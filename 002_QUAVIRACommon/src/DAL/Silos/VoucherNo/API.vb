@@ -83,9 +83,9 @@ Public Class API
         item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVoucherNo)
         item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVoucherNo)
         '  setup data adapter
-        Dim dc As New Framework.Connection
+        Dim conn As New Framework.Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim da As New SqlClient.SqlDataAdapter
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As New DataTable
         Dim startTicks As Long = Date.Now.Ticks
 
@@ -94,15 +94,15 @@ Public Class API
           RENNONOR.ShowDALHourGlass?.Invoke()
           ' Throwing sends a connection failure through the general catch, so Finalise reports it
           ' like any other error.
-          If dc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-            Throw New Exception(dc.ConnectionError)
+          If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+            Throw New Exception(conn.ConnectionError)
           End If
-          cmd = New SqlClient.SqlCommand With {.Connection = dc.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = item.QueryTimeout, .CommandText = item.ProcName}
+          cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = item.QueryTimeout, .CommandText = item.ProcName}
           cmd.Parameters.AddRange(item.SQLParameters.ToArray)
-          da.SelectCommand = cmd
+          adapter.SelectCommand = cmd
 
           dt.BeginLoadData()
-          da.Fill(dt)
+          adapter.Fill(dt)
           dt.EndLoadData()
 
           Dim rows = dt.Rows.Count
@@ -127,12 +127,12 @@ Public Class API
           item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
         Finally
-          If dc IsNot Nothing Then
-            dc.CloseConn()
+          If conn IsNot Nothing Then
+            conn.CloseConn()
           End If
 
-          dc.Dispose()
-          da.Dispose()
+          conn.Dispose()
+          adapter.Dispose()
 
         End Try
 

@@ -13,12 +13,12 @@ Public Class CacheItem
 
   Public ReadOnly Property SQLParameters As List(Of SqlParameter)
     Get
-      Dim ls As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
 
       ' Always sends the VoucherNo parameter, even when no voucher was requested.
-      ls.Add(ParameterHelper.CreateParameter("VoucherNo", SqlDbType.Int, ParameterDirection.Input, VoucherNo))
+      parameters.Add(ParameterHelper.CreateParameter("VoucherNo", SqlDbType.Int, ParameterDirection.Input, VoucherNo))
 
-      Return ls
+      Return parameters
     End Get
   End Property
 
@@ -28,9 +28,9 @@ Public Class CacheItem
   ''' </remarks>
   Public ReadOnly Property LinqParameters As List(Of SqlParameter)
     Get
-      Dim l As New List(Of SqlParameter)
-      l.AddRange(SQLParameters)
-      Return l
+      Dim parameters As New List(Of SqlParameter)
+      parameters.AddRange(SQLParameters)
+      Return parameters
     End Get
   End Property
 

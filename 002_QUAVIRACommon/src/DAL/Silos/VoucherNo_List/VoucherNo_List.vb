@@ -30,14 +30,14 @@ Namespace DAL.Silos.VoucherNo_List
 
       Get
 
-        Dim pars = New List(Of SqlParameter)
-        pars.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-        pars.Add(DAL.Helpers.ParameterHelper.CreateParameter("HasValueRemaining", SqlDbType.Bit, ParameterDirection.Input, HasValueRemaining))
-        pars.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsDispatched", SqlDbType.Bit, ParameterDirection.Input, IsDispatched))
-        pars.Add(DAL.Helpers.ParameterHelper.CreateParameter("VoucherNo", SqlDbType.Int, ParameterDirection.Input, VoucherNo))
-        pars.Add(DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceVoucherNo", SqlDbType.VarChar, ParameterDirection.Input, WooCommerceVoucherNo))
+        Dim parameters = New List(Of SqlParameter)
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("HasValueRemaining", SqlDbType.Bit, ParameterDirection.Input, HasValueRemaining))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsDispatched", SqlDbType.Bit, ParameterDirection.Input, IsDispatched))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VoucherNo", SqlDbType.Int, ParameterDirection.Input, VoucherNo))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceVoucherNo", SqlDbType.VarChar, ParameterDirection.Input, WooCommerceVoucherNo))
 
-        Return pars
+        Return parameters
 
       End Get
 
@@ -51,10 +51,10 @@ Namespace DAL.Silos.VoucherNo_List
 
       Get
 
-        Dim pars = New List(Of SqlParameter)
-        pars.AddRange(SQLParameters)
+        Dim parameters = New List(Of SqlParameter)
+        parameters.AddRange(SQLParameters)
 
-        Return pars
+        Return parameters
 
       End Get
 

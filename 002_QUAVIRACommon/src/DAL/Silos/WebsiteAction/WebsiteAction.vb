@@ -73,9 +73,9 @@ Namespace DAL.Silos.WebsiteAction
           ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetWebsiteAction)
 
           ' Load the data
-          Dim cn As New DAL.Framework.Connection
+          Dim conn As New DAL.Framework.Connection
           Dim cmd As SqlCommand
-          Dim da As New SqlDataAdapter
+          Dim adapter As New SqlDataAdapter
           Dim dt As New DataTable
           Dim startTicks As Long = Date.Now.Ticks
           ' This is set before the Try, so the item records its parameters even when the load
@@ -88,16 +88,16 @@ Namespace DAL.Silos.WebsiteAction
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             ' Open the database connection
-            If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                                _appDbCredentials.UserName, _appDbCredentials.Password) Then
               ' A connection failure becomes an exception so the Catch below records it on the
               ' item.
-              Throw New Exception(cn.ConnectionError)
+              Throw New Exception(conn.ConnectionError)
             End If
 
             ' Create the command object
             cmd = New SqlCommand With {
-              .Connection = cn.Conn,
+              .Connection = conn.Conn,
               .CommandType = Global.System.Data.CommandType.StoredProcedure,
               .CommandTimeout = ci.QueryTimeout,
               .CommandText = ci.ProcName
@@ -108,9 +108,9 @@ Namespace DAL.Silos.WebsiteAction
 
             ' Execute the procedure and fill the data table
             ' (completely replaces any data that was previously in the table).
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' Adjust the table if the max row count has been exceeded.
@@ -135,9 +135,9 @@ Namespace DAL.Silos.WebsiteAction
           Catch ex As Exception
             ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            If Not (cn Is Nothing) Then cn.CloseConn()
-            cn.Dispose()
-            da.Dispose()
+            If Not (conn Is Nothing) Then conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed load returns before the max-rows handler is raised.
@@ -195,10 +195,10 @@ Namespace DAL.Silos.WebsiteAction
 
       Get
 
-        Dim pars = New List(Of SqlParameter)
-        pars.AddRange(SQLParameters)
+        Dim parameters = New List(Of SqlParameter)
+        parameters.AddRange(SQLParameters)
 
-        Return pars
+        Return parameters
 
       End Get
 

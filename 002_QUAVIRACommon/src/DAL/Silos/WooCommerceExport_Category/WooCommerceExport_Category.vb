@@ -29,20 +29,20 @@ Public Class CacheItem
 	Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
 		Get
 			
-			Dim p = New List(Of SqlClient.SqlParameter)
-			p.Add(Helpers.ParameterHelper.CreateParameter("LevelNo", SqlDbType.Int, ParameterDirection.Input, LevelNo))
+			Dim parameters = New List(Of SqlClient.SqlParameter)
+			parameters.Add(Helpers.ParameterHelper.CreateParameter("LevelNo", SqlDbType.Int, ParameterDirection.Input, LevelNo))
 			
-			Return p
+			Return parameters
 		End Get
 	End Property
 	
 	Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
 		Get
-			Dim p = New List(Of SqlClient.SqlParameter)
+			Dim parameters = New List(Of SqlClient.SqlParameter)
 			
-			p.AddRange(SQLParameters)
+			parameters.AddRange(SQLParameters)
 			
-			Return p
+			Return parameters
 		End Get
 	End Property
 	
@@ -122,29 +122,29 @@ Public Class API
 				item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Category)
 				item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Category)
 				item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Category)
-				Dim dc As DAL.Framework.Connection = New DAL.Framework.Connection
-				Dim command As SqlClient.SqlCommand
-				Dim DA As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter
+				Dim conn As DAL.Framework.Connection = New DAL.Framework.Connection
+				Dim cmd As SqlClient.SqlCommand
+				Dim adapter As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter
 				Dim DT As DataTable = New DataTable
 				Dim startTicks As Long = DateTime.Now.Ticks
 				item.Parameters = item.SQLParameters
 				Try
 					QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-					If Not dc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						Throw New Exception(dc.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New Exception(conn.ConnectionError)
 					End If
-					command = New SqlClient.SqlCommand With {
-						.Connection = dc.Conn,
+					cmd = New SqlClient.SqlCommand With {
+						.Connection = conn.Conn,
 						.CommandType = System.Data.CommandType.StoredProcedure,
 						.CommandTimeout = item.QueryTimeout,
 						.CommandText = item.ProcName
 					}
-					command.Parameters.AddRange(item.SQLParameters.ToArray)
-					DA.SelectCommand = command
+					cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+					adapter.SelectCommand = cmd
 					' Suspends notifications, index upkeep and constraint checks while rows load.
 					' EndLoadData turns them back on.
 					DT.BeginLoadData()
-					DA.Fill(DT)
+					adapter.Fill(DT)
 					DT.EndLoadData()
 					' Example: MaxRows 200 with 350 rows keeps 200 and sets IsMaxRows. With
 					' MaxRows 0, an empty table with the same columns is kept.
@@ -161,11 +161,11 @@ Public Class API
 				Catch ex As Exception
 					item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					If dc IsNot Nothing Then
-						dc.CloseConn
+					If conn IsNot Nothing Then
+						conn.CloseConn
 					End If
-					dc.Dispose
-					DA.Dispose
+					conn.Dispose
+					adapter.Dispose
 				End Try
 				' Failed loads skip the max-rows handler.
 				If Not item.Success Then

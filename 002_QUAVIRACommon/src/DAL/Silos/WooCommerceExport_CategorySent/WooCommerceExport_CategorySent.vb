@@ -33,14 +33,14 @@ Public Class API
 	) As DAL.Framework.ProcResult
 		Dim parameters As List(Of SqlClient.SqlParameter) = New List(Of SqlClient.SqlParameter)
 		Dim webUserName As String = Nothing
-		Dim Proc As DAL.Framework.ProcResult
+		Dim result As DAL.Framework.ProcResult
 		
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
 			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CategoryID", SqlDbType.Int, ParameterDirection.Input, CategoryID))
 			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceCategoryID", SqlDbType.Int, ParameterDirection.Input, WooCommerceCategoryID))
-			Proc = New DAL.Framework.ProcResult
-			With Proc
+			result = New DAL.Framework.ProcResult
+			With result
 				.ProcName = "usp_ProcessWooCommerceExport_CategorySent"
 				.RootName = "WooCommerceExport_CategorySent"
 				.Parameters = parameters
@@ -61,18 +61,18 @@ Public Class API
 				cmd.Connection = conn.Conn
 				cmd.CommandType = System.Data.CommandType.StoredProcedure
 				cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_CategorySent)
-				cmd.CommandText = Proc.ProcName
+				cmd.CommandText = result.ProcName
 				cmd.Parameters.AddRange(parameters.ToArray)
 				
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				cmd.ExecuteNonQuery()
-				Proc.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
-				Proc.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				Proc.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
-				Proc.Information = _infoMessage
+				result.Information = _infoMessage
 				' Connection is set only after OpenConn succeeds, so it is Nothing when opening
 				' failed.
 				If cmd.Connection IsNot Nothing Then
@@ -87,7 +87,7 @@ Public Class API
 				End If
 				conn.Dispose
 			End Try
-			Return Proc
+			Return result
 		Finally
 			QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 		End Try

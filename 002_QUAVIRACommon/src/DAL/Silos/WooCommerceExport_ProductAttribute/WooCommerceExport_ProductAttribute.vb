@@ -20,17 +20,17 @@ Public Class CacheItem
 		Get			
 			' A new list of new SqlParameter objects is built on every read, so each command gets
 			' its own instances. A SqlParameter can belong to only one SqlParameterCollection.
-			Dim p = New List(Of SqlClient.SqlParameter)			
-			p.Add(Helpers.ParameterHelper.CreateParameter("ExportProductID", SqlDbType.Int, ParameterDirection.Input, ExportProductID))			
-			Return p
+			Dim parameters = New List(Of SqlClient.SqlParameter)			
+			parameters.Add(Helpers.ParameterHelper.CreateParameter("ExportProductID", SqlDbType.Int, ParameterDirection.Input, ExportProductID))			
+			Return parameters
 		End Get
 	End Property
 	
 	Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
 		Get
-			Dim p = New List(Of SqlClient.SqlParameter)			
-			p.AddRange(SQLParameters)			
-			Return p
+			Dim parameters = New List(Of SqlClient.SqlParameter)			
+			parameters.AddRange(SQLParameters)			
+			Return parameters
 		End Get
 	End Property
 	
@@ -107,27 +107,27 @@ Public Class API
 				item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductAttribute)
 				item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductAttribute)
 				item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductAttribute)
-				Dim dc As DAL.Framework.Connection = New DAL.Framework.Connection
-				Dim command As SqlClient.SqlCommand
-				Dim DA As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter
+				Dim conn As DAL.Framework.Connection = New DAL.Framework.Connection
+				Dim cmd As SqlClient.SqlCommand
+				Dim adapter As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter
 				Dim DT As DataTable = New DataTable
 				Dim startTicks As Long = DateTime.Now.Ticks
 				item.Parameters = item.SQLParameters
 				Try
 					QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-					If Not dc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						Throw New Exception(dc.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New Exception(conn.ConnectionError)
 					End If
-					command = New SqlClient.SqlCommand With {
-						.Connection = dc.Conn,
+					cmd = New SqlClient.SqlCommand With {
+						.Connection = conn.Conn,
 						.CommandType = System.Data.CommandType.StoredProcedure,
 						.CommandTimeout = item.QueryTimeout,
 						.CommandText = item.ProcName
 					}
-					command.Parameters.AddRange(item.SQLParameters.ToArray)
-					DA.SelectCommand = command
+					cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+					adapter.SelectCommand = cmd
 					DT.BeginLoadData()
-					DA.Fill(DT)
+					adapter.Fill(DT)
 					DT.EndLoadData()
 					' Example: MaxRows 500 with 620 rows returned keeps the first 500 and sets
 					' IsMaxRows. A MaxRows of 0 keeps an empty table with the same columns.
@@ -145,11 +145,11 @@ Public Class API
 				Catch ex As Exception
 					item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					If dc IsNot Nothing Then
-						dc.CloseConn
+					If conn IsNot Nothing Then
+						conn.CloseConn
 					End If
-					dc.Dispose
-					DA.Dispose
+					conn.Dispose
+					adapter.Dispose
 				End Try
 				' A failed load returns before the max-rows handler runs.
 				If Not item.Success Then

@@ -57,9 +57,9 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
           returnValue.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductBySKU)
           returnValue.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductBySKU)
           returnValue.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductBySKU)
-          Dim db As New Connection
+          Dim conn As New Connection
           Dim cmd As SqlCommand
-          Dim da As New SqlDataAdapter
+          Dim adapter As New SqlDataAdapter
           Dim dt As New DataTable
           Dim startTicks As Long = Date.Now.Ticks
 
@@ -67,19 +67,19 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
 
           Try
             RENNONOR.ShowDALHourGlass?.Invoke
-            If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(db.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
             ' SQLParameters builds a new list on each read, so the command gets its own parameter
             ' objects rather than the list stored in Parameters.
-            cmd = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = returnValue.QueryTimeout, .CommandText = returnValue.ProcName}
+            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = returnValue.QueryTimeout, .CommandText = returnValue.ProcName}
             cmd.Parameters.AddRange(returnValue.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' MaxRows is nullable. When it is Nothing the comparison yields Nothing, which If
@@ -100,9 +100,9 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
           Catch ex As Exception
             returnValue.Finalise(webUserName, startTicks, Nothing, ex)
           Finally
-            db?.CloseConn()
-            db.Dispose()
-            da.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed query returns here and skips the max-rows handler.
@@ -140,16 +140,16 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
       Get
-        Dim returnValue As New List(Of SqlParameter)
-        returnValue.Add(DAL.Helpers.ParameterHelper.CreateParameter("SKU", SqlDbType.VarChar, ParameterDirection.Input, Me.SKU))
-        Return returnValue
+        Dim parameters As New List(Of SqlParameter)
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SKU", SqlDbType.VarChar, ParameterDirection.Input, Me.SKU))
+        Return parameters
       End Get
     End Property
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
       Get
-        Dim returnValue As New List(Of SqlParameter)
-        returnValue.AddRange(Me.SQLParameters)
-        Return returnValue
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(Me.SQLParameters)
+        Return parameters
       End Get
     End Property
 #End Region

@@ -38,7 +38,7 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
         parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ExportProductID", SqlDbType.Int, ParameterDirection.Input, ExportProductID))
         parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceProductID", SqlDbType.Int, ParameterDirection.Input, WooCommerceProductID))
 
-        Dim returnValue As New ProcResult With {.ProcName = "usp_ProcessWooCommerceExport_ProductSent", .RootName = "WooCommerceExport_ProductSent", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.PROCESS}
+        Dim result As New ProcResult With {.ProcName = "usp_ProcessWooCommerceExport_ProductSent", .RootName = "WooCommerceExport_ProductSent", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.PROCESS}
 
         RENNONOR.ShowDALHourGlass?.Invoke
         Dim conn As New Connection
@@ -56,7 +56,7 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_ProductSent)
-          cmd.CommandText = returnValue.ProcName
+          cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
 
           ' SqlConnection raises InfoMessage for messages the server sends alongside results, such
@@ -64,16 +64,16 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           cmd.ExecuteNonQuery()
-          returnValue.Finalise(webUserName, startTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          returnValue.Finalise(webUserName, startTicks, , , ex)
+          result.Finalise(webUserName, startTicks, , , ex)
         Catch ex As Exception
-          returnValue.Finalise(webUserName, startTicks, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
         Finally
           ' Set even when the procedure fails, so any messages received before the failure are
           ' still returned.
-          returnValue.Information = _infoMessage
+          result.Information = _infoMessage
           ' Detached so later messages on this connection object are not appended to this
           ' instance's builder.
           If cmd.Connection IsNot Nothing Then
@@ -86,7 +86,7 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
           conn.Dispose()
         End Try
 
-        Return returnValue
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke

@@ -69,26 +69,26 @@ Public Class API
                 _Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductTag)
                 _Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductTag)
                 _Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductTag)
-                Dim p_DBConnection As New Connection
-                Dim p_SqlCommand As SqlCommand
-                Dim p_SqlAdapter As New SqlDataAdapter
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim p_Table As New DataTable
                 Dim startTicks = Date.Now.Ticks
                 _Item.Parameters = _Item.SQLParameters
                 '    Get data
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
-                    If p_DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        p_SqlCommand = New SqlCommand With {
-                            .Connection = p_DBConnection.Conn,
+                    If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        cmd = New SqlCommand With {
+                            .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = _Item.QueryTimeout,
                             .CommandText = _Item.ProcName
                         }
-                        p_SqlCommand.Parameters.AddRange(_Item.SQLParameters.ToArray())
-                        p_SqlAdapter.SelectCommand = p_SqlCommand
+                        cmd.Parameters.AddRange(_Item.SQLParameters.ToArray())
+                        adapter.SelectCommand = cmd
                         p_Table.BeginLoadData()
-                        p_SqlAdapter.Fill(p_Table)
+                        adapter.Fill(p_Table)
                         p_Table.EndLoadData()
                         Dim rowCount As Integer = p_Table.Rows.Count
                         ' When MaxRows is Nothing the comparison yields Nothing and no cap
@@ -105,16 +105,16 @@ Public Class API
                         CacheItemList.Add(_Item)
                         _Item.Finalise(webUserName, startTicks)
                     Else
-                        Throw New Exception(p_DBConnection.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
                 Catch sqlEx As SqlException
                     _Item.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
                     _Item.Finalise(webUserName, startTicks, , ex)
                 Finally
-                    If p_DBConnection IsNot Nothing Then p_DBConnection.CloseConn()
-                    p_DBConnection.Dispose()
-                    p_SqlAdapter.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 '        If we failed to load data then return the results
                 If Not _Item.Success Then
@@ -145,16 +145,16 @@ Public Class CacheItem
         Get
             ' A new list is built on each read, so Parameters and the command each get their own
             ' list.
-            Dim response As New List(Of SqlParameter)
-            response.Add(Helpers.ParameterHelper.CreateParameter("ExportProductID", SqlDbType.Int, ParameterDirection.Input, ExportProductID))
-            Return response
+            Dim parameters As New List(Of SqlParameter)
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ExportProductID", SqlDbType.Int, ParameterDirection.Input, ExportProductID))
+            Return parameters
         End Get
     End Property
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim response As New List(Of SqlParameter)
-            response.AddRange(SQLParameters)
-            Return response
+            Dim parameters As New List(Of SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
     Public Sub New()

@@ -31,11 +31,11 @@ Public Class API
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            Dim response As New ProcResult
-            response.ProcName = "usp_ProcessWooCommerceExport_Refresh"
-            response.RootName = "WooCommerceExport_Refresh"
-            response.Parameters = parameters
-            response.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.PROCESS
+            Dim result As New ProcResult
+            result.ProcName = "usp_ProcessWooCommerceExport_Refresh"
+            result.RootName = "WooCommerceExport_Refresh"
+            result.Parameters = parameters
+            result.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.PROCESS
 
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
@@ -49,21 +49,21 @@ Public Class API
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_Refresh)
-                    cmd.CommandText = response.ProcName
+                    cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray())
                     '    Attach the info message event handler
                     ' SQL Server delivers PRINT output and low-severity RAISERROR messages through
                     ' InfoMessage instead of raising them as errors.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
-                    response.Finalise(webUserName, startTicks)
+                    result.Finalise(webUserName, startTicks)
                 End If
             Catch sqlEx As SqlException
-                response.Finalise(webUserName, startTicks, , , sqlEx)
+                result.Finalise(webUserName, startTicks, , , sqlEx)
             Catch ex As Exception
-                response.Finalise(webUserName, startTicks, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
-                response.Information = _infoMessage
+                result.Information = _infoMessage
                 ' Detached so later messages on this connection are not appended to this builder.
                 If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 ' Inside the Finally, so the caches are cleared whether the procedure succeeded or
@@ -72,7 +72,7 @@ Public Class API
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
             End Try
-            Return response
+            Return result
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try

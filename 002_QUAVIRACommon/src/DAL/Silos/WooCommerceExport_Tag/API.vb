@@ -52,9 +52,9 @@ Namespace DAL.Silos.WooCommerceExport_Tag
           result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Tag)
           result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Tag)
 
-          Dim dbConn As New Connection
+          Dim conn As New Connection
           Dim cmd As SqlCommand
-          Dim dataAdaptor As New SqlDataAdapter
+          Dim adapter As New SqlDataAdapter
           Dim dataTable As New DataTable
           Dim startTicks As Long = DateTime.Now.Ticks
           result.Parameters = result.SQLParameters
@@ -62,12 +62,12 @@ Namespace DAL.Silos.WooCommerceExport_Tag
 
             Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-            If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
                                    _appDbCredentials.Password) Then _
-              Throw New Exception(dbConn.ConnectionError)
+              Throw New Exception(conn.ConnectionError)
 
             cmd = New SqlCommand With {
-              .Connection = dbConn.Conn,
+              .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
               .CommandTimeout = result.QueryTimeout,
               .CommandText = result.ProcName
@@ -75,11 +75,11 @@ Namespace DAL.Silos.WooCommerceExport_Tag
 
             cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
-            dataAdaptor.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             ' BeginLoadData turns off notifications, index upkeep and constraints while Fill loads
             ' the rows.
             dataTable.BeginLoadData()
-            dataAdaptor.Fill(dataTable)
+            adapter.Fill(dataTable)
             dataTable.EndLoadData()
 
             ' With MaxRows 500 and 620 rows returned, the first 500 are kept and IsMaxRows is set.
@@ -99,9 +99,9 @@ Namespace DAL.Silos.WooCommerceExport_Tag
           Catch ex As Exception
             result.Finalise(webUserName, startTicks, exception:=ex)
           Finally
-            If dbConn IsNot Nothing Then dbConn.CloseConn
-            dbConn.Dispose()
-            dataAdaptor.Dispose()
+            If conn IsNot Nothing Then conn.CloseConn
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed query returns here and skips the max-rows handler.

@@ -9,8 +9,8 @@ Namespace DAL.Silos.WooCommerceExport_Tag
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
       Get
-        Dim result As New List(Of SqlParameter)
-        Return result
+        Dim parameters As New List(Of SqlParameter)
+        Return parameters
       End Get
     End Property
 
@@ -19,9 +19,9 @@ Namespace DAL.Silos.WooCommerceExport_Tag
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
       Get
-        Dim result As New List(Of SqlParameter)
-        result.AddRange(SQLParameters)
-        Return result
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

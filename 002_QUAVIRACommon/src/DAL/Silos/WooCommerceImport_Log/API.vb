@@ -95,9 +95,9 @@ Public Class API
                 currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceImport_Log)
                 currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceImport_Log)
                 currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceImport_Log)
-                Dim cn As New Connection
-                Dim command As SqlClient.SqlCommand
-                Dim dataAdapter As New SqlClient.SqlDataAdapter
+                Dim conn As New Connection
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dtReturn As New DataTable
                 Dim startTicks As Long = Now.Ticks
 
@@ -106,20 +106,20 @@ Public Class API
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(cn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    command = New SqlClient.SqlCommand
-                    command.Connection = cn.Conn
-                    command.CommandType = CommandType.StoredProcedure
-                    command.CommandTimeout = currentItem.QueryTimeout
-                    command.CommandText = currentItem.ProcName
-                    command.Parameters.AddRange(currentItem.SQLParameters.ToArray)
+                    cmd = New SqlClient.SqlCommand
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = currentItem.QueryTimeout
+                    cmd.CommandText = currentItem.ProcName
+                    cmd.Parameters.AddRange(currentItem.SQLParameters.ToArray)
 
-                    dataAdapter.SelectCommand = command
+                    adapter.SelectCommand = cmd
                     dtReturn.BeginLoadData()
-                    dataAdapter.Fill(dtReturn)
+                    adapter.Fill(dtReturn)
                     dtReturn.EndLoadData()
 
                     ' With MaxRows 1000 and 1200 rows returned, the first 1000 are kept and
@@ -142,9 +142,9 @@ Public Class API
                 Catch ex As Exception
                     currentItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
-                    If cn IsNot Nothing Then cn.CloseConn()
-                    cn.Dispose()
-                    dataAdapter.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed load is returned as it is, without ApplyLinq or the max-rows handler.

@@ -77,7 +77,7 @@ Public Class API
                 inputCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceImport_LogRetryList)
 
                Using conn As New Connection
-                    Using da As New SqlClient.SqlDataAdapter
+                    Using adapter As New SqlClient.SqlDataAdapter
                         Dim cmd As SqlClient.SqlCommand
                         Dim dt As New DataTable
                         Dim startTicks As Long = DateTime.Now.Ticks
@@ -103,9 +103,9 @@ Public Class API
                                 .CommandText = inputCacheItem.ProcName
                             }
                             cmd.Parameters.AddRange(inputCacheItem.SQLParameters.ToArray)
-                            da.SelectCommand = cmd
+                            adapter.SelectCommand = cmd
                             dt.BeginLoadData()
-                            da.Fill(dt)
+                            adapter.Fill(dt)
                             dt.EndLoadData()
                             Dim rowCount As Integer = dt.Rows.Count
 

@@ -16,18 +16,18 @@ Public Class CacheItem
     Public Property SalesOrderWooCommerceID As Integer?
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim params As New List(Of SqlClient.SqlParameter)
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderWooCommerceID", SqlDbType.Int, ParameterDirection.Input, SalesOrderWooCommerceID))
-            Return params
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderWooCommerceID", SqlDbType.Int, ParameterDirection.Input, SalesOrderWooCommerceID))
+            Return parameters
         End Get
     End Property
 
     Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
         Get
-            Dim params As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
 
-            params.AddRange(SQLParameters)
-            Return params
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
 
