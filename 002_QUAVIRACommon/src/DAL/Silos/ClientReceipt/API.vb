@@ -195,7 +195,7 @@ Public Class API
                 Dim adapter As New SqlClient.SqlDataAdapter        'dispose before exiting 
                 Dim allData As New DataTable
 
-                Dim dateTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -238,13 +238,12 @@ Public Class API
                     ' cached.
                     Me.CacheItemList.Add(cacheItem)
 
-                    ' dateTime holds the ticks taken before the connection was opened.
-                    cacheItem.Finalise(webUserName, dateTime, Nothing, Nothing, Nothing, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlClient.SqlException
-                    cacheItem.Finalise(webUserName, dateTime, Nothing, Nothing, sqlEx, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    cacheItem.Finalise(webUserName, dateTime, Nothing, ex, Nothing, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     conn?.CloseConn()
@@ -315,7 +314,7 @@ Public Class API
 
             Dim conn As New Framework.Connection
             Dim cmd As SqlClient.SqlCommand
-            Dim dateTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
 
             Try
 
@@ -340,12 +339,12 @@ Public Class API
                     result.ReturnValue = CType(cmd.Parameters("@ClientReceiptID").Value, Integer?)
                 End If
 
-                result.Finalise(webUserName, dateTime, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlClient.SqlException
-                result.Finalise(webUserName, dateTime, Nothing, Nothing, sqlEx, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-                result.Finalise(webUserName, dateTime, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs whether the save succeeded or failed, so cached lists are never served
                 ' after a save attempt that may have changed data.
