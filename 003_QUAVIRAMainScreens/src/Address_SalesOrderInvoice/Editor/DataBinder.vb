@@ -49,7 +49,7 @@ Public Class DataBinder
 
     Public Sub RefreshControls()
 
-        Dim wf As Fields = _cfg.Fields
+        Dim screenFields As Fields = _cfg.Fields
 
         ' Stops the field TextChanged and ToggleStateChanged handlers firing while values are
         ' loaded.
@@ -58,21 +58,21 @@ Public Class DataBinder
         ' First load only: blank all fields, then take AddressID from the spawn parameters.
         If Not _cfg.IsInitialised Then
 
-            wf.AddressID = Nothing
-            wf.PostcodeUrl = Nothing
-            wf.SalesOrderID = Nothing
-            wf.Address1TextBox.Value = Nothing
-            wf.Address2TextBox.Value = Nothing
-            wf.Address3TextBox.Value = Nothing
-            wf.CountryTextBox.Value = Nothing
-            wf.CountyTextBox.Value = Nothing
-            wf.IsMainDeliveryAddressCheckBox.IsChecked = False
-            wf.IsMainInvoiceAddressCheckBox.IsChecked = False
-            wf.PostcodeTextBox.Value = Nothing
-            wf.TownTextBox.Value = Nothing
-            wf.IsClientAddressUpdateCheckBox.IsChecked = False
+            screenFields.AddressID = Nothing
+            screenFields.PostcodeUrl = Nothing
+            screenFields.SalesOrderID = Nothing
+            screenFields.Address1TextBox.Value = Nothing
+            screenFields.Address2TextBox.Value = Nothing
+            screenFields.Address3TextBox.Value = Nothing
+            screenFields.CountryTextBox.Value = Nothing
+            screenFields.CountyTextBox.Value = Nothing
+            screenFields.IsMainDeliveryAddressCheckBox.IsChecked = False
+            screenFields.IsMainInvoiceAddressCheckBox.IsChecked = False
+            screenFields.PostcodeTextBox.Value = Nothing
+            screenFields.TownTextBox.Value = Nothing
+            screenFields.IsClientAddressUpdateCheckBox.IsChecked = False
 
-            wf.AddressID = _cfg.SpawnParameters.AddressID
+            screenFields.AddressID = _cfg.SpawnParameters.AddressID
 
         End If
 
@@ -83,7 +83,7 @@ Public Class DataBinder
             WFSV.IsSuppressEvents = False
         Else
 
-            With wf
+            With screenFields
 
                 ' Cached values are read only when AddressID is set, because CacheItem is Nothing
                 ' for a new address.

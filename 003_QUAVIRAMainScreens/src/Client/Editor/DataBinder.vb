@@ -28,7 +28,7 @@ Namespace Client.Editor
 
 		Public Sub RefreshControls()
 
-			Dim MainControls As Fields = _cfg.Fields
+			Dim screenFields As Fields = _cfg.Fields
 
 			' Events stay suppressed while values are assigned. Both normal exits below switch
 			' suppression back off.
@@ -37,26 +37,26 @@ Namespace Client.Editor
 
 			' Only the first load clears the controls. Later refreshes keep what is on screen.
 			If Not _cfg.IsInitialised Then
-				MainControls.ClientID = Nothing
-				MainControls.ClientTypeID = Nothing
-				MainControls.SalesOrderID = Nothing
-				MainControls.ClientNameTextBox.Value = Nothing
-				MainControls.IsWWAgencyCheckBox.IsChecked = False
-				MainControls.Address1TextBox.Value = Nothing
-				MainControls.Address2TextBox.Value = Nothing
-				MainControls.Address3TextBox.Value = Nothing
-				MainControls.CountryTextBox.Value = Nothing
-				MainControls.CountyTextBox.Value = Nothing
-				MainControls.EmailAddressTextBox.Value = Nothing
-				MainControls.FirstNameTextBox.Value = Nothing
-				MainControls.HomePhoneTextBox.Value = Nothing
-				MainControls.LastNameTextBox.Value = Nothing
-				MainControls.MobilePhoneTextBox.Value = Nothing
-				MainControls.OfficePhoneTextBox.Value = Nothing
-				MainControls.PostcodeTextBox.Value = Nothing
-				MainControls.TitleIDComboBox.SelectedValue = Nothing
-				MainControls.TownTextBox.Value = Nothing
-				MainControls.ClientTypeNameTextBox.Value = Nothing
+				screenFields.ClientID = Nothing
+				screenFields.ClientTypeID = Nothing
+				screenFields.SalesOrderID = Nothing
+				screenFields.ClientNameTextBox.Value = Nothing
+				screenFields.IsWWAgencyCheckBox.IsChecked = False
+				screenFields.Address1TextBox.Value = Nothing
+				screenFields.Address2TextBox.Value = Nothing
+				screenFields.Address3TextBox.Value = Nothing
+				screenFields.CountryTextBox.Value = Nothing
+				screenFields.CountyTextBox.Value = Nothing
+				screenFields.EmailAddressTextBox.Value = Nothing
+				screenFields.FirstNameTextBox.Value = Nothing
+				screenFields.HomePhoneTextBox.Value = Nothing
+				screenFields.LastNameTextBox.Value = Nothing
+				screenFields.MobilePhoneTextBox.Value = Nothing
+				screenFields.OfficePhoneTextBox.Value = Nothing
+				screenFields.PostcodeTextBox.Value = Nothing
+				screenFields.TitleIDComboBox.SelectedValue = Nothing
+				screenFields.TownTextBox.Value = Nothing
+				screenFields.ClientTypeNameTextBox.Value = Nothing
 			End If
 
 			LoadScreenData()
@@ -69,28 +69,28 @@ Namespace Client.Editor
 
 			' With a ClientID, values come from SCREENDATA.CacheItem, which must hold that client.
 			' Without one, values come from SpawnParameters, but only on the first load.
-			If MainControls.ClientID IsNot Nothing Then MainControls.ClientTypeID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Client.Fields.CLIENTTYPEID)
+			If screenFields.ClientID IsNot Nothing Then screenFields.ClientTypeID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Client.Fields.CLIENTTYPEID)
 
-			If MainControls.ClientID Is Nothing Then
+			If screenFields.ClientID Is Nothing Then
 				If Not _cfg.IsInitialised Then
-					MainControls.ClientTypeID = _cfg.SpawnParameters.ClientTypeID
+					screenFields.ClientTypeID = _cfg.SpawnParameters.ClientTypeID
 				End If
 			End If
 
-			If MainControls.ClientID Is Nothing Then
+			If screenFields.ClientID Is Nothing Then
 				If Not _cfg.IsInitialised Then
-					MainControls.SalesOrderID = _cfg.SpawnParameters.SalesOrderID
+					screenFields.SalesOrderID = _cfg.SpawnParameters.SalesOrderID
 				End If
 			End If
 
 
-			If MainControls.ClientID IsNot Nothing Then MainControls.ClientNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Client.Fields.CLIENTNAME)
+			If screenFields.ClientID IsNot Nothing Then screenFields.ClientNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Client.Fields.CLIENTNAME)
 
-			If MainControls.ClientID IsNot Nothing Then MainControls.IsWWAgencyCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Client.Fields.ISWWAGENCY)
+			If screenFields.ClientID IsNot Nothing Then screenFields.IsWWAgencyCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Client.Fields.ISWWAGENCY)
 
-			If MainControls.ClientID Is Nothing Then
+			If screenFields.ClientID Is Nothing Then
 				If Not _cfg.IsInitialised Then
-					MainControls.IsWWAgencyCheckBox.IsChecked = _cfg.SpawnParameters.IsWWAgency
+					screenFields.IsWWAgencyCheckBox.IsChecked = _cfg.SpawnParameters.IsWWAgency
 				End If
 			End If
 
@@ -101,18 +101,18 @@ Namespace Client.Editor
 
 			If Not SCREENDATA.TitleIDComboBox_CACHEITEM.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(SCREENDATA.TitleIDComboBox_CACHEITEM, False, False)
 
-			MainControls.TitleIDComboBox.Initialize(SCREENDATA.TitleIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Title.Fields.TITLEID, QUAVIRA.Common.DAL.Silos.Title.Fields.TITLENAME)
+			screenFields.TitleIDComboBox.Initialize(SCREENDATA.TitleIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Title.Fields.TITLEID, QUAVIRA.Common.DAL.Silos.Title.Fields.TITLENAME)
 
 
-			If MainControls.ClientID IsNot Nothing Then
-				MainControls.ClientTypeNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Client.Fields.CLIENTTYPENAME)
+			If screenFields.ClientID IsNot Nothing Then
+				screenFields.ClientTypeNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Client.Fields.CLIENTTYPENAME)
 			End If
 
 			' A new client with a known type gets the type name from a data-layer lookup.
-			If MainControls.ClientID Is Nothing AndAlso
-				   MainControls.ClientTypeID IsNot Nothing Then
+			If screenFields.ClientID Is Nothing AndAlso
+				   screenFields.ClientTypeID IsNot Nothing Then
 
-				MainControls.ClientTypeNameTextBox.Value = RENNONOR.DataLayer.ClientType.Get(MainControls.ClientTypeID).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.ClientType.Fields.CLIENTTYPENAME)
+				screenFields.ClientTypeNameTextBox.Value = RENNONOR.DataLayer.ClientType.Get(screenFields.ClientTypeID).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.ClientType.Fields.CLIENTTYPENAME)
 
 			End If
 
@@ -137,7 +137,7 @@ Namespace Client.Editor
 		Public Function Main_PreSave() As Boolean
 
 			Dim Errors As New List(Of String)
-			Dim MainControls As Fields = _cfg.Fields
+			Dim screenFields As Fields = _cfg.Fields
 
 			If Errors.Count > 0 Then MessageBoxHelper.ShowOK(String.Join(vbNewLine, Errors))
 
@@ -149,35 +149,35 @@ Namespace Client.Editor
 		Public Function Main_Save() As Boolean
 
 			Dim pr As ProcResult
-			Dim MainControls As Fields = _cfg.Fields
+			Dim screenFields As Fields = _cfg.Fields
 
 			' The arguments are positional and must follow Client_Add.Execute's parameter order.
 			' IsChecked.Value requires the check box to hold a definite value.
 			pr = RENNONOR.DataLayer.Client_Add.Execute(
-				CStr(MainControls.Address1TextBox.Value),
-				CStr(MainControls.Address2TextBox.Value),
-				CStr(MainControls.Address3TextBox.Value),
-				MainControls.ClientID,
-				CStr(MainControls.ClientNameTextBox.Value),
-				MainControls.ClientTypeID,
-				CStr(MainControls.CountryTextBox.Value),
-				CStr(MainControls.CountyTextBox.Value),
-				CStr(MainControls.EmailAddressTextBox.Value),
-				CStr(MainControls.FirstNameTextBox.Value),
-				CStr(MainControls.HomePhoneTextBox.Value),
-				CStr(MainControls.LastNameTextBox.Value),
-				CStr(MainControls.MobilePhoneTextBox.Value),
-				CStr(MainControls.OfficePhoneTextBox.Value),
-				CStr(MainControls.PostcodeTextBox.Value),
-				MainControls.TitleIDComboBox.SelectedValue,
-				CStr(MainControls.TownTextBox.Value),
-				MainControls.IsWWAgencyCheckBox.IsChecked.Value,
-				MainControls.SalesOrderID)
+				CStr(screenFields.Address1TextBox.Value),
+				CStr(screenFields.Address2TextBox.Value),
+				CStr(screenFields.Address3TextBox.Value),
+				screenFields.ClientID,
+				CStr(screenFields.ClientNameTextBox.Value),
+				screenFields.ClientTypeID,
+				CStr(screenFields.CountryTextBox.Value),
+				CStr(screenFields.CountyTextBox.Value),
+				CStr(screenFields.EmailAddressTextBox.Value),
+				CStr(screenFields.FirstNameTextBox.Value),
+				CStr(screenFields.HomePhoneTextBox.Value),
+				CStr(screenFields.LastNameTextBox.Value),
+				CStr(screenFields.MobilePhoneTextBox.Value),
+				CStr(screenFields.OfficePhoneTextBox.Value),
+				CStr(screenFields.PostcodeTextBox.Value),
+				screenFields.TitleIDComboBox.SelectedValue,
+				CStr(screenFields.TownTextBox.Value),
+				screenFields.IsWWAgencyCheckBox.IsChecked.Value,
+				screenFields.SalesOrderID)
 
 			If pr.Success Then
 
 				' The returned ID is kept so the fields now refer to the saved client.
-				MainControls.ClientID = pr.ReturnValue
+				screenFields.ClientID = pr.ReturnValue
 
 				IsDirty = False
 

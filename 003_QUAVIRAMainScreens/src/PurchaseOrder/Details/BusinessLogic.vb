@@ -601,7 +601,7 @@ Namespace PurchaseOrder.Details
 			System.Diagnostics.Debug.Print("PurchaseOrderLineGrid_ButtonClick " & buttonName)
 			#End If
 
-			Dim grid As Fields = Me._cfg.Fields
+			Dim screenFields As Fields = Me._cfg.Fields
 
 			Select Case buttonName
 
@@ -620,7 +620,7 @@ Namespace PurchaseOrder.Details
 
 					' A row that was never added yet has no ID does not exist in the database or
 					' in the pending inserts, so it cannot be deleted.
-					If Not grid.PurchaseOrderLineGrid.CurrentRow.IsAdded AndAlso grid.PurchaseOrderLineGrid.CurrentRow.Value(Fields.PurchaseOrderLineGrid_Columns.PurchaseOrderLineID) Is Nothing Then
+					If Not screenFields.PurchaseOrderLineGrid.CurrentRow.IsAdded AndAlso screenFields.PurchaseOrderLineGrid.CurrentRow.Value(Fields.PurchaseOrderLineGrid_Columns.PurchaseOrderLineID) Is Nothing Then
 						CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK("This row cannot be deleted as it does not exist in the database")
 						Exit Sub
 					End If
@@ -628,18 +628,18 @@ Namespace PurchaseOrder.Details
 					' Unsaved rows with no ID, Nothing or DBNull, are removed at once. Saved rows
 					' are only flagged, so a second click undoes the flag and the delete happens
 					' on save.
-					If grid.PurchaseOrderLineGrid.CurrentRow.Value(Fields.PurchaseOrderLineGrid_Columns.PurchaseOrderLineID) Is Nothing OrElse grid.PurchaseOrderLineGrid.CurrentRow.Value(Fields.PurchaseOrderLineGrid_Columns.PurchaseOrderLineID) Is DBNull.Value Then
-						grid.PurchaseOrderLineGrid.DeleteCurrentRow()
+					If screenFields.PurchaseOrderLineGrid.CurrentRow.Value(Fields.PurchaseOrderLineGrid_Columns.PurchaseOrderLineID) Is Nothing OrElse screenFields.PurchaseOrderLineGrid.CurrentRow.Value(Fields.PurchaseOrderLineGrid_Columns.PurchaseOrderLineID) Is DBNull.Value Then
+						screenFields.PurchaseOrderLineGrid.DeleteCurrentRow()
 					Else
-						grid.PurchaseOrderLineGrid.CurrentRow.Value(Fields.PurchaseOrderLineGrid_Columns.COLUMN_ISDELETED) = Not grid.PurchaseOrderLineGrid.CurrentRow.Value(Fields.PurchaseOrderLineGrid_Columns.COLUMN_ISDELETED)
+						screenFields.PurchaseOrderLineGrid.CurrentRow.Value(Fields.PurchaseOrderLineGrid_Columns.COLUMN_ISDELETED) = Not screenFields.PurchaseOrderLineGrid.CurrentRow.Value(Fields.PurchaseOrderLineGrid_Columns.COLUMN_ISDELETED)
 					End If
-					grid.PurchaseOrderLineGrid.RepaintCurrentRow()
-					' Marking the grid dirty makes the line Save button appear through the
+					screenFields.PurchaseOrderLineGrid.RepaintCurrentRow()
+					' Marking the screenFields dirty makes the line Save button appear through the
 					' permission refresh below.
-					grid.PurchaseOrderLineGrid.IsDirty = True
+					screenFields.PurchaseOrderLineGrid.IsDirty = True
 					' Re-running GridChanged stores the row's validity and refreshes Save and
 					' Cancel for the changed row.
-					Me.PurchaseOrderLineGrid_GridChanged(grid.PurchaseOrderLineGrid, grid.PurchaseOrderLineGrid.CurrentRow)
+					Me.PurchaseOrderLineGrid_GridChanged(screenFields.PurchaseOrderLineGrid, screenFields.PurchaseOrderLineGrid.CurrentRow)
 
 			End Select
 
@@ -655,7 +655,7 @@ Namespace PurchaseOrder.Details
 			System.Diagnostics.Debug.Print("DeliveryOrderLineGrid_ButtonClick " & buttonName)
 			#End If
 
-			Dim grid As Fields = Me._cfg.Fields
+			Dim screenFields As Fields = Me._cfg.Fields
 
 			Select Case buttonName
 
@@ -679,7 +679,7 @@ Namespace PurchaseOrder.Details
 			System.Diagnostics.Debug.Print("PurchaseOrderCreditLineGrid_ButtonClick " & buttonName)
 			#End If
 
-			Dim grid As Fields = Me._cfg.Fields
+			Dim screenFields As Fields = Me._cfg.Fields
 
 			Select Case buttonName
 
@@ -703,7 +703,7 @@ Namespace PurchaseOrder.Details
 		' RowClick
 		Friend Sub PurchaseOrderLineGrid_RowClick(Sender As Object, column As GridColumn, row As GridRow)
 
-			Dim grid As Fields = Me._cfg.Fields
+			Dim screenFields As Fields = Me._cfg.Fields
 
 			' Only the error-icon column reacts, and only on rows flagged with an error. An empty
 			' error text gets a generic message.
@@ -721,7 +721,7 @@ Namespace PurchaseOrder.Details
 		' RowDoubleClick
 		Friend Sub PurchaseOrderLineGrid_RowDoubleClick(Sender As Object, row As GridRow)
 
-			Dim grid As Fields = Me._cfg.Fields
+			Dim screenFields As Fields = Me._cfg.Fields
 
 			' The editor opens when the edit button is enabled. It also opens when the button is
 			' denied but is neither a data action nor modal-locked, so a locked order can still be
@@ -739,7 +739,7 @@ Namespace PurchaseOrder.Details
 		' RowDoubleClick
 		Friend Sub DeliveryOrderLineGrid_RowDoubleClick(Sender As Object, row As GridRow)
 
-			Dim grid As Fields = Me._cfg.Fields
+			Dim screenFields As Fields = Me._cfg.Fields
 
 			If Fields.DeliveryOrderLineGrid_Columns.EditDeliveryOrderLineButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse (Fields.DeliveryOrderLineGrid_Columns.EditDeliveryOrderLineButton.ControlPermissions.CurrentPermissionType = PermissionType.Denied AndAlso Not Fields.DeliveryOrderLineGrid_Columns.EditDeliveryOrderLineButton.IsDataAction AndAlso Not Fields.DeliveryOrderLineGrid_Columns.EditDeliveryOrderLineButton.ControlPermissions.IsModal) Then
 				Me.DeliveryOrderLineGrid_ButtonClick(Sender, "DELIVERYORDERLINEGRID_EDITDELIVERYORDERLINEBUTTON", row)
@@ -755,7 +755,7 @@ Namespace PurchaseOrder.Details
 		' RowDoubleClick
 		Friend Sub PurchaseOrderCreditLineGrid_RowDoubleClick(Sender As Object, row As GridRow)
 
-			Dim grid As Fields = Me._cfg.Fields
+			Dim screenFields As Fields = Me._cfg.Fields
 
 			If Fields.PurchaseOrderCreditLineGrid_Columns.EditPurchaseOrderCreditLineButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled OrElse (Fields.PurchaseOrderCreditLineGrid_Columns.EditPurchaseOrderCreditLineButton.ControlPermissions.CurrentPermissionType = PermissionType.Denied AndAlso Not Fields.PurchaseOrderCreditLineGrid_Columns.EditPurchaseOrderCreditLineButton.IsDataAction AndAlso Not Fields.PurchaseOrderCreditLineGrid_Columns.EditPurchaseOrderCreditLineButton.ControlPermissions.IsModal) Then
 				Me.PurchaseOrderCreditLineGrid_ButtonClick(Sender, "PURCHASEORDERCREDITLINEGRID_EDITPURCHASEORDERCREDITLINEBUTTON", row)

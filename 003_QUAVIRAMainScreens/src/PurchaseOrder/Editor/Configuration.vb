@@ -217,31 +217,31 @@ Namespace PurchaseOrder.Editor
     ''' </summary>
     Public Overrides Sub ApplyInitialPermissions()
 
-      Dim fs As Fields = Fields
+      Dim screenFields As Fields = Fields
 
-      fs.InBondDeliveryCheckBox.ControlPermissions.ApplyPermissionType()
-      fs.InBondDeliveryCheckBox_Label.ControlPermissions.ApplyPermissionType()
-      fs.PurchaseByUIDComboBox.ControlPermissions.ApplyPermissionType()
-      fs.PurchaseByUIDComboBox_Label.ControlPermissions.ApplyPermissionType()
-      fs.ScheduledDeliveryDateDatePicker.ControlPermissions.ApplyPermissionType()
-      fs.ScheduledDeliveryDateDatePicker_Label.ControlPermissions.ApplyPermissionType()
-      fs.StockTypeIDComboBox.ControlPermissions.ApplyPermissionType()
-      fs.StockTypeIDComboBox_Label.ControlPermissions.ApplyPermissionType()
-      fs.SupplierIDSelector.ControlPermissions.ApplyPermissionType()
-      fs.SupplierIDSelector_Label.ControlPermissions.ApplyPermissionType()
-      fs.SupplierIDSelector_Button.ControlPermissions.ApplyPermissionType()
-      fs.GenerateItemsCheckBox.ControlPermissions.ApplyPermissionType()
-      fs.GenerateItemsCheckBox_Label.ControlPermissions.ApplyPermissionType()
-      fs.CurrencyCodeTextBox.ControlPermissions.ApplyPermissionType()
-      fs.CurrencyCodeTextBox_Label.ControlPermissions.ApplyPermissionType()
-      fs.DeliveryLocationIDComboBox.ControlPermissions.ApplyPermissionType()
-      fs.DeliveryLocationIDComboBox_Label.ControlPermissions.ApplyPermissionType()
-      fs.SupplierQuoteIDComboBox.ControlPermissions.ApplyPermissionType()
-      fs.SupplierQuoteIDComboBox_Label.ControlPermissions.ApplyPermissionType()
+      screenFields.InBondDeliveryCheckBox.ControlPermissions.ApplyPermissionType()
+      screenFields.InBondDeliveryCheckBox_Label.ControlPermissions.ApplyPermissionType()
+      screenFields.PurchaseByUIDComboBox.ControlPermissions.ApplyPermissionType()
+      screenFields.PurchaseByUIDComboBox_Label.ControlPermissions.ApplyPermissionType()
+      screenFields.ScheduledDeliveryDateDatePicker.ControlPermissions.ApplyPermissionType()
+      screenFields.ScheduledDeliveryDateDatePicker_Label.ControlPermissions.ApplyPermissionType()
+      screenFields.StockTypeIDComboBox.ControlPermissions.ApplyPermissionType()
+      screenFields.StockTypeIDComboBox_Label.ControlPermissions.ApplyPermissionType()
+      screenFields.SupplierIDSelector.ControlPermissions.ApplyPermissionType()
+      screenFields.SupplierIDSelector_Label.ControlPermissions.ApplyPermissionType()
+      screenFields.SupplierIDSelector_Button.ControlPermissions.ApplyPermissionType()
+      screenFields.GenerateItemsCheckBox.ControlPermissions.ApplyPermissionType()
+      screenFields.GenerateItemsCheckBox_Label.ControlPermissions.ApplyPermissionType()
+      screenFields.CurrencyCodeTextBox.ControlPermissions.ApplyPermissionType()
+      screenFields.CurrencyCodeTextBox_Label.ControlPermissions.ApplyPermissionType()
+      screenFields.DeliveryLocationIDComboBox.ControlPermissions.ApplyPermissionType()
+      screenFields.DeliveryLocationIDComboBox_Label.ControlPermissions.ApplyPermissionType()
+      screenFields.SupplierQuoteIDComboBox.ControlPermissions.ApplyPermissionType()
+      screenFields.SupplierQuoteIDComboBox_Label.ControlPermissions.ApplyPermissionType()
 
-      fs.MainSaveButton.ControlPermissions.ApplyPermissionType()
+      screenFields.MainSaveButton.ControlPermissions.ApplyPermissionType()
 
-      fs = Nothing
+      screenFields = Nothing
 
     End Sub
 

@@ -22,7 +22,7 @@ Namespace SalesOrder.Details
             Dim pt As PermissionType
             Dim gridPt As PermissionType
 
-            Dim cfg As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
             ' Holds the last modal state applied. The block below runs only when the binder's
             ' dirty state differs from it, so repeated refreshes during one edit do not reapply
             ' permissions. It starts False, so a first call with a clean binder leaves tabs and
@@ -53,32 +53,32 @@ Namespace SalesOrder.Details
                 SetScreenTabModalPermissionType("DeliveryDetails", pt)
 
                 'Other controls on this tab
-                cfg.AddSalesOrderButton.ControlPermissions.ModalPermissionType = gridPt
-                cfg.CancelSalesOrderButton.ControlPermissions.ModalPermissionType = gridPt
-                cfg.ConfirmSalesOrderButton.ControlPermissions.ModalPermissionType = gridPt
-                cfg.EditSalesOrder_ProcessButton.ControlPermissions.ModalPermissionType = gridPt
-                cfg.AddBondedPickListButton.ControlPermissions.ModalPermissionType = gridPt
-                cfg.DeliveryDetails_AddContactButton.ControlPermissions.ModalPermissionType = gridPt
-                cfg.DeliveryDetails_EditAddressButton.ControlPermissions.ModalPermissionType = gridPt
-                cfg.DeliveryDetails_EditContactButton.ControlPermissions.ModalPermissionType = gridPt
-                cfg.DeliveryDetails_AddAddressButton.ControlPermissions.ModalPermissionType = gridPt
+                screenFields.AddSalesOrderButton.ControlPermissions.ModalPermissionType = gridPt
+                screenFields.CancelSalesOrderButton.ControlPermissions.ModalPermissionType = gridPt
+                screenFields.ConfirmSalesOrderButton.ControlPermissions.ModalPermissionType = gridPt
+                screenFields.EditSalesOrder_ProcessButton.ControlPermissions.ModalPermissionType = gridPt
+                screenFields.AddBondedPickListButton.ControlPermissions.ModalPermissionType = gridPt
+                screenFields.DeliveryDetails_AddContactButton.ControlPermissions.ModalPermissionType = gridPt
+                screenFields.DeliveryDetails_EditAddressButton.ControlPermissions.ModalPermissionType = gridPt
+                screenFields.DeliveryDetails_EditContactButton.ControlPermissions.ModalPermissionType = gridPt
+                screenFields.DeliveryDetails_AddAddressButton.ControlPermissions.ModalPermissionType = gridPt
             End If
 
             'Not to be method, as required to exclude current screen from SetScreenTabModalPermissionType when necessary
             If newIsModal AndAlso newGridSaveStyle Then
-                cfg.DeliveryDetailsSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Editable
+                screenFields.DeliveryDetailsSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Editable
             Else
-                cfg.DeliveryDetailsSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Locked
+                screenFields.DeliveryDetailsSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Locked
             End If
             ' A new order with no SalesOrderID keeps Cancel available even when nothing is dirty,
             ' so the user can always back out of an unsaved order.
-            If newIsModal OrElse Not cfg.SalesOrderID.HasValue Then
-                cfg.DeliveryDetailsCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Editable
+            If newIsModal OrElse Not screenFields.SalesOrderID.HasValue Then
+                screenFields.DeliveryDetailsCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Editable
             Else
-                cfg.DeliveryDetailsCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Locked
+                screenFields.DeliveryDetailsCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Locked
             End If
 
-            cfg = Nothing
+            screenFields = Nothing
         End Sub
 
         ''' <summary>
@@ -87,58 +87,58 @@ Namespace SalesOrder.Details
         ''' own branch here, or it stays reachable during modal edits.
         ''' </summary>
         Friend Sub SetScreenTabModalPermissionType(excludeScreenTab As String, permissionType As PermissionType)
-            Dim cfg As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
 
             If excludeScreenTab <> "Main" Then
-                cfg.MainTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.MainTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "WooCommerceError" Then
-                cfg.WooCommerceErrorTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.WooCommerceErrorTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "SalesOrderLine" Then
-                cfg.SalesOrderLineTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.SalesOrderLineTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "SalesOrderCreditLine" Then
-                cfg.SalesOrderCreditLineTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.SalesOrderCreditLineTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "DeliveryDetails" Then
-                cfg.DeliveryDetailsTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.DeliveryDetailsTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "SalesOrderLine_VCIS" Then
-                cfg.SalesOrderLine_VCISTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.SalesOrderLine_VCISTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "ClientReceiptReconciliation" Then
-                cfg.ClientReceiptReconciliationTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.ClientReceiptReconciliationTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "SalesOrderLine_Dispatch" Then
-                cfg.SalesOrderLine_DispatchTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.SalesOrderLine_DispatchTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "SalesOrder_DispatchReport" Then
-                cfg.SalesOrder_DispatchReportTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.SalesOrder_DispatchReportTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "SalesOrder_PickListReport" Then
-                cfg.SalesOrder_PickListReportTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.SalesOrder_PickListReportTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "SalesOrder_VCISOrderReport" Then
-                cfg.SalesOrder_VCISOrderReportTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.SalesOrder_VCISOrderReportTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "SalesOrder_TastingNotesGiftReport" Then
-                cfg.SalesOrder_TastingNotesGiftReportTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.SalesOrder_TastingNotesGiftReportTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "SalesOrder_TastingNotesReport" Then
-                cfg.SalesOrder_TastingNotesReportTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.SalesOrder_TastingNotesReportTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "SalesOrderReport" Then
-                cfg.SalesOrderReportTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.SalesOrderReportTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "SalesOrder_BrokingReport" Then
-                cfg.SalesOrder_BrokingReportTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.SalesOrder_BrokingReportTab.ControlPermissions.ModalPermissionType = permissionType
             End If
             If excludeScreenTab <> "History" Then
-                cfg.HistoryTab.ControlPermissions.ModalPermissionType = permissionType
+                screenFields.HistoryTab.ControlPermissions.ModalPermissionType = permissionType
             End If
 
-            cfg = Nothing
+            screenFields = Nothing
         End Sub
 #End Region
 
@@ -148,38 +148,38 @@ Namespace SalesOrder.Details
         ''' returns False. Delivery amounts fail only when they are Nothing, so a value of 0 passes.
         ''' </summary>
         Public Function Main_IsValid() As Boolean
-            Dim cfg As Fields = _cfg.Fields
-            If Not cfg.SaleByUID.HasValue Then
+            Dim screenFields As Fields = _cfg.Fields
+            If Not screenFields.SaleByUID.HasValue Then
                 Return False
-            ElseIf Not cfg.SaleLocationID.HasValue Then
+            ElseIf Not screenFields.SaleLocationID.HasValue Then
                 Return False
-            ElseIf Not cfg.StockTypeID.HasValue Then
+            ElseIf Not screenFields.StockTypeID.HasValue Then
                 Return False
-            ElseIf cfg.DeliveryExcVatTextBox.Value Is Nothing Then
+            ElseIf screenFields.DeliveryExcVatTextBox.Value Is Nothing Then
                 Return False
-            ElseIf cfg.DeliveryIncVATTextBox.Value Is Nothing Then
+            ElseIf screenFields.DeliveryIncVATTextBox.Value Is Nothing Then
                 Return False
-            ElseIf Not cfg.ClientID.HasValue Then
+            ElseIf Not screenFields.ClientID.HasValue Then
                 Return False
-            ElseIf Not cfg.DispatchLocationIDComboBox.SelectedValue.HasValue Then
+            ElseIf Not screenFields.DispatchLocationIDComboBox.SelectedValue.HasValue Then
                 Return False
             End If
 
             Return True
         End Function
         Public Function SalesOrderLineGrid_IsValid() As Boolean
-            Dim cfg As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
 
             ' A locked grid or one with no data never blocks validation.
-            If cfg.SalesOrderLineGrid.ControlPermissions.CurrentPermissionType = PermissionType.Locked OrElse cfg.SalesOrderLineGrid.Data Is Nothing Then
+            If screenFields.SalesOrderLineGrid.ControlPermissions.CurrentPermissionType = PermissionType.Locked OrElse screenFields.SalesOrderLineGrid.Data Is Nothing Then
                 Return True
             Else
                 ' Any row whose stored COLUMN_ISVALID flag is False fails the whole grid.
-                Dim isValid As Boolean = Not cfg.SalesOrderLineGrid.Data.AsEnumerable().Any(Function(row As DataRow) (Not row.Field(Of Boolean?)(Fields.SalesOrderLineGrid_Columns.COLUMN_ISVALID.ColumnName)))
+                Dim isValid As Boolean = Not screenFields.SalesOrderLineGrid.Data.AsEnumerable().Any(Function(row As DataRow) (Not row.Field(Of Boolean?)(Fields.SalesOrderLineGrid_Columns.COLUMN_ISVALID.ColumnName)))
                 ' Stored flags may lag behind the row being edited, so when the grid is dirty the
                 ' current row is rechecked with the field rules.
-                If isValid AndAlso cfg.SalesOrderLineGrid.IsDirty Then
-                    isValid = SalesOrderLineGrid_RowIsValid(cfg.SalesOrderLineGrid.CurrentRow(True))
+                If isValid AndAlso screenFields.SalesOrderLineGrid.IsDirty Then
+                    isValid = SalesOrderLineGrid_RowIsValid(screenFields.SalesOrderLineGrid.CurrentRow(True))
                 End If
                 Return isValid
             End If
@@ -189,7 +189,7 @@ Namespace SalesOrder.Details
         ''' so removed lines cannot block a save. A quantity of 0 passes and -1 fails.
         ''' </summary>
         Public Function SalesOrderLineGrid_RowIsValid(row As GridRow) As Boolean
-            Dim cfg As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
 
             If row Is Nothing Then
                 Return False
@@ -208,24 +208,24 @@ Namespace SalesOrder.Details
 #End Region
 
         Protected Function GetState() As State
-            Dim cfg As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
             ' Arguments are positional and many are Boolean, so swapping two of them still
             ' compiles but silently changes which actions the screen allows. Keep this order in
             ' step with the State constructor's parameters.
-            Return New State(Not cfg.SalesOrderID.HasValue, cfg.ClientID.ExactMatch(1) AndAlso cfg.IsNotFullyPaid,
-                             cfg.ClientID.ExactMatch(1),
-                             cfg.SalesOrderID.HasValue, cfg.HasGiftVoucher.ExactMatch(True), cfg.HasLineItem.ExactMatch(True),
-                             Not cfg.ClientID.HasValue, Not cfg.ClientInvoiceSummaryID.HasValue,
-                             Not cfg.DeliveryAddressIDComboBox.SelectedValue.HasValue, Not cfg.DeliveryContactIDComboBox.SelectedValue.HasValue,
-                             cfg.HasDispatchNote.ExactMatch(False), cfg.HasGiftVoucher.ExactMatch(False), Not cfg.InvoiceAddressIDComboBox.SelectedValue.HasValue,
-                             cfg.HasLineItem.ExactMatch(False), cfg.HasLineItem.ExactMatch(False) AndAlso cfg.HasDeliveryPrice.ExactMatch(False), GreaterThan(cfg.TotalItemQtyTextBox.Value, 0) AndAlso Not cfg.HasGiftVoucher,
-                             Not cfg.OrderContactIDComboBox.SelectedValue.HasValue, cfg.HasRelatedBondedPickList.ExactMatch(False),
-                             cfg.WooCommerceErrorMessageTextBox.Value Is Nothing, Not cfg.WooCommerceID.HasValue,
-                             cfg.HasStockReturnCreditLineItem.ExactMatch(True),
-                             cfg.WooCommerceID.HasValue, cfg.IsAllDispatched.ExactMatch(True), cfg.IsCancelled.ExactMatch(True), cfg.IsConfirmed.ExactMatch(True), cfg.IsDispatched.ExactMatch(True), cfg.IsDispatchTilburyDutyPaid.ExactMatch(True),
-                             cfg.IsDutyOnly.ExactMatch(True), cfg.IsDutyOnly.ExactMatch(True) AndAlso cfg.IsConfirmed.ExactMatch(True), cfg.IsDutyOnlyOrBrokingDutyPaid.ExactMatch(True), cfg.IsDutyPaidDispatchFromBond.ExactMatch(True), cfg.IsIncomplete.ExactMatch(True), cfg.IsConfirmedDutyOnly.ExactMatch(False), cfg.IsDispatchTilburyDutyPaid.ExactMatch(False) AndAlso Not cfg.IsDutyPaidDispatchFromBond, cfg.IsTilburyDispatch.ExactMatch(False), Not cfg.OrderStatusID.ExactMatch(1),
-                             Not cfg.ParentClientTypeID.ExactMatch(1), cfg.SellingClientID.ExactMatch(1), cfg.StockTypeID.ExactMatch(2), Not cfg.StockTypeID.ExactMatch(2), Not cfg.StockTypeID.ExactMatch(1),
-                             cfg.ClientBalanceTextBox.Value.ExactMatch(0))
+            Return New State(Not screenFields.SalesOrderID.HasValue, screenFields.ClientID.ExactMatch(1) AndAlso screenFields.IsNotFullyPaid,
+                             screenFields.ClientID.ExactMatch(1),
+                             screenFields.SalesOrderID.HasValue, screenFields.HasGiftVoucher.ExactMatch(True), screenFields.HasLineItem.ExactMatch(True),
+                             Not screenFields.ClientID.HasValue, Not screenFields.ClientInvoiceSummaryID.HasValue,
+                             Not screenFields.DeliveryAddressIDComboBox.SelectedValue.HasValue, Not screenFields.DeliveryContactIDComboBox.SelectedValue.HasValue,
+                             screenFields.HasDispatchNote.ExactMatch(False), screenFields.HasGiftVoucher.ExactMatch(False), Not screenFields.InvoiceAddressIDComboBox.SelectedValue.HasValue,
+                             screenFields.HasLineItem.ExactMatch(False), screenFields.HasLineItem.ExactMatch(False) AndAlso screenFields.HasDeliveryPrice.ExactMatch(False), GreaterThan(screenFields.TotalItemQtyTextBox.Value, 0) AndAlso Not screenFields.HasGiftVoucher,
+                             Not screenFields.OrderContactIDComboBox.SelectedValue.HasValue, screenFields.HasRelatedBondedPickList.ExactMatch(False),
+                             screenFields.WooCommerceErrorMessageTextBox.Value Is Nothing, Not screenFields.WooCommerceID.HasValue,
+                             screenFields.HasStockReturnCreditLineItem.ExactMatch(True),
+                             screenFields.WooCommerceID.HasValue, screenFields.IsAllDispatched.ExactMatch(True), screenFields.IsCancelled.ExactMatch(True), screenFields.IsConfirmed.ExactMatch(True), screenFields.IsDispatched.ExactMatch(True), screenFields.IsDispatchTilburyDutyPaid.ExactMatch(True),
+                             screenFields.IsDutyOnly.ExactMatch(True), screenFields.IsDutyOnly.ExactMatch(True) AndAlso screenFields.IsConfirmed.ExactMatch(True), screenFields.IsDutyOnlyOrBrokingDutyPaid.ExactMatch(True), screenFields.IsDutyPaidDispatchFromBond.ExactMatch(True), screenFields.IsIncomplete.ExactMatch(True), screenFields.IsConfirmedDutyOnly.ExactMatch(False), screenFields.IsDispatchTilburyDutyPaid.ExactMatch(False) AndAlso Not screenFields.IsDutyPaidDispatchFromBond, screenFields.IsTilburyDispatch.ExactMatch(False), Not screenFields.OrderStatusID.ExactMatch(1),
+                             Not screenFields.ParentClientTypeID.ExactMatch(1), screenFields.SellingClientID.ExactMatch(1), screenFields.StockTypeID.ExactMatch(2), Not screenFields.StockTypeID.ExactMatch(2), Not screenFields.StockTypeID.ExactMatch(1),
+                             screenFields.ClientBalanceTextBox.Value.ExactMatch(0))
         End Function
     End Class
 End Namespace
