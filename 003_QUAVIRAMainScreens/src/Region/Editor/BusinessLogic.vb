@@ -80,10 +80,10 @@ Public Class BusinessLogic
 
                 ' Populate some fields that depend on the value of this field.
 
-                .RegionTypeID = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, CType(.ParentRegionID, Integer?), Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Region.Fields.CHILDREGIONTYPEID, True), Nothing)
+                .RegionTypeID = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, .ParentRegionID, Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Region.Fields.CHILDREGIONTYPEID, True), Nothing)
 
-                .ParentRegionNameTextBox.Value = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, CType(.ParentRegionID, Integer?), Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Region.Fields.REGIONNAME, True), Nothing)
-                .RegionTypeNameTextBox.Value = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, CType(.ParentRegionID, Integer?), Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Region.Fields.CHILDREGIONTYPENAME, True), Nothing)
+                .ParentRegionNameTextBox.Value = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, .ParentRegionID, Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Region.Fields.REGIONNAME, True), Nothing)
+                .RegionTypeNameTextBox.Value = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, .ParentRegionID, Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Region.Fields.CHILDREGIONTYPENAME, True), Nothing)
 
                 _cfg.DataBinder.IsDirty = True
 
@@ -232,16 +232,13 @@ Public Class BusinessLogic
 #Region "State Handling"
 
     Protected Function GetState() As State
-        Dim state As State
 
         With _cfg.Fields
 
             ' With no RegionID the screen adds a new record. Otherwise it edits the existing one.
-            state = New State(Add:=If(.RegionID Is Nothing, True, False), Edit:=If(.RegionID IsNot Nothing, True, False))
+            Return New State(Add:=.RegionID Is Nothing, Edit:=.RegionID IsNot Nothing)
 
         End With
-
-        Return state
 
     End Function
 

@@ -43,11 +43,10 @@ Namespace SalesOrder.Details
             })
 
       ' Below 1150 by 200 pixels the panel scrolls rather than shrinking the grid any further.
-      Dim x As New Panels.Panel(views) With {
+      Return New Panels.Panel(views) With {
         .AutoScrollMinSize = New System.Drawing.Size(1150, 200),
         .AutoScroll = True
       }
-      Return x
 
     End Function
 
@@ -124,12 +123,10 @@ Namespace SalesOrder.Details
 
       ' Scrollbars appear once the panel is smaller than 1150 by 447 pixels; that height is set
       ' here, not worked out from the four 29-pixel rows (116 pixels).
-      Dim x As New Panels.Panel(views) With {
+      Return New Panels.Panel(views) With {
         .AutoScrollMinSize = New System.Drawing.Size(1150, 447),
         .AutoScroll = True
       }
-
-      Return x
     End Function
 
     ''' <summary>
@@ -161,9 +158,7 @@ Namespace SalesOrder.Details
            })
 
       ' No AutoScrollMinSize or AutoScroll is set here, unlike the dispatch and history panels.
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -190,9 +185,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -219,9 +212,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -248,9 +239,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -277,9 +266,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -306,9 +293,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -335,9 +320,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
   End Class

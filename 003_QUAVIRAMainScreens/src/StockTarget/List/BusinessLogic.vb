@@ -98,7 +98,7 @@ Public Class BusinessLogic
 
             With _cfg
 
-                '3291: F18 doesn't work as stbf doesn't grab focus.
+                'F18 doesn't work as stbf doesn't grab focus.
                 If e.KeyCode = Keys.F12 Then
                     If .Fields.Tabs.SelectedTab = "Grid" Then _cfg.Fields.GridSaveButton.Select()
                     Return
@@ -606,8 +606,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' The state counts as having no grid data when nothing is cached or the cached data is
             ' empty.
-            Dim s As New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-            Return s
+            Return New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
         End With
     End Function
 

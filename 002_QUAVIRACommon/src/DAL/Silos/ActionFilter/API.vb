@@ -58,27 +58,27 @@ Namespace DAL.Silos.ActionFilter
 				If result.MasterData Is Nothing Then
 					' The creation time in ticks is the ID that CacheExists looks up.
 					result.CacheItemID = DateTime.Now.Ticks
-					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10600)
-					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10600)
-					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(10600)
+					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetActionFilter)
+					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetActionFilter)
+					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetActionFilter)
 
 					Dim conn As New Connection
-					Dim sqlComm As SqlCommand
-					Dim sqlDataAdapt As New SqlDataAdapter
+					Dim cmd As SqlCommand
+					Dim adapter As New SqlDataAdapter
 					Dim dt As New DataTable
 					' Taken before the connection opens, so ExecutionTime includes connection
 					' time.
-					Dim timer As Long = DateTime.Now.Ticks
+					Dim startTicks As Long = DateTime.Now.Ticks
 					result.Parameters = result.SQLParameters
 
 					Try
 						RENNONOR.ShowDALHourGlass?.Invoke()
 						If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-						sqlComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
-						sqlComm.Parameters.AddRange(result.SQLParameters.ToArray)
-						sqlDataAdapt.SelectCommand = sqlComm
+						cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+						cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+						adapter.SelectCommand = cmd
 						dt.BeginLoadData()
-						sqlDataAdapt.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 						' Extra rows are dropped and flagged. For example, 620 rows with a MaxRows
 						' of 500 keep the first 500 and set IsMaxRows.
@@ -92,15 +92,15 @@ Namespace DAL.Silos.ActionFilter
 						CacheItemList.Add(result)
 
 						' Finalise
-						result.Finalise(webUserName, timer)
+						result.Finalise(webUserName, startTicks)
 					Catch ex As SqlException
-						result.Finalise(webUserName, timer, sqlException:=ex)
+						result.Finalise(webUserName, startTicks, sqlException:=ex)
 					Catch ex As Exception
-						result.Finalise(webUserName, timer, exception:=ex)
+						result.Finalise(webUserName, startTicks, exception:=ex)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()
-						sqlDataAdapt.Dispose()
+						adapter.Dispose()
 					End Try
 
 					' Only a successful load reaches Add, so failures are never cached and the

@@ -56,27 +56,27 @@ Namespace DAL.Silos.ActionPriority
 				If result.MasterData Is Nothing Then
 					' The creation time in ticks becomes the ID that CacheExists checks.
 					result.CacheItemID = DateTime.Now.Ticks
-					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(49)
-					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(49)
-					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(49)
+					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetActionPriority)
+					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetActionPriority)
+					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetActionPriority)
 
 					Dim conn As New Connection
-					Dim sqlComm As SqlCommand
-					Dim sqlDataAdapt As New SqlDataAdapter
+					Dim cmd As SqlCommand
+					Dim adapter As New SqlDataAdapter
 					Dim dt As New DataTable
 					' Started before the connection opens, so the logged time covers opening the
 					' connection too.
-					Dim timer As Long = DateTime.Now.Ticks
+					Dim startTicks As Long = DateTime.Now.Ticks
 					result.Parameters = result.SQLParameters
 
 					Try
 						RENNONOR.ShowDALHourGlass?.Invoke()
 						If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-						sqlComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
-						sqlComm.Parameters.AddRange(result.SQLParameters.ToArray)
-						sqlDataAdapt.SelectCommand = sqlComm
+						cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+						cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+						adapter.SelectCommand = cmd
 						dt.BeginLoadData()
-						sqlDataAdapt.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 						' Rows past MaxRows are cut off. For example, 300 rows with a MaxRows of
 						' 200 keep 200 and set IsMaxRows for the handler.
@@ -90,15 +90,15 @@ Namespace DAL.Silos.ActionPriority
 						CacheItemList.Add(result)
 
 						' Finalise
-						result.Finalise(webUserName, timer)
+						result.Finalise(webUserName, startTicks)
 					Catch ex As SqlException
-						result.Finalise(webUserName, timer, sqlException:=ex)
+						result.Finalise(webUserName, startTicks, sqlException:=ex)
 					Catch ex As Exception
-						result.Finalise(webUserName, timer, exception:=ex)
+						result.Finalise(webUserName, startTicks, exception:=ex)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()
-						sqlDataAdapt.Dispose()
+						adapter.Dispose()
 					End Try
 
 					' A failed load never reaches Add, so nothing is cached and the next call

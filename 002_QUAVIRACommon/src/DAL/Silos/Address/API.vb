@@ -56,7 +56,7 @@ Namespace DAL.Silos.Address
             requiredCacheItem.RootName = "Address"
             requiredCacheItem.RootDisplayName = "Address"
 
-            Dim error_message As String = Nothing
+            Dim webUserName As String = Nothing
 
 
             'Write the Date to the Last Activity file 
@@ -116,10 +116,10 @@ Namespace DAL.Silos.Address
                     'connect, copy data, stop connection.
                     Dim conn As New Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
-                    Dim ad As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
                     ' Start time in ticks, handed to Finalise with the outcome.
-                    Dim execution_time As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     'Add the parameters found by our list to the object giving the call.
                     requiredCacheItem.Parameters = requiredCacheItem.SQLParameters
@@ -145,13 +145,13 @@ Namespace DAL.Silos.Address
 
                             cmd.Parameters.AddRange(requiredCacheItem.SQLParameters.ToArray)
 
-                            ad.SelectCommand = cmd
+                            adapter.SelectCommand = cmd
 
                             ' BeginLoadData suspends notifications, index upkeep and constraint
                             ' checks during Fill; EndLoadData restores them and can throw if
                             ' loaded rows break a constraint.
                             dt.BeginLoadData()
-                            ad.Fill(dt)
+                            adapter.Fill(dt)
                             dt.EndLoadData()
 
                             ' The server still sends every row; only the first MaxRows are kept.
@@ -172,20 +172,20 @@ Namespace DAL.Silos.Address
                         'Add our new result to our cache store
                         CacheItemList.Add(requiredCacheItem)
 
-                        requiredCacheItem.Finalise(error_message, execution_time)
+                        requiredCacheItem.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlClient.SqlException
                         ' SQL errors and other exceptions go to different Finalise arguments so
                         ' Finalise can tell them apart.
-                        requiredCacheItem.Finalise(error_message, execution_time, Nothing, Nothing, ex)
+                        requiredCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                     Catch ex As Exception
-                        requiredCacheItem.Finalise(error_message, execution_time, Nothing, ex, Nothing)
+                        requiredCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                     Finally
                         'Disconnect from Database, destroy all leftover structures
                         If conn IsNot Nothing Then conn.CloseConn()
 
                         conn.Dispose()
-                        ad.Dispose()
+                        adapter.Dispose()
 
                     End Try
 
@@ -227,7 +227,7 @@ Namespace DAL.Silos.Address
                     ) As Framework.ProcResult
 
             Dim Parameters As New List(Of SqlClient.SqlParameter)
-            Dim error_message As String = Nothing
+            Dim webUserName As String = Nothing
 
 
             'Write the Date to the Last Activity file 
@@ -250,7 +250,7 @@ Namespace DAL.Silos.Address
                 Parameters.Add(Helpers.ParameterHelper.CreateParameter("IsMainInvoiceAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainInvoiceAddress))
 
                 ' Built before connecting so every Catch has a result to Finalise.
-                Dim save_result As New Framework.ProcResult With {
+                Dim result As New Framework.ProcResult With {
                                                                 .ProcName = "usp_SaveAddress",
                                                                 .RootName = "Address",
                                                                 .Parameters = Parameters,
@@ -263,7 +263,7 @@ Namespace DAL.Silos.Address
 
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim execution_time As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' The Finally expires save-related cache whether or not the save succeeded, then
                 ' closes the connection.
@@ -273,7 +273,7 @@ Namespace DAL.Silos.Address
 
                         If (Not .OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then Throw New Exception(.ConnectionError)
 
-                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveAddress), .CommandText = save_result.ProcName}
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveAddress), .CommandText = result.ProcName}
                         cmd.Parameters.AddRange(Parameters.ToArray)
 
                         cmd.ExecuteNonQuery()
@@ -282,16 +282,16 @@ Namespace DAL.Silos.Address
                         ' A DBNull id throws into the general Catch, so the save is finalised with
                         ' that error.
                         If cmd.Parameters("@AddressID").Value Is DBNull.Value Then Throw New Exception("No value was returned for AddressID")
-                        save_result.ReturnValue = cmd.Parameters("@AddressID").Value
+                        result.ReturnValue = cmd.Parameters("@AddressID").Value
 
-                        save_result.Finalise(error_message, execution_time)
+                        result.Finalise(webUserName, startTicks)
 
                     End With
 
                 Catch ex As SqlClient.SqlException
-                    save_result.Finalise(error_message, execution_time, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    save_result.Finalise(error_message, execution_time, Nothing, ex, Nothing)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                 Finally
                     'Expire cache for environment as data has been updated!
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -302,7 +302,7 @@ Namespace DAL.Silos.Address
 
                 End Try
 
-                Return save_result
+                Return result
 
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke
@@ -316,7 +316,7 @@ Namespace DAL.Silos.Address
                     ) As Framework.ProcResult
 
             Dim Parameters As New List(Of SqlClient.SqlParameter)
-            Dim error_message As String = Nothing
+            Dim webUserName As String = Nothing
 
 
             'Write the Date to the Last Activity file 
@@ -326,7 +326,7 @@ Namespace DAL.Silos.Address
 
                 Parameters.Add(Helpers.ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
 
-                Dim delete_result As New Framework.ProcResult With {
+                Dim result As New Framework.ProcResult With {
                                                                 .ProcName = "usp_DeleteAddress",
                                                                 .RootName = "Address",
                                                                 .Parameters = Parameters,
@@ -339,7 +339,7 @@ Namespace DAL.Silos.Address
 
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim execution_time As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' The Finally expires delete-related cache on success and on failure before
                 ' closing.
@@ -349,7 +349,7 @@ Namespace DAL.Silos.Address
 
                         If (Not .OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then Throw New Exception(.ConnectionError)
 
-                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteAddress), .CommandText = delete_result.ProcName}
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteAddress), .CommandText = result.ProcName}
                         cmd.Parameters.AddRange(Parameters.ToArray)
 
                         ' The affected-row count is discarded, so a delete matching no row takes
@@ -357,14 +357,14 @@ Namespace DAL.Silos.Address
                         cmd.ExecuteNonQuery()
 
 
-                        delete_result.Finalise(error_message, execution_time)
+                        result.Finalise(webUserName, startTicks)
 
                     End With
 
                 Catch ex As SqlClient.SqlException
-                    delete_result.Finalise(error_message, execution_time, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    delete_result.Finalise(error_message, execution_time, Nothing, ex, Nothing)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                 Finally
                     'Expire cache for environment as data has been updated!
                     CacheExpiry.ExpireDeleteRelatedCache()
@@ -375,7 +375,7 @@ Namespace DAL.Silos.Address
 
                 End Try
 
-                Return delete_result
+                Return result
 
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke

@@ -36,7 +36,7 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
             ret.ProcName = "usp_GetAddress_SalesOrderDelivery"
             ret.RootName = "Address_SalesOrderDelivery"
             ret.RootDisplayName = "Address_SalesOrderDelivery"
-            Dim userUID As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Now()
             Try
                 If CacheItemList.Any(Function(ci) ci.ExpiryDateTime <= (Now)) Then
@@ -65,14 +65,14 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
                 If ret.MasterData Is Nothing Then
                     ' The fetch time in ticks becomes the id that CacheExists looks up.
                     ret.CacheItemID = Now.Ticks
-                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20028)
-                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20028)
-                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(20028)
+                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDelivery)
+                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDelivery)
+                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDelivery)
                     Dim Conn As New Connection()
-                    Dim Comm As SqlCommand
-                    Dim DA As New SqlDataAdapter
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim DT As New DataTable
-                    Dim t1 As Long = Now.Ticks
+                    Dim startTicks As Long = Now.Ticks
                     ret.Parameters = ret.SQLParameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
@@ -80,16 +80,16 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
                         If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                             Throw New Exception(Conn.ConnectionError)
                         End If
-                        Comm = New SqlCommand With {
+                        cmd = New SqlCommand With {
                             .Connection = Conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = ret.QueryTimeout,
                             .CommandText = ret.ProcName
                         }
-                        Comm.Parameters.AddRange(ret.SQLParameters.ToArray)
-                        DA.SelectCommand = Comm
+                        cmd.Parameters.AddRange(ret.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
                         DT.BeginLoadData()
-                        DA.Fill(DT)
+                        adapter.Fill(DT)
                         DT.EndLoadData()
 
                         Dim v = DT.Rows.Count
@@ -102,15 +102,15 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
                         ret.MasterData = DT
                         ' Only a fetch that got this far is cached.
                         CacheItemList.Add(ret)
-                        ret.Finalise(userUID, t1, Nothing, Nothing, Nothing, False)
+                        ret.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
-                        ret.Finalise(userUID, t1, Nothing, Nothing, ex, False)
+                        ret.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        ret.Finalise(userUID, t1, Nothing, ex, Nothing, False)
+                        ret.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         Conn?.CloseConn()
                         Conn.Dispose()
-                        DA.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failure returns here without the max-rows notice.
                     If Not ret.Success Then Return ret
@@ -138,17 +138,17 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
         ''' </summary>
         Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
             Get
-                Dim ret As New List(Of SqlParameter)
-                ret.Add(ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
-                Return ret
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
             Get
-                Dim ret As New List(Of SqlParameter)
-                ret.AddRange(SQLParameters)
-                Return ret
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

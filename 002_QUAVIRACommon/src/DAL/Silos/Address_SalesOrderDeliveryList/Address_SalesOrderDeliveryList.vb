@@ -37,7 +37,7 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
             ret.ProcName = "usp_GetAddress_SalesOrderDeliveryList"
             ret.RootName = "Address_SalesOrderDeliveryList"
             ret.RootDisplayName = "Address_SalesOrderDeliveryList"
-            Dim userUID As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Now()
             Try
                 Dim liveItems = (From ci In CacheItemList
@@ -62,14 +62,14 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
                 If ret.MasterData Is Nothing Then
                     ' The fetch time in ticks becomes the id that CacheExists looks up.
                     ret.CacheItemID = Now.Ticks
-                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20022)
-                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20022)
-                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(20022)
+                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDeliveryList)
+                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDeliveryList)
+                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDeliveryList)
                     Dim Conn As New Connection()
-                    Dim Comm As SqlCommand
-                    Dim DA As New SqlDataAdapter
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim DT As New DataTable
-                    Dim t1 As Long = Now.Ticks
+                    Dim startTicks As Long = Now.Ticks
                     ret.Parameters = ret.SQLParameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
@@ -77,16 +77,16 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
                         If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                             Throw New Exception(Conn.ConnectionError)
                         End If
-                        Comm = New SqlCommand With {
+                        cmd = New SqlCommand With {
                             .Connection = Conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = ret.QueryTimeout,
                             .CommandText = ret.ProcName
                         }
-                        Comm.Parameters.AddRange(ret.SQLParameters.ToArray)
-                        DA.SelectCommand = Comm
+                        cmd.Parameters.AddRange(ret.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
                         DT.BeginLoadData()
-                        DA.Fill(DT)
+                        adapter.Fill(DT)
                         DT.EndLoadData()
 
                         Dim v = DT.Rows.Count
@@ -99,15 +99,15 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
                         ret.MasterData = DT
                         ' Only a fetch that got this far is cached.
                         CacheItemList.Add(ret)
-                        ret.Finalise(userUID, t1, Nothing, Nothing, Nothing, False)
+                        ret.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
-                        ret.Finalise(userUID, t1, Nothing, Nothing, ex, False)
+                        ret.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        ret.Finalise(userUID, t1, Nothing, ex, Nothing, False)
+                        ret.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         Conn?.CloseConn()
                         Conn.Dispose()
-                        DA.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failure returns here without the max-rows notice.
                     If Not ret.Success Then Return ret
@@ -135,17 +135,17 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
         ''' </summary>
         Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
             Get
-                Dim ret As New List(Of SqlParameter)
-                ret.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-                Return ret
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
             Get
-                Dim ret As New List(Of SqlParameter)
-                ret.AddRange(SQLParameters)
-                Return ret
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -54,7 +54,7 @@ Public Class API
         masterCacheItem.ProcName = procName
         masterCacheItem.RootName = "BondedPickList"
         masterCacheItem.RootDisplayName = "BondedPickList"
-        Dim connectionError As String = Nothing
+        Dim webUserName As String = Nothing
         ' Marks activity even when the cache answers the call.
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -88,16 +88,16 @@ Public Class API
             If masterCacheItem.MasterData Is Nothing Then
 
                 masterCacheItem.CacheItemID = Date.Now.Ticks
-                masterCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(589)
-                masterCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(589)
-                masterCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(589)
+                masterCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedPickList)
+                masterCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedPickList)
+                masterCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedPickList)
 
                 ' Nothing in the cache - reload data from the database
-                Dim cnSql As New Framework.Connection
-                Dim cmSQL As SqlCommand
-                Dim adpSQL As New SqlDataAdapter
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim tblDB As New DataTable
-                Dim startTick As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 ' Each read of SQLParameters builds a new list, so this stored list and the one
                 ' given to the command are separate lists.
@@ -107,15 +107,15 @@ Public Class API
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
                     ' Create DB connection object 
-                    If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     ' Create command and parameters
-                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = masterCacheItem.QueryTimeout, .CommandText = masterCacheItem.ProcName}
-                    cmSQL.Parameters.AddRange(masterCacheItem.SQLParameters.ToArray)
-                    adpSQL.SelectCommand = cmSQL
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = masterCacheItem.QueryTimeout, .CommandText = masterCacheItem.ProcName}
+                    cmd.Parameters.AddRange(masterCacheItem.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
 
                     tblDB.BeginLoadData()
-                    adpSQL.Fill(tblDB)
+                    adapter.Fill(tblDB)
                     tblDB.EndLoadData()
 
                     Dim rowCount As Integer = tblDB.Rows.Count
@@ -136,17 +136,17 @@ Public Class API
                     CacheItemList.Add(masterCacheItem)
 
                     'Finalise the cache item
-                    masterCacheItem.Finalise(connectionError, startTick)
+                    masterCacheItem.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    masterCacheItem.Finalise(connectionError, startTick, Nothing, Nothing, ex)
+                    masterCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    masterCacheItem.Finalise(connectionError, startTick, Nothing, ex)
+                    masterCacheItem.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' Free resources
-                    If cnSql IsNot Nothing Then cnSql.CloseConn()
-                    cnSql.Dispose()
-                    adpSQL.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed load returns here, so the max-rows handler never runs for it.
@@ -177,44 +177,44 @@ Public Class API
         ''' </summary>
         Public Function Save(BondedPickListID As Integer?, BondedPickListTypeID As Integer?, ClientID As Integer?, FromLocationID As Integer?, ToLocationID As Integer?,
                Notes As String, RelatedBondedPickListID As Integer?) As Framework.ProcResult
-            Dim params As New List(Of SqlParameter)
-            Dim connectionError As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' InputOutput so the procedure can write the ID back. It is read only after
                 ' ExecuteNonQuery.
-                params.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.InputOutput, BondedPickListID))
-                params.Add(ParameterHelper.CreateParameter("BondedPickListTypeID", SqlDbType.Int, ParameterDirection.Input, BondedPickListTypeID))
-                params.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-                params.Add(ParameterHelper.CreateParameter("FromLocationID", SqlDbType.Int, ParameterDirection.Input, FromLocationID))
-                params.Add(ParameterHelper.CreateParameter("ToLocationID", SqlDbType.Int, ParameterDirection.Input, ToLocationID))
-                params.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-                params.Add(ParameterHelper.CreateParameter("RelatedBondedPickListID", SqlDbType.Int, ParameterDirection.Input, RelatedBondedPickListID))
+                parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.InputOutput, BondedPickListID))
+                parameters.Add(ParameterHelper.CreateParameter("BondedPickListTypeID", SqlDbType.Int, ParameterDirection.Input, BondedPickListTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(ParameterHelper.CreateParameter("FromLocationID", SqlDbType.Int, ParameterDirection.Input, FromLocationID))
+                parameters.Add(ParameterHelper.CreateParameter("ToLocationID", SqlDbType.Int, ParameterDirection.Input, ToLocationID))
+                parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+                parameters.Add(ParameterHelper.CreateParameter("RelatedBondedPickListID", SqlDbType.Int, ParameterDirection.Input, RelatedBondedPickListID))
 
-                Dim procResult As New Framework.ProcResult With {.ProcName = "usp_SaveBondedPickList", .RootName = "BondedPickList", .Parameters = params, .ProcType = Constants.Enums.ProcType.SAVE}
+                Dim procResult As New Framework.ProcResult With {.ProcName = "usp_SaveBondedPickList", .RootName = "BondedPickList", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
                 RENNONOR.ShowDALHourGlass?.Invoke()
-                Dim cnSql As New Framework.Connection
-                Dim cmSQL As SqlCommand
-                Dim startTick As Long = DateTime.Now.Ticks
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlCommand
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
-                    If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
-                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(592), .CommandText = procResult.ProcName}
-                    cmSQL.Parameters.AddRange(params.ToArray)
-                    cmSQL.ExecuteNonQuery()
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBondedPickList), .CommandText = procResult.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     ' A DBNull output counts as failure and is finalised as a general exception,
                     ' leaving ReturnValue unset.
-                    If cmSQL.Parameters.Item("@BondedPickListID").Value Is DBNull.Value Then Throw New Exception("No value was returned for BondedPickListID")
-                    procResult.ReturnValue = CType(cmSQL.Parameters.Item("@BondedPickListID").Value, Integer?)
-                    procResult.Finalise(connectionError, startTick)
+                    If cmd.Parameters.Item("@BondedPickListID").Value Is DBNull.Value Then Throw New Exception("No value was returned for BondedPickListID")
+                    procResult.ReturnValue = CType(cmd.Parameters.Item("@BondedPickListID").Value, Integer?)
+                    procResult.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    procResult.Finalise(connectionError, startTick, Nothing, Nothing, ex)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    procResult.Finalise(connectionError, startTick, Nothing, ex)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' Free resources
                     CacheExpiry.ExpireSaveRelatedCache()
-                    If cnSql IsNot Nothing Then cnSql.CloseConn()
-                    cnSql.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 Return procResult
@@ -230,32 +230,32 @@ Public Class API
         ''' when an exception is raised.
         ''' </summary>
         Public Function Delete(BondedPickListID As Integer?) As Framework.ProcResult
-            Dim params As New List(Of SqlParameter)
-            Dim connectionError As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
-                params.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+                parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
 
-                Dim procResult As New Framework.ProcResult With {.ProcName = "usp_DeleteBondedPickList", .RootName = "BondedPickList", .Parameters = params, .ProcType = Constants.Enums.ProcType.DELETE}
+                Dim procResult As New Framework.ProcResult With {.ProcName = "usp_DeleteBondedPickList", .RootName = "BondedPickList", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
                 RENNONOR.ShowDALHourGlass?.Invoke()
-                Dim cnSql As New Framework.Connection
-                Dim cmSQL As SqlCommand
-                Dim startTick As Long = DateTime.Now.Ticks
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlCommand
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
-                    If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
-                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(602), .CommandText = procResult.ProcName}
-                    cmSQL.Parameters.AddRange(params.ToArray)
-                    cmSQL.ExecuteNonQuery()
-                    procResult.Finalise(connectionError, startTick)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBondedPickList), .CommandText = procResult.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
+                    procResult.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    procResult.Finalise(connectionError, startTick, Nothing, Nothing, ex)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    procResult.Finalise(connectionError, startTick, Nothing, ex)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' Free resources
                     CacheExpiry.ExpireDeleteRelatedCache()
-                    If cnSql IsNot Nothing Then cnSql.CloseConn()
-                    cnSql.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 Return procResult

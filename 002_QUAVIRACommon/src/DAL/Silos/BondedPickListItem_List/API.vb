@@ -45,7 +45,7 @@ Public Class API
             .RootDisplayName = "BondedPickListItem_List"
         } ' <><><>
 
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' MOD START 101878
         RENNONOR.LastActivityDateTime = Date.Now
@@ -97,35 +97,35 @@ Public Class API
                 searchCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedPickListItem_List) ' <><><>
                 searchCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedPickListItem_List) ' <><><>
 
-                Dim objConnection = New Connection()
-                Dim objCommand As SqlCommand
-                Dim objAdapter = New SqlDataAdapter()
+                Dim conn = New Connection()
+                Dim cmd As SqlCommand
+                Dim adapter = New SqlDataAdapter()
                 Dim objDataTable As New DataTable
                 ' The timestamp is taken before the connection opens, so the time passed to
                 ' Finalise covers both the open and the fill.
-                Dim queryTimestamp = Date.Now.Ticks
+                Dim startTicks = Date.Now.Ticks
                 searchCacheItem.Parameters = searchCacheItem.SQLParameters
                 Try
                     ' MOD START 42734
                     RENNONOR.ShowDALHourGlass?.Invoke() ' ADD 42762
                     ' A failed open is turned into an exception. The catch below then records it
                     ' through Finalise.
-                    If Not objConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' MOD END 42734
-                        Throw New Exception(objConnection.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     Else
-                        objCommand = New SqlCommand With {
-                                    .Connection = objConnection.Conn,
+                        cmd = New SqlCommand With {
+                                    .Connection = conn.Conn,
                                     .CommandType = CommandType.StoredProcedure,
                                     .CommandTimeout = searchCacheItem.QueryTimeout,
                                     .CommandText = searchCacheItem.ProcName
                                 }
 
-                        objCommand.Parameters.AddRange(searchCacheItem.SQLParameters.ToArray)
-                        objAdapter.SelectCommand = objCommand
+                        cmd.Parameters.AddRange(searchCacheItem.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
 
                         objDataTable.BeginLoadData()
-                        objAdapter.Fill(objDataTable)
+                        adapter.Fill(objDataTable)
                         objDataTable.EndLoadData()
 
                         Dim lngRowCount = objDataTable.Rows.Count
@@ -142,21 +142,21 @@ Public Class API
                         ' This is reached only after a successful fill, so failed loads never
                         ' enter the cache.
                         CacheItemList.Add(searchCacheItem)
-                        searchCacheItem.Finalise(errorMessage, queryTimestamp, Nothing, Nothing, Nothing, False)
+                        searchCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     End If
 
                 Catch ex As SqlException
                     ' SqlException and other exceptions go to different Finalise arguments, which
                     ' lets callers tell database errors apart from other failures.
-                    searchCacheItem.Finalise(errorMessage, queryTimestamp, Nothing, Nothing, ex, False)
+                    searchCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    searchCacheItem.Finalise(errorMessage, queryTimestamp, Nothing, ex, Nothing, False)
+                    searchCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If objConnection IsNot Nothing Then
-                        objConnection.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    objConnection.Dispose()
-                    objAdapter.Dispose()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed item is returned unfiltered and uncached.

@@ -54,22 +54,22 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
          ) As ProcResult
 
 
-            Dim inputParameters As New List(Of SqlParameter)
-            Dim lastErrorMessage As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
 
             ' Stamped before any work, so a call that fails still counts as activity.
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
                 ' add parameters
-                inputParameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+                parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
 
 
                 ' execute proc
                 Dim procResult As New ProcResult With {
                     .ProcName = "usp_ProcessBondedPickList_ClientBondedRedemption",
                     .RootName = "BondedPickList_ClientBondedRedemption",
-                    .Parameters = inputParameters,
+                    .Parameters = parameters,
                     .ProcType = Constants.Enums.ProcType.PROCESS
                 }
 
@@ -78,10 +78,10 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
                 Dim conn As New Connection
-                Dim comm As New SqlCommand
+                Dim cmd As New SqlCommand
                 ' Taken before the connection opens, so the timing passed to Finalise includes
                 ' connect time. Ticks are 100 ns units: 10,000,000 ticks is one second.
-                Dim startDartTime As Int64 = DateTime.Now.Ticks
+                Dim startTicks As Int64 = DateTime.Now.Ticks
                 _infoMessage = New StringBuilder
 
                 Try
@@ -91,12 +91,12 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                         Throw New Exception(conn.ConnectionError)
                     End If
 
-                    With comm
+                    With cmd
                         .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(594)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_ClientBondedRedemption)
                         .CommandText = procResult.ProcName
-                        .Parameters.AddRange(inputParameters.ToArray())
+                        .Parameters.AddRange(parameters.ToArray())
 
                         ' Attach Proc_InfoMessage event to capture the debug messages from the stored procedure
                         ' Attached before ExecuteNonQuery so that PRINT output sent during
@@ -109,23 +109,23 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                     End With
 
                     ' obtain the output parameter after the command has been executed
-                    procResult.Finalise(lastErrorMessage, startDartTime)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch sqlEx As SqlException
                     ' SqlException must be caught before Exception. With the order swapped,
                     ' database errors would reach the general branch and lose their own argument
                     ' slot in Finalise.
-                    procResult.Finalise(lastErrorMessage, startDartTime, , , sqlEx)
+                    procResult.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
-                    procResult.Finalise(lastErrorMessage, startDartTime, , ex)
+                    procResult.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' Append debug information messages
                     procResult.Information = _infoMessage
                     ' Delete the attached event so that it will not impact other events
-                    If comm.Connection IsNot Nothing Then
+                    If cmd.Connection IsNot Nothing Then
                         ' Connection is Nothing when opening failed, because it is only assigned
                         ' after a successful open.
-                        RemoveHandler comm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
 
                     ' Runs in Finally, so the related caches are cleared after a failed run as

@@ -38,16 +38,16 @@ Public Class API
     Public Function Execute(
                            Optional ByVal BondedPickListID As Integer? = Nothing
                        ) As ProcResult
-        Dim params As New List(Of SqlParameter)
-        Dim queryCacheExpiry As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            params.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
-            Dim result As New ProcResult With {.ProcName = "usp_ProcessBondedPickList_OurBondedTransfer", .RootName = "BondedPickList_OurBondedTransfer", .Parameters = params, .ProcType = Enums.ProcType.PROCESS}
+            parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+            Dim result As New ProcResult With {.ProcName = "usp_ProcessBondedPickList_OurBondedTransfer", .RootName = "BondedPickList_OurBondedTransfer", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection()
             Dim cmd As New SqlClient.SqlCommand
-            Dim nowTicks As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             ' A new builder is created before the handler is attached, so the messages
             ' belong to this run only.
             _infoMessage = New StringBuilder
@@ -57,12 +57,12 @@ Public Class API
                               _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(599)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_OurBondedTransfer)
                     cmd.CommandText = result.ProcName
-                    cmd.Parameters.AddRange(params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
-                    result.Finalise(queryCacheExpiry, nowTicks)
+                    result.Finalise(webUserName, startTicks)
                 Else
                     'error
                     Throw New Exception(conn.ConnectionError)
@@ -70,9 +70,9 @@ Public Class API
             Catch sqlEx As SqlException
                 ' Errors are stored on the result and not rethrown, and the Finally block still
                 ' attaches the messages gathered so far.
-                result.Finalise(queryCacheExpiry, nowTicks, , , sqlEx)
+                result.Finalise(webUserName, startTicks, , , sqlEx)
             Catch ex As Exception
-                result.Finalise(queryCacheExpiry, nowTicks, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 result.Information = _infoMessage
                 If cmd.Connection IsNot Nothing Then

@@ -31,7 +31,7 @@ Namespace DAL.Silos.BondedPickList_OurBottling
         Public Function Execute(Optional ByVal BondedPickListID As Integer? = Nothing) As ProcResult
             Dim procResult As ProcResult
             Dim parameters As List(Of SqlClient.SqlParameter) = New List(Of SqlClient.SqlParameter)
-            Dim data As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Stamped before anything can fail, so a failed call still counts as activity.
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -47,7 +47,7 @@ Namespace DAL.Silos.BondedPickList_OurBottling
                 Dim cmd As New SqlClient.SqlCommand
                 ' Ticks count 100-nanosecond units from year one, not a Unix epoch. It is taken
                 ' before connecting, so the time passed on includes opening the connection.
-                Dim callDateEpoch As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     _infoMessage = New StringBuilder
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -58,7 +58,7 @@ Namespace DAL.Silos.BondedPickList_OurBottling
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10397)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_OurBottling)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray())
 
@@ -68,13 +68,12 @@ Namespace DAL.Silos.BondedPickList_OurBottling
 
                     cmd.ExecuteNonQuery()
 
-                    ' data stays Nothing because ExecuteNonQuery reads no result set.
-                    procResult.Finalise(data, callDateEpoch)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlClient.SqlException
-                    procResult.Finalise(data, callDateEpoch, sqlException:=ex)
+                    procResult.Finalise(webUserName, startTicks, sqlException:=ex)
                 Catch ex As Exception
-                    procResult.Finalise(data, callDateEpoch, exception:=ex)
+                    procResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     procResult.Information = _infoMessage
                     If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

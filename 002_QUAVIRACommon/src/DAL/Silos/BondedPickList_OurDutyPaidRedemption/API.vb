@@ -31,8 +31,8 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
 
         ''' <summary>Executes the [usp_ProcessBondedPickList_OurDutyPaidRedemption] procedure and returns a <see cref="ProcResult"/></summary>
         Public Function Execute(Optional BondedPickListID As Integer? = Nothing) As ProcResult
-            Dim paramCol As New List(Of SqlClient.SqlParameter)
-            Dim postProcessCall As String = Nothing
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            Dim webUserName As String = Nothing
 
             ' The activity time is set before the call runs, so it is updated even when the call
             ' fails.
@@ -40,17 +40,17 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
             Try
                 'build parameters based on original types (input, data type defined by sql param context) & directions (by sql param context) for all parameters instead of just populating ones passed
                 'need to get all parameters even if they are output as we defined it in the return base type / list
-                paramCol.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+                parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
                 'create the result
                 Dim result As New ProcResult With {
                     .ProcName = "usp_ProcessBondedPickList_OurDutyPaidRedemption",
                     .RootName = "BondedPickList_OurDutyPaidRedemption",
-                    .Parameters = paramCol,
+                    .Parameters = parameters,
                     .ProcType = Enums.ProcType.PROCESS}
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim Conn As New Framework.Connection
                 Dim cmd As New SqlClient.SqlCommand
-                Dim timeStamp As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 Try
                     ' A new buffer is created before the handler is attached, so Information holds
                     ' only this call's server messages.
@@ -60,19 +60,19 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
                     If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Conn.ConnectionError)
                     cmd.Connection = Conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(601)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_OurDutyPaidRedemption)
                     'set the procedure name and parameters 
                     cmd.CommandText = result.ProcName
-                    cmd.Parameters.AddRange(paramCol.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage ' Register to receive InfoMessage events (PRINT statements from the DB)
                     cmd.ExecuteNonQuery()
-                    result.Finalise(postProcessCall, timeStamp, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlClient.SqlException
                     ' SqlException must be caught before Exception, or the general handler would
                     ' take it and it would be recorded in the other error slot.
-                    result.Finalise(postProcessCall, timeStamp, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(postProcessCall, timeStamp, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Information is set even on failure, so it keeps any messages printed before
                     ' the error.

@@ -39,7 +39,7 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
             cacheItem.RootName = "BondedStockPurchaseDetails"
             cacheItem.RootDisplayName = "BondedStockPurchaseDetails"
 
-            Dim methodExecutionTime As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
 
@@ -88,15 +88,15 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
 
                     ' Tick count as ID, so two fetches in the same tick share an ID.
                     cacheItem.CacheItemID = Date.Now.Ticks
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(53)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(53)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(53)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseDetails)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseDetails)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseDetails)
 
                     Dim connection As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim sqlCommand As SqlClient.SqlCommand
-                    Dim dataAdapter As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dataTable As New DataTable
-                    Dim methodStartTickCount As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
 
                     cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -121,10 +121,10 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
                         ' not the objects stored in Parameters.
                         sqlCommand.Parameters.AddRange(cacheItem.SQLParameters.ToArray())
 
-                        dataAdapter.SelectCommand = sqlCommand
+                        adapter.SelectCommand = sqlCommand
 
                         dataTable.BeginLoadData()
-                        dataAdapter.Fill(dataTable)
+                        adapter.Fill(dataTable)
                         dataTable.EndLoadData()
 
                         Dim rowCount As Integer = dataTable.Rows.Count
@@ -141,16 +141,16 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
                         ' Only successful fills are cached, so a failed query is tried again on
                         ' the next call.
                         CacheItemList.Add(cacheItem)
-                        cacheItem.Finalise(methodExecutionTime, methodStartTickCount, Nothing, Nothing, Nothing, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        cacheItem.Finalise(methodExecutionTime, methodStartTickCount, Nothing, Nothing, ex, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        cacheItem.Finalise(methodExecutionTime, methodStartTickCount, Nothing, ex, Nothing, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         connection.CloseConn()
                         connection.Dispose()
-                        dataAdapter.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     ' A failure returns the item with its error state and skips filtering.
@@ -189,21 +189,21 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
 
-                Dim prms As New List(Of SqlClient.SqlParameter)
+                Dim parameters As New List(Of SqlClient.SqlParameter)
 
-                prms.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-                prms.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+                parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+                parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
 
-                Return prms
+                Return parameters
 
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim prms As New List(Of SqlClient.SqlParameter)
-                prms.AddRange(SQLParameters)
-                Return prms
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -46,7 +46,7 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
             result.RootName = "BondedStockPurchaseSummary_Search"
             result.RootDisplayName = "BondedStockPurchaseSummary_Search"
 
-            Dim errCode As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'ALWAYS remove expired objects from cache
@@ -86,25 +86,25 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
                 If result.MasterData Is Nothing Then
                     ' The current tick count becomes the cache ID that CacheExists looks up.
                     result.CacheItemID = Date.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15243)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15243)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(15243)
-                    Dim cn As New Framework.Connection
-                    Dim daCmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary_Search)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary_Search)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary_Search)
+                    Dim conn As New Framework.Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim timeElapsed As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
                     result.Parameters = result.SQLParameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
-                        If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(cn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
-                        daCmd = New SqlCommand() With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
-                        daCmd.Parameters.AddRange(result.SQLParameters.ToArray)
-                        da.SelectCommand = daCmd
+                        cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+                        cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         'If the number of rows returned is > MaxRows, then we need to flag this
                         'whole set of data as Is MaxRows (meaning that this data set is a subset
@@ -119,17 +119,17 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
                         ' Reached only after a fill without an exception, so a failed load is
                         ' never cached.
                         CacheItemList.Add(result)
-                        result.Finalise(errCode, timeElapsed)
+                        result.Finalise(webUserName, startTicks)
                     Catch ex As SqlException
-                        result.Finalise(errCode, timeElapsed, Nothing, Nothing, ex)
+                        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                     Catch ex As Exception
-                        result.Finalise(errCode, timeElapsed, Nothing, ex)
+                        result.Finalise(webUserName, startTicks, Nothing, ex)
                     Finally
-                        If cn IsNot Nothing Then
-                            cn.CloseConn()
+                        If conn IsNot Nothing Then
+                            conn.CloseConn()
                         End If
-                        cn.Dispose()
-                        da.Dispose()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed item is returned as it stands, without filtering.
                     If result.Success = False Then

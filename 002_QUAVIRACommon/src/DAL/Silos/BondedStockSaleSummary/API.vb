@@ -34,7 +34,7 @@ Public Class API
         requestItem.ProcName = "usp_GetBondedStockSaleSummary"
         requestItem.RootName = "BondedStockSaleSummary"
         requestItem.RootDisplayName = "BondedStockSaleSummary"
-        Dim user As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
@@ -91,9 +91,9 @@ Public Class API
 
                 Dim conn As New Connection()
                 Dim cmd As SqlClient.SqlCommand
-                Dim da As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim executionDateTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 requestItem.Parameters = requestItem.SQLParameters
 
@@ -119,11 +119,11 @@ Public Class API
                     cmd.Parameters.AddRange(requestItem.SQLParameters.ToArray())
 
                     'Open data adapter to command
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
 
                     'Fill data table by data adapter
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     ' Example: MaxRows 500 with 620 rows keeps the first 500 and sets IsMaxRows.
@@ -140,16 +140,16 @@ Public Class API
                     'Add cache item into cache item list
                     CacheItemList.Add(requestItem)
 
-                    requestItem.Finalise(user, executionDateTime, Nothing, Nothing, Nothing, False)
+                    requestItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
 
                     ' SQL errors take their own Finalise argument, apart from other exceptions.
-                    requestItem.Finalise(user, executionDateTime, Nothing, Nothing, ex, False)
+                    requestItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
 
-                    requestItem.Finalise(user, executionDateTime, Nothing, ex, Nothing, False)
+                    requestItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
 
@@ -157,7 +157,7 @@ Public Class API
                         conn.CloseConn()
                     End If
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
 
                 End Try
 

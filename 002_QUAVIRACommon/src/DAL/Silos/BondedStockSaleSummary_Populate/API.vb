@@ -49,8 +49,8 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
         Public Function Execute() As ProcResult
 
             ' The procedure takes no parameters, so this list stays empty.
-            Dim Params As New List(Of SqlParameter)
-            Dim ErrorText As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
             ' Update the Last Activity DateTime as user is performing an Activity
             RENNONOR.LastActivityDateTime = DateTime.Now()
 
@@ -61,7 +61,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
                 ' Get the Process object and set the Procedure Parameters etc
                 Dim result = New ProcResult With {.ProcName = "usp_ProcessBondedStockSaleSummary_Populate",
                                                   .RootName = "BondedStockSaleSummary_Populate",
-                                                  .Parameters = Params,
+                                                  .Parameters = parameters,
                                                   .ProcType = Constants.Enums.ProcType.PROCESS}
                 ' Display the HourGlass Cursor
                 RENNONOR.ShowDALHourGlass?.Invoke()
@@ -70,10 +70,10 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
                 Dim connection As New Connection
 
                 ' Instantiate a new Command object
-                Dim command As New SqlCommand
+                Dim cmd As New SqlCommand
 
                 ' Get the Start DateTime
-                Dim Start As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
 
                 ' Connection and SQL failures are recorded on the result rather than thrown, so
@@ -94,40 +94,40 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
 
 
                     ' Setup the Command object with the Connection object, Procedure Parameters etc.
-                    command.Connection = connection.Conn
-                    command.CommandType = System.Data.CommandType.StoredProcedure
+                    cmd.Connection = connection.Conn
+                    cmd.CommandType = System.Data.CommandType.StoredProcedure
                     ' Replaces SqlCommand's 30-second default with the configured timeout, since a
                     ' rebuild can run longer.
-                    command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15904)
-                    command.CommandText = result.ProcName
-                    command.Parameters.AddRange(Params.ToArray)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedStockSaleSummary_Populate)
+                    cmd.CommandText = result.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
 
                     ' Setup the Info Message event
                     ' Attached before ExecuteNonQuery so that messages raised during the run are
                     ' captured.
-                    AddHandler command.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+                    AddHandler cmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
 
                     ' Execute the Procedure and assign results to the Process object
-                    command.ExecuteNonQuery()
-                    result.Finalise(ErrorText, Start)
+                    cmd.ExecuteNonQuery()
+                    result.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
                     ' SqlException must be caught before Exception. Otherwise the general handler
                     ' takes it and the SQL-specific argument stays Nothing.
-                    result.Finalise(ErrorText, Start, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    result.Finalise(ErrorText, Start, Nothing, ex, Nothing)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                 Finally
 
                     ' Feed back any info message
                     result.Information = _infoMessage
 
                     ' Remove info Event Handler from the Command object
-                    If command.Connection IsNot Nothing Then
+                    If cmd.Connection IsNot Nothing Then
                         ' Detached so the connection holds no reference to this instance. The
                         ' cache expiry below also runs after a failed or partial rebuild.
-                        RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
 
                     ' Expire all items from Cache related to Key DB Entities affected by Procedure

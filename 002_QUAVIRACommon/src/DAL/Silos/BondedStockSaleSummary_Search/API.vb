@@ -59,7 +59,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
             cacheItem.RootName = "BondedStockSaleSummary_Search"
             cacheItem.RootDisplayName = "BondedStockSaleSummary_Search"
 
-            Dim ErrorText As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Update the Last Activity DateTime as user is performing an Activity
             RENNONOR.LastActivityDateTime = DateTime.Now()
@@ -114,28 +114,28 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                     cacheItem.CacheItemID = DateTime.Now.Ticks
 
                     ' Set the Timeout for the Query
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15237)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary_Search)
 
                     ' Set the CacheItem Expiration (Mins)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15237)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary_Search)
 
                     ' Set the maximum rows returned by the query
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15237)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary_Search)
 
                     ' Instantiate a new Connection object
                     Dim connection As New Connection
 
                     ' Declare the Command object
-                    Dim command As SqlCommand
+                    Dim cmd As SqlCommand
 
                     ' Instantiate a new DataAdapter object
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
 
                     ' Instantiate a new DataTable object
                     Dim dt As New DataTable
 
                     ' Get the Start DateTime
-                    Dim Start As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     ' Set the Master DataTable Parameters to the same as the Search Parameters
                     cacheItem.Parameters = cacheItem.SQLParameters
@@ -156,22 +156,22 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                         End If
 
                         ' Instantiate a new Command object and set the CommandTimeout, CommandType, CommandText properties
-                        command = New SqlCommand With {.Connection = connection.Conn,
+                        cmd = New SqlCommand With {.Connection = connection.Conn,
                                                         .CommandType = CommandType.StoredProcedure,
                                                         .CommandTimeout = cacheItem.QueryTimeout,
                                                         .CommandText = cacheItem.ProcName}
 
                         ' The master is fetched with the request's full criteria, which later
                         ' requests may narrow further.
-                        command.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
                         ' Set the command into the Adapter
-                        da.SelectCommand = command
+                        adapter.SelectCommand = cmd
 
                         ' Fetch the Data
                         dt.BeginLoadData()
                         ' BeginLoadData suspends notifications and constraints while rows load.
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         ' Check row count
@@ -191,14 +191,14 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                         CacheItemList.Add(cacheItem)
 
                         ' Finalise the cache item (SUCCESS)
-                        cacheItem.Finalise(ErrorText, Start)
+                        cacheItem.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlException
                         ' Finalise the cache item (FAILURE)
-                        cacheItem.Finalise(ErrorText, Start, Nothing, Nothing, ex)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                     Catch ex As Exception
                         ' Finalise the cache item (FAILURE)
-                        cacheItem.Finalise(ErrorText, Start, Nothing, ex, Nothing)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                     Finally
                         ' Close Connection if open
                         If connection IsNot Nothing Then connection.CloseConn()
@@ -207,7 +207,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                         connection.Dispose()
 
                         ' Dispose DataAdapter
-                        da.Dispose()
+                        adapter.Dispose()
 
                     End Try
 

@@ -25,7 +25,7 @@ Namespace DAL.Silos.BondedStockSummary
         .RootName = "BondedStockSummary"
         .RootDisplayName = "BondedStockSummary"
       End With
-      Dim sScopeIdentity As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' Activity time is updated on cache hits too, not only on database loads.
       RENNONOR.LastActivityDateTime = Date.Now
@@ -71,17 +71,17 @@ Namespace DAL.Silos.BondedStockSummary
           ' then reports as False.
           _cacheItem.CacheItemID = System.DateTime.Now.Ticks
           ' Timeout, expiry and row limit are all looked up with the same key.
-          _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18454)
-          _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18454)
-          _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18454)
+          _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockSummary)
+          _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSummary)
+          _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockSummary)
 
           ' OK so no cache item available _ CREATE it by calling DB !
 
-          Dim oDBConn As New Connection
-          Dim oSQLComm As SqlClient.SqlCommand
-          Dim oAdapter As New SqlClient.SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlClient.SqlCommand
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
-          Dim iStart As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           'just the once!
           _cacheItem.Parameters = _cacheItem.SQLParameters
@@ -89,23 +89,23 @@ Namespace DAL.Silos.BondedStockSummary
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            If Not oDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(oDBConn.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
-            oSQLComm = New SqlClient.SqlCommand()
-            With oSQLComm
-              .Connection = oDBConn.Conn
+            cmd = New SqlClient.SqlCommand()
+            With cmd
+              .Connection = conn.Conn
               .CommandType = CommandType.StoredProcedure
               .CommandTimeout = _cacheItem.QueryTimeout
               .CommandText = _cacheItem.ProcName
             End With
 
-            oSQLComm.Parameters.AddRange(_cacheItem.SQLParameters.ToArray)
+            cmd.Parameters.AddRange(_cacheItem.SQLParameters.ToArray)
 
-            oAdapter.SelectCommand = oSQLComm
+            adapter.SelectCommand = cmd
             dt.BeginLoadData()
-            oAdapter.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' does result contain MaxRows or more Rows than specified ?
@@ -123,19 +123,19 @@ Namespace DAL.Silos.BondedStockSummary
             ' cache the item
             CacheItemList.Add(_cacheItem)
 
-            _cacheItem.Finalise(sScopeIdentity, iStart, Nothing, Nothing, Nothing, False)
+            _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlClient.SqlException
             ' On failure the item is never added to the cache, so the next call queries the
             ' database again.
-            _cacheItem.Finalise(sScopeIdentity, iStart, Nothing, Nothing, ex, False)
+            _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            _cacheItem.Finalise(sScopeIdentity, iStart, Nothing, ex, Nothing, False)
+            _cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             ' Runs on every path, so the connection is closed even when Fill throws.
-            oDBConn.CloseConn()
-            oDBConn.Dispose()
-            oAdapter.Dispose()
+            conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed load is returned unfiltered, with its error recorded.

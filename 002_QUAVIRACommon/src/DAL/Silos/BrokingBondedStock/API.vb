@@ -43,7 +43,7 @@ Namespace DAL.Silos.BrokingBondedStock
             cacheResult.ProcName = "usp_GetBrokingBondedStock"
             cacheResult.RootName = "BrokingBondedStock"
             cacheResult.RootDisplayName = "BrokingBondedStock"
-            Dim ErrorMessage As String = Nothing
+            Dim webUserName As String = Nothing
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
                 Dim itemX As CacheItem = Nothing
@@ -94,16 +94,16 @@ Namespace DAL.Silos.BrokingBondedStock
                     cacheResult.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit share one key for this fetch; Save and Delete
                     ' read theirs under their own keys.
-                    cacheResult.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10219)
-                    cacheResult.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10219)
-                    cacheResult.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10219)
+                    cacheResult.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBrokingBondedStock)
+                    cacheResult.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBrokingBondedStock)
+                    cacheResult.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBrokingBondedStock)
 
-                    Using dbConn As New Connection
+                    Using conn As New Connection
 
-                        Dim sqlComm As SqlCommand
-                        Dim da As New SqlDataAdapter
+                        Dim cmd As SqlCommand
+                        Dim adapter As New SqlDataAdapter
                         Dim proxyData As New DataTable
-                        Dim start As Long = Now.Ticks
+                        Dim startTicks As Long = Now.Ticks
 
                         cacheResult.Parameters = cacheResult.SQLParameters
 
@@ -111,18 +111,18 @@ Namespace DAL.Silos.BrokingBondedStock
                             RENNONOR.ShowDALHourGlass?.Invoke()
                             ' OpenConn reports failure by returning False, so this throws to route
                             ' ConnectionError through the catch blocks into Finalise.
-                            If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(dbConn.ConnectionError)
-                            sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheResult.QueryTimeout, .CommandText = cacheResult.ProcName}
+                            If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
+                            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheResult.QueryTimeout, .CommandText = cacheResult.ProcName}
                             ' SQLParameters builds new SqlParameter objects on every read, so
                             ' these are not the ones stored in Parameters. One parameter cannot
                             ' sit in two command collections.
-                            sqlComm.Parameters.AddRange(cacheResult.SQLParameters.ToArray)
-                            da.SelectCommand = sqlComm
+                            cmd.Parameters.AddRange(cacheResult.SQLParameters.ToArray)
+                            adapter.SelectCommand = cmd
 
                             ' Suspends notifications and constraint checks while Fill loads the
                             ' rows.
                             proxyData.BeginLoadData()
-                            da.Fill(proxyData)
+                            adapter.Fill(proxyData)
                             proxyData.EndLoadData()
 
                             ' Example: with MaxRows 500 and 620 rows returned, only the first 500
@@ -136,16 +136,16 @@ Namespace DAL.Silos.BrokingBondedStock
                             ' nothing in the list.
                             cacheResult.MasterData = proxyData
                             CacheItemList.Add(cacheResult)
-                            cacheResult.Finalise(ErrorMessage, start)
+                            cacheResult.Finalise(webUserName, startTicks)
 
                         Catch sqlEx As SqlException
-                            cacheResult.Finalise(ErrorMessage, start, Nothing, Nothing, sqlEx)
+                            cacheResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
                         Catch ex As Exception
-                            cacheResult.Finalise(ErrorMessage, start, Nothing, ex)
+                            cacheResult.Finalise(webUserName, startTicks, Nothing, ex)
                         Finally
-                            dbConn.CloseConn()
-                            dbConn.Dispose()
-                            da.Dispose()
+                            conn.CloseConn()
+                            conn.Dispose()
+                            adapter.Dispose()
                         End Try
 
                         ' On failure the unfiltered result goes back with MasterData still
@@ -180,62 +180,62 @@ Namespace DAL.Silos.BrokingBondedStock
                              RotationNo As String,
                              SalesOrderLineID As Integer?) As ProcResult
 
-            Dim lstParams As New List(Of SqlParameter)
-            Dim ErrorMessage As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
-                lstParams.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
+                parameters.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
                 ' The read below looks up "@BrokingBondedStockID", so the name this parameter ends
                 ' up with must match it.
-                lstParams.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.InputOutput, BrokingBondedStockID))
-                lstParams.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-                lstParams.Add(ParameterHelper.CreateParameter("CommissionExcVAT", SqlDbType.Money, ParameterDirection.Input, CommissionExcVAT))
-                lstParams.Add(ParameterHelper.CreateParameter("ItemPriceExcVAT", SqlDbType.Money, ParameterDirection.Input, ItemPriceExcVAT))
-                lstParams.Add(ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
-                lstParams.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-                lstParams.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-                lstParams.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-                lstParams.Add(ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
-                lstParams.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
+                parameters.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.InputOutput, BrokingBondedStockID))
+                parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(ParameterHelper.CreateParameter("CommissionExcVAT", SqlDbType.Money, ParameterDirection.Input, CommissionExcVAT))
+                parameters.Add(ParameterHelper.CreateParameter("ItemPriceExcVAT", SqlDbType.Money, ParameterDirection.Input, ItemPriceExcVAT))
+                parameters.Add(ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
+                parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+                parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
+                parameters.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
 
-                Dim procResult = New ProcResult With {.ProcName = "usp_SaveBrokingBondedStock", .RootName = "BrokingBondedStock", .Parameters = lstParams, .ProcType = Constants.Enums.ProcType.SAVE}
+                Dim procResult = New ProcResult With {.ProcName = "usp_SaveBrokingBondedStock", .RootName = "BrokingBondedStock", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Using dbConn As New Connection
-                    Dim sqlComm As SqlCommand
-                    Dim start As Long = Now.Ticks
+                Using conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim startTicks As Long = Now.Ticks
 
                     Try
-                        If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-                            Throw New Exception(dbConn.ConnectionError)
+                        If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
 
-                        sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10220), .CommandText = procResult.ProcName}
-                        sqlComm.Parameters.AddRange(lstParams.ToArray)
-                        sqlComm.ExecuteNonQuery()
+                        cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBrokingBondedStock), .CommandText = procResult.ProcName}
+                        cmd.Parameters.AddRange(parameters.ToArray)
+                        cmd.ExecuteNonQuery()
 
                         ' A DBNull output counts as a failure, even though ExecuteNonQuery has
                         ' already completed.
-                        If sqlComm.Parameters("@BrokingBondedStockID").Value Is DBNull.Value Then
+                        If cmd.Parameters("@BrokingBondedStockID").Value Is DBNull.Value Then
                             Throw New Exception("No value was returned for BrokingBondedStockID")
                         Else
-                            procResult.ReturnValue = sqlComm.Parameters("@BrokingBondedStockID").Value
+                            procResult.ReturnValue = cmd.Parameters("@BrokingBondedStockID").Value
                         End If
 
-                        procResult.Finalise(ErrorMessage, start)
+                        procResult.Finalise(webUserName, startTicks)
 
                     Catch sqlEx As SqlException
-                        procResult.Finalise(ErrorMessage, start, Nothing, Nothing, sqlEx)
+                        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
                     Catch ex As Exception
                         ' Every exception is recorded in procResult rather than rethrown, so
                         ' callers must check the result.
-                        procResult.Finalise(ErrorMessage, start, Nothing, ex)
+                        procResult.Finalise(webUserName, startTicks, Nothing, ex)
                     Finally
                         ' In Finally, so the caches are cleared even when the save fails partway.
                         CacheExpiry.ExpireSaveRelatedCache()
-                        dbConn.CloseConn()
+                        conn.CloseConn()
                     End Try
                 End Using
 
@@ -247,35 +247,35 @@ Namespace DAL.Silos.BrokingBondedStock
 
         Public Function Delete(BrokingBondedStockID As Integer?) As ProcResult
 
-            Dim lstParams As New List(Of SqlParameter)
-            Dim ErrorMessage As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
-                lstParams.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.Input, BrokingBondedStockID))
-                Dim procResult = New ProcResult With {.ProcName = "usp_DeleteBrokingBondedStock", .RootName = "BrokingBondedStock", .Parameters = lstParams, .ProcType = Constants.Enums.ProcType.DELETE}
+                parameters.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.Input, BrokingBondedStockID))
+                Dim procResult = New ProcResult With {.ProcName = "usp_DeleteBrokingBondedStock", .RootName = "BrokingBondedStock", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
                 RENNONOR.ShowDALHourGlass?.Invoke()
-                Using dbConn As New Connection
+                Using conn As New Connection
 
-                    Dim sqlComm As SqlCommand
-                    Dim start As Long = Now.Ticks
+                    Dim cmd As SqlCommand
+                    Dim startTicks As Long = Now.Ticks
 
                     Try
-                        If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(dbConn.ConnectionError)
-                        sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10221), .CommandText = procResult.ProcName}
-                        sqlComm.Parameters.AddRange(lstParams.ToArray)
-                        sqlComm.ExecuteNonQuery()
+                        If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
+                        cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBrokingBondedStock), .CommandText = procResult.ProcName}
+                        cmd.Parameters.AddRange(parameters.ToArray)
+                        cmd.ExecuteNonQuery()
 
-                        procResult.Finalise(ErrorMessage, start)
+                        procResult.Finalise(webUserName, startTicks)
                     Catch sqlEx As SqlException
-                        procResult.Finalise(ErrorMessage, start, Nothing, Nothing, sqlEx)
+                        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
                     Catch ex As Exception
-                        procResult.Finalise(ErrorMessage, start, Nothing, ex)
+                        procResult.Finalise(webUserName, startTicks, Nothing, ex)
                     Finally
                         ' In Finally, so the caches are cleared whether or not the delete
                         ' succeeds.
                         CacheExpiry.ExpireDeleteRelatedCache()
-                        dbConn.CloseConn()
+                        conn.CloseConn()
                     End Try
                 End Using
 

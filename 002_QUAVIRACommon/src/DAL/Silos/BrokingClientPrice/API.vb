@@ -66,7 +66,7 @@ Public Class API
     CacheItem.ProcName = "usp_GetBrokingClientPrice"
     CacheItem.RootName = "BrokingClientPrice"
     CacheItem.RootDisplayName = "BrokingClientPrice"
-    Dim cnnErr As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
       If CacheItemList.Any(Function(ci) ci.ExpiryDateTime <= Date.Now) Then
@@ -121,22 +121,22 @@ Public Class API
         ' Two items created in the same tick share an ID, and CacheExists still reports True for it.
         CacheItem.CacheItemID = Date.Now.Ticks
         ' Timeout, expiry and row cap all come from the same lookup key.
-        CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(6569)
-        CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(6569)
-        CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(6569)
-        Dim cnn As New Connection
+        CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBrokingClientPrice)
+        CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBrokingClientPrice)
+        CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBrokingClientPrice)
+        Dim conn As New Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim da As New SqlClient.SqlDataAdapter
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As New DataTable
         Dim StartTicks As Long = Date.Now.Ticks
         CacheItem.Parameters = CacheItem.SQLParameters
         Try
           ' Shown only on a cache miss; the outer Finally hides it on every call.
           RENNONOR.ShowDALHourGlass?.Invoke()
-          If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnn.ConnectionError)
-          cmd = New SqlClient.SqlCommand With {.Connection = cnn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = CacheItem.QueryTimeout, .CommandText = CacheItem.ProcName}
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+          cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = CacheItem.QueryTimeout, .CommandText = CacheItem.ProcName}
           cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
-          da.SelectCommand = cmd : dt.BeginLoadData() : da.Fill(dt) : dt.EndLoadData()
+          adapter.SelectCommand = cmd : dt.BeginLoadData() : adapter.Fill(dt) : dt.EndLoadData()
           ' Example: MaxRows 1000 with 1500 rows returned keeps the first 1000 and flags the item.
           ' A Nothing MaxRows makes the comparison Nothing, so no cap applies.
           If dt.Rows.Count > CacheItem.MaxRows Then
@@ -146,15 +146,15 @@ Public Class API
           CacheItem.MasterData = dt
           ' Only reached when the fill succeeded, so failed queries are never cached.
           CacheItemList.Add(CacheItem)
-          CacheItem.Finalise(cnnErr, StartTicks)
+          CacheItem.Finalise(webUserName, StartTicks)
         Catch sqlex As SqlException
-          CacheItem.Finalise(cnnErr, StartTicks, , , sqlex)
+          CacheItem.Finalise(webUserName, StartTicks, , , sqlex)
         Catch ex As Exception
-          CacheItem.Finalise(cnnErr, StartTicks, , ex)
+          CacheItem.Finalise(webUserName, StartTicks, , ex)
         Finally
-          If Not cnn Is Nothing Then cnn.CloseConn()
-          cnn.Dispose()
-          da.Dispose()
+          If Not conn Is Nothing Then conn.CloseConn()
+          conn.Dispose()
+          adapter.Dispose()
         End Try
         ' A failed read returns the empty, unfiltered item and skips the max-rows handler.
         If Not CacheItem.Success Then Return CacheItem
@@ -193,43 +193,43 @@ Public Class API
                         ProductID As Nullable(Of Integer),
                         SellingClientID As Nullable(Of Integer)
       ) As ProcResult
-    Dim params As New List(Of SqlParameter), ProcResult As ProcResult
-    Dim cnnErr As String = Nothing
+    Dim parameters As New List(Of SqlParameter), ProcResult As ProcResult
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
-      params.Add(ParameterHelper.CreateParameter("CommissionExcVAT", SqlDbType.Money, ParameterDirection.Input, CommissionExcVAT))
-      params.Add(ParameterHelper.CreateParameter("ItemPriceExcVAT", SqlDbType.Money, ParameterDirection.Input, ItemPriceExcVAT))
-      params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+      parameters.Add(ParameterHelper.CreateParameter("CommissionExcVAT", SqlDbType.Money, ParameterDirection.Input, CommissionExcVAT))
+      parameters.Add(ParameterHelper.CreateParameter("ItemPriceExcVAT", SqlDbType.Money, ParameterDirection.Input, ItemPriceExcVAT))
+      parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
       ' InputOutput: the SellingClientID the proc returns becomes ProcResult.ReturnValue.
-      params.Add(ParameterHelper.CreateParameter("SellingClientID", SqlDbType.Int, ParameterDirection.InputOutput, SellingClientID))
+      parameters.Add(ParameterHelper.CreateParameter("SellingClientID", SqlDbType.Int, ParameterDirection.InputOutput, SellingClientID))
       ProcResult = New ProcResult With {.ProcName = "usp_SaveBrokingClientPrice",
           .RootName = "BrokingClientPrice",
-          .Parameters = params,
+          .Parameters = parameters,
           .ProcType = Constants.Enums.ProcType.SAVE}
       RENNONOR.ShowDALHourGlass?.Invoke()
-      Dim cnn As New Connection, cmd As SqlClient.SqlCommand
+      Dim conn As New Connection, cmd As SqlClient.SqlCommand
       Dim StartTicks As Long = Date.Now.Ticks
       Try
-        If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnn.ConnectionError)
-        cmd = New SqlClient.SqlCommand With {.Connection = cnn.Conn,
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn,
                    .CommandType = CommandType.StoredProcedure,
-                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(6571),
+                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBrokingClientPrice),
                    .CommandText = ProcResult.ProcName}
-        cmd.Parameters.AddRange(params.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
         cmd.ExecuteNonQuery()
         ' A DBNull output is reported as failure even though the proc has already run.
         If cmd.Parameters("@SellingClientID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SellingClientID")
         ProcResult.ReturnValue = CType(cmd.Parameters("@SellingClientID").Value, Nullable(Of Integer))
-        ProcResult.Finalise(cnnErr, StartTicks)
+        ProcResult.Finalise(webUserName, StartTicks)
       Catch sqlex As SqlException
-        ProcResult.Finalise(cnnErr, StartTicks, , , sqlex)
+        ProcResult.Finalise(webUserName, StartTicks, , , sqlex)
       Catch ex As Exception
-        ProcResult.Finalise(cnnErr, StartTicks, , ex)
+        ProcResult.Finalise(webUserName, StartTicks, , ex)
       Finally
         ' Runs whether or not the save succeeded.
         CacheExpiry.ExpireSaveRelatedCache() ' Need a new Select if cached data can't be updated
-        If Not cnn Is Nothing Then cnn.CloseConn()
-        cnn.Dispose()
+        If Not conn Is Nothing Then conn.CloseConn()
+        conn.Dispose()
       End Try
       Return ProcResult
     Finally
@@ -248,37 +248,37 @@ Public Class API
                            SellingClientID As Nullable(Of Integer),
                            StockTypeID As Nullable(Of Integer)
        ) As ProcResult
-    Dim params As New List(Of SqlParameter), ProcResult As ProcResult
-    Dim cnnErr As String = Nothing
+    Dim parameters As New List(Of SqlParameter), ProcResult As ProcResult
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
-      params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-      params.Add(ParameterHelper.CreateParameter("SellingClientID", SqlDbType.Int, ParameterDirection.Input, SellingClientID))
-      params.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
+      parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+      parameters.Add(ParameterHelper.CreateParameter("SellingClientID", SqlDbType.Int, ParameterDirection.Input, SellingClientID))
+      parameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
       ProcResult = New ProcResult With {.ProcName = "usp_DeleteBrokingClientPrice",
           .RootName = "BrokingClientPrice",
-          .Parameters = params,
+          .Parameters = parameters,
           .ProcType = Constants.Enums.ProcType.DELETE}
       RENNONOR.ShowDALHourGlass?.Invoke()
-      Dim cnn As New Connection, cmd As SqlClient.SqlCommand
+      Dim conn As New Connection, cmd As SqlClient.SqlCommand
       Dim StartTicks As Long = Date.Now.Ticks
       Try
-        If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnn.ConnectionError)
-        cmd = New SqlClient.SqlCommand With {.Connection = cnn.Conn,
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn,
                    .CommandType = CommandType.StoredProcedure,
-                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(6572),
+                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBrokingClientPrice),
                    .CommandText = ProcResult.ProcName}
-        cmd.Parameters.AddRange(params.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
         cmd.ExecuteNonQuery()
-        ProcResult.Finalise(cnnErr, StartTicks)
+        ProcResult.Finalise(webUserName, StartTicks)
       Catch sqlex As SqlException
-        ProcResult.Finalise(cnnErr, StartTicks, , , sqlex)
+        ProcResult.Finalise(webUserName, StartTicks, , , sqlex)
       Catch ex As Exception
-        ProcResult.Finalise(cnnErr, StartTicks, , ex)
+        ProcResult.Finalise(webUserName, StartTicks, , ex)
       Finally
         CacheExpiry.ExpireDeleteRelatedCache() ' Need a new Select if cached data can't be updated
-        If Not cnn Is Nothing Then cnn.CloseConn()
-        cnn.Dispose()
+        If Not conn Is Nothing Then conn.CloseConn()
+        conn.Dispose()
       End Try
       Return ProcResult
     Finally

@@ -50,7 +50,7 @@ Namespace DAL.Silos.BrokingStock_CombinedList
             CacheItem.RootName = "BrokingStock_CombinedList"
             CacheItem.RootDisplayName = "BrokingStock_CombinedList"
 
-            Dim perfLogName As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -113,10 +113,10 @@ Namespace DAL.Silos.BrokingStock_CombinedList
                     CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBrokingStock_CombinedList)
                     CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBrokingStock_CombinedList)
                     Dim connection As New Connection
-                    Dim command As SqlClient.SqlCommand
+                    Dim cmd As SqlClient.SqlCommand
                     Dim adapter As New SqlClient.SqlDataAdapter
                     Dim table As New DataTable
-                    Dim dtStart As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     CacheItem.Parameters = CacheItem.SQLParameters
 
@@ -127,7 +127,7 @@ Namespace DAL.Silos.BrokingStock_CombinedList
                         ' Finalise.
                         If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
 
-                        command = New SqlCommand With {
+                        cmd = New SqlCommand With {
                         .Connection = connection.Conn,
                         .CommandType = System.Data.CommandType.StoredProcedure,
                         .CommandTimeout = CacheItem.QueryTimeout,
@@ -136,9 +136,9 @@ Namespace DAL.Silos.BrokingStock_CombinedList
 
                         ' Each read of SQLParameters builds new SqlParameter objects; one already
                         ' held in another parameter collection cannot be added to this command.
-                        command.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
 
-                        adapter.SelectCommand = command
+                        adapter.SelectCommand = cmd
 
                         ' Suspends notifications, index upkeep and constraint checks while the
                         ' adapter fills the table.
@@ -164,12 +164,12 @@ Namespace DAL.Silos.BrokingStock_CombinedList
                         ' Only a successfully filled entry is cached; failed fetches never are.
                         CacheItemList.Add(CacheItem)
 
-                        CacheItem.Finalise(perfLogName, dtStart, Nothing, Nothing, Nothing, False)
+                        CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        CacheItem.Finalise(perfLogName, dtStart, Nothing, Nothing, ex, False)
+                        CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        CacheItem.Finalise(perfLogName, dtStart, Nothing, ex, Nothing, False)
+                        CacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         connection?.CloseConn()
                         connection.Dispose()

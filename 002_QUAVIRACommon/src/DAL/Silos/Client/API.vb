@@ -41,7 +41,7 @@ Public Class API
         CacheItem.ProcName = "usp_GetClient"
         CacheItem.RootName = "Client"
         CacheItem.RootDisplayName = "Client"
-        Dim ErrMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Activity is recorded even when the result comes from cache.
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -87,11 +87,11 @@ Public Class API
                 CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient)
 
                 Dim Conn As New Connection
-                Dim Comm As SqlCommand
-                Dim DA As New SqlClient.SqlDataAdapter
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim DT As New DataTable
                 ' Start ticks are passed to Finalise along with the result.
-                Dim ProcStartTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 CacheItem.Parameters = CacheItem.SQLParameters
 
@@ -102,19 +102,19 @@ Public Class API
 
                     If Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-                        Comm = New SqlCommand() With {
+                        cmd = New SqlCommand() With {
                             .Connection = Conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = CacheItem.QueryTimeout,
                             .CommandText = CacheItem.ProcName
                         }
 
-                        Comm.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
 
-                        DA.SelectCommand = Comm
+                        adapter.SelectCommand = cmd
 
                         DT.BeginLoadData()
-                        DA.Fill(DT)
+                        adapter.Fill(DT)
                         DT.EndLoadData()
 
                         'Set any flags and trim DT if neccessary
@@ -135,7 +135,7 @@ Public Class API
                         ' cached and the next call queries again.
                         Me.CacheItemList.Add(CacheItem)
 
-                        CacheItem.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, Nothing, False)
+                        CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Else
                         ' A connection failure is raised as a general Exception, so the handler
@@ -146,13 +146,13 @@ Public Class API
                 Catch ex As SqlException
                     ' SqlExceptions and other exceptions go to different Finalise arguments, so
                     ' callers can tell database errors from others.
-                    CacheItem.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, ex, False)
+                    CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex2 As Exception
-                    CacheItem.Finalise(ErrMsg, ProcStartTime, Nothing, ex2, Nothing, False)
+                    CacheItem.Finalise(webUserName, startTicks, Nothing, ex2, Nothing, False)
                 Finally
                     If Conn IsNot Nothing Then Conn.CloseConn()
                     Conn.Dispose()
-                    DA.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed read returns here, skipping the max-rows handler; the outer Finally
@@ -182,87 +182,87 @@ Public Class API
     ''' </summary>
     Public Function Save(AccountManagerUID As Integer?, ClientID As Integer?, ClientName As String, ClientPriceGroupID As Integer?, ClientShortName As String, ClientTypeID As Integer?, CreditDays As Integer?, CreditDaysGrace As Integer?, CreditFromTypeID As Integer?, CreditLimit As Decimal?, CreditLimitGrace As Decimal?, DefaultMargin As Decimal?, DeliveryDayOfWeekID As Integer?, DirectDebitScheduleTypeID As Integer?, DiscPercent As Decimal?, IsActive As Boolean, IsAllowedSales As Boolean, IsSentStatements As Boolean, MainPhone As String, Notes As String, VATNo As String, IsWWAgency As Boolean, DefaultDeliveryMethodID As Integer?, PickListAndDispatchNotes As String) As Framework.ProcResult
 
-        Dim Params As New List(Of SqlParameter)
-        Dim ErrMsg As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             'Create parameters
-            Params.Add(Helpers.ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
             ' The client ID is InputOutput so the procedure can hand back the saved client's ID,
             ' which is read after execution.
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.InputOutput, ClientID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientName", SqlDbType.VarChar, ParameterDirection.Input, ClientName))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, ClientPriceGroupID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientShortName", SqlDbType.VarChar, ParameterDirection.Input, ClientShortName))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("CreditDays", SqlDbType.Int, ParameterDirection.Input, CreditDays))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("CreditDaysGrace", SqlDbType.Int, ParameterDirection.Input, CreditDaysGrace))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("CreditFromTypeID", SqlDbType.Int, ParameterDirection.Input, CreditFromTypeID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("CreditLimit", SqlDbType.Money, ParameterDirection.Input, CreditLimit))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("CreditLimitGrace", SqlDbType.Money, ParameterDirection.Input, CreditLimitGrace))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("DefaultMargin", SqlDbType.Decimal, ParameterDirection.Input, DefaultMargin))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryDayOfWeekID", SqlDbType.Int, ParameterDirection.Input, DeliveryDayOfWeekID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("DirectDebitScheduleTypeID", SqlDbType.Int, ParameterDirection.Input, DirectDebitScheduleTypeID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("DiscPercent", SqlDbType.Decimal, ParameterDirection.Input, DiscPercent))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("IsAllowedSales", SqlDbType.Bit, ParameterDirection.Input, IsAllowedSales))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("IsSentStatements", SqlDbType.Bit, ParameterDirection.Input, IsSentStatements))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("MainPhone", SqlDbType.VarChar, ParameterDirection.Input, MainPhone))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("VATNo", SqlDbType.VarChar, ParameterDirection.Input, VATNo))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("DefaultDeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DefaultDeliveryMethodID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("PickListAndDispatchNotes", SqlDbType.VarChar, ParameterDirection.Input, PickListAndDispatchNotes))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.InputOutput, ClientID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientName", SqlDbType.VarChar, ParameterDirection.Input, ClientName))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, ClientPriceGroupID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientShortName", SqlDbType.VarChar, ParameterDirection.Input, ClientShortName))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("CreditDays", SqlDbType.Int, ParameterDirection.Input, CreditDays))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("CreditDaysGrace", SqlDbType.Int, ParameterDirection.Input, CreditDaysGrace))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("CreditFromTypeID", SqlDbType.Int, ParameterDirection.Input, CreditFromTypeID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("CreditLimit", SqlDbType.Money, ParameterDirection.Input, CreditLimit))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("CreditLimitGrace", SqlDbType.Money, ParameterDirection.Input, CreditLimitGrace))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DefaultMargin", SqlDbType.Decimal, ParameterDirection.Input, DefaultMargin))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DeliveryDayOfWeekID", SqlDbType.Int, ParameterDirection.Input, DeliveryDayOfWeekID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DirectDebitScheduleTypeID", SqlDbType.Int, ParameterDirection.Input, DirectDebitScheduleTypeID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DiscPercent", SqlDbType.Decimal, ParameterDirection.Input, DiscPercent))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsAllowedSales", SqlDbType.Bit, ParameterDirection.Input, IsAllowedSales))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsSentStatements", SqlDbType.Bit, ParameterDirection.Input, IsSentStatements))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("MainPhone", SqlDbType.VarChar, ParameterDirection.Input, MainPhone))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("VATNo", SqlDbType.VarChar, ParameterDirection.Input, VATNo))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DefaultDeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DefaultDeliveryMethodID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PickListAndDispatchNotes", SqlDbType.VarChar, ParameterDirection.Input, PickListAndDispatchNotes))
 
             Dim ProcResult As New Framework.ProcResult With {
                 .ProcName = "usp_SaveClient",
                 .RootName = "Client",
-                .Parameters = Params,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim Conn As New Connection
-            Dim Comm As SqlCommand
-            Dim ProcStartTime As Long = DateTime.Now.Ticks
+            Dim cmd As SqlCommand
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
                 If Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-                    Comm = New SqlCommand() With {
+                    cmd = New SqlCommand() With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClient),
                         .CommandText = ProcResult.ProcName
                     }
 
-                    Comm.Parameters.AddRange(Params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    Comm.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     'Check return value has been set
-                    If Comm.Parameters("@ClientID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@ClientID").Value Is DBNull.Value Then
                         ' Throwing inside the Try sends this to the general handler, so the caller
                         ' gets a failed ProcResult rather than an exception.
                         Throw New Exception("No value was returned for ClientID")
                     Else
-                        ProcResult.ReturnValue = CType(Comm.Parameters("@ClientID").Value, Integer?)
+                        ProcResult.ReturnValue = CType(cmd.Parameters("@ClientID").Value, Integer?)
                     End If
 
-                    ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, Nothing, False)
+                    ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Else
                     Throw New Exception(Conn.ConnectionError)
                 End If
 
             Catch ex As System.Data.SqlClient.SqlException
-                ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, ex, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex2 As Exception
-                ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, ex2, Nothing, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, ex2, Nothing, False)
             Finally
                 'Blanket expiry
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -286,52 +286,52 @@ Public Class API
     ''' </summary>
     Public Function Delete(ClientID As Integer?) As Framework.ProcResult
 
-        Dim Params As New List(Of SqlParameter)
-        Dim ErrMsg As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
 
             'Create parameters
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
 
             Dim ProcResult As New Framework.ProcResult With {
                 .ProcName = "usp_DeleteClient",
                 .RootName = "Client",
-                .Parameters = Params,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.DELETE
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim Conn As New Connection
-            Dim Comm As SqlCommand
-            Dim ProcStartTime As Long = DateTime.Now.Ticks
+            Dim cmd As SqlCommand
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
                 If Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-                    Comm = New SqlCommand() With {
+                    cmd = New SqlCommand() With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClient),
                         .CommandText = ProcResult.ProcName
                     }
 
-                    Comm.Parameters.AddRange(Params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    Comm.ExecuteNonQuery()
-                    ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, Nothing, False)
+                    cmd.ExecuteNonQuery()
+                    ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Else
                     Throw New Exception(Conn.ConnectionError)
                 End If
 
             Catch ex As System.Data.SqlClient.SqlException
-                ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, ex, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex2 As Exception
-                ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, ex2, Nothing, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, ex2, Nothing, False)
             Finally
                 'Blanket expiry
                 CacheExpiry.ExpireDeleteRelatedCache()

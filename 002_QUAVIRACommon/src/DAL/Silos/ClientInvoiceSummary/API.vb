@@ -29,7 +29,7 @@ Public Class API
 
         ' Local variables.
         Dim item = New CacheItem(StatementDateFrom, StatementDateTo, ClientID, ClientInvoiceSummaryID, IsNotSent, IsNotWWAgency, IsWWAgency)
-        Dim sqlErrorNumbers As String = Nothing
+        Dim webUserName As String = Nothing
 
         item.ProcName = "usp_GetClientInvoiceSummary"
         item.RootName = "ClientInvoiceSummary"
@@ -79,9 +79,9 @@ Public Class API
             If item.MasterData Is Nothing Then
                 ' CacheExists looks items up by this ID.
                 item.CacheItemID = Date.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(60)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(60)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(60)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientInvoiceSummary)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientInvoiceSummary)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientInvoiceSummary)
                 ' Create a connection, command, adapter and table that we can then use to 
                 ' retrieve the relevant objects from the RENNONOR DB, if valid.
                 Dim conn = New Connection
@@ -144,18 +144,18 @@ Public Class API
                     CacheItemList.Add(item)
 
                     ' Finalise the item's values and raise an event to show how successful the method was.
-                    item.Finalise(sqlErrorNumbers, startTicks, Nothing, Nothing, Nothing, False)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
 
                     ' A failed fetch never reaches CacheItemList.Add, so nothing is cached and the
                     ' next call queries again.
-                    item.Finalise(sqlErrorNumbers, startTicks, Nothing, Nothing, ex, False)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
 
                     ' Exceptions other than SqlException go in the slot before the SQL one.
-                    item.Finalise(sqlErrorNumbers, startTicks, Nothing, ex, Nothing, False)
+                    item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' Close the connection.

@@ -30,7 +30,7 @@ Namespace DAL.Silos.ClientPrice
             cacheItem.RootName = "ClientPrice"
             cacheItem.RootDisplayName = "ClientPrice"
 
-            Dim procResultText As String = Nothing
+            Dim webUserName As String = Nothing
             ' Set before the cache lookup, so cache hits also count as activity.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -66,16 +66,16 @@ Namespace DAL.Silos.ClientPrice
                     cacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Read only on a miss, so a cached item keeps the timeout, expiry and row
                     ' limit it was loaded with.
-                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(62)
-                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(62)
-                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(62)
+                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientPrice)
+                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientPrice)
+                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPrice)
 
                     'Step 4B Config objects/Start Time
-                    Dim dbConnection As New Framework.Connection
+                    Dim conn As New Framework.Connection
                     Dim sqlCommand As System.Data.SqlClient.SqlCommand
-                    Dim adap As New System.Data.SqlClient.SqlDataAdapter
+                    Dim adapter As New System.Data.SqlClient.SqlDataAdapter
                     Dim table As New System.Data.DataTable
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     'Step 4C) Set proc Params
                     cacheItem.Parameters = cacheItem.SQLParameters
@@ -85,12 +85,12 @@ Namespace DAL.Silos.ClientPrice
                         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                         ' OpenConn reports failure by returning False. Rethrowing its message
                         ' sends it to the generic catch and into Finalise.
-                        If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(dbConnection.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
                         sqlCommand = New System.Data.SqlClient.SqlCommand
                         With sqlCommand
-                            .Connection = dbConnection.Conn
+                            .Connection = conn.Conn
                             .CommandType = CommandType.StoredProcedure
                             .CommandTimeout = cacheItem.QueryTimeout
                             .CommandText = cacheItem.ProcName
@@ -98,9 +98,9 @@ Namespace DAL.Silos.ClientPrice
                             ' its own instances, separate from those stored in Parameters.
                             .Parameters.AddRange(cacheItem.SQLParameters.ToArray)
                         End With
-                        adap.SelectCommand = sqlCommand
+                        adapter.SelectCommand = sqlCommand
                         table.BeginLoadData()
-                        adap.Fill(table)
+                        adapter.Fill(table)
                         table.EndLoadData()
                         ' Example: with MaxRows 500 and 520 rows, the first 500 are kept and
                         ' IsMaxRows is set. With MaxRows 0 and any row, Take yields nothing and
@@ -115,18 +115,18 @@ Namespace DAL.Silos.ClientPrice
                         ' the next Get queries again.
                         Me.CacheItemList.Add(cacheItem)
 
-                        cacheItem.Finalise(procResultText, startTime)
+                        cacheItem.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlClient.SqlException
                         ' SqlException must be caught before Exception. It goes into a different
                         ' Finalise argument than other errors.
-                        cacheItem.Finalise(procResultText, startTime, , , ex)
+                        cacheItem.Finalise(webUserName, startTicks, , , ex)
                     Catch ex As Exception
-                        cacheItem.Finalise(procResultText, startTime, , ex)
+                        cacheItem.Finalise(webUserName, startTicks, , ex)
                     Finally
-                        If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-                        dbConnection.Dispose()
-                        adap.Dispose()
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     If Not cacheItem.Success Then
@@ -158,45 +158,45 @@ Namespace DAL.Silos.ClientPrice
         Public Function Save(ByVal ClientID As Integer?, ByVal ClientPriceID As Integer?, ByVal ClientResalePrice As Decimal?, ByVal ItemPrice As Decimal?, ByVal ProductID As Integer?, ByVal RefNo As String) As Framework.ProcResult
 
             'Step 1) Config objects
-            Dim params As New List(Of System.Data.SqlClient.SqlParameter)
+            Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)
 
             'Step 2) Set proc info
             Dim procResult As New Framework.ProcResult 'In: ClientID, ClientPriceID, ClientResalePrice, ItemPrice, ProductID, RefNo : Out: ClientPriceID
             procResult.ProcName = "usp_SaveClientPrice"
             procResult.RootName = "ClientPrice"
-            Dim procResultText As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
                 'Step 3) Set proc Params
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
                 ' InputOutput lets the procedure write the ID back. It is read by the name
                 ' "@ClientPriceID", so rename both together.
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceID", SqlDbType.Int, ParameterDirection.InputOutput, ClientPriceID))
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientResalePrice", SqlDbType.Money, ParameterDirection.Input, ClientResalePrice))
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("RefNo", SqlDbType.VarChar, ParameterDirection.Input, RefNo))
-                procResult.Parameters = params
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceID", SqlDbType.Int, ParameterDirection.InputOutput, ClientPriceID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientResalePrice", SqlDbType.Money, ParameterDirection.Input, ClientResalePrice))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("RefNo", SqlDbType.VarChar, ParameterDirection.Input, RefNo))
+                procResult.Parameters = parameters
                 procResult.ProcType = DAL.Constants.Enums.ProcType.SAVE
 
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                 'Step 4) Execute DAL Code
-                Dim dbConnection As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As System.Data.SqlClient.SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
-                    If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConnection.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
                     cmd = New SqlClient.SqlCommand
                     With cmd
-                        .Connection = dbConnection.Conn
+                        .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12728)
+                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientPrice)
                         .CommandText = procResult.ProcName
-                        .Parameters.AddRange(params.ToArray)
+                        .Parameters.AddRange(parameters.ToArray)
                         .ExecuteNonQuery()
                         ' DBNull means the procedure gave back no ID. Throwing sends this to the
                         ' generic catch, so the caller gets a failed ProcResult, not an exception.
@@ -206,17 +206,17 @@ Namespace DAL.Silos.ClientPrice
                             procResult.ReturnValue = .Parameters("@ClientPriceID").Value
                         End If
                     End With
-                    procResult.Finalise(procResultText, startTime)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlClient.SqlException
-                    procResult.Finalise(procResultText, startTime, , , ex)
+                    procResult.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(procResultText, startTime, , ex)
+                    procResult.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' In Finally, so related cache is expired whether or not the save succeeded.
                     CacheExpiry.ExpireSaveRelatedCache()
-                    If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-                    dbConnection.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 'Return result of saved data to caller
@@ -232,51 +232,51 @@ Namespace DAL.Silos.ClientPrice
         Public Function Delete(ByVal ClientPriceID As Integer?) As Framework.ProcResult
 
             'Step 1) Config objects
-            Dim params As New List(Of System.Data.SqlClient.SqlParameter)
+            Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)
 
             'Step 2) Set proc info
             Dim procResult As New Framework.ProcResult 'In: ClientPriceID
             procResult.ProcName = "usp_DeleteClientPrice"
             procResult.RootName = "ClientPrice"
-            Dim procResultText As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
                 'Step 3) Set proc Params
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceID", SqlDbType.Int, ParameterDirection.Input, ClientPriceID))
-                procResult.Parameters = params
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceID", SqlDbType.Int, ParameterDirection.Input, ClientPriceID))
+                procResult.Parameters = parameters
                 procResult.ProcType = DAL.Constants.Enums.ProcType.DELETE
 
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                 'Step 4) Execute DAL code
-                Dim dbConnection As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As System.Data.SqlClient.SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
-                    If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConnection.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
                     cmd = New SqlClient.SqlCommand
                     With cmd
-                        .Connection = dbConnection.Conn
+                        .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(5)
+                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientPrice)
                         .CommandText = procResult.ProcName
-                        .Parameters.AddRange(params.ToArray)
+                        .Parameters.AddRange(parameters.ToArray)
                         .ExecuteNonQuery()
                     End With
-                    procResult.Finalise(procResultText, startTime)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlClient.SqlException
-                    procResult.Finalise(procResultText, startTime, , , ex)
+                    procResult.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(procResultText, startTime, , ex)
+                    procResult.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' In Finally, so related cache is expired even when the delete fails.
                     CacheExpiry.ExpireDeleteRelatedCache()
-                    If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-                    dbConnection.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 'Return result of delete to caller

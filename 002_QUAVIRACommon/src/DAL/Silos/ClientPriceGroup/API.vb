@@ -37,7 +37,7 @@ Public Class API
         cacheItem.RootName = "ClientPriceGroup"
         cacheItem.RootDisplayName = "ClientPriceGroup"
 
-        Dim errLocation As String = Nothing
+        Dim webUserName As String = Nothing
         Global.QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Cache cleanup - expired items:
@@ -73,26 +73,26 @@ Public Class API
             'Data processing:
             If cacheItem.MasterData Is Nothing Then
                 cacheItem.CacheItemID = Date.Now.Ticks
-                cacheItem.QueryTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(63)
-                cacheItem.CacheExpiryMins = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(63)
-                cacheItem.MaxRows = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(63)
+                cacheItem.QueryTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientPriceGroup)
+                cacheItem.CacheExpiryMins = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientPriceGroup)
+                cacheItem.MaxRows = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPriceGroup)
 
-                Dim AppDBConnection As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim da As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim procStartTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 cacheItem.Parameters = cacheItem.SQLParameters 'Set cacheitem params explicitly
 
                 Try
                     Global.QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-                    If Not AppDBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(AppDBConnection.ConnectionError)
-                    cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                    cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
                     cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
                     Dim rowCount As Integer = dt.Rows.Count
                     ' For example, with MaxRows 500 and 620 rows returned, the first 500 are kept
@@ -106,15 +106,15 @@ Public Class API
                     ' The item is cached only after the fill succeeds, so a failed query is
                     ' retried on the next call. The truncated set is cached too.
                     CacheItemList.Add(cacheItem)
-                    cacheItem.Finalise(errLocation, procStartTime, , , )
+                    cacheItem.Finalise(webUserName, startTicks, , , )
                 Catch sqlEx As SqlClient.SqlException
-                    cacheItem.Finalise(errLocation, procStartTime, , , sqlEx)
+                    cacheItem.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
-                    cacheItem.Finalise(errLocation, procStartTime, , ex)
+                    cacheItem.Finalise(webUserName, startTicks, , ex)
                 Finally
-                    AppDBConnection?.CloseConn()
-                    AppDBConnection.Dispose()
-                    da.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' On failure the unfiltered item is returned so the caller can read its error
                 ' state.
@@ -140,7 +140,7 @@ Public Class API
     ''' </summary>
     Public Function Save(ClientPriceGroupId As Integer?, ClientPriceGroupName As String) As Framework.ProcResult
         Dim Parameters As New List(Of SqlClient.SqlParameter)
-        Dim errLocation As String = Nothing
+        Dim webUserName As String = Nothing
         Global.QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Parameters:
@@ -157,29 +157,29 @@ Public Class API
 
             'Execute stored procedure:
             Global.QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim AppDBConnection As New Framework.Connection
+            Dim conn As New Framework.Connection
             Dim cmd As SqlClient.SqlCommand
-            Dim procStartTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
-                If Not AppDBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(AppDBConnection.ConnectionError)
-                cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(288), .CommandText = procResult.ProcName}
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientPriceGroup), .CommandText = procResult.ProcName}
                 cmd.Parameters.AddRange(Parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' A missing output id is treated as a failure and recorded through the general
                 ' catch.
                 If cmd.Parameters("@ClientPriceGroupId").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientPriceGroupId")
                 procResult.ReturnValue = DirectCast(cmd.Parameters("@ClientPriceGroupId").Value, Integer?)
-                procResult.Finalise(errLocation, procStartTime,,,)
+                procResult.Finalise(webUserName, startTicks,,,)
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(errLocation, procStartTime,,, sqlEx)
+                procResult.Finalise(webUserName, startTicks,,, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(errLocation, procStartTime,, ex)
+                procResult.Finalise(webUserName, startTicks,, ex)
             Finally
                 ' The cache is expired in Finally, so it runs whether the save succeeded or
                 ' failed.
                 CacheExpiry.ExpireSaveRelatedCache()
-                AppDBConnection?.CloseConn()
-                AppDBConnection.Dispose()
+                conn?.CloseConn()
+                conn.Dispose()
             End Try
             Return procResult
         Finally
@@ -189,7 +189,7 @@ Public Class API
 
     Public Function Delete(ClientPriceGroupID As Integer?) As Framework.ProcResult
         Dim Parameters As New List(Of SqlClient.SqlParameter)
-        Dim errLocation As String = Nothing
+        Dim webUserName As String = Nothing
         Global.QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Parameters:
@@ -205,24 +205,24 @@ Public Class API
 
             'Execute stored procedure:
             Global.QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim AppDBConnection As New Framework.Connection
+            Dim conn As New Framework.Connection
             Dim cmd As SqlClient.SqlCommand
-            Dim procStartTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
-                If Not AppDBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(AppDBConnection.ConnectionError)
-                cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19363), .CommandText = procResult.ProcName}
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientPriceGroup), .CommandText = procResult.ProcName}
                 cmd.Parameters.AddRange(Parameters.ToArray)
                 cmd.ExecuteNonQuery()
-                procResult.Finalise(errLocation, procStartTime,,,)
+                procResult.Finalise(webUserName, startTicks,,,)
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(errLocation, procStartTime,,, sqlEx)
+                procResult.Finalise(webUserName, startTicks,,, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(errLocation, procStartTime,, ex)
+                procResult.Finalise(webUserName, startTicks,, ex)
             Finally
                 ' As in Save, related cache is expired even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
-                AppDBConnection?.CloseConn()
-                AppDBConnection.Dispose()
+                conn?.CloseConn()
+                conn.Dispose()
             End Try
             Return procResult
         Finally

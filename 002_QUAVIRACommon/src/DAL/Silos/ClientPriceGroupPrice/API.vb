@@ -42,7 +42,7 @@ Public Class API
     ' The new item has no MasterData until it is filled. If no cached item matches, this item is
     ' sent to the database.
     Dim item As New CacheItem(ClientPriceGroupID, ProductID, ProductTypeID, DBSearchText, MaxProductStrength, MinProductStrength) With {.ProcName = "usp_GetClientPriceGroupPrice", .RootName = "ClientPriceGroupPrice", .RootDisplayName = "ClientPriceGroupPrice"}
-    Dim errProcName As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Date.Now
     Try
@@ -84,16 +84,16 @@ Public Class API
     If item.MasterData Is Nothing Then 'Nothing validated
       'This logic means that you can only cache one business object concurrently
       item.CacheItemID = Date.Now.Ticks
-      item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12730)
-      item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12730)
-      item.MaxRows = RENNONOR.DataLayer.GetMaxRows(12730) 'set by the client at the time
+      item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientPriceGroupPrice)
+      item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientPriceGroupPrice)
+      item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPriceGroupPrice) 'set by the client at the time
 
       Using conn As New Framework.Connection
-        Using da As New SqlDataAdapter
+        Using adapter As New SqlDataAdapter
           Dim dt As New DataTable
           Dim cmd As SqlCommand
           ' Ticks are captured before connecting, so the recorded timing includes connection time.
-          Dim startTime As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           'Map the parameters
           item.Parameters = item.SQLParameters
@@ -116,11 +116,11 @@ Public Class API
 
             'Add parameters
             cmd.Parameters.AddRange(item.SQLParameters.ToArray)
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             'Load the results directly into the data table
             dt.BeginLoadData()
-            da.Fill(dt) 'execute the sql and fill data table
+            adapter.Fill(dt) 'execute the sql and fill data table
             dt.EndLoadData()
 
             'Handle returning MaxRows + 1 so that you can check if there were more rows returned than would normally have been returned
@@ -142,12 +142,12 @@ Public Class API
             CacheItemList.Add(item)
 
             'Finalise the item
-            item.Finalise(errProcName, startTime)
+            item.Finalise(webUserName, startTicks)
 
           Catch ex As SqlException
-            item.Finalise(errProcName, startTime, Nothing, Nothing, ex)
+            item.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
           Catch ex As Exception
-            item.Finalise(errProcName, startTime, Nothing, ex)
+            item.Finalise(webUserName, startTicks, Nothing, ex)
           Finally
             conn?.CloseConn()
           End Try
@@ -173,7 +173,7 @@ Public Class API
 
   Public Function Save(ClientPriceGroupID As Integer?, ClientPriceGroupPriceID As Integer?, ItemPrice As Decimal?, ProductID As Integer?) As ProcResult
 
-    Dim errProcName As String = Nothing
+    Dim webUserName As String = Nothing
     Dim parameters As New List(Of SqlParameter)
 
     RENNONOR.LastActivityDateTime = Date.Now
@@ -198,7 +198,7 @@ Public Class API
 
       Using conn As New Framework.Connection
         Dim cmd As SqlCommand
-        Dim startTime As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         Try
           'establish a connection
@@ -209,7 +209,7 @@ Public Class API
           cmd = New SqlCommand With {
     .Connection = conn.Conn,
     .CommandType = CommandType.StoredProcedure,
-    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12731),
+    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientPriceGroupPrice),
     .CommandText = result.ProcName
 }
 
@@ -224,12 +224,12 @@ Public Class API
           ' value throws above.
           result.ReturnValue = CType(cmd.Parameters("@ClientPriceGroupPriceID").Value, Nullable(Of Integer))
 
-          result.Finalise(errProcName, startTime)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          result.Finalise(errProcName, startTime, Nothing, Nothing, ex)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
         Catch ex As Exception
-          result.Finalise(errProcName, startTime, Nothing, ex)
+          result.Finalise(webUserName, startTicks, Nothing, ex)
         Finally
           ' This is in Finally, so related caches are expired even when the save fails or the
           ' connection cannot open.
@@ -249,7 +249,7 @@ Public Class API
 
   Public Function Delete(ClientPriceGroupPriceID As Integer?) As ProcResult
 
-    Dim errProcName As String = Nothing
+    Dim webUserName As String = Nothing
     Dim parameters As New List(Of SqlParameter)
 
     RENNONOR.LastActivityDateTime = Date.Now
@@ -269,7 +269,7 @@ Public Class API
 
       Using conn As New Framework.Connection
         Dim cmd As SqlCommand
-        Dim startTime As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         Try
           'establish a connection
@@ -280,7 +280,7 @@ Public Class API
           cmd = New SqlCommand With {
     .Connection = conn.Conn,
     .CommandType = CommandType.StoredProcedure,
-    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12729),
+    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientPriceGroupPrice),
     .CommandText = result.ProcName
 }
 
@@ -289,12 +289,12 @@ Public Class API
 
           cmd.ExecuteNonQuery() 'execute the sql and fill data table
 
-          result.Finalise(errProcName, startTime)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          result.Finalise(errProcName, startTime, Nothing, Nothing, ex)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
         Catch ex As Exception
-          result.Finalise(errProcName, startTime, Nothing, ex)
+          result.Finalise(webUserName, startTicks, Nothing, ex)
         Finally
           ' This is in Finally, so related caches are expired even when the delete fails.
           CacheExpiry.ExpireDeleteRelatedCache()

@@ -44,7 +44,7 @@ Namespace DAL.Silos.ClientPrice_Insert
             Optional ByVal ProductID As Integer? = Nothing) As ProcResult
 
             Dim parameters As New List(Of SqlParameter)
-            Dim productKey As String = Nothing
+            Dim webUserName As String = Nothing
             ' The activity time is stamped before any work, so it moves forward even when the call
             ' fails.
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -65,11 +65,11 @@ Namespace DAL.Silos.ClientPrice_Insert
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim oConn As New QUAVIRA.Common.DAL.Framework.Connection
-                Dim sqlComm As New SqlCommand
+                Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+                Dim cmd As New SqlCommand
                 ' The start is taken in ticks of 100 nanoseconds before the connection opens, so
                 ' any interval measured from it includes the connect time.
-                Dim intStart As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' A new builder for each call keeps server messages from earlier calls out of
                 ' this result. It must exist before the handler is attached, because the
@@ -78,41 +78,41 @@ Namespace DAL.Silos.ClientPrice_Insert
 
                 Try
 
-                    If Not oConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                                           _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' A failed open becomes a general exception. The catch below records it on
                         ' the result, so the caller gets a result back instead of an exception.
-                        Throw New System.Exception(oConn.ConnectionError)
+                        Throw New System.Exception(conn.ConnectionError)
                     End If
 
-                    sqlComm.Connection = oConn.Conn
-                    sqlComm.CommandType = CommandType.StoredProcedure
-                    sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13242)
-                    sqlComm.CommandText = result.ProcName
-                    sqlComm.Parameters.AddRange(parameters.ToArray)
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientPrice_Insert)
+                    cmd.CommandText = result.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-                    sqlComm.ExecuteNonQuery()
-                    result.Finalise(productKey, intStart, Nothing, Nothing, Nothing, False)
+                    cmd.ExecuteNonQuery()
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
                     ' SqlException must be caught before Exception, because it derives from
                     ' Exception and would otherwise never reach this branch.
-                    result.Finalise(productKey, intStart, Nothing, Nothing, sqlEx, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(productKey, intStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     result.Information = _infoMessage
                     ' Detaching the handler stops the connection from holding this instance and
                     ' from appending later messages to a builder that has already been handed to
                     ' the result.
-                    If (sqlComm.Connection IsNot Nothing) Then RemoveHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If (cmd.Connection IsNot Nothing) Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     ' This runs in Finally, so every listed cache is cleared after each call,
                     ' whether the procedure succeeded or failed.
                     CacheExpiry.ExpireProcessRelatedCache()
-                    If oConn IsNot Nothing Then oConn.CloseConn()
-                    oConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 ' Database and connection failures are reported through the result rather than

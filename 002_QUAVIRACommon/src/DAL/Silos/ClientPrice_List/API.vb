@@ -80,7 +80,7 @@ Namespace DAL.Silos.ClientPrice_List
                 .RootName = "ClientPrice_List"
                 .RootDisplayName = "ClientPrice_List"
             End With
-            Dim callerMemberName As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Updated on every call, whether or not the cache is hit.
             RENNONOR.LastActivityDateTime = Now()
@@ -215,33 +215,33 @@ Namespace DAL.Silos.ClientPrice_List
                 If result.MasterData Is Nothing Then
                     result.CacheItemID = Date.Now.Ticks
                     ' The same setting key feeds the timeout, expiry and row limit.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14967)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14967)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(14967)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientPrice_List)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientPrice_List)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPrice_List)
 
-                    Dim DBConn As New Connection
-                    Dim sqlCom As SqlCommand
-                    Dim dataAdapter As New SqlDataAdapter
+                    Dim conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim sqlDataTable As New DataTable
-                    Dim sqlStartTime As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
                     result.Parameters = result.SQLParameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
-                        If Not DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(DBConn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         Else
-                            sqlCom = New SqlClient.SqlCommand
-                            With sqlCom
-                                .Connection = DBConn.Conn
+                            cmd = New SqlClient.SqlCommand
+                            With cmd
+                                .Connection = conn.Conn
                                 .CommandType = CommandType.StoredProcedure
                                 .CommandTimeout = result.QueryTimeout
                                 .CommandText = result.ProcName
                                 .Parameters.AddRange(result.SQLParameters.ToArray)
                             End With
-                            dataAdapter.SelectCommand = sqlCom
+                            adapter.SelectCommand = cmd
                             With sqlDataTable
                                 .BeginLoadData()
-                                dataAdapter.Fill(sqlDataTable)
+                                adapter.Fill(sqlDataTable)
                                 .EndLoadData()
 
                                 ' Worked example: with MaxRows 500 and 620 rows returned, the
@@ -257,19 +257,19 @@ Namespace DAL.Silos.ClientPrice_List
                                 ' Only a successful fill reaches the cache; a failed query is
                                 ' never stored.
                                 CacheItemList.Add(result)
-                                result.Finalise(callerMemberName, sqlStartTime, Nothing, Nothing, Nothing, False)
+                                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                             End With
                         End If
                     Catch ex As SqlException
                         ' SQL errors and other errors are recorded in different Finalise
                         ' arguments. Neither is rethrown; the caller sees them through Success.
-                        result.Finalise(callerMemberName, sqlStartTime, Nothing, Nothing, ex, False)
+                        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        result.Finalise(callerMemberName, sqlStartTime, Nothing, ex, Nothing, False)
+                        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
-                        DBConn?.CloseConn()
-                        DBConn.Dispose()
-                        dataAdapter.Dispose()
+                        conn?.CloseConn()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed fetch returns at once, with no max-rows notice and no in-memory
                     ' filtering.

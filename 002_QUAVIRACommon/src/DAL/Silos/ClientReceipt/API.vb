@@ -74,7 +74,7 @@ Public Class API
         cacheItem.RootName = "ClientReceipt"
         cacheItem.RootDisplayName = "ClientReceipt"
 
-        Dim sqlError As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Every call, including a cache hit, counts as activity.
         RENNONOR.LastActivityDateTime = Date.Now
@@ -186,16 +186,16 @@ Public Class API
 
                 ' A new id is assigned only when this item will be queried and added to the cache.
                 cacheItem.CacheItemID = Date.Now.Ticks
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(66)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(66)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(66)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientReceipt)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientReceipt)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientReceipt)
 
-                Dim dbConn As New Framework.Connection
-                Dim dbCmd As SqlClient.SqlCommand
-                Dim dbDataAdapter As New SqlClient.SqlDataAdapter        'dispose before exiting 
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter        'dispose before exiting 
                 Dim allData As New DataTable
 
-                Dim dateTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -204,22 +204,22 @@ Public Class API
                     ' The hourglass is shown only when the database is actually queried.
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    dbCmd = New SqlClient.SqlCommand() With {
-                        .Connection = dbConn.Conn,
+                    cmd = New SqlClient.SqlCommand() With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = cacheItem.QueryTimeout,
                         .CommandText = cacheItem.ProcName
                     }
 
-                    dbCmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                    dbDataAdapter.SelectCommand = dbCmd
+                    cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
 
                     allData.BeginLoadData()
-                    dbDataAdapter.Fill(allData)
+                    adapter.Fill(allData)
                     allData.EndLoadData()
 
                     Dim totalRows As Integer = allData.Rows.Count
@@ -238,18 +238,17 @@ Public Class API
                     ' cached.
                     Me.CacheItemList.Add(cacheItem)
 
-                    ' dateTime holds the ticks taken before the connection was opened.
-                    cacheItem.Finalise(sqlError, dateTime, Nothing, Nothing, Nothing, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlClient.SqlException
-                    cacheItem.Finalise(sqlError, dateTime, Nothing, Nothing, sqlEx, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    cacheItem.Finalise(sqlError, dateTime, Nothing, ex, Nothing, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
-                    dbConn?.CloseConn()
-                    dbConn.Dispose()
-                    dbDataAdapter.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' On failure the error details go back unfiltered and nothing is added to the
@@ -287,7 +286,7 @@ Public Class API
 
         Dim parameters As New List(Of SqlClient.SqlParameter)
 
-        Dim sqlError As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -304,7 +303,7 @@ Public Class API
             parameters.Add(ParameterHelper.CreateParameter("VoucherNo", SqlDbType.Int, ParameterDirection.Input, VoucherNo))
             parameters.Add(ParameterHelper.CreateParameter("WooCommerceTransactionID", SqlDbType.VarChar, ParameterDirection.Input, WooCommerceTransactionID))
 
-            Dim icud As New ProcResult() With {
+            Dim result As New ProcResult() With {
                 .ProcName = "usp_SaveClientReceipt",
                 .RootName = "ClientReceipt",
                 .Parameters = parameters,
@@ -313,48 +312,48 @@ Public Class API
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            Dim dbConn As New Framework.Connection
-            Dim dbCmd As SqlClient.SqlCommand
-            Dim dateTime As Long = Date.Now.Ticks
+            Dim conn As New Framework.Connection
+            Dim cmd As SqlClient.SqlCommand
+            Dim startTicks As Long = Date.Now.Ticks
 
             Try
 
-                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
-                dbCmd = New SqlClient.SqlCommand() With {
-                    .Connection = dbConn.Conn,
+                cmd = New SqlClient.SqlCommand() With {
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(290),
-                    .CommandText = icud.ProcName
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientReceipt),
+                    .CommandText = result.ProcName
                 }
 
-                dbCmd.Parameters.AddRange(parameters.ToArray)
-                dbCmd.ExecuteNonQuery()
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
                 ' A missing id is treated as a failed save even though the procedure ran without
                 ' error.
-                If dbCmd.Parameters("@ClientReceiptID").Value Is DBNull.Value Then
+                If cmd.Parameters("@ClientReceiptID").Value Is DBNull.Value Then
                     Throw New Exception("No value was returned for ClientReceiptID")
                 Else
-                    icud.ReturnValue = CType(dbCmd.Parameters("@ClientReceiptID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@ClientReceiptID").Value, Integer?)
                 End If
 
-                icud.Finalise(sqlError, dateTime, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlClient.SqlException
-                icud.Finalise(sqlError, dateTime, Nothing, Nothing, sqlEx, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-                icud.Finalise(sqlError, dateTime, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs whether the save succeeded or failed, so cached lists are never served
                 ' after a save attempt that may have changed data.
                 CacheExpiry.ExpireSaveRelatedCache()
-                dbConn?.CloseConn()
-                dbConn.Dispose()
+                conn?.CloseConn()
+                conn.Dispose()
             End Try
 
-            Return icud
+            Return result
 
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()

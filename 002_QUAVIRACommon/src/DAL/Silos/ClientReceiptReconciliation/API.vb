@@ -55,7 +55,7 @@ IsWWAgency
                 .RootName = "ClientReceiptReconciliation"
                 .RootDisplayName = "ClientReceiptReconciliation"
             End With
-            Dim errMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Activity is stamped before any work, so it is updated even when the call fails.
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -104,25 +104,25 @@ IsWWAgency
                     ' The tick count serves as the item ID. Two items created in the same tick
                     ' share one, and CacheExists still reports True for it.
                     i.CacheItemID = DateTime.Now.Ticks
-                    i.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(69)
-                    i.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(69)
-                    i.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(69)
+                    i.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientReceiptReconciliation)
+                    i.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientReceiptReconciliation)
+                    i.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientReceiptReconciliation)
                     Dim conn As New DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
-                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim sqlStartTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     i.Parameters = i.SQLParameters
                     Try
                         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                         cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = i.QueryTimeout, .CommandText = i.ProcName}
                         cmd.Parameters.AddRange(i.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' BeginLoadData suspends notifications and constraint checks while Fill
                         ' runs. EndLoadData restores them.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         Dim rowCount = dt.Rows.Count
                         ' Get MaxRows
@@ -134,15 +134,15 @@ IsWWAgency
                         ' The item is cached only after the fill succeeds. A failed query leaves
                         ' nothing in the cache.
                         CacheItemList.Add(i)
-                        i.Finalise(errMsg, sqlStartTime)
+                        i.Finalise(webUserName, startTicks)
                     Catch ex As SqlClient.SqlException
-                        i.Finalise(errMsg, sqlStartTime, , , ex)
+                        i.Finalise(webUserName, startTicks, , , ex)
                     Catch ex As Exception
-                        i.Finalise(errMsg, sqlStartTime, , ex)
+                        i.Finalise(webUserName, startTicks, , ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' On failure the unfiltered item carrying the error is returned, and ApplyLinq
                     ' is skipped.
@@ -181,39 +181,39 @@ IsWWAgency)
           ByVal ClientReceiptID As Integer?, ByVal SalesOrderID As Integer?
         ) As DAL.Framework.ProcResult
             Dim result As DAL.Framework.ProcResult
-            Dim SQLParams As New List(Of SqlClient.SqlParameter)
-            Dim errMsg As String = Nothing
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             ' Errors while building parameters are outside the inner Try. They propagate to the
             ' caller rather than being recorded in a result.
             Try
-                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientReceiptID", SqlDbType.Int, ParameterDirection.Input, ClientReceiptID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientReceiptID", SqlDbType.Int, ParameterDirection.Input, ClientReceiptID))
                 ' The procedure writes the saved SalesOrderID back through this InputOutput
                 ' parameter.
-                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
 
-                result = New DAL.Framework.ProcResult With {.ProcName = "usp_SaveClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = SQLParams, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
+                result = New DAL.Framework.ProcResult With {.ProcName = "usp_SaveClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
                 ' Save DB data
                 Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim sqlStartTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(291), .CommandText = result.ProcName}
-                    cmd.Parameters.AddRange(SQLParams.ToArray)
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientReceiptReconciliation), .CommandText = result.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
                     ' A save that returns no SalesOrderID counts as a failure, even though the
                     ' procedure itself ran. The lookup relies on the parameter being named with
                     ' the "@" prefix.
                     If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderID")
                     result.ReturnValue = cmd.Parameters("@SalesOrderID").Value
-                    result.Finalise(errMsg, sqlStartTime)
+                    result.Finalise(webUserName, startTicks)
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(errMsg, sqlStartTime, , , ex)
+                    result.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    result.Finalise(errMsg, sqlStartTime, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' Related caches are expired in Finally, so they are cleared even when the
                     ' save fails partway.
@@ -236,30 +236,30 @@ IsWWAgency)
           ByVal ClientReceiptID As Integer?, ByVal SalesOrderID As Integer?
         ) As DAL.Framework.ProcResult
             Dim result As DAL.Framework.ProcResult
-            Dim SQLParams As New List(Of SqlClient.SqlParameter)
-            Dim errMsg As String = Nothing
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             Try
-                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientReceiptID", SqlDbType.Int, ParameterDirection.Input, ClientReceiptID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientReceiptID", SqlDbType.Int, ParameterDirection.Input, ClientReceiptID))
                 ' Unlike Save, SalesOrderID is input only here, and no value is read back.
-                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
-                result = New DAL.Framework.ProcResult With {.ProcName = "usp_DeleteClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = SQLParams, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE}
+                result = New DAL.Framework.ProcResult With {.ProcName = "usp_DeleteClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE}
                 Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim sqlStartTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(1933), .CommandText = result.ProcName}
-                    cmd.Parameters.AddRange(SQLParams.ToArray)
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientReceiptReconciliation), .CommandText = result.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
-                    result.Finalise(errMsg, sqlStartTime)
+                    result.Finalise(webUserName, startTicks)
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(errMsg, sqlStartTime, , , ex)
+                    result.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    result.Finalise(errMsg, sqlStartTime, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' Related caches are expired in Finally, so they are cleared even when the
                     ' delete fails.

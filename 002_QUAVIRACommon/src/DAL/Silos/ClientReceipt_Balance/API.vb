@@ -41,7 +41,7 @@ Public Class API
     item.RootName = "ClientReceipt_Balance"
     item.RootDisplayName = "ClientReceipt_Balance"
 
-    Dim SagePaySiteCode As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
@@ -79,14 +79,14 @@ Public Class API
         ' Ah OK, we need to fetch the data
         item.CacheItemID = DateTime.Now.Ticks
         ' The same key, 67, is used for the timeout, expiry and row-limit lookups.
-        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(67)
-        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(67)
-        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(67)
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientReceipt_Balance)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientReceipt_Balance)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientReceipt_Balance)
         Dim conn As New Connection
-        Dim sqlComm As SqlCommand
-        Dim da As New SqlDataAdapter
+        Dim cmd As SqlCommand
+        Dim adapter As New SqlDataAdapter
         Dim dt As New DataTable
-        Dim fetchStarted As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         item.Parameters = item.SQLParameters
         Try
           Try
@@ -97,18 +97,18 @@ Public Class API
               Throw New Exception(conn.ConnectionError)
             End If
 
-            sqlComm = New SqlCommand
-            With sqlComm
+            cmd = New SqlCommand
+            With cmd
               .Connection = conn.Conn
               .CommandType = Data.CommandType.StoredProcedure
               .CommandTimeout = item.QueryTimeout
               .CommandText = item.ProcName
             End With
-            sqlComm.Parameters.AddRange(item.SQLParameters.ToArray)
+            cmd.Parameters.AddRange(item.SQLParameters.ToArray)
 
-            da.SelectCommand = sqlComm
+            adapter.SelectCommand = cmd
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' See whether we have reached the max row return level for this data 
@@ -126,20 +126,20 @@ Public Class API
             Me.CacheItemList.Add(item)
             ' Errors are not rethrown here. They go to Finalise, and callers learn of them through
             ' item.Success.
-            item.Finalise(SagePaySiteCode, fetchStarted, Nothing, Nothing, Nothing, False)
+            item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-          Catch sex As SqlException
+          Catch sqlEx As SqlException
             ' Some sql error
-            item.Finalise(SagePaySiteCode, fetchStarted, Nothing, Nothing, sex, False)
+            item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
-            item.Finalise(SagePaySiteCode, fetchStarted, Nothing, ex, Nothing, False)
+            item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           End Try
         Finally
           If conn IsNot Nothing Then
             conn.CloseConn()
           End If
           conn.Dispose()
-          da.Dispose()
+          adapter.Dispose()
         End Try
 
         ' A failed fetch returns before the max-rows handler runs.

@@ -33,7 +33,7 @@ Public Class API
     cacheItem.RootName = "ClientStatement"
     cacheItem.RootDisplayName = "ClientStatement"
 
-    Dim errMessage As String = Nothing
+    Dim webUserName As String = Nothing
 
     ' Updated on every call, including cache hits.
     RENNONOR.LastActivityDateTime = Now
@@ -75,9 +75,9 @@ Public Class API
 
         Dim conn As New Framework.Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim da As New SqlClient.SqlDataAdapter
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As New Data.DataTable
-        Dim starttime = DateTime.Now.Ticks
+        Dim startTicks = DateTime.Now.Ticks
         cacheItem.Parameters = cacheItem.SQLParameters
 
         Try
@@ -85,9 +85,9 @@ Public Class API
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
           cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
           cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-          da.SelectCommand = cmd
+          adapter.SelectCommand = cmd
           dt.BeginLoadData()
-          da.Fill(dt)
+          adapter.Fill(dt)
           dt.EndLoadData()
 
           ' Example: MaxRows 500 and 620 rows returned keeps the first 500 and flags the item.
@@ -101,15 +101,15 @@ Public Class API
           ' Added only after the rows are in place; a load that throws is not cached and the next
           ' call queries again.
           CacheItemList.Add(cacheItem)
-          cacheItem.Finalise(errMessage, starttime, Nothing, Nothing, Nothing, False)
-        Catch exSQL As SqlClient.SqlException
-          cacheItem.Finalise(errMessage, starttime, Nothing, Nothing, exSQL, False)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+        Catch sqlEx As SqlClient.SqlException
+          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
-          cacheItem.Finalise(errMessage, starttime, Nothing, ex, Nothing, False)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
-          da.Dispose()
+          adapter.Dispose()
         End Try
 
         ' Failed loads return here without the max-rows callback; callers check Success.
@@ -135,37 +135,37 @@ Public Class API
     LocationID As Integer?,
     Notes As String) As Framework.ProcResult
 
-    Dim params As New List(Of SqlClient.SqlParameter)
-    Dim errMessage As String = Nothing
+    Dim parameters As New List(Of SqlClient.SqlParameter)
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Now
 
     Try
 
       ' InputOutput so the procedure's ID can be read back after execution.
-      params.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.InputOutput, ClientStatementID))
-      params.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-      params.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-      Dim result As New Framework.ProcResult With {.ProcName = "usp_SaveClientStatement", .RootName = "ClientStatement", .Parameters = params, .ProcType = Constants.Enums.ProcType.SAVE}
+      parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.InputOutput, ClientStatementID))
+      parameters.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+      parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+      Dim result As New Framework.ProcResult With {.ProcName = "usp_SaveClientStatement", .RootName = "ClientStatement", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
 
       RENNONOR.ShowDALHourGlass?.Invoke()
 
       Dim conn As New Framework.Connection
       Dim cmd As SqlClient.SqlCommand
-      Dim starttime = DateTime.Now.Ticks
+      Dim startTicks = DateTime.Now.Ticks
       Try
         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
         cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientStatement), .CommandText = result.ProcName}
-        cmd.Parameters.AddRange(params.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
         cmd.ExecuteNonQuery()
         ' A missing output ID counts as a failure through the generic catch.
         If cmd.Parameters("@ClientStatementID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientStatementID")
         result.ReturnValue = DirectCast(cmd.Parameters("@ClientStatementID").Value, Integer?)
-        result.Finalise(errMessage, starttime, Nothing, Nothing, Nothing, False)
-      Catch exSQL As SqlClient.SqlException
-        result.Finalise(errMessage, starttime, Nothing, Nothing, exSQL, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+      Catch sqlEx As SqlClient.SqlException
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
       Catch ex As Exception
-        result.Finalise(errMessage, starttime, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
         ' Runs whether or not the procedure succeeded, so the next Get always reloads.
         Call CacheExpiry.ExpireSaveRelatedCache
@@ -182,31 +182,31 @@ Public Class API
 
   Public Function Delete(ClientStatementID As Integer?) As Framework.ProcResult
 
-    Dim params As New List(Of SqlClient.SqlParameter)
-    Dim errMessage As String = Nothing
+    Dim parameters As New List(Of SqlClient.SqlParameter)
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Now
 
     Try
 
-      params.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
-      Dim result As New Framework.ProcResult With {.ProcName = "usp_DeleteClientStatement", .RootName = "ClientStatement", .Parameters = params, .ProcType = Constants.Enums.ProcType.DELETE}
+      parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
+      Dim result As New Framework.ProcResult With {.ProcName = "usp_DeleteClientStatement", .RootName = "ClientStatement", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
 
       RENNONOR.ShowDALHourGlass?.Invoke()
 
       Dim conn As New Framework.Connection
       Dim cmd As SqlClient.SqlCommand
-      Dim starttime = DateTime.Now.Ticks
+      Dim startTicks = DateTime.Now.Ticks
       Try
         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
         cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientStatement), .CommandText = result.ProcName}
-        cmd.Parameters.AddRange(params.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
         cmd.ExecuteNonQuery()
-        result.Finalise(errMessage, starttime, Nothing, Nothing, Nothing, False)
-      Catch exSQL As SqlClient.SqlException
-        result.Finalise(errMessage, starttime, Nothing, Nothing, exSQL, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+      Catch sqlEx As SqlClient.SqlException
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
       Catch ex As Exception
-        result.Finalise(errMessage, starttime, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
         ' Runs whether or not the delete succeeded, so the next Get always reloads.
         Call CacheExpiry.ExpireDeleteRelatedCache

@@ -31,7 +31,7 @@ Public Class API
         sqlItem.ProcName = "usp_GetClientStatementSalesOrder"
         sqlItem.RootName = "ClientStatementSalesOrder"
         sqlItem.RootDisplayName = "ClientStatementSalesOrder"
-        Dim userName As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now()
         Try
@@ -65,26 +65,26 @@ Public Class API
                 sqlItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientStatementSalesOrder)
 
                 Dim conn As New Framework.Connection
-                Dim comm As SqlClient.SqlCommand
-                Dim adp As New SqlClient.SqlDataAdapter
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim startTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 sqlItem.Parameters = sqlItem.SQLParameters
 
                 Try
                     ' The outer Finally hides it on every exit path.
                     RENNONOR.ShowDALHourGlass?.Invoke()
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    comm = New SqlClient.SqlCommand With {.Connection = conn.Conn,
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn,
                                                           .CommandType = CommandType.StoredProcedure,
                                                           .CommandTimeout = sqlItem.QueryTimeout,
                                                           .CommandText = sqlItem.ProcName}
-                    comm.Parameters.AddRange(sqlItem.SQLParameters.ToArray)
-                    adp.SelectCommand = comm
+                    cmd.Parameters.AddRange(sqlItem.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
 
                     'Call proc
                     dt.BeginLoadData()
-                    adp.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
                     ' With MaxRows 500 and 520 rows, the first 500 are kept. With MaxRows 0 and
                     ' any rows, an empty table with the same columns is kept.
@@ -99,15 +99,15 @@ Public Class API
                     ' Only successful fills are cached, so a failed call is retried on the next
                     ' Get.
                     Me.CacheItemList.Add(sqlItem)
-                    sqlItem.Finalise(userName, startTime, Nothing, Nothing, Nothing, False)
+                    sqlItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch sqlEx As SqlClient.SqlException
-                    sqlItem.Finalise(userName, startTime, Nothing, Nothing, sqlEx, False)
+                    sqlItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    sqlItem.Finalise(userName, startTime, Nothing, ex, Nothing, False)
+                    sqlItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    adp.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 If Not sqlItem.Success Then Return sqlItem

@@ -42,7 +42,7 @@ Public Class API
         currentCacheItem.RootName = "ClientStatement_EmailList"
         currentCacheItem.RootDisplayName = "ClientStatement_EmailList"
 
-        Dim originatedFrom As String = Nothing
+        Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
@@ -79,16 +79,16 @@ Public Class API
                 ' Set up the current cache item based on the settings in the resource file specified against the database.
                 currentCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' 72 selects this silo's timeout, expiry and row limit settings.
-                currentCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(72)
-                currentCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(72)
-                currentCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(72)
+                currentCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientStatement_EmailList)
+                currentCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientStatement_EmailList)
+                currentCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientStatement_EmailList)
 
                 ' Create objects needed to get information from the database.
                 Dim conn As New DAL.Framework.Connection()
                 Dim cmd As SqlClient.SqlCommand
-                Dim da As New SqlClient.SqlDataAdapter()
+                Dim adapter As New SqlClient.SqlDataAdapter()
                 Dim dt As New DataTable()
-                Dim startOfGet As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 currentCacheItem.Parameters = currentCacheItem.SQLParameters
 
                 Try
@@ -104,9 +104,9 @@ Public Class API
                         .CommandText = currentCacheItem.ProcName
                     }
                     cmd.Parameters.AddRange(currentCacheItem.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     ' Fill reads every returned row, then rows beyond MaxRows are dropped, e.g.
@@ -120,17 +120,17 @@ Public Class API
 
                     ' Add the entry to the cache for use next time.
                     CacheItemList.Add(currentCacheItem)
-                    currentCacheItem.Finalise(originatedFrom, startOfGet)
+                    currentCacheItem.Finalise(webUserName, startTicks)
                 Catch sqlEx As SqlClient.SqlException
-                    currentCacheItem.Finalise(originatedFrom, startOfGet, sqlexception:=sqlEx)
+                    currentCacheItem.Finalise(webUserName, startTicks, sqlexception:=sqlEx)
                 Catch ex As Exception
-                    currentCacheItem.Finalise(originatedFrom, startOfGet, exception:=ex)
+                    currentCacheItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' Runs on success and failure, so the connection and adapter are released
                     ' either way.
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' Failed loads return here, before the max-rows handler runs.

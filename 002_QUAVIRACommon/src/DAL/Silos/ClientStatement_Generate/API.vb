@@ -47,27 +47,27 @@ Public Class API
         Optional ClientID As Integer? = Nothing,
         Optional ClientStatementID As Integer? = Nothing) As QUAVIRA.Common.DAL.Framework.ProcResult
 
-        Dim sqlParameters As New List(Of SqlClient.SqlParameter)
-        Dim originatedFrom As String = Nothing
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             ' Add the parameters.
-            sqlParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-            sqlParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.InputOutput, ClientStatementID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.InputOutput, ClientStatementID))
 
             ' Create the procresult for this method call.
             Dim procResult As New DAL.Framework.ProcResult With {
                 .ProcName = "usp_ProcessClientStatement_Generate",
                 .RootName = "ClientStatement_Generate",
-                .Parameters = sqlParameters,
+                .Parameters = parameters,
                 .ProcType = ProcType.PROCESS
             }
             Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim conn As New DAL.Framework.Connection()
             Dim cmd As New SqlClient.SqlCommand
-            Dim startOfProc As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 ' Reset before the handler is attached, so a call reports only its own messages.
@@ -77,9 +77,9 @@ Public Class API
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 ' 2094 selects this procedure's timeout setting.
-                cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(2094)
+                cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientStatement_Generate)
                 cmd.CommandText = procResult.ProcName
-                cmd.Parameters.AddRange(sqlParameters.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -92,13 +92,13 @@ Public Class API
                     procResult.ReturnValue = CType(cmd.Parameters("@ClientStatementID").Value, Integer?)
                 End If
 
-                procResult.Finalise(originatedFrom, startOfProc)
+                procResult.Finalise(webUserName, startTicks)
 
             Catch sqlex As SqlClient.SqlException
-                procResult.Finalise(originatedFrom, startOfProc, sqlexception:=sqlex)
+                procResult.Finalise(webUserName, startTicks, sqlexception:=sqlex)
 
             Catch ex As Exception
-                procResult.Finalise(originatedFrom, startOfProc, exception:=ex)
+                procResult.Finalise(webUserName, startTicks, exception:=ex)
 
             Finally
                 ' Set in Finally, so messages received before a failure are still reported.

@@ -31,7 +31,7 @@ Public Class API
 		cacheItem.ProcName = "usp_GetClientType"
 		cacheItem.RootName = "ClientType"
 		cacheItem.RootDisplayName = "ClientType"
-		Dim errLogID As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = DateTime.Now	'signifies use of this API (particularly ShowHourGlass)
 		Try
 
@@ -71,31 +71,31 @@ Public Class API
 				' Tick-based IDs are only unique if two loads never fall in the same tick. If they
 				' do, CacheExists still reports True for it.
 				cacheItem.CacheItemID = Date.Now.Ticks
-				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(75)
-				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(75)
-				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(75)
-				Dim thisConnection As New Connection
-				Dim sqlCmd As SqlCommand
-				Dim dataAdapter As New SqlDataAdapter
+				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientType)
+				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientType)
+				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientType)
+				Dim conn As New Connection
+				Dim cmd As SqlCommand
+				Dim adapter As New SqlDataAdapter
 				Dim dataTable As New DataTable
-				Dim ticksStart As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 
 				cacheItem.Parameters = cacheItem.SQLParameters
 				Try
 					RENNONOR.ShowDALHourGlass?.Invoke
-					If thisConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
-											_appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(thisConnection.ConnectionError)
-					sqlCmd = New SqlCommand() With {
-						.Connection = thisConnection.Conn,
+					If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+											_appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
+					cmd = New SqlCommand() With {
+						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
 						.CommandTimeout = cacheItem.QueryTimeout,
 						.CommandText = cacheItem.ProcName
 					}
-					sqlCmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray())
-					dataAdapter.SelectCommand = sqlCmd
+					cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray())
+					adapter.SelectCommand = cmd
 
 					dataTable.BeginLoadData()
-					dataAdapter.Fill(dataTable)
+					adapter.Fill(dataTable)
 					dataTable.EndLoadData()
 
 					'Check if maxRows has been exceeded; if so, mark as IsMaxRows and save MaxRows number of records to MasterData
@@ -112,16 +112,16 @@ Public Class API
 					cacheItem.MasterData = dataTable
 					'Add this new cache item
 					CacheItemList.Add(cacheItem)
-					cacheItem.Finalise(errLogID, ticksStart)
+					cacheItem.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlException
-					cacheItem.Finalise(errLogID, ticksStart, sqlException:=ex)
+					cacheItem.Finalise(webUserName, startTicks, sqlException:=ex)
 				Catch ex As Exception
-					cacheItem.Finalise(errLogID, ticksStart, exception:=ex)
+					cacheItem.Finalise(webUserName, startTicks, exception:=ex)
 				Finally
-					thisConnection?.CloseConn
-					thisConnection.Dispose
-					dataAdapter.Dispose
+					conn?.CloseConn
+					conn.Dispose
+					adapter.Dispose
 				End Try
 				' A failed load returns the item with its error, without ApplyLinq filtering.
 				If cacheItem.Success = False Then Return cacheItem
@@ -138,7 +138,7 @@ Public Class API
 
     Public Function Save(ClientTypeID As Integer?, ClientTypeName As String, DepartmentCode As Integer?, MarginFloorPercent As Decimal?, NominalCode As String, ParentClientTypeID As Integer?, PromotionText As String, MarginInclDeliveryFloorPercent As Decimal?) As ProcResult
         Dim sqlParameters = New List (Of SqlParameter)
-		Dim errLogID As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = DateTime.Now	'signifies use of this API (particularly ShowHourGlass)
 		Try
 			'Create SQL parameters
@@ -158,39 +158,39 @@ Public Class API
                         }
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
-			Dim thisConnection As New Connection
-			Dim sqlCmd As SqlCommand
-			Dim ticksStart As Long = Date.Now.Ticks
+			Dim conn As New Connection
+			Dim cmd As SqlCommand
+			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
-				If thisConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+				If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
 										_appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-					Throw New Exception(thisConnection.ConnectionError)
+					Throw New Exception(conn.ConnectionError)
 				End If
-				sqlCmd = New SqlCommand() With {
-					.Connection = thisConnection.Conn,
+				cmd = New SqlCommand() With {
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(293),
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientType),
 					.CommandText = procResult.ProcName
 				}
 
-				sqlCmd.Parameters.AddRange(sqlParameters.ToArray)
-				sqlCmd.ExecuteNonQuery()
+				cmd.Parameters.AddRange(sqlParameters.ToArray)
+				cmd.ExecuteNonQuery()
 				'Don't rely upon Return Values, assign direct from the output parameter instead
-				If sqlCmd.Parameters("@ClientTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientTypeID")
-				procResult.ReturnValue = sqlCmd.Parameters("@ClientTypeID").Value
+				If cmd.Parameters("@ClientTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientTypeID")
+				procResult.ReturnValue = cmd.Parameters("@ClientTypeID").Value
 
-				procResult.Finalise(errLogID, ticksStart)
+				procResult.Finalise(webUserName, startTicks)
 
 			Catch sqlEx As SqlException
-				procResult.Finalise(errLogID, ticksStart, sqlException:=sqlEx)
+				procResult.Finalise(webUserName, startTicks, sqlException:=sqlEx)
 			Catch ex As Exception
-				procResult.Finalise(errLogID, ticksStart, exception:=ex)
+				procResult.Finalise(webUserName, startTicks, exception:=ex)
 			Finally
 				' Runs in Finally, so caches are expired even when the save fails.
 				CacheExpiry.ExpireSaveRelatedCache
-				thisConnection?.CloseConn
-				thisConnection.Dispose
+				conn?.CloseConn
+				conn.Dispose
 			End Try
 
 			Return procResult

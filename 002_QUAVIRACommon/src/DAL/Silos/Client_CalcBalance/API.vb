@@ -21,8 +21,7 @@ Namespace DAL.Silos.Client_CalcBalance
             Get
                 ' True when at least one cached item has this ID, so a duplicated ID also gives
                 ' True.
-                Dim result As Boolean = CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
-                Return result
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
@@ -33,21 +32,21 @@ Namespace DAL.Silos.Client_CalcBalance
 
 
 		Public Function Execute(Optional ByVal ClientID As Integer? = Nothing) As ProcResult
-			Dim paramList As New List(Of SqlParameter)
-			Dim errorReference As String = Nothing
+			Dim parameters As New List(Of SqlParameter)
+			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = Date.Now
 
 			Try
-				paramList.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+				parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
 
-				Dim result As New ProcResult() With {.ProcName = "usp_ProcessClient_CalcBalance", .RootName = "Client_CalcBalance", .Parameters = paramList, .ProcType = Enums.ProcType.PROCESS}
+				Dim result As New ProcResult() With {.ProcName = "usp_ProcessClient_CalcBalance", .RootName = "Client_CalcBalance", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
 
 				RENNONOR.ShowDALHourGlass?.Invoke()
 
 				Dim conn As New Connection
 				Dim cmd As New SqlCommand
-				Dim swStartTicks As Long = DateTime.Now.Ticks
+				Dim startTicks As Long = DateTime.Now.Ticks
 				_infoMessage = New System.Text.StringBuilder
 				Try
 					' A failed open becomes an exception so it is finalised into the result like
@@ -58,18 +57,18 @@ Namespace DAL.Silos.Client_CalcBalance
 
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
-					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(14534)
+					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClient_CalcBalance)
 					cmd.CommandText = result.ProcName
-					cmd.Parameters.AddRange(paramList.ToArray())
+					cmd.Parameters.AddRange(parameters.ToArray())
 
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 					cmd.ExecuteNonQuery()
-					result.Finalise(errorReference, swStartTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch sqlEx As SqlException
-					result.Finalise(errorReference, swStartTicks, Nothing, Nothing, sqlEx, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 				Catch ex As Exception
-					result.Finalise(errorReference, swStartTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Set in Finally so messages received before a failure stay with the error
 					' result.

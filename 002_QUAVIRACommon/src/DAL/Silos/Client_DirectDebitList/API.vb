@@ -30,7 +30,7 @@ Namespace DAL.Silos.Client_DirectDebitList
             item.ProcName = "usp_GetClient_DirectDebitList"
             item.RootName = "Client_DirectDebitList"
             item.RootDisplayName = "Client_DirectDebitList"
-            Dim appInstanceID As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Remove old cache entries
@@ -75,15 +75,15 @@ Namespace DAL.Silos.Client_DirectDebitList
                 If item.MasterData Is Nothing Then
                     ' No valid cache entry, run query and cache the results
                     item.CacheItemID = DateTime.Now.Ticks
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15758)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15758)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(15758)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient_DirectDebitList)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_DirectDebitList)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_DirectDebitList)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim startTimestamp = Date.Now.Ticks
+                    Dim startTicks = Date.Now.Ticks
                     item.Parameters = item.SQLParameters
 
                     Try
@@ -98,11 +98,11 @@ Namespace DAL.Silos.Client_DirectDebitList
                             .CommandText = item.ProcName
                         }
                         cmd.Parameters.AddRange(item.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' Suspends notifications, index upkeep and constraints while Fill loads
                         ' rows.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         Dim totalRows = dt.Rows.Count
@@ -117,15 +117,15 @@ Namespace DAL.Silos.Client_DirectDebitList
                         ' Reached only on success, so failures are never cached and the next call
                         ' queries again.
                         CacheItemList.Add(item)
-                        item.Finalise(appInstanceID, startTimestamp, Nothing, Nothing, Nothing, False)
+                        item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
-                        item.Finalise(appInstanceID, startTimestamp, Nothing, Nothing, ex, False)
+                        item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        item.Finalise(appInstanceID, startTimestamp, Nothing, ex, Nothing, False)
+                        item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     ' A failed item returns with its error, skipping the max-rows handler and the

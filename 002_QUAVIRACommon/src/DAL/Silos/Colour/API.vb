@@ -35,7 +35,7 @@ Public Class API
             .RootName = "Colour"
             .RootDisplayName = "Colour"
         End With
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
 
@@ -60,8 +60,8 @@ Public Class API
                 objCacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetColour)
 
 
-                Dim objConnn As New Connection
-                Dim cmdd As SqlCommand
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
                 Dim Adapter As New SqlDataAdapter
                 Dim dt As New DataTable
                 Dim StartTicks As Long = DateTime.Now.Ticks 'YES THIS IS in sync ticks
@@ -72,18 +72,18 @@ Public Class API
                 Try
                     'get connections
                     ShowDALHourGlass?.Invoke()
-                    If Not objConnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(objConnn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    cmdd = New SqlCommand With {
-                        .Connection = objConnn.Conn,
+                    cmd = New SqlCommand With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = objCacheItem.QueryTimeout,
                         .CommandText = objCacheItem.ProcName
                     }
-                    cmdd.Parameters.AddRange(objCacheItem.SQLParameters.ToArray)
+                    cmd.Parameters.AddRange(objCacheItem.SQLParameters.ToArray)
 
-                    Adapter.SelectCommand = cmdd
+                    Adapter.SelectCommand = cmd
                     dt.BeginLoadData()
                     Adapter.Fill(dt)
                     dt.EndLoadData()
@@ -99,17 +99,17 @@ Public Class API
                     ' This is reached only when the fill succeeds. A failed query is never cached,
                     ' so the next call tries the database again.
                     CacheItemList.Add(objCacheItem)
-                    objCacheItem.Finalise(ErrorMessage, StartTicks)
+                    objCacheItem.Finalise(webUserName, StartTicks)
 
                 Catch ex As SqlException
                     ' Errors are recorded on the item through Finalise instead of being rethrown.
                     ' The caller must check Success.
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , , ex)
                 Catch ex As Exception
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
-                    If objConnn IsNot Nothing Then objConnn.CloseConn()
-                    objConnn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                     Adapter.Dispose()
                 End Try
 
@@ -132,60 +132,60 @@ Public Class API
 
 #Region "Save Functions"
     Public Function Save(ByVal ColourID As Integer?, ByVal ColourName As String) As ProcResult
-        Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             'build params
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.InputOutput, ColourID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourName", SqlDbType.VarChar, ParameterDirection.Input, ColourName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.InputOutput, ColourID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourName", SqlDbType.VarChar, ParameterDirection.Input, ColourName))
 
-            Dim objSaveResult As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_SaveColour",
                 .RootName = "Colour",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
                 'get connections
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveColour),
-                    .CommandText = objSaveResult.ProcName
+                    .CommandText = result.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' A DBNull output is treated as a failed save. Looking up "@ColourID" throws if no
                 ' parameter has exactly that name, and that exception lands in the general Catch.
                 If cmd.Parameters("@ColourID").Value Is System.DBNull.Value Then
                     Throw New Exception("No value was returned for ColourID")
                 Else
-                    objSaveResult.ReturnValue = CType(cmd.Parameters("@ColourID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@ColourID").Value, Integer?)
                 End If
-                objSaveResult.Finalise(ErrorMessage, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objSaveResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objSaveResult.Finalise(ErrorMessage, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 ' Related caches are expired in Finally, so this happens whether the save
                 ' succeeded or failed.
                 CacheExpiry.ExpireSaveRelatedCache()
 
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
-            Return objSaveResult
+            Return result
         Finally
             HideDALHourGlass?.Invoke()
         End Try
@@ -198,52 +198,52 @@ Public Class API
     ''' before assuming the row is gone.
     ''' </summary>
     Public Function Delete(ByVal ColourID As Integer?) As ProcResult
-        Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
 
         Try
             'build params
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
 
-            'build objDeleteResult
-            Dim objDeleteResult As New ProcResult With {
+            'build result
+            Dim result As New ProcResult With {
                 .ProcName = "usp_DeleteColour",
                 .RootName = "Colour",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.DELETE
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteColour),
-                    .CommandText = objDeleteResult.ProcName
+                    .CommandText = result.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
-                objDeleteResult.Finalise(ErrorMessage, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objDeleteResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                result.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objDeleteResult.Finalise(ErrorMessage, StartTicks, , ex)
+                result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 ' As with Save, related caches are expired even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
 
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
-            Return objDeleteResult
+            Return result
 
         Finally
             HideDALHourGlass?.Invoke()

@@ -40,7 +40,7 @@ Namespace DAL.Silos.CommType
 			cacheitem.ProcName = "usp_GetCommType"
 			cacheitem.RootName = "CommType"
 			cacheitem.RootDisplayName = "CommType"
-			Dim errorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 
 
@@ -65,10 +65,10 @@ Namespace DAL.Silos.CommType
 
 					'populate expiry date before executing the query
 					cacheitem.CacheItemID = DateTime.Now.Ticks
-					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20174)
-					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20174)
-					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(20174)
-					Dim dbConnection As New Connection
+					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCommType)
+					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCommType)
+					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCommType)
+					Dim conn As New Connection
 					Dim sqlCommand As SqlCommand
 					Dim sqlDataAdapter As New SqlDataAdapter
 					Dim dataTable As New DataTable
@@ -82,11 +82,11 @@ Namespace DAL.Silos.CommType
 						RENNONOR.ShowDALHourGlass?.Invoke()
 
 						'Get data from database
-						If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+						If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 						sqlCommand = New SqlCommand
 						With cacheitem
 							With sqlCommand
-								.Connection = dbConnection.Conn
+								.Connection = conn.Conn
 								.CommandType = CommandType.StoredProcedure
 								.CommandTimeout = cacheitem.QueryTimeout
 								.CommandText = cacheitem.ProcName
@@ -114,24 +114,24 @@ Namespace DAL.Silos.CommType
 						' Reached only after a fill and trim succeed, so failed loads are never
 						' cached.
 						CacheItemList.Add(cacheitem)
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 
 					Catch sqlException As SqlClient.SqlException
 
 						' This handler must stay before the general one, or SQL errors would go
 						' there instead.
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlException, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlException, False)
 
-					Catch generalException As Exception
+					Catch ex As Exception
 
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, generalException, Nothing, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 					Finally
-						If dbConnection IsNot Nothing Then
-							dbConnection.CloseConn()
+						If conn IsNot Nothing Then
+							conn.CloseConn()
 						End If
-						dbConnection.Dispose()
+						conn.Dispose()
 						sqlDataAdapter.Dispose()
 					End Try
 

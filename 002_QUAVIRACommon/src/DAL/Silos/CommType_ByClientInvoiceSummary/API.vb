@@ -41,7 +41,7 @@ Namespace DAL.Silos.CommType_ByClientInvoiceSummary
 			cacheitem.ProcName = "usp_GetCommType_ByClientInvoiceSummary"
 			cacheitem.RootName = "CommType_ByClientInvoiceSummary"
 			cacheitem.RootDisplayName = "CommType_ByClientInvoiceSummary"
-			Dim errorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 
 
@@ -76,10 +76,10 @@ Namespace DAL.Silos.CommType_ByClientInvoiceSummary
 
 					'populate expiry date before executing the query
 					cacheitem.CacheItemID = DateTime.Now.Ticks
-					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14949)
-					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14949)
-					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(14949)
-					Dim dbConnection As New Connection
+					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCommType_ByClientInvoiceSummary)
+					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCommType_ByClientInvoiceSummary)
+					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCommType_ByClientInvoiceSummary)
+					Dim conn As New Connection
 					Dim sqlCommand As SqlCommand
 					Dim sqlDataAdapter As New SqlDataAdapter
 					Dim dataTable As New DataTable
@@ -93,11 +93,11 @@ Namespace DAL.Silos.CommType_ByClientInvoiceSummary
 						RENNONOR.ShowDALHourGlass?.Invoke()
 
 						'Get data from database
-						If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+						If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 						sqlCommand = New SqlCommand
 						With cacheitem
 							With sqlCommand
-								.Connection = dbConnection.Conn
+								.Connection = conn.Conn
 								.CommandType = CommandType.StoredProcedure
 								.CommandTimeout = cacheitem.QueryTimeout
 								.CommandText = cacheitem.ProcName
@@ -125,24 +125,24 @@ Namespace DAL.Silos.CommType_ByClientInvoiceSummary
 						' Reached only after a fill and trim succeed, so failed loads are never
 						' cached.
 						CacheItemList.Add(cacheitem)
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 
 					Catch sqlException As SqlClient.SqlException
 
 						' This handler must stay before the general one, or SQL errors would go
 						' there instead.
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlException, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlException, False)
 
-					Catch generalException As Exception
+					Catch ex As Exception
 
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, generalException, Nothing, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 					Finally
-						If dbConnection IsNot Nothing Then
-							dbConnection.CloseConn()
+						If conn IsNot Nothing Then
+							conn.CloseConn()
 						End If
-						dbConnection.Dispose()
+						conn.Dispose()
 						sqlDataAdapter.Dispose()
 					End Try
 

@@ -41,7 +41,7 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
 			cacheitem.ProcName = "usp_GetCommType_ByPurchaseOrder"
 			cacheitem.RootName = "CommType_ByPurchaseOrder"
 			cacheitem.RootDisplayName = "CommType_ByPurchaseOrder"
-			Dim errorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 
 
@@ -77,10 +77,10 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
 
 					'populate expiry date before executing the query
 					cacheitem.CacheItemID = DateTime.Now.Ticks
-					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14950)
-					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14950)
-					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(14950)
-					Dim dbConnection As New Connection
+					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCommType_ByPurchaseOrder)
+					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCommType_ByPurchaseOrder)
+					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCommType_ByPurchaseOrder)
+					Dim conn As New Connection
 					Dim sqlCommand As SqlCommand
 					Dim sqlDataAdapter As New SqlDataAdapter
 					Dim dataTable As New DataTable
@@ -94,11 +94,11 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
 						RENNONOR.ShowDALHourGlass?.Invoke()
 
 						'Get data from database
-						If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+						If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 						sqlCommand = New SqlCommand
 						With cacheitem
 							With sqlCommand
-								.Connection = dbConnection.Conn
+								.Connection = conn.Conn
 								.CommandType = CommandType.StoredProcedure
 								.CommandTimeout = cacheitem.QueryTimeout
 								.CommandText = cacheitem.ProcName
@@ -126,24 +126,24 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
 						' Reached only after a fill and trim succeed, so failed loads are never
 						' cached.
 						CacheItemList.Add(cacheitem)
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 
 					Catch sqlException As SqlClient.SqlException
 
 						' This handler must stay before the general one, or SQL errors would go
 						' there instead.
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlException, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlException, False)
 
-					Catch generalException As Exception
+					Catch ex As Exception
 
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, generalException, Nothing, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 					Finally
-						If dbConnection IsNot Nothing Then
-							dbConnection.CloseConn()
+						If conn IsNot Nothing Then
+							conn.CloseConn()
 						End If
-						dbConnection.Dispose()
+						conn.Dispose()
 						sqlDataAdapter.Dispose()
 					End Try
 

@@ -33,24 +33,24 @@ Public Class API
     ''' Process AzureLevelElevatedDateTime.
     ''' </summary>
     Public Function Execute(Optional IsElevated As Boolean = False) As ProcResult
-        Dim _result As ProcResult
-        Dim _parameters = New List(Of SqlClient.SqlParameter)
-        Dim _traceInfo As String = Nothing
+        Dim result As ProcResult
+        Dim parameters = New List(Of SqlClient.SqlParameter)
+        Dim webUserName As String = Nothing
 
         ' Reset last activity
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
-            With _parameters
+            With parameters
                 ' The parameter is sent as a SQL bit. When the caller passes nothing, the call
                 ' records the level as not raised.
                 .Add(Helpers.ParameterHelper.CreateParameter("IsElevated", SqlDbType.Bit, ParameterDirection.Input, IsElevated))
             End With
 
             'Initialise result
-            _result = New ProcResult With {.ProcName = "usp_System_ProcessConfig_AzureLevelElevatedDateTime" _
+            result = New ProcResult With {.ProcName = "usp_System_ProcessConfig_AzureLevelElevatedDateTime" _
                                             , .RootName = "Config_AzureLevelElevatedDateTime" _
-                                            , .Parameters = _parameters _
+                                            , .Parameters = parameters _
                                             , .ProcType = ProcType.PROCESS}
 
             ' The hourglass is shown inside the outer Try, so the outer Finally hides it again
@@ -58,65 +58,65 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
 
 
-            Dim _connection As New Connection
-            Dim _command As New SqlClient.SqlCommand
+            Dim conn As New Connection
+            Dim cmd As New SqlClient.SqlCommand
 
             ' The start time is taken before the connection opens, so the reported timing includes
             ' the time spent connecting.
-            Dim _startTicks = DateTime.Now.Ticks
+            Dim startTicks = DateTime.Now.Ticks
 
             Try
 
                 'Initialise info message capture
                 _infoMessage = New StringBuilder
 
-                If _connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                     ' Throwing here sends a failed connection to the general Catch, so the error
                     ' is stored in the result instead of reaching the caller.
-                    Throw New Exception(_connection.ConnectionError)
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
-                _command.Connection = _connection.Conn
-                _command.CommandType = CommandType.StoredProcedure
-                _command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21970)
-                _command.CommandText = _result.ProcName
+                cmd.Connection = conn.Conn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_AzureLevelElevatedDateTime)
+                cmd.CommandText = result.ProcName
 
-                _command.Parameters.AddRange(_parameters.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 ' The handler must be attached before the command runs, or messages the server
                 ' sends during execution are lost.
-                AddHandler _command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-                _command.ExecuteNonQuery()
+                cmd.ExecuteNonQuery()
 
-                _result.Finalise(_traceInfo, _startTicks)
+                result.Finalise(webUserName, startTicks)
 
             Catch ex As SqlClient.SqlException
                 ' The SqlException catch must stay ahead of the general Exception catch.
                 ' SqlException derives from Exception, so the general catch would otherwise take
                 ' it.
-                _result.Finalise(_traceInfo, _startTicks,, ,ex)
+                result.Finalise(webUserName, startTicks,, ,ex)
             Catch ex As Exception
-                _result.Finalise(_traceInfo, _startTicks, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
 
                 'Capture information messages and free handler
-                _result.Information = _infoMessage
-                If _command.Connection IsNot Nothing Then RemoveHandler _command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                result.Information = _infoMessage
+                If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 'Expire relevant caches
                 CacheExpiry.ExpireProcessRelatedCache()
 
                 ' Drop connection and command
-                If _connection IsNot Nothing Then _connection.CloseConn()
+                If conn IsNot Nothing Then conn.CloseConn()
 
-                _connection.Dispose()
+                conn.Dispose()
 
             End Try
 
             ' Errors from opening the connection or running the procedure come back inside this
             ' result, so callers must check it.
-            Return _result
+            Return result
 
         Finally
 

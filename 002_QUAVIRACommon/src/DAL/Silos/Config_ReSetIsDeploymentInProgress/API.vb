@@ -47,8 +47,8 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 		Public Function Execute() As ProcResult
 			' The procedure takes no parameters, so this list stays empty but is still passed to
 			' the command and recorded on the result.
-			Dim procParams As New List(Of SqlParameter)
-			Dim executionId As String = Nothing
+			Dim parameters As New List(Of SqlParameter)
+			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -57,14 +57,14 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 
 				procResult.ProcName = "usp_System_ProcessConfig_ReSetIsDeploymentInProgress"
 				procResult.RootName = "Config_ReSetIsDeploymentInProgress"
-				procResult.Parameters = procParams
+				procResult.Parameters = parameters
 				procResult.ProcType = Enums.ProcType.PROCESS
 
 				RENNONOR.ShowDALHourGlass?.Invoke()
 
-				Dim wwConn As New Connection()
+				Dim conn As New Connection()
 				Dim cmd As New SqlCommand
-				Dim startTickCount As Long = DateTime.Now.Ticks
+				Dim startTicks As Long = DateTime.Now.Ticks
 
 				Try
 
@@ -72,13 +72,13 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 					' from the next.
 					_infoMessage = New StringBuilder
 
-					If wwConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						cmd.Connection = wwConn.Conn
+					If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						cmd.Connection = conn.Conn
 						cmd.CommandType = CommandType.StoredProcedure
-						cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13930)
+						cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_ReSetIsDeploymentInProgress)
 						cmd.CommandText = procResult.ProcName
 
-						cmd.Parameters.AddRange(procParams.ToArray())
+						cmd.Parameters.AddRange(parameters.ToArray())
 
 						' The handler is attached before the procedure runs so that messages
 						' printed during execution are captured.
@@ -86,20 +86,20 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 
 						cmd.ExecuteNonQuery()
 
-						procResult.Finalise(executionId, startTickCount, Nothing, Nothing, Nothing, False)
+						procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 					Else
 						' A failure to open is raised here so the general handler below records it
 						' as a non-SQL error.
-						Throw New Exception(wwConn.ConnectionError)
+						Throw New Exception(conn.ConnectionError)
 					End If
 
-				Catch ex1 As SqlException
+				Catch sqlEx As SqlException
 					' SqlException must be caught before Exception, which would otherwise take it;
 					' it is passed in its own argument.
-					procResult.Finalise(executionId, startTickCount, Nothing, Nothing, ex1, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
 				Catch ex As Exception
-					procResult.Finalise(executionId, startTickCount, Nothing, ex, Nothing, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 				Finally
 					procResult.Information = _infoMessage
@@ -114,11 +114,11 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 					' successful ones.
 					CacheExpiry.ExpireProcessRelatedCache()
 
-					If wwConn IsNot Nothing Then
-						wwConn.CloseConn()
+					If conn IsNot Nothing Then
+						conn.CloseConn()
 					End If
 
-					wwConn.Dispose()
+					conn.Dispose()
 				End Try
 
 				Return procResult

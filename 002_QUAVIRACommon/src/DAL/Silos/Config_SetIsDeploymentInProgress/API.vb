@@ -26,25 +26,25 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
 
     Public Function Execute() As ProcResult
 
-      Dim parList As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
-      ' This stays Nothing on every call, so Finalise always receives a Nothing key.
-      Dim key As String = Nothing
+      ' This stays Nothing on every call, so Finalise never receives a web user name.
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
 
-        Dim r As New ProcResult With {
+        Dim result As New ProcResult With {
           .ProcName = "usp_System_ProcessConfig_SetIsDeploymentInProgress",
           .RootName = "Config_SetIsDeploymentInProgress",
-          .Parameters = parList,
+          .Parameters = parameters,
           .ProcType = Constants.Enums.ProcType.PROCESS
         }
 
         RENNONOR.ShowDALHourGlass?.Invoke()
 
-        Dim c As New Connection
+        Dim conn As New Connection
         Dim cmd As New SqlClient.SqlCommand
 
         ' Ticks are taken before the connection opens, so the timing includes the connect time.
@@ -57,35 +57,35 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
           ' carried over. The handler is attached before ExecuteNonQuery so that messages raised
           ' while the procedure runs are caught.
           _infoMessage = New Text.StringBuilder
-          If Not c.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(c.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-          cmd.Connection = c.Conn
+          cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13929)
-          cmd.CommandText = r.ProcName
-          cmd.Parameters.AddRange(parList.ToArray)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_SetIsDeploymentInProgress)
+          cmd.CommandText = result.ProcName
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           cmd.ExecuteNonQuery()
 
-          r.Finalise(key, startTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlClient.SqlException
 
           ' A SqlException goes in a different argument slot from other exceptions, so Finalise
           ' can tell the two kinds apart.
-          r.Finalise(key, startTicks, , , ex)
+          result.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
 
-          r.Finalise(key, startTicks, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
 
           ' This is set in Finally, so the server messages reach the caller even when the call
           ' failed.
-          r.Information = _infoMessage
+          result.Information = _infoMessage
 
           ' The connection is Nothing if OpenConn failed before it was assigned.
           If cmd.Connection IsNot Nothing Then
@@ -96,13 +96,13 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
           ' or failed.
           CacheExpiry.ExpireProcessRelatedCache()
 
-          If c IsNot Nothing Then c.CloseConn()
+          If conn IsNot Nothing Then conn.CloseConn()
 
-          c.Dispose()
+          conn.Dispose()
 
         End Try
 
-        Return r
+        Return result
 
       Finally
 

@@ -34,7 +34,7 @@ Namespace DAL.Silos.ContactLog
             Result.ProcName = "usp_GetContactLog"
             Result.RootName = "ContactLog"
             Result.RootDisplayName = "ContactLog"
-            Dim SilentError As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Now
             Try
                 'First remove all expired cache items
@@ -86,22 +86,22 @@ Namespace DAL.Silos.ContactLog
                     Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContactLog)
                     Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContactLog)
                     Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContactLog)
-                    Dim db As New Connection
-                    Dim comm As SqlCommand
-                    Dim dad As New SqlDataAdapter
+                    Dim conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New Data.DataTable
                     Dim startTicks As Long = Now.Ticks
                     Result.Parameters = Result.SQLParameters 'Add SQLParameters to Parameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
-                        If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(db.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
-                        comm = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Result.QueryTimeout, .CommandText = Result.ProcName}
-                        comm.Parameters.AddRange(Result.SQLParameters.ToArray)
-                        dad.SelectCommand = comm
+                        cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Result.QueryTimeout, .CommandText = Result.ProcName}
+                        cmd.Parameters.AddRange(Result.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        dad.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         Dim CountFromSQL As Integer = dt.Rows.Count
@@ -115,16 +115,16 @@ Namespace DAL.Silos.ContactLog
                         ' The item is cached before Finalise, so an exception raised before this
                         ' line leaves nothing cached.
                         CacheItemList.Add(Result)
-                        Result.Finalise(SilentError, startTicks)
+                        Result.Finalise(webUserName, startTicks)
 
-                    Catch exSQL As SqlException
-                        Result.Finalise(SilentError, startTicks, , , exSQL)
+                    Catch sqlEx As SqlException
+                        Result.Finalise(webUserName, startTicks, , , sqlEx)
                     Catch ex As Exception
-                        Result.Finalise(SilentError, startTicks, , ex)
+                        Result.Finalise(webUserName, startTicks, , ex)
                     Finally
-                        db?.CloseConn()
-                        db.Dispose() 'Includes call to CloseConn
-                        dad?.Dispose()
+                        conn?.CloseConn()
+                        conn.Dispose() 'Includes call to CloseConn
+                        adapter?.Dispose()
                     End Try
                     If Not Result.Success Then
                         Return Result
@@ -147,35 +147,35 @@ Namespace DAL.Silos.ContactLog
         ''' Deletes one entry by ID, then clears the related caches.
         ''' </summary>
         Public Function Delete(ByVal ContactLogID As Integer?) As ProcResult
-            Dim SQLParams As New List(Of SqlParameter)
-            Dim SilentError As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Now
             Try
-                SQLParams.Add(ParameterHelper.CreateParameter("ContactLogID", SqlDbType.Int, ParameterDirection.Input, ContactLogID))
-                Dim Result As New ProcResult With {.ProcName = "usp_DeleteContactLog", .RootName = "ContactLog", .Parameters = SQLParams, .ProcType = Enums.ProcType.DELETE}
+                parameters.Add(ParameterHelper.CreateParameter("ContactLogID", SqlDbType.Int, ParameterDirection.Input, ContactLogID))
+                Dim Result As New ProcResult With {.ProcName = "usp_DeleteContactLog", .RootName = "ContactLog", .Parameters = parameters, .ProcType = Enums.ProcType.DELETE}
                 ' Shown after the parameter is built. The outer Finally hides it on every path.
                 RENNONOR.ShowDALHourGlass?.Invoke()
-                Dim db As New Connection
-                Dim comm As SqlCommand
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
                 Dim startTicks As Long = Now.Ticks
                 Try
-                    If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(db.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    comm = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteContactLog), .CommandText = Result.ProcName}
-                    comm.Parameters.AddRange(SQLParams.ToArray)
-                    comm.ExecuteNonQuery()
-                    Result.Finalise(SilentError, startTicks)
-                Catch exSQL As SqlException
-                    Result.Finalise(SilentError, startTicks, , , exSQL)
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteContactLog), .CommandText = Result.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
+                    Result.Finalise(webUserName, startTicks)
+                Catch sqlEx As SqlException
+                    Result.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
-                    Result.Finalise(SilentError, startTicks, , ex)
+                    Result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' Runs in Finally, so the related caches are cleared whether the delete
                     ' succeeded or failed.
                     CacheExpiry.ExpireDeleteRelatedCache()
-                    db?.CloseConn()
-                    db.Dispose() 'Includes call to CloseConn
+                    conn?.CloseConn()
+                    conn.Dispose() 'Includes call to CloseConn
                 End Try
                 Return Result
             Finally

@@ -26,7 +26,7 @@ Namespace DAL.Silos.ContactLog_Client
         Public Function Save(ByVal ActionByUID As Integer?, ByVal ActionDate As Date?, ByVal ActionPriorityID As Integer?, ByVal AddedByUID As Integer?, ByVal AddedDateTime As Date?, ByVal ClientID As Integer?, ByVal CompletedByUID As Integer?, ByVal CompletedDateTime As Date?, ByVal ContactLogID As Integer?, ByVal ContactName As String, ByVal Notes As String, ByVal Subject As String) As ProcResult
 
             Dim parameters As New List(Of SqlParameter)
-            Dim returnvalue As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' This timestamp is set before any validation, so a failed save still counts as
             ' activity.
@@ -58,33 +58,33 @@ Namespace DAL.Silos.ContactLog_Client
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
                 Dim conn As New Framework.Connection
-                Dim start As Int64 = DateTime.Now.Ticks
+                Dim startTicks As Int64 = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                    Dim sqlCmd As New SqlCommand With {
+                    Dim cmd As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15529),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContactLog_Client),
                         .CommandText = result.ProcName
                     }
-                    sqlCmd.Parameters.AddRange(parameters.ToArray)
-                    sqlCmd.ExecuteNonQuery()
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
 
                     ' This exception is caught below and recorded in the result. Callers must
                     ' check the ProcResult, because failures are never thrown from Save.
-                    If sqlCmd.Parameters("@ContactLogID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ContactLogID")
+                    If cmd.Parameters("@ContactLogID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ContactLogID")
 
-                    result.ReturnValue = DirectCast(sqlCmd.Parameters("@ContactLogID").Value, Integer?)
+                    result.ReturnValue = DirectCast(cmd.Parameters("@ContactLogID").Value, Integer?)
 
                     ' This is reached only after the ID is read back. SQL errors and other errors
                     ' go to separate Finalise overloads.
-                    result.Finalise(returnvalue, start)
+                    result.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    result.Finalise(returnvalue, start, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    result.Finalise(returnvalue, start, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     '--- as we are expecting to use this as a creator we expire all saved related objects
                     CacheExpiry.ExpireSaveRelatedCache()

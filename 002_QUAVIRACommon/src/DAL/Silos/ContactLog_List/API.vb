@@ -38,7 +38,7 @@ Public Class API
     CacheItem.RootName = "ContactLog_List"
     CacheItem.RootDisplayName = "ContactLog_List"
 
-    Dim msg As String = Nothing
+    Dim webUserName As String = Nothing
 
     QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -102,15 +102,15 @@ Public Class API
       If CacheItem.MasterData Is Nothing Then
         CacheItem.CacheItemID = Date.Now.Ticks
 
-        CacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15678)
-        CacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15678)
-        CacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15678)
+        CacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContactLog_List)
+        CacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContactLog_List)
+        CacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContactLog_List)
 
         Dim conn As New Connection
-        Dim comm As SqlCommand
-        Dim adpt As New SqlDataAdapter
+        Dim cmd As SqlCommand
+        Dim adapter As New SqlDataAdapter
         Dim dt As New DataTable
-        Dim start As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         CacheItem.Parameters = CacheItem.SQLParameters
 
@@ -126,7 +126,7 @@ Public Class API
             Throw New Exception(conn.ConnectionError)
           End If
 
-          comm = New SqlCommand() With
+          cmd = New SqlCommand() With
             {
               .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
@@ -134,12 +134,12 @@ Public Class API
               .CommandText = CacheItem.ProcName
             }
 
-          comm.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+          cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
 
-          adpt.SelectCommand = comm
+          adapter.SelectCommand = cmd
 
           dt.BeginLoadData()
-          adpt.Fill(dt)
+          adapter.Fill(dt)
           dt.EndLoadData()
 
           ' With MaxRows 500 and 620 rows returned, the first 500 are kept and IsMaxRows is set.
@@ -153,16 +153,16 @@ Public Class API
           ' Only loads that got this far are cached; a failure before this line adds nothing.
           CacheItemList.Add(CacheItem)
 
-          CacheItem.Finalise(msg, start, Nothing, Nothing, Nothing, False)
+          CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
-          CacheItem.Finalise(msg, start, Nothing, Nothing, ex, False)
+          CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
         Catch ex As Exception
-          CacheItem.Finalise(msg, start, Nothing, ex, Nothing, False)
+          CacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
-          adpt.Dispose()
+          adapter.Dispose()
         End Try
 
         If Not CacheItem.Success Then Return CacheItem

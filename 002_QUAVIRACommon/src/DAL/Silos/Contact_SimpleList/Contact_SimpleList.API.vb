@@ -33,7 +33,7 @@ Public Class API
     result.ProcName = "usp_GetContact_SimpleList"
     result.RootName = "Contact_SimpleList"
     result.RootDisplayName = "Contact_SimpleList"
-    Dim outputParams As String = Nothing
+    Dim webUserName As String = Nothing
 
     QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -84,16 +84,16 @@ Public Class API
         result.CacheItemID = DateTime.Now.Ticks
 
         '************************ fields to change - start ************************
-        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15203)
-        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15203)
-        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(15203)
+        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContact_SimpleList)
+        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContact_SimpleList)
+        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContact_SimpleList)
         '************************ fields to change - end **************************
 
         Dim conn As New Framework.Connection
-        Dim sqlCmd As SqlClient.SqlCommand
-        Dim da As New SqlClient.SqlDataAdapter
+        Dim cmd As SqlClient.SqlCommand
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As New DataTable
-        Dim timeStarted As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         result.Parameters = result.SQLParameters
 
@@ -104,21 +104,21 @@ Public Class API
             Throw New Exception(conn.ConnectionError)  '*will be handled below
           End If
 
-          sqlCmd = New SqlClient.SqlCommand
-          sqlCmd.Connection = conn.Conn
-          sqlCmd.CommandType = CommandType.StoredProcedure
-          sqlCmd.CommandTimeout = result.QueryTimeout
-          sqlCmd.CommandText = result.ProcName
+          cmd = New SqlClient.SqlCommand
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = result.QueryTimeout
+          cmd.CommandText = result.ProcName
           ' SQLParameters builds fresh objects, so these are not the ones stored in
           ' result.Parameters. An SqlParameter can belong to only one command's collection.
-          sqlCmd.Parameters.AddRange(result.SQLParameters.ToArray)
-          da.SelectCommand = sqlCmd
+          cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+          adapter.SelectCommand = cmd
 
           ' BeginLoadData suspends notifications, index upkeep and constraints during Fill.
           ' EndLoadData restores them and can throw ConstraintException.
           dt.BeginLoadData()
 
-          da.Fill(dt)
+          adapter.Fill(dt)
 
           dt.EndLoadData()
 
@@ -136,18 +136,18 @@ Public Class API
           ' cached.
           Me.CacheItemList.Add(result)
 
-          result.Finalise(outputParams, timeStarted)
+          result.Finalise(webUserName, startTicks)
 
-        Catch ex1 As SqlClient.SqlException
-          result.Finalise(outputParams, timeStarted, , , ex1)
+        Catch sqlEx As SqlClient.SqlException
+          result.Finalise(webUserName, startTicks, , , sqlEx)
 
-        Catch ex2 As Exception
-          result.Finalise(outputParams, timeStarted, , ex2)
+        Catch ex As Exception
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
-          da.Dispose()
+          adapter.Dispose()
         End Try
 
         If result.Success = False Then

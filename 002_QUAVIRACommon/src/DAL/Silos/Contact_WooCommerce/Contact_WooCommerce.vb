@@ -30,8 +30,8 @@ Namespace DAL.Silos.Contact_WooCommerce
 
 		Public Function Execute(Optional ClientID As Integer? = Nothing, Optional ContactID As Integer? = Nothing, Optional EmailAddress As String = Nothing, Optional FirstName As String = Nothing, Optional LastName As String = Nothing, Optional MobilePhone As String = Nothing) As Framework.ProcResult
 
-			Dim params As New List(Of SqlClient.SqlParameter)
-			Dim bizRuleError As String = Nothing
+			Dim parameters As New List(Of SqlClient.SqlParameter)
+			Dim webUserName As String = Nothing
 
 			' Stamped before anything else, so a call that fails still counts as activity.
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -40,19 +40,19 @@ Namespace DAL.Silos.Contact_WooCommerce
 			' or the result throws.
 			Try
 
-				params.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
 				' InputOutput, so the procedure's value for ContactID comes back and is read into
 				' ReturnValue after execution.
-				params.Add(Helpers.ParameterHelper.CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.InputOutput, ContactID))
-				params.Add(Helpers.ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
-				params.Add(Helpers.ParameterHelper.CreateParameter("FirstName", SqlDbType.VarChar, ParameterDirection.Input, FirstName))
-				params.Add(Helpers.ParameterHelper.CreateParameter("LastName", SqlDbType.VarChar, ParameterDirection.Input, LastName))
-				params.Add(Helpers.ParameterHelper.CreateParameter("MobilePhone", SqlDbType.VarChar, ParameterDirection.Input, MobilePhone))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.InputOutput, ContactID))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("FirstName", SqlDbType.VarChar, ParameterDirection.Input, FirstName))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("LastName", SqlDbType.VarChar, ParameterDirection.Input, LastName))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("MobilePhone", SqlDbType.VarChar, ParameterDirection.Input, MobilePhone))
 
-				Dim pd As New Framework.ProcResult With {
+				Dim result As New Framework.ProcResult With {
 					.ProcName = "usp_ProcessContact_WooCommerce",
 					.RootName = "Contact_WooCommerce",
-					.Parameters = params,
+					.Parameters = parameters,
 					.ProcType = ProcType.PROCESS
 				}
 
@@ -64,7 +64,7 @@ Namespace DAL.Silos.Contact_WooCommerce
 
 				' Taken before the connection opens, so the time passed to Finalise includes
 				' opening the connection.
-				Dim execTicks = DateTime.Now.Ticks
+				Dim startTicks = DateTime.Now.Ticks
 				' A new builder for each call, so only this run's server messages are collected.
 				_infoMessage = New StringBuilder
 
@@ -77,9 +77,9 @@ Namespace DAL.Silos.Contact_WooCommerce
 					With cmd
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16680)
-						.CommandText = pd.ProcName
-						.Parameters.AddRange(params.ToArray)
+						.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessContact_WooCommerce)
+						.CommandText = result.ProcName
+						.Parameters.AddRange(parameters.ToArray)
 					End With
 
 					' Attached before execution, so this run's server messages are collected.
@@ -89,19 +89,19 @@ Namespace DAL.Silos.Contact_WooCommerce
 					' A NULL output becomes Nothing; otherwise the boxed Integer is unboxed into
 					' Integer?.
 					If cmd.Parameters("@ContactID").Value Is DBNull.Value Then
-						pd.ReturnValue = Nothing
+						result.ReturnValue = Nothing
 					Else
-						pd.ReturnValue = DirectCast(cmd.Parameters("@ContactID").Value, Integer?)
+						result.ReturnValue = DirectCast(cmd.Parameters("@ContactID").Value, Integer?)
 					End If
 
-					pd.Finalise(bizRuleError, execTicks)
+					result.Finalise(webUserName, startTicks)
 
-				Catch elSql As SqlClient.SqlException
-					pd.Finalise(bizRuleError, execTicks, , , elSql)
-				Catch el As Exception
-					pd.Finalise(bizRuleError, execTicks, , el)
+				Catch sqlEx As SqlClient.SqlException
+					result.Finalise(webUserName, startTicks, , , sqlEx)
+				Catch ex As Exception
+					result.Finalise(webUserName, startTicks, , ex)
 				Finally
-					pd.Information = _infoMessage
+					result.Information = _infoMessage
 					' Detached so the connection object does not keep calling back into this
 					' instance after the call.
 					If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -112,7 +112,7 @@ Namespace DAL.Silos.Contact_WooCommerce
 					conn.Dispose()
 				End Try
 
-				Return pd
+				Return result
 			Finally
 				QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 			End Try

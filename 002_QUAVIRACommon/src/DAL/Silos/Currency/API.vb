@@ -49,7 +49,7 @@ Public Class API
         o.ProcName = "usp_GetCurrency"
         o.RootName = "Currency"
         o.RootDisplayName = "Currency"
-        Dim errString As String = Nothing
+        Dim webUserName As String = Nothing
 
         'Keep a track of the most recent time there was any activity
         RENNONOR.LastActivityDateTime = Date.Now
@@ -94,31 +94,31 @@ Public Class API
                 o.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCurrency)
                 o.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCurrency)
                 o.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCurrency)
-                Dim dbConn As New Connection
-                Dim sqlcmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
-                Dim queryStartTime = Date.Now.Ticks
+                Dim startTicks = Date.Now.Ticks
                 o.Parameters = o.SQLParameters
 
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
-                    If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     'Build the query that will obtain the required data
-                    sqlcmd = New SqlCommand()
-                    With sqlcmd
-                        .Connection = dbConn.Conn
+                    cmd = New SqlCommand()
+                    With cmd
+                        .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
                         .CommandTimeout = o.QueryTimeout
                         .CommandText = o.ProcName
                         .Parameters.AddRange(o.SQLParameters.ToArray)
                     End With
-                    da.SelectCommand = sqlcmd
+                    adapter.SelectCommand = cmd
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
                     Dim rowCount = dt.Rows.Count
                     ' If MaxRows is Nothing the comparison yields Nothing and no rows are dropped.
@@ -134,19 +134,19 @@ Public Class API
                     ' cache.
                     Me.CacheItemList.Add(o)
 
-                    o.Finalise(errString, queryStartTime)
+                    o.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
                     ' SqlException and other exceptions go to different Finalise arguments; keep
                     ' the SqlException catch first or it would never be reached.
-                    o.Finalise(errString, queryStartTime, , , ex)
+                    o.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    o.Finalise(errString, queryStartTime, , ex)
+                    o.Finalise(webUserName, startTicks, , ex)
                 Finally
-                    If Not dbConn Is Nothing Then
-                        dbConn.CloseConn()
+                    If Not conn Is Nothing Then
+                        conn.CloseConn()
                     End If
-                    dbConn.Dispose()
-                    da.Dispose()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed query returns the item unfiltered, with Success False, and skips the
                 ' max-rows handler.
@@ -171,7 +171,7 @@ Public Class API
     ''' </summary>
     Public Function Save(CurrencyCode As String, CurrencyID? As Integer, CurrencyName As String, ExchangeRate? As Decimal, SageCurrency? As Integer) As ProcResult
         Dim parameters As New List(Of SqlParameter)
-        Dim errString As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -186,16 +186,16 @@ Public Class API
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SageCurrency", SqlDbType.Int, ParameterDirection.Input, SageCurrency))
             Dim result As New ProcResult With {.ProcName = "usp_SaveCurrency", .RootName = "Currency", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim dbConn As New Connection
-            Dim sqlcmd As SqlCommand
-            Dim queryStartTime = Date.Now.Ticks
+            Dim conn As New Connection
+            Dim cmd As SqlCommand
+            Dim startTicks = Date.Now.Ticks
             Try
-                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
-                sqlcmd = New SqlCommand()
-                With sqlcmd
-                    .Connection = dbConn.Conn
+                cmd = New SqlCommand()
+                With cmd
+                    .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveCurrency)
                     .CommandText = result.ProcName
@@ -209,20 +209,20 @@ Public Class API
                         result.ReturnValue = DirectCast(.Parameters("@CurrencyID").Value, Integer?)
                     End If
 
-                    result.Finalise(errString, queryStartTime)
+                    result.Finalise(webUserName, startTicks)
                 End With
             Catch ex As SqlException
-                result.Finalise(errString, queryStartTime, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                result.Finalise(errString, queryStartTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' In Finally, so related cache is expired even when the save fails or the
                 ' connection never opens.
                 CacheExpiry.ExpireSaveRelatedCache()
-                If Not dbConn Is Nothing Then
-                    dbConn.CloseConn()
+                If Not conn Is Nothing Then
+                    conn.CloseConn()
                 End If
-                dbConn.Dispose()
+                conn.Dispose()
             End Try
 
             ' Database and connection errors are recorded in result rather than thrown.
@@ -235,7 +235,7 @@ Public Class API
 
     Public Function Delete(CurrencyID? As Integer) As ProcResult
         Dim parameters As New List(Of SqlParameter)
-        Dim errString As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -244,35 +244,35 @@ Public Class API
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
             Dim result As New ProcResult With {.ProcName = "usp_DeleteCurrency", .RootName = "Currency", .Parameters = parameters, .ProcType = Enums.ProcType.DELETE}
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim dbConn As New Connection
-            Dim sqlcmd As SqlCommand
-            Dim queryStartTime = Date.Now.Ticks
+            Dim conn As New Connection
+            Dim cmd As SqlCommand
+            Dim startTicks = Date.Now.Ticks
             Try
-                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
-                sqlcmd = New SqlCommand()
-                With sqlcmd
-                    .Connection = dbConn.Conn
+                cmd = New SqlCommand()
+                With cmd
+                    .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteCurrency)
                     .CommandText = result.ProcName
                     .Parameters.AddRange(parameters.ToArray)
                     .ExecuteNonQuery()
 
-                    result.Finalise(errString, queryStartTime)
+                    result.Finalise(webUserName, startTicks)
                 End With
             Catch ex As SqlException
-                result.Finalise(errString, queryStartTime, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                result.Finalise(errString, queryStartTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' Related cache is expired whether or not the delete succeeded.
                 CacheExpiry.ExpireDeleteRelatedCache()
-                If Not dbConn Is Nothing Then
-                    dbConn.CloseConn()
+                If Not conn Is Nothing Then
+                    conn.CloseConn()
                 End If
-                dbConn.Dispose()
+                conn.Dispose()
             End Try
 
             Return result

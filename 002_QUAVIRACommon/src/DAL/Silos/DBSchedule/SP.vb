@@ -31,7 +31,7 @@ Namespace DAL.Silos.DBSchedule
             CacheItem.ProcName = "usp_System_GetDBSchedule"
             CacheItem.RootName = "DBSchedule"
             CacheItem.RootDisplayName = "DBSchedule"
-            Dim Source As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -64,13 +64,13 @@ Namespace DAL.Silos.DBSchedule
                 If CacheItem.MasterData Is Nothing Then
                     CacheItem.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit are all read with this query's key.
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10302)
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10302)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10302)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBSchedule)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBSchedule)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBSchedule)
 
 
                     Dim Connection As New Connection
-                    Dim Command As SqlCommand
+                    Dim cmd As SqlCommand
                     Dim Adapter As New SqlClient.SqlDataAdapter
                     Dim Datatable As New DataTable
                     Dim StartTicks As Long = DateTime.Now.Ticks
@@ -82,15 +82,15 @@ Namespace DAL.Silos.DBSchedule
                         If Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                             Throw New Exception(Connection.ConnectionError)
                         Else
-                            Command = New SqlCommand
-                            Command.Connection = Connection.Conn
-                            Command.CommandType = CommandType.StoredProcedure
-                            Command.CommandTimeout = CacheItem.QueryTimeout
-                            Command.CommandText = CacheItem.ProcName
+                            cmd = New SqlCommand
+                            cmd.Connection = Connection.Conn
+                            cmd.CommandType = CommandType.StoredProcedure
+                            cmd.CommandTimeout = CacheItem.QueryTimeout
+                            cmd.CommandText = CacheItem.ProcName
                             ' Fresh parameter objects on each read, separate from those stored in
                             ' Parameters.
-                            Command.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
-                            Adapter.SelectCommand = Command
+                            cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                            Adapter.SelectCommand = cmd
 
                             Datatable.BeginLoadData()
                             Adapter.Fill(Datatable)
@@ -108,13 +108,13 @@ Namespace DAL.Silos.DBSchedule
                             ' Only a successful load is cached.
                             CacheItemList.Add(CacheItem)
 
-                            CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, Nothing, False)
+                            CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, Nothing, False)
                         End If
 
                     Catch ex As SqlException
-                        CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, ex, False)
+                        CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        CacheItem.Finalise(Source, StartTicks, Nothing, ex, Nothing, False)
+                        CacheItem.Finalise(webUserName, StartTicks, Nothing, ex, Nothing, False)
                     Finally
                         Connection?.CloseConn()
                         Connection.Dispose()

@@ -31,7 +31,7 @@ Namespace DAL.Silos.DBScheduler
             CacheItem.ProcName = "usp_System_GetDBScheduler"
             CacheItem.RootName = "DBScheduler"
             CacheItem.RootDisplayName = "DBScheduler"
-            Dim Source As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -62,13 +62,13 @@ Namespace DAL.Silos.DBScheduler
                 If CacheItem.MasterData Is Nothing Then
                     CacheItem.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit are all read with this query's key.
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14956)
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14956)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(14956)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBScheduler)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBScheduler)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBScheduler)
 
 
                     Dim Connection As New Connection
-                    Dim Command As SqlCommand
+                    Dim cmd As SqlCommand
                     Dim Adapter As New SqlClient.SqlDataAdapter
                     Dim Datatable As New DataTable
                     Dim StartTicks As Long = DateTime.Now.Ticks
@@ -84,16 +84,16 @@ Namespace DAL.Silos.DBScheduler
                         If Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                             Throw New Exception(Connection.ConnectionError)
                         Else
-                            Command = New SqlCommand
-                            Command.Connection = Connection.Conn
-                            Command.CommandType = CommandType.StoredProcedure
-                            Command.CommandTimeout = CacheItem.QueryTimeout
-                            Command.CommandText = CacheItem.ProcName
+                            cmd = New SqlCommand
+                            cmd.Connection = Connection.Conn
+                            cmd.CommandType = CommandType.StoredProcedure
+                            cmd.CommandTimeout = CacheItem.QueryTimeout
+                            cmd.CommandText = CacheItem.ProcName
                             ' SQLParameters builds new SqlParameter objects on each read, so these
                             ' are not the ones stored in Parameters; a parameter can belong to
                             ' only one collection.
-                            Command.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
-                            Adapter.SelectCommand = Command
+                            cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                            Adapter.SelectCommand = cmd
 
                             Datatable.BeginLoadData()
                             Adapter.Fill(Datatable)
@@ -113,13 +113,13 @@ Namespace DAL.Silos.DBScheduler
                             ' stored.
                             CacheItemList.Add(CacheItem)
 
-                            CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, Nothing, False)
+                            CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, Nothing, False)
                         End If
 
                     Catch ex As SqlException
-                        CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, ex, False)
+                        CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        CacheItem.Finalise(Source, StartTicks, Nothing, ex, Nothing, False)
+                        CacheItem.Finalise(webUserName, StartTicks, Nothing, ex, Nothing, False)
                     Finally
                         Connection?.CloseConn()
                         Connection.Dispose()
@@ -154,16 +154,16 @@ Namespace DAL.Silos.DBScheduler
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim _SQLParameters = New List(Of SqlClient.SqlParameter)
-                _SQLParameters.Add(ParameterHelper.CreateParameter("SchedulerName", SqlDbType.VarChar, ParameterDirection.Input, SchedulerName))
-                Return _SQLParameters
+                Dim parameters = New List(Of SqlClient.SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter("SchedulerName", SqlDbType.VarChar, ParameterDirection.Input, SchedulerName))
+                Return parameters
             End Get
         End Property
         Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim _LinqParameters = New List(Of SqlClient.SqlParameter)
-                _LinqParameters.AddRange(SQLParameters)
-                Return _LinqParameters
+                Dim parameters = New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -27,7 +27,7 @@ Namespace DAL.Silos.DBUser
             CacheItem.ProcName = "usp_Permissions_GetDBUser"
             CacheItem.RootName = "DBUser"
             CacheItem.RootDisplayName = "DBUser"
-            Dim callerModuleName As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 'Clean up expired cache in CacheItemList
@@ -60,14 +60,14 @@ Namespace DAL.Silos.DBUser
                     'We use Ticks to achieve unique ID for: same or differing QueryParams. 
                     '2**63-1 (9,223,372,036,854,775,807) Long.MaxValue
                     CacheItem.CacheItemID = DateTime.Now.Ticks
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(715)
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(715)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(715)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser)
                     Dim conn As New Framework.Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim results As New DataTable
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     ' Set before executing so Finalise can log the parameters on the failure paths
                     ' too.
                     CacheItem.Parameters = CacheItem.SQLParameters ' required for logging
@@ -79,12 +79,12 @@ Namespace DAL.Silos.DBUser
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                         cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = CacheItem.QueryTimeout, .CommandText = CacheItem.ProcName}
                         cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' BeginLoadData suspends notifications, index upkeep and constraints
                         ' during Fill. EndLoadData turns them back on and can throw if loaded rows
                         ' break a constraint; that lands in the general catch.
                         results.BeginLoadData()
-                        da.Fill(results)
+                        adapter.Fill(results)
                         results.EndLoadData()
                         ' More than MaxRows rows sets the flag, but exactly MaxRows does not. For
                         ' example, 1,200 rows with MaxRows 1,000 keeps the first 1,000 and sets
@@ -99,15 +99,15 @@ Namespace DAL.Silos.DBUser
                         ' added, so the next call queries again. Truncated results are cached
                         ' along with their IsMaxRows flag.
                         CacheItemList.Add(CacheItem)
-                        CacheItem.Finalise(callerModuleName, startTime)
+                        CacheItem.Finalise(webUserName, startTicks)
                     Catch ex As SqlException
-                        CacheItem.Finalise(callerModuleName, startTime, SqlException:=ex)
+                        CacheItem.Finalise(webUserName, startTicks, SqlException:=ex)
                     Catch ex As Exception
-                        CacheItem.Finalise(callerModuleName, startTime, exception:=ex)
+                        CacheItem.Finalise(webUserName, startTicks, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' On failure the item is returned as it is, skipping the max-rows handler and
                     ' ApplyLinq.
@@ -126,47 +126,47 @@ Namespace DAL.Silos.DBUser
             End Try
         End Function
         Public Function Save(DBUserID As Integer?, DisplayName As String, EmailAddress As String, IsActive As Boolean, OfficePhone As String, UserInitials As String, UserName As String, UserRoleID As Integer?, HasTwoFactor As Boolean, CurrentLocationID As Integer?, IsAccountManager As Boolean) As DAL.Framework.ProcResult
-            Dim params As New List(Of SqlParameter)
-            Dim callerModuleName As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Create parameters
-                params.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
-                params.Add(Helpers.ParameterHelper.CreateParameter("DisplayName", SqlDbType.VarChar, ParameterDirection.Input, DisplayName))
-                params.Add(Helpers.ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
-                params.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-                params.Add(Helpers.ParameterHelper.CreateParameter("OfficePhone", SqlDbType.VarChar, ParameterDirection.Input, OfficePhone))
-                params.Add(Helpers.ParameterHelper.CreateParameter("UserInitials", SqlDbType.VarChar, ParameterDirection.Input, UserInitials))
-                params.Add(Helpers.ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
-                params.Add(Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
-                params.Add(Helpers.ParameterHelper.CreateParameter("HasTwoFactor", SqlDbType.Bit, ParameterDirection.Input, HasTwoFactor))
-                params.Add(Helpers.ParameterHelper.CreateParameter("CurrentLocationID", SqlDbType.Int, ParameterDirection.Input, CurrentLocationID))
-                params.Add(Helpers.ParameterHelper.CreateParameter("IsAccountManager", SqlDbType.Bit, ParameterDirection.Input, IsAccountManager))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("DisplayName", SqlDbType.VarChar, ParameterDirection.Input, DisplayName))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("OfficePhone", SqlDbType.VarChar, ParameterDirection.Input, OfficePhone))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("UserInitials", SqlDbType.VarChar, ParameterDirection.Input, UserInitials))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("HasTwoFactor", SqlDbType.Bit, ParameterDirection.Input, HasTwoFactor))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("CurrentLocationID", SqlDbType.Int, ParameterDirection.Input, CurrentLocationID))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("IsAccountManager", SqlDbType.Bit, ParameterDirection.Input, IsAccountManager))
                 ' Create Save Cache Item
-                Dim SaveCacheItem As New DAL.Framework.ProcResult
-                SaveCacheItem.ProcName = "usp_Permissions_SaveDBUser"
-                SaveCacheItem.RootName = "DBUser"
-                SaveCacheItem.Parameters = params
-                SaveCacheItem.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE
+                Dim result As New DAL.Framework.ProcResult
+                result.ProcName = "usp_Permissions_SaveDBUser"
+                result.RootName = "DBUser"
+                result.Parameters = parameters
+                result.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(739), .CommandText = SaveCacheItem.ProcName}
-                    cmd.Parameters.AddRange(params.ToArray)
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser), .CommandText = result.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
                     ' Looking up "@DBUserID" needs CreateParameter to have named the parameter
                     ' with an @ prefix, because the collection indexer throws for an unknown name.
                     ' A DBNull output counts as a failed save.
                     If cmd.Parameters("@DBUserID").Value Is DBNull.Value Then Throw New Exception("No value was returned for DBUserID")
-                    SaveCacheItem.ReturnValue = cmd.Parameters("@DBUserID").Value
-                    SaveCacheItem.Finalise(callerModuleName, startTime)
+                    result.ReturnValue = cmd.Parameters("@DBUserID").Value
+                    result.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    SaveCacheItem.Finalise(callerModuleName, startTime, SqlException:=ex)
+                    result.Finalise(webUserName, startTicks, SqlException:=ex)
                 Catch ex As Exception
-                    SaveCacheItem.Finalise(callerModuleName, startTime, exception:=ex)
+                    result.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' This is in Finally, so related cache is expired whether the save succeeded
                     ' or failed.
@@ -176,38 +176,38 @@ Namespace DAL.Silos.DBUser
                 End Try
                 ' Errors are recorded by Finalise and not thrown, so callers learn the outcome
                 ' only from the returned result.
-                Return SaveCacheItem
+                Return result
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke()
             End Try
         End Function
         Public Function Delete(DBUserID As Integer?) As DAL.Framework.ProcResult
-            Dim params As New List(Of SqlParameter)
-            Dim callerModuleName As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Create parameters
-                params.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
                 ' Create Delete Cache Item
-                Dim DeleteCacheItem As New DAL.Framework.ProcResult
-                DeleteCacheItem.ProcName = "usp_Permissions_DeleteDBUser"
-                DeleteCacheItem.RootName = "DBUser"
-                DeleteCacheItem.Parameters = params
-                DeleteCacheItem.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE
+                Dim result As New DAL.Framework.ProcResult
+                result.ProcName = "usp_Permissions_DeleteDBUser"
+                result.RootName = "DBUser"
+                result.Parameters = parameters
+                result.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(709), .CommandText = DeleteCacheItem.ProcName}
-                    cmd.Parameters.AddRange(params.ToArray)
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUser), .CommandText = result.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
-                    DeleteCacheItem.Finalise(callerModuleName, startTime)
+                    result.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    DeleteCacheItem.Finalise(callerModuleName, startTime, SqlException:=ex)
+                    result.Finalise(webUserName, startTicks, SqlException:=ex)
                 Catch ex As Exception
-                    DeleteCacheItem.Finalise(callerModuleName, startTime, exception:=ex)
+                    result.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' This is in Finally, so related cache is expired whether the delete succeeded
                     ' or failed.
@@ -215,7 +215,7 @@ Namespace DAL.Silos.DBUser
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return DeleteCacheItem
+                Return result
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke()
             End Try

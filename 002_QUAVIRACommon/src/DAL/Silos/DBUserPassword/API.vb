@@ -42,20 +42,20 @@ Public Class API
     End Sub
 
     Public Function Save(ByVal DBUserID As Integer?, ByVal UserPassword As String, ByVal WebUID As Integer?) As ProcResult
-        Dim sqlParams As New List(Of SqlClient.SqlParameter)
-        Dim xOK As String = Nothing
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        Dim webUserName As String = Nothing
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
 
             ' InputOutput so the stored procedure can hand back the ID, which is read after
             ' execution.
-            sqlParams.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
-            sqlParams.Add(Helpers.ParameterHelper.CreateParameter("UserPassword", SqlDbType.VarChar, ParameterDirection.Input, UserPassword))
-            sqlParams.Add(Helpers.ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("UserPassword", SqlDbType.VarChar, ParameterDirection.Input, UserPassword))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
 
             ' The parameter list includes the password in plain text.
-            Dim procResult As ProcResult = New ProcResult() With {.ProcName = "usp_Permissions_SaveDBUserPassword", .RootName = "DBUserPassword", .IsHideParameterText = True, .Parameters = sqlParams, .ProcType = ProcType.SAVE}
+            Dim procResult As ProcResult = New ProcResult() With {.ProcName = "usp_Permissions_SaveDBUserPassword", .RootName = "DBUserPassword", .IsHideParameterText = True, .Parameters = parameters, .ProcType = ProcType.SAVE}
 
 
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -70,9 +70,9 @@ Public Class API
                     Throw New Exception(conn.ConnectionError)
                 End If
 
-                cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18273), .CommandText = procResult.ProcName}
+                cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserPassword), .CommandText = procResult.ProcName}
 
-                cmd.Parameters.AddRange(sqlParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
                 ' Checked before the cast so a missing ID gives a clear message instead of an
@@ -80,11 +80,11 @@ Public Class API
                 If cmd.Parameters("@DBUserID").Value Is DBNull.Value Then Throw New Exception("No value was returned for DBUserID")
 
                 procResult.ReturnValue = DirectCast(cmd.Parameters("@DBUserID").Value, Integer?)
-                procResult.Finalise(xOK, startTicks, Nothing, Nothing, Nothing, False)
+                procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
-                procResult.Finalise(xOK, startTicks, Nothing, Nothing, ex, False)
+                procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                procResult.Finalise(xOK, startTicks, Nothing, ex, Nothing, False)
+                procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs on success and failure alike, so related caches are cleared even when the
                 ' save fails.

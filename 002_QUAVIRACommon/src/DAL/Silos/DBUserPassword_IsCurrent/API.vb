@@ -38,7 +38,7 @@ Public Class API
 
     Public Function Execute() As ProcResult
         Dim parameters = New List(Of SqlClient.SqlParameter)   ' No parameters,
-        Dim cmdText As String = Nothing                        ' cmdText not used at present but may be passed to Finalise like in the Queries
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             Dim ProcResult As New ProcResult With {
@@ -58,7 +58,7 @@ Public Class API
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                 sqlCommand.Connection = conn.Conn
                 sqlCommand.CommandType = CommandType.StoredProcedure
-                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21359)
+                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUserPassword_IsCurrent)
                 sqlCommand.CommandText = ProcResult.ProcName
                 sqlCommand.Parameters.AddRange(parameters.ToArray)
                 ' The handler must be attached before ExecuteNonQuery, because info messages
@@ -66,14 +66,14 @@ Public Class API
                 AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 sqlCommand.ExecuteNonQuery()
 
-                ProcResult.Finalise(cmdText, startTicks, Nothing, Nothing, Nothing, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlClient.SqlException
                 ' SqlException goes to a different Finalise argument from other errors, so this
                 ' catch must stay ahead of the general one.
-                ProcResult.Finalise(cmdText, startTicks, Nothing, Nothing, ex, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                ProcResult.Finalise(cmdText, startTicks, Nothing, ex, Nothing, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ProcResult.Information = _infoMessage
                 If sqlCommand.Connection IsNot Nothing Then RemoveHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -43,7 +43,7 @@ Public Class API
         objCacheItem.ProcName = "usp_Permissions_GetDBUserPermission"
         objCacheItem.RootName = "DBUserPermission"
         objCacheItem.RootDisplayName = "DBUserPermission"
-        Dim cmdText As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             ' Clear out expired CacheItems
@@ -72,12 +72,12 @@ Public Class API
             If objCacheItem.MasterData Is Nothing Then
                 ' The load time in ticks becomes the item's ID, as checked by CacheExists.
                 objCacheItem.CacheItemID = Date.Now.Ticks
-                objCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(716)
-                objCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(716)
-                objCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(716)
+                objCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUserPermission)
+                objCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUserPermission)
+                objCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserPermission)
                 Dim conn As New Connection
                 Dim sqlCommand As SqlClient.SqlCommand
-                Dim adptr As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
                 Dim startTicks As Int64 = Date.Now.Ticks
                 objCacheItem.Parameters = objCacheItem.SQLParameters
@@ -91,9 +91,9 @@ Public Class API
                         .CommandText = objCacheItem.ProcName
                         }
                     sqlCommand.Parameters.AddRange(objCacheItem.SQLParameters.ToArray)
-                    adptr.SelectCommand = sqlCommand
+                    adapter.SelectCommand = sqlCommand
                     dt.BeginLoadData()
-                    adptr.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     Dim rowCount As Integer = dt.Rows.Count
@@ -106,15 +106,15 @@ Public Class API
                     objCacheItem.MasterData = dt
                     ' Reached only after a successful fill, so a failed load is never cached.
                     CacheItemList.Add(objCacheItem)
-                    objCacheItem.Finalise(cmdText, startTicks, Nothing, Nothing, Nothing, False)
+                    objCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlClient.SqlException
-                    objCacheItem.Finalise(cmdText, startTicks, Nothing, Nothing, ex, False)
+                    objCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    objCacheItem.Finalise(cmdText, startTicks, Nothing, ex, Nothing, False)
+                    objCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    adptr.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed load returns here and does not raise the max-rows event.
                 If Not objCacheItem.Success Then Return objCacheItem

@@ -38,7 +38,7 @@ Public Class API
             .RootName = "DBUserRole"
             .RootDisplayName = "DBUserRole"
         End With
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
 
@@ -65,7 +65,7 @@ Public Class API
                 objCacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRole)
                 objCacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRole)
 
-                Dim objConn As New Connection
+                Dim conn As New Connection
                 Dim cmd As SqlCommand
                 Dim Adapter As New SqlDataAdapter
                 Dim dt As New DataTable
@@ -75,11 +75,11 @@ Public Class API
 
                 Try
                     ShowDALHourGlass?.Invoke()
-                    If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(objConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
                     cmd = New SqlCommand With {
-                        .Connection = objConn.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = objCacheItem.QueryTimeout,
                         .CommandText = objCacheItem.ProcName
@@ -96,15 +96,15 @@ Public Class API
                     End If
                     objCacheItem.MasterData = dt
                     CacheItemList.Add(objCacheItem)
-                    objCacheItem.Finalise(ErrorMessage, StartTicks)
+                    objCacheItem.Finalise(webUserName, StartTicks)
 
                 Catch ex As SqlException
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , , ex)
                 Catch ex As Exception
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
-                    If objConn IsNot Nothing Then objConn.CloseConn()
-                    objConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                     Adapter.Dispose()
                 End Try
 
@@ -128,7 +128,7 @@ Public Class API
     ''' </summary>
     Public Function Save(ByVal UserRoleID As Integer?, ByVal UserRoleName As String, ByVal UserRoleTypeID As Integer?, ByVal IsWebUser As Boolean?, ByVal IsWindowsUser As Boolean?) As ProcResult
         Dim parameters As New List(Of SqlParameter)
-        Dim errString As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = Date.Now
         Try
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.InputOutput, UserRoleID))
@@ -138,27 +138,27 @@ Public Class API
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsWindowsUser", SqlDbType.Bit, ParameterDirection.Input, IsWindowsUser))
             Dim result As New ProcResult With {.ProcName = "usp_Permissions_SaveDBUserRole", .RootName = "DBUserRole", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
             ShowDALHourGlass?.Invoke()
-            Dim dbConn As New Connection
-            Dim queryStartTime = Date.Now.Ticks
+            Dim conn As New Connection
+            Dim startTicks = Date.Now.Ticks
             Try
-                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
-                Dim sqlcmd As New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandText = result.ProcName,
+                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandText = result.ProcName,
                                                   .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserRole)}
-                sqlcmd.Parameters.AddRange(parameters.ToArray)
-                sqlcmd.ExecuteNonQuery()
-                If sqlcmd.Parameters("@UserRoleID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleID")
-                result.ReturnValue = DirectCast(sqlcmd.Parameters("@UserRoleID").Value, Integer?)
-                result.Finalise(errString, queryStartTime)
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
+                If cmd.Parameters("@UserRoleID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleID")
+                result.ReturnValue = DirectCast(cmd.Parameters("@UserRoleID").Value, Integer?)
+                result.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                result.Finalise(errString, queryStartTime, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                result.Finalise(errString, queryStartTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
-                dbConn.CloseConn()
-                dbConn.Dispose()
+                conn.CloseConn()
+                conn.Dispose()
             End Try
             Return result
         Finally
@@ -168,31 +168,31 @@ Public Class API
 
     Public Function Delete(ByVal UserRoleID As Integer?) As ProcResult
         Dim parameters As New List(Of SqlParameter)
-        Dim errString As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = Date.Now
         Try
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
             Dim result As New ProcResult With {.ProcName = "usp_Permissions_DeleteDBUserRole", .RootName = "DBUserRole", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
             ShowDALHourGlass?.Invoke()
-            Dim dbConn As New Connection
-            Dim queryStartTime = Date.Now.Ticks
+            Dim conn As New Connection
+            Dim startTicks = Date.Now.Ticks
             Try
-                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
-                Dim sqlcmd As New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandText = result.ProcName,
+                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandText = result.ProcName,
                                                   .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUserRole)}
-                sqlcmd.Parameters.AddRange(parameters.ToArray)
-                sqlcmd.ExecuteNonQuery()
-                result.Finalise(errString, queryStartTime)
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
+                result.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                result.Finalise(errString, queryStartTime, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                result.Finalise(errString, queryStartTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 CacheExpiry.ExpireDeleteRelatedCache()
-                dbConn.CloseConn()
-                dbConn.Dispose()
+                conn.CloseConn()
+                conn.Dispose()
             End Try
             Return result
         Finally

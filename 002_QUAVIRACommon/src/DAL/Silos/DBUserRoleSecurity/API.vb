@@ -33,7 +33,7 @@ Namespace DAL.Silos.DBUserRoleSecurity
             ' signal to load from the database.
             Dim useFromCache As CacheItem = New CacheItem(UserRoleSecurityID) With {.ProcName = "usp_Permissions_GetDBUserRoleSecurity", .RootName = "DBUserRoleSecurity", .RootDisplayName = "DBUserRoleSecurity"}
 
-            Dim cacheExpiryDateTime As String
+            Dim webUserName As String
 
             RENNONOR.LastActivityDateTime = Date.Now
 
@@ -86,21 +86,21 @@ Namespace DAL.Silos.DBUserRoleSecurity
                     ' Ticks serve as the ID that CacheExists looks up. Two loads in the same tick
                     ' would share an ID, and CacheExists still reports True for it.
                     useFromCache.CacheItemID = DateTime.Now.Ticks
-                    useFromCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(718)
-                    useFromCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(718)
-                    useFromCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(718)
+                    useFromCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
+                    useFromCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
+                    useFromCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
 
                     ' New connection
                     Dim conn As Connection = New Connection()
 
-                    Dim dbCommand As SqlCommand
+                    Dim cmd As SqlCommand
 
-                    Dim dbDataAdapter As SqlDataAdapter = New SqlDataAdapter()
+                    Dim adapter As SqlDataAdapter = New SqlDataAdapter()
 
                     Dim dt As DataTable = New DataTable
 
                     ' Set to current date time
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     useFromCache.Parameters = useFromCache.SQLParameters
 
@@ -113,19 +113,19 @@ Namespace DAL.Silos.DBUserRoleSecurity
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                         'Create Command
-                        dbCommand = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = useFromCache.QueryTimeout, .CommandText = useFromCache.ProcName}
+                        cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = useFromCache.QueryTimeout, .CommandText = useFromCache.ProcName}
 
                         'add parameters
-                        dbCommand.Parameters.AddRange(useFromCache.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(useFromCache.SQLParameters.ToArray)
 
                         'Set up the adapter to transfer data between SQL server and the data table
-                        dbDataAdapter.SelectCommand = dbCommand
+                        adapter.SelectCommand = cmd
 
                         'start load data into datatable
                         dt.BeginLoadData()
 
                         ' Add rows to the data table.
-                        dbDataAdapter.Fill(dt)
+                        adapter.Fill(dt)
 
                         'end load data
                         dt.EndLoadData()
@@ -149,21 +149,21 @@ Namespace DAL.Silos.DBUserRoleSecurity
                         'Add to list
                         CacheItemList.Add(useFromCache)
 
-                        useFromCache.Finalise(cacheExpiryDateTime, startTime)
+                        useFromCache.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlException
 
-                        useFromCache.Finalise(cacheExpiryDateTime, startTime, , , ex)
+                        useFromCache.Finalise(webUserName, startTicks, , , ex)
 
                     Catch ex As Exception
 
-                        useFromCache.Finalise(cacheExpiryDateTime, startTime, , ex)
+                        useFromCache.Finalise(webUserName, startTicks, , ex)
 
                     Finally
 
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        dbDataAdapter.Dispose()
+                        adapter.Dispose()
 
                     End Try
 
@@ -196,51 +196,51 @@ Namespace DAL.Silos.DBUserRoleSecurity
                             ByVal UserRoleSecurityID As Integer?
         ) As ProcResult
 
-            Dim sqlParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
-            Dim cacheExpiryDateTime As String
+            Dim webUserName As String
 
             RENNONOR.LastActivityDateTime = Date.Now
 
             Try
 
                 'Add Parameters
-                sqlParams.Add(ParameterHelper.CreateParameter("PermissionTypeID", SqlDbType.Int, ParameterDirection.Input, PermissionTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("PermissionTypeID", SqlDbType.Int, ParameterDirection.Input, PermissionTypeID))
                 ' InputOutput lets the procedure write the resulting ID back, and it is read after
                 ' execution.
-                sqlParams.Add(ParameterHelper.CreateParameter("UserRoleSecurityID", SqlDbType.Int, ParameterDirection.InputOutput, UserRoleSecurityID))
+                parameters.Add(ParameterHelper.CreateParameter("UserRoleSecurityID", SqlDbType.Int, ParameterDirection.InputOutput, UserRoleSecurityID))
 
-                Dim procResult As New ProcResult() With {.ProcName = "usp_Permissions_SaveDBUserRoleSecurity", .RootName = "DBUserRoleSecurity", .Parameters = sqlParams, .ProcType = Constants.Enums.ProcType.SAVE}
+                Dim procResult As New ProcResult() With {.ProcName = "usp_Permissions_SaveDBUserRoleSecurity", .RootName = "DBUserRoleSecurity", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
                 Dim conn As New Connection()
 
-                Dim dbComm As SqlCommand
-                Dim startTime = Date.Now.Ticks
+                Dim cmd As SqlCommand
+                Dim startTicks = Date.Now.Ticks
 
                 Try
 
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     'onto processing
-                    dbComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(741), .CommandText = procResult.ProcName}
-                    dbComm.Parameters.AddRange(sqlParams.ToArray)
-                    dbComm.ExecuteNonQuery()
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserRoleSecurity), .CommandText = procResult.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     ' CType on DBNull would throw a cast error, so an empty output gets a clear
                     ' message instead.
-                    If dbComm.Parameters("@UserRoleSecurityID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleSecurityID")
-                    procResult.ReturnValue = CType(dbComm.Parameters("@UserRoleSecurityID").Value, Integer)
+                    If cmd.Parameters("@UserRoleSecurityID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleSecurityID")
+                    procResult.ReturnValue = CType(cmd.Parameters("@UserRoleSecurityID").Value, Integer)
 
-                    procResult.Finalise(cacheExpiryDateTime, startTime)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
 
-                    procResult.Finalise(cacheExpiryDateTime, startTime, , , ex)
+                    procResult.Finalise(webUserName, startTicks, , , ex)
 
                 Catch ex As Exception
 
-                    procResult.Finalise(cacheExpiryDateTime, startTime, , ex)
+                    procResult.Finalise(webUserName, startTicks, , ex)
 
                 Finally
                     ' Runs in Finally, so save-related caches are expired even when the save

@@ -29,7 +29,7 @@ Namespace DAL.Silos.DBUser_ByUserName
 				.RootName = "DBUser_ByUserName",
 				.RootDisplayName = "DBUser_ByUserName"
 			}
-			Dim matchFlag As String = Nothing
+			Dim webUserName As String = Nothing
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 			Try
 				' Delete expired cache items
@@ -57,17 +57,17 @@ Namespace DAL.Silos.DBUser_ByUserName
 				If userCacheItem.MasterData Is Nothing Then
 					' Carry out database query to refresh cache
 					userCacheItem.CacheItemID = Date.Now.Ticks
-					userCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17115)
+					userCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ByUserName)
 
-					userCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17115)
+					userCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ByUserName)
 
-					userCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17115)
+					userCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ByUserName)
 
 					Dim conn As New Framework.Connection
 					Dim cmd As SqlClient.SqlCommand
-					Dim sdap As New SqlClient.SqlDataAdapter
+					Dim adapter As New SqlClient.SqlDataAdapter
 					Dim dt As New DataTable
-					Dim startedDateTime As Long = Date.Now.Ticks
+					Dim startTicks As Long = Date.Now.Ticks
 					userCacheItem.Parameters = userCacheItem.SQLParameters
 					Try
 						QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -80,9 +80,9 @@ Namespace DAL.Silos.DBUser_ByUserName
 						cmd.CommandTimeout = userCacheItem.QueryTimeout
 						cmd.CommandText = userCacheItem.ProcName
 						cmd.Parameters.AddRange(userCacheItem.SQLParameters.ToArray)
-						sdap.SelectCommand = cmd
+						adapter.SelectCommand = cmd
 						dt.BeginLoadData()
-						sdap.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 						' Check for cache overflow
 						If dt.Rows.Count > userCacheItem.MaxRows Then
@@ -95,15 +95,15 @@ Namespace DAL.Silos.DBUser_ByUserName
 						' The item is added only after the fill succeeds, so a failed query is
 						' never cached.
 						Me.CacheItemList.Add(userCacheItem)
-						userCacheItem.Finalise(matchFlag, startedDateTime, Nothing, Nothing, Nothing, False)
-					Catch exSql As SqlClient.SqlException
-						userCacheItem.Finalise(matchFlag, startedDateTime, Nothing, Nothing, exSql, False)
+						userCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+					Catch sqlEx As SqlClient.SqlException
+						userCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 					Catch ex As Exception
-						userCacheItem.Finalise(matchFlag, startedDateTime, Nothing, ex, Nothing, False)
+						userCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()
-						sdap?.Dispose()
+						adapter?.Dispose()
 					End Try
 					' A failed item is returned with its error, and HandleDALIsMaxRows is not
 					' raised.

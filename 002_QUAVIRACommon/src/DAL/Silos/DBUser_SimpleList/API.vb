@@ -41,7 +41,7 @@ Public Class API
         item.ProcName = "usp_GetDBUser_SimpleList"
         item.RootName = "DBUser_SimpleList"
         item.RootDisplayName = "DBUser_SimpleList"
-        Const infoMessage As String = Nothing
+        Const webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Remove cache items beyond their expiry time as soon as possible so as not to consume memory
@@ -80,28 +80,28 @@ Public Class API
             ' CacheItem has no data until it is filled.
             If item.MasterData Is Nothing Then
                 item.CacheItemID = Date.Now.Ticks
-                item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(21223)
-                item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(21223)
-                item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(21223)
+                item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDBUser_SimpleList)
+                item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDBUser_SimpleList)
+                item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDBUser_SimpleList)
                 Dim conn As New Connection
-                Dim sqlComm As SqlClient.SqlCommand
+                Dim cmd As SqlClient.SqlCommand
                 Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim timeStarted As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 item.Parameters = item.SQLParameters
                 Try
                     QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                     ' A failed open becomes an exception, so it is recorded on the item by the
                     ' general Catch.
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    sqlComm = New SqlClient.SqlCommand With {
+                    cmd = New SqlClient.SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = item.QueryTimeout,
                         .CommandText = item.ProcName
                     }
-                    sqlComm.Parameters.AddRange(item.SQLParameters.ToArray)
-                    adapter.SelectCommand = sqlComm
+                    cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
                     dt.BeginLoadData()
                     adapter.Fill(dt)
                     dt.EndLoadData()
@@ -118,11 +118,11 @@ Public Class API
                     ' Only a successful fill reaches this line, so a failed query never enters the
                     ' cache.
                     CacheItemList.Add(item)
-                    item.Finalise(infoMessage, timeStarted, Nothing, Nothing, Nothing, False)
-                Catch sqlExp As SqlException
-                    item.Finalise(infoMessage, timeStarted, Nothing, Nothing, sqlExp, False)
-                Catch exp As Exception
-                    item.Finalise(infoMessage, timeStarted, Nothing, exp, Nothing, False)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                Catch sqlEx As SqlException
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
+                Catch ex As Exception
+                    item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     conn.CloseConn() 'Always close the connection
                     conn.Dispose()

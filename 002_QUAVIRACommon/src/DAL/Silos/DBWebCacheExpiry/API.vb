@@ -50,7 +50,7 @@ Public Class API
 		newCacheItem.RootName = "DBWebCacheExpiry"
 		newCacheItem.RootDisplayName = "DBWebCacheExpiry"
 
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -69,18 +69,18 @@ Public Class API
 				' The ID is the fetch start time in ticks (100 ns units).
 				newCacheItem.CacheItemID = Date.Now.Ticks
 				'get query timeout from primefacts
-				newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18634)
-				newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18634)
-				newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18634)
+				newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBWebCacheExpiry)
+				newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBWebCacheExpiry)
+				newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBWebCacheExpiry)
 
 				'Execute proc
-				Dim dbConnection As New Connection
-				Dim dbCommand As SqlClient.SqlCommand
-				Dim da As New SqlClient.SqlDataAdapter
+				Dim conn As New Connection
+				Dim cmd As SqlClient.SqlCommand
+				Dim adapter As New SqlClient.SqlDataAdapter
 				Dim dbTable As New DataTable
 				' Timing starts before the connection opens, so the time passed to Finalise
 				' includes connecting.
-				Dim curDataLayerGetDataStartTicks As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 
 				' SQLParameters builds a new list on each call, so this list and the one added to
 				' the command are separate objects.
@@ -93,20 +93,20 @@ Public Class API
 
 					' OpenConn reports failure by returning False, so it is turned into an
 					' exception here and Finalise records it.
-					If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						Throw New Exception(dbConnection.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New Exception(conn.ConnectionError)
 					End If
 
-					dbCommand = New SqlClient.SqlCommand()
-					dbCommand.Connection = dbConnection.Conn
-					dbCommand.CommandType = CommandType.StoredProcedure
-					dbCommand.CommandTimeout = newCacheItem.QueryTimeout
-					dbCommand.CommandText = newCacheItem.ProcName
-					dbCommand.Parameters.AddRange(newCacheItem.SQLParameters.ToArray())
-					da.SelectCommand = dbCommand
+					cmd = New SqlClient.SqlCommand()
+					cmd.Connection = conn.Conn
+					cmd.CommandType = CommandType.StoredProcedure
+					cmd.CommandTimeout = newCacheItem.QueryTimeout
+					cmd.CommandText = newCacheItem.ProcName
+					cmd.Parameters.AddRange(newCacheItem.SQLParameters.ToArray())
+					adapter.SelectCommand = cmd
 
 					dbTable.BeginLoadData()
-					da.Fill(dbTable)
+					adapter.Fill(dbTable)
 					dbTable.EndLoadData()
 
 					Dim RowCount As Integer = dbTable.Rows.Count
@@ -127,19 +127,19 @@ Public Class API
 					' never cached.
 					CacheItemList.Add(newCacheItem)
 
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks)
+					newCacheItem.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlClient.SqlException
 					' SqlException goes in a different optional slot from other exceptions, so
 					' Finalise can tell them apart.
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+					newCacheItem.Finalise(webUserName, startTicks, , , ex)
 				Catch ex As Exception
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+					newCacheItem.Finalise(webUserName, startTicks, , ex)
 				Finally
 					' The connection is closed and disposed whether or not the fetch worked.
-					If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-					dbConnection.Dispose()
-					da.Dispose()
+					If conn IsNot Nothing Then conn.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 
 
@@ -172,7 +172,7 @@ Public Class API
 	''' </summary>
 	Public Function Save(ByVal ProcID As Integer?) As ProcResult
 		Dim parameters As New List(Of SqlClient.SqlParameter)
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -181,51 +181,51 @@ Public Class API
 			' This name must match the "@ProcID" lookup after execution.
 			parameters.Add(ParameterHelper.CreateParameter("ProcID", SqlDbType.Int, ParameterDirection.InputOutput, ProcID))
 
-			Dim r As New ProcResult
-			r.ProcName = "usp_System_SaveDBWebCacheExpiry"
-			r.RootName = "DBWebCacheExpiry"
-			r.Parameters = parameters
-			r.ProcType = Constants.Enums.ProcType.SAVE
+			Dim result As New ProcResult
+			result.ProcName = "usp_System_SaveDBWebCacheExpiry"
+			result.RootName = "DBWebCacheExpiry"
+			result.Parameters = parameters
+			result.ProcType = Constants.Enums.ProcType.SAVE
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
-			Dim dbConnection As New Connection
-			Dim dbCommand As SqlClient.SqlCommand
-			Dim curDataLayerGetDataStartTicks As Long = Date.Now.Ticks
+			Dim conn As New Connection
+			Dim cmd As SqlClient.SqlCommand
+			Dim startTicks As Long = Date.Now.Ticks
 			Try
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				End If
 
-				dbCommand = New SqlClient.SqlCommand()
-				dbCommand.Connection = dbConnection.Conn
-				dbCommand.CommandType = CommandType.StoredProcedure
-				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18635)
-				dbCommand.CommandText = r.ProcName
-				dbCommand.Parameters.AddRange(parameters.ToArray)
+				cmd = New SqlClient.SqlCommand()
+				cmd.Connection = conn.Conn
+				cmd.CommandType = CommandType.StoredProcedure
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveDBWebCacheExpiry)
+				cmd.CommandText = result.ProcName
+				cmd.Parameters.AddRange(parameters.ToArray)
 
-				dbCommand.ExecuteNonQuery()
+				cmd.ExecuteNonQuery()
 				' A null output is thrown so that it ends in the general catch and Finalise
 				' records it.
-				If dbCommand.Parameters("@ProcID").Value Is DBNull.Value Then
+				If cmd.Parameters("@ProcID").Value Is DBNull.Value Then
 					Throw New Exception("No value was returned for ProcID")
 				Else
-					r.ReturnValue = CType(dbCommand.Parameters("@ProcID").Value, Integer?)
+					result.ReturnValue = CType(cmd.Parameters("@ProcID").Value, Integer?)
 				End If
 
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks)
+				result.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+				result.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+				result.Finalise(webUserName, startTicks, , ex)
 			Finally
-			' This runs even when the save failed. A throw here would escape before r is returned.
+			' This runs even when the save failed. A throw here would escape before result is returned.
 			CacheExpiry.ExpireSaveRelatedCache()
-			If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-			dbConnection.Dispose()
+			If conn IsNot Nothing Then conn.CloseConn()
+			conn.Dispose()
 			End Try
 
-			Return r
+			Return result
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()
 		End Try
@@ -236,50 +236,50 @@ Public Class API
 	''' </summary>
 	Public Function Delete() As ProcResult
 		Dim parameters As New List(Of SqlClient.SqlParameter)
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
-			Dim r As New ProcResult
-			r.ProcName = "usp_System_DeleteDBWebCacheExpiry"
-			r.RootName = "DBWebCacheExpiry"
-			r.Parameters = parameters
-			r.ProcType = Constants.Enums.ProcType.DELETE
+			Dim result As New ProcResult
+			result.ProcName = "usp_System_DeleteDBWebCacheExpiry"
+			result.RootName = "DBWebCacheExpiry"
+			result.Parameters = parameters
+			result.ProcType = Constants.Enums.ProcType.DELETE
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
-			Dim dbConnection As New Connection
-			Dim dbCommand As SqlClient.SqlCommand
-			Dim curDataLayerGetDataStartTicks As Long = Date.Now.Ticks
+			Dim conn As New Connection
+			Dim cmd As SqlClient.SqlCommand
+			Dim startTicks As Long = Date.Now.Ticks
 			Try
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				End If
 
-				dbCommand = New SqlClient.SqlCommand()
-				dbCommand.Connection = dbConnection.Conn
-				dbCommand.CommandType = CommandType.StoredProcedure
-				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18633)
-				dbCommand.CommandText = r.ProcName
-				dbCommand.Parameters.AddRange(parameters.ToArray)
+				cmd = New SqlClient.SqlCommand()
+				cmd.Connection = conn.Conn
+				cmd.CommandType = CommandType.StoredProcedure
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_DeleteDBWebCacheExpiry)
+				cmd.CommandText = result.ProcName
+				cmd.Parameters.AddRange(parameters.ToArray)
 
-				dbCommand.ExecuteNonQuery()
+				cmd.ExecuteNonQuery()
 
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks)
+				result.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+				result.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+				result.Finalise(webUserName, startTicks, , ex)
 			Finally
 			CacheExpiry.ExpireDeleteRelatedCache()
-			If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-			dbConnection.Dispose()
+			If conn IsNot Nothing Then conn.CloseConn()
+			conn.Dispose()
 			End Try
 
 
-			Return r
+			Return result
 
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()

@@ -50,7 +50,7 @@ Public Class API
 		newCacheItem.RootName = "DeliveryBandCost"
 		newCacheItem.RootDisplayName = "DeliveryBandCost"
 
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -80,18 +80,18 @@ Public Class API
 			If newCacheItem.MasterData Is Nothing Then
 				newCacheItem.CacheItemID = Date.Now.Ticks
 				'get query timeout from primefacts
-				newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17426)
-				newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17426)
-				newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17426)
+				newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryBandCost)
+				newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryBandCost)
+				newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryBandCost)
 
 				'Execute proc
-				Dim dbConnection As New Connection
-				Dim dbCommand As SqlClient.SqlCommand
-				Dim da As New SqlClient.SqlDataAdapter
+				Dim conn As New Connection
+				Dim cmd As SqlClient.SqlCommand
+				Dim adapter As New SqlClient.SqlDataAdapter
 				Dim dbTable As New DataTable
 				' Timing starts before the connection opens, so the time passed to Finalise
 				' includes connecting.
-				Dim curDataLayerGetDataStartTicks As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 
 				newCacheItem.Parameters = newCacheItem.SQLParameters
 
@@ -102,20 +102,20 @@ Public Class API
 
 					' OpenConn reports failure by returning False, so it is turned into an
 					' exception here and Finalise records it.
-					If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						Throw New Exception(dbConnection.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New Exception(conn.ConnectionError)
 					End If
 
-					dbCommand = New SqlClient.SqlCommand()
-					dbCommand.Connection = dbConnection.Conn
-					dbCommand.CommandType = CommandType.StoredProcedure
-					dbCommand.CommandTimeout = newCacheItem.QueryTimeout
-					dbCommand.CommandText = newCacheItem.ProcName
-					dbCommand.Parameters.AddRange(newCacheItem.SQLParameters.ToArray())
-					da.SelectCommand = dbCommand
+					cmd = New SqlClient.SqlCommand()
+					cmd.Connection = conn.Conn
+					cmd.CommandType = CommandType.StoredProcedure
+					cmd.CommandTimeout = newCacheItem.QueryTimeout
+					cmd.CommandText = newCacheItem.ProcName
+					cmd.Parameters.AddRange(newCacheItem.SQLParameters.ToArray())
+					adapter.SelectCommand = cmd
 
 					dbTable.BeginLoadData()
-					da.Fill(dbTable)
+					adapter.Fill(dbTable)
 					dbTable.EndLoadData()
 
 					Dim RowCount As Integer = dbTable.Rows.Count
@@ -134,18 +134,18 @@ Public Class API
 					' never cached.
 					CacheItemList.Add(newCacheItem)
 
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks)
+					newCacheItem.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlClient.SqlException
 					' SqlException goes in a different optional slot from other exceptions, so
 					' Finalise can tell them apart.
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+					newCacheItem.Finalise(webUserName, startTicks, , , ex)
 				Catch ex As Exception
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+					newCacheItem.Finalise(webUserName, startTicks, , ex)
 				Finally
-					If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-					dbConnection.Dispose()
-					da.Dispose()
+					If conn IsNot Nothing Then conn.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 
 
@@ -178,7 +178,7 @@ Public Class API
 	''' </summary>
 	Public Function Save(ByVal BandCost As Decimal?, ByVal DeliveryBandCostID As Integer?, ByVal DeliveryMethodID As Integer?, ByVal MaxItemQty As Integer?) As ProcResult
 		Dim parameters As New List(Of SqlClient.SqlParameter)
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -191,51 +191,51 @@ Public Class API
 			parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
 			parameters.Add(ParameterHelper.CreateParameter("MaxItemQty", SqlDbType.Int, ParameterDirection.Input, MaxItemQty))
 
-			Dim r As New ProcResult
-			r.ProcName = "usp_SaveDeliveryBandCost"
-			r.RootName = "DeliveryBandCost"
-			r.Parameters = parameters
-			r.ProcType = Constants.Enums.ProcType.SAVE
+			Dim result As New ProcResult
+			result.ProcName = "usp_SaveDeliveryBandCost"
+			result.RootName = "DeliveryBandCost"
+			result.Parameters = parameters
+			result.ProcType = Constants.Enums.ProcType.SAVE
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
-			Dim dbConnection As New Connection
-			Dim dbCommand As SqlClient.SqlCommand
-			Dim curDataLayerGetDataStartTicks As Long = Date.Now.Ticks
+			Dim conn As New Connection
+			Dim cmd As SqlClient.SqlCommand
+			Dim startTicks As Long = Date.Now.Ticks
 			Try
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				End If
 
-				dbCommand = New SqlClient.SqlCommand()
-				dbCommand.Connection = dbConnection.Conn
-				dbCommand.CommandType = CommandType.StoredProcedure
-				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17427)
-				dbCommand.CommandText = r.ProcName
-				dbCommand.Parameters.AddRange(parameters.ToArray)
+				cmd = New SqlClient.SqlCommand()
+				cmd.Connection = conn.Conn
+				cmd.CommandType = CommandType.StoredProcedure
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryBandCost)
+				cmd.CommandText = result.ProcName
+				cmd.Parameters.AddRange(parameters.ToArray)
 
-				dbCommand.ExecuteNonQuery()
+				cmd.ExecuteNonQuery()
 				' A null output is thrown so that it ends in the general catch and Finalise
 				' records it.
-				If dbCommand.Parameters("@DeliveryBandCostID").Value Is DBNull.Value Then
+				If cmd.Parameters("@DeliveryBandCostID").Value Is DBNull.Value Then
 					Throw New Exception("No value was returned for DeliveryBandCostID")
 				Else
-					r.ReturnValue = CType(dbCommand.Parameters("@DeliveryBandCostID").Value, Integer?)
+					result.ReturnValue = CType(cmd.Parameters("@DeliveryBandCostID").Value, Integer?)
 				End If
 
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks)
+				result.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+				result.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+				result.Finalise(webUserName, startTicks, , ex)
 			Finally
-			' This runs even when the save failed. A throw here would escape before r is returned.
+			' This runs even when the save failed. A throw here would escape before result is returned.
 			CacheExpiry.ExpireSaveRelatedCache()
-			If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-			dbConnection.Dispose()
+			If conn IsNot Nothing Then conn.CloseConn()
+			conn.Dispose()
 			End Try
 
-			Return r
+			Return result
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()
 		End Try
@@ -246,7 +246,7 @@ Public Class API
 	''' </summary>
 	Public Function Delete(ByVal DeliveryBandCostID As Integer?) As ProcResult
 		Dim parameters As New List(Of SqlClient.SqlParameter)
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -254,46 +254,46 @@ Public Class API
 		Try
 			parameters.Add(ParameterHelper.CreateParameter("DeliveryBandCostID", SqlDbType.Int, ParameterDirection.Input, DeliveryBandCostID))
 
-			Dim r As New ProcResult
-			r.ProcName = "usp_DeleteDeliveryBandCost"
-			r.RootName = "DeliveryBandCost"
-			r.Parameters = parameters
-			r.ProcType = Constants.Enums.ProcType.DELETE
+			Dim result As New ProcResult
+			result.ProcName = "usp_DeleteDeliveryBandCost"
+			result.RootName = "DeliveryBandCost"
+			result.Parameters = parameters
+			result.ProcType = Constants.Enums.ProcType.DELETE
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
-			Dim dbConnection As New Connection
-			Dim dbCommand As SqlClient.SqlCommand
-			Dim curDataLayerGetDataStartTicks As Long = Date.Now.Ticks
+			Dim conn As New Connection
+			Dim cmd As SqlClient.SqlCommand
+			Dim startTicks As Long = Date.Now.Ticks
 			Try
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				End If
 
-				dbCommand = New SqlClient.SqlCommand()
-				dbCommand.Connection = dbConnection.Conn
-				dbCommand.CommandType = CommandType.StoredProcedure
-				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17425)
-				dbCommand.CommandText = r.ProcName
-				dbCommand.Parameters.AddRange(parameters.ToArray)
+				cmd = New SqlClient.SqlCommand()
+				cmd.Connection = conn.Conn
+				cmd.CommandType = CommandType.StoredProcedure
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryBandCost)
+				cmd.CommandText = result.ProcName
+				cmd.Parameters.AddRange(parameters.ToArray)
 
-				dbCommand.ExecuteNonQuery()
+				cmd.ExecuteNonQuery()
 
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks)
+				result.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+				result.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+				result.Finalise(webUserName, startTicks, , ex)
 			Finally
-			' This runs even when the delete failed. A throw here would escape before r is
+			' This runs even when the delete failed. A throw here would escape before result is
 			' returned.
 			CacheExpiry.ExpireDeleteRelatedCache()
-			If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-			dbConnection.Dispose()
+			If conn IsNot Nothing Then conn.CloseConn()
+			conn.Dispose()
 			End Try
 
 
-			Return r
+			Return result
 
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()

@@ -37,7 +37,7 @@ Namespace DAL.Silos.DeliveryCostType
                 .RootDisplayName = "DeliveryCostType"
             }
 
-            Dim Detail As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -61,15 +61,15 @@ Namespace DAL.Silos.DeliveryCostType
                     ' The tick count of creation doubles as the entry's ID for CacheExists.
                     _cacheItem.CacheItemID = DateTime.Now.Ticks
                     ' One key feeds the timeout, expiry and row limit for this read.
-                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17428)
-                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17428)
-                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17428)
+                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryCostType)
+                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryCostType)
+                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryCostType)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     _cacheItem.Parameters = _cacheItem.SQLParameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
@@ -84,9 +84,9 @@ Namespace DAL.Silos.DeliveryCostType
                             .CommandText = _cacheItem.ProcName
                         }
                         cmd.Parameters.AddRange(_cacheItem.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         Dim rowCount As Integer = dt.Rows.Count
                         ' Example: MaxRows 500 and 620 rows returned keeps the first 500 and flags
@@ -100,17 +100,17 @@ Namespace DAL.Silos.DeliveryCostType
                         ' Only a successful fill reaches this line, so failed reads are never
                         ' cached.
                         CacheItemList.Add(_cacheItem)
-                        _cacheItem.Finalise(Detail, startTime, Nothing, Nothing, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
                         ' SQL errors go in a different Finalise argument from other errors;
                         ' neither is rethrown, and callers check Success.
-                        _cacheItem.Finalise(Detail, startTime, Nothing, Nothing, ex, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        _cacheItem.Finalise(Detail, startTime, Nothing, ex, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed read returns before the max-rows handler is called.
                     If Not _cacheItem.Success Then
@@ -138,20 +138,20 @@ Namespace DAL.Silos.DeliveryCostType
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim Params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
 
-                Return Params
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim Params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                Params.AddRange(SQLParameters)
+                parameters.AddRange(SQLParameters)
 
-                Return Params
+                Return parameters
             End Get
         End Property
 

@@ -40,7 +40,7 @@ Namespace DAL.Silos.DeliveryItemCost
                 .RootDisplayName = "DeliveryItemCost"
             }
 
-            Dim Detail As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -69,15 +69,15 @@ Namespace DAL.Silos.DeliveryItemCost
                 If _cacheItem.MasterData Is Nothing Then
                     _cacheItem.CacheItemID = DateTime.Now.Ticks
                     ' One key feeds the timeout, expiry and row limit for this read.
-                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17423)
-                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17423)
-                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17423)
+                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryItemCost)
+                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryItemCost)
+                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryItemCost)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     ' Kept on the item so Finalise and the max-rows handler can see which filter
                     ' produced the data.
                     _cacheItem.Parameters = _cacheItem.SQLParameters
@@ -94,9 +94,9 @@ Namespace DAL.Silos.DeliveryItemCost
                             .CommandText = _cacheItem.ProcName
                         }
                         cmd.Parameters.AddRange(_cacheItem.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         Dim rowCount As Integer = dt.Rows.Count
                         ' Example: MaxRows 500 and 620 rows keeps the first 500 and flags
@@ -109,17 +109,17 @@ Namespace DAL.Silos.DeliveryItemCost
                         _cacheItem.MasterData = dt
                         ' Reached only after a successful fill, so errors are never cached.
                         CacheItemList.Add(_cacheItem)
-                        _cacheItem.Finalise(Detail, startTime, Nothing, Nothing, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
                         ' SqlException and other exceptions go in different Finalise arguments;
                         ' nothing is rethrown, so callers must check Success.
-                        _cacheItem.Finalise(Detail, startTime, Nothing, Nothing, ex, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        _cacheItem.Finalise(Detail, startTime, Nothing, ex, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' On failure the max-rows handler is skipped.
                     If Not _cacheItem.Success Then
@@ -145,22 +145,22 @@ Namespace DAL.Silos.DeliveryItemCost
                              ProductTypeID As Integer?
                              ) As ProcResult
 
-            Dim _Parameters As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
-            Dim Detail As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' InputOutput, so the ID the procedure sets comes back in this parameter after
                 ' execution.
-                _Parameters.Add(ParameterHelper.CreateParameter("DeliveryItemCostID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryItemCostID))
-                _Parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
-                _Parameters.Add(ParameterHelper.CreateParameter("ItemCost", SqlDbType.Money, ParameterDirection.Input, ItemCost))
-                _Parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryItemCostID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryItemCostID))
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
+                parameters.Add(ParameterHelper.CreateParameter("ItemCost", SqlDbType.Money, ParameterDirection.Input, ItemCost))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
 
-                Dim _procResult As New ProcResult() With {
+                Dim result As New ProcResult() With {
                 .ProcName = "usp_SaveDeliveryItemCost",
                 .RootName = "DeliveryItemCost",
-                .Parameters = _Parameters,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE
             }
 
@@ -168,7 +168,7 @@ Namespace DAL.Silos.DeliveryItemCost
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
 
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -178,10 +178,10 @@ Namespace DAL.Silos.DeliveryItemCost
                     cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17424),
-                    .CommandText = _procResult.ProcName
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryItemCost),
+                    .CommandText = result.ProcName
                 }
-                    cmd.Parameters.AddRange(_Parameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
                     ' The name carries the '@' prefix here. A DBNull output is treated as a failed
@@ -190,14 +190,14 @@ Namespace DAL.Silos.DeliveryItemCost
                         Throw New Exception("No value was returned for DeliveryItemCostID")
                     Else
                         ' The boxed Integer unboxes directly into Integer?.
-                        _procResult.ReturnValue = DirectCast(cmd.Parameters("@DeliveryItemCostID").Value, Integer?)
+                        result.ReturnValue = DirectCast(cmd.Parameters("@DeliveryItemCostID").Value, Integer?)
                     End If
 
-                    _procResult.Finalise(Detail, startTime, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
-                    _procResult.Finalise(Detail, startTime, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    _procResult.Finalise(Detail, startTime, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs even when the save fails, so cached item costs and delivery methods are
                     ' always refetched on the next read.
@@ -205,7 +205,7 @@ Namespace DAL.Silos.DeliveryItemCost
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return _procResult
+                Return result
             Finally
                 ' Runs on every exit, including exceptions thrown while building the parameters.
                 RENNONOR.HideDALHourGlass?.Invoke()
@@ -218,24 +218,24 @@ Namespace DAL.Silos.DeliveryItemCost
         Public Function Delete(DeliveryItemCostID As Integer?
                                ) As ProcResult
 
-            Dim _Parameters As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
-            Dim Detail As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Input only, unlike Save, because nothing is returned.
-                _Parameters.Add(ParameterHelper.CreateParameter("DeliveryItemCostID", SqlDbType.Int, ParameterDirection.Input, DeliveryItemCostID))
-                Dim _procResult As New ProcResult() With {
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryItemCostID", SqlDbType.Int, ParameterDirection.Input, DeliveryItemCostID))
+                Dim result As New ProcResult() With {
                 .ProcName = "usp_DeleteDeliveryItemCost",
                 .RootName = "DeliveryItemCost",
-                .Parameters = _Parameters,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.DELETE
             }
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
 
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -244,24 +244,24 @@ Namespace DAL.Silos.DeliveryItemCost
                     cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17422),
-                    .CommandText = _procResult.ProcName
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryItemCost),
+                    .CommandText = result.ProcName
                 }
-                    cmd.Parameters.AddRange(_Parameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
-                    _procResult.Finalise(Detail, startTime, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
-                    _procResult.Finalise(Detail, startTime, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    _procResult.Finalise(Detail, startTime, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Clears the caches whether or not the delete succeeded.
                     CacheExpiry.ExpireDeleteRelatedCache()
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return _procResult
+                Return result
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke()
             End Try
@@ -280,21 +280,21 @@ Namespace DAL.Silos.DeliveryItemCost
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim Params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                Params.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
 
-                Return Params
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim Params As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                Params.AddRange(SQLParameters)
+                parameters.AddRange(SQLParameters)
 
-                Return Params
+                Return parameters
             End Get
         End Property
 

@@ -61,7 +61,7 @@ Public Class API
         Dim item As New CacheItem(DeliveryMethodID) With {.ProcName = "usp_GetDeliveryMethod",
                                                           .RootName = "DeliveryMethod",
                                                           .RootDisplayName = "DeliveryMethod"}
-        Dim errMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Updated on every call, including cache hits.
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -112,17 +112,17 @@ Public Class API
                 item.CacheItemID = Date.Now.Ticks
                 ' The same key, 17420, selects the timeout, the expiry and the row limit for this
                 ' fetch.
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17420)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17420)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(17420)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryMethod)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryMethod)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryMethod)
 
                 Dim conn As New Framework.Connection
 
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim masterTable As New DataTable
 
-                Dim fetchStart As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 item.Parameters = item.SQLParameters
 
@@ -144,13 +144,13 @@ Public Class API
 
                     cmd.Parameters.AddRange(item.SQLParameters.ToArray)
 
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
 
                     ' Load mode suspends notifications, index upkeep and constraint checks during
                     ' Fill; EndLoadData restores them.
                     masterTable.BeginLoadData()
 
-                    da.Fill(masterTable)
+                    adapter.Fill(masterTable)
 
                     masterTable.EndLoadData()
 
@@ -173,15 +173,15 @@ Public Class API
                     ' Added only on the success path, so a failed fetch is never cached.
                     CacheItemList.Add(item)
 
-                    item.Finalise(errMsg, fetchStart)
+                    item.Finalise(webUserName, startTicks)
 
-                Catch sEx As SqlException
+                Catch sqlEx As SqlException
 
-                    item.Finalise(errMsg, fetchStart, Nothing, Nothing, sEx)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
                 Catch ex As Exception
 
-                    item.Finalise(errMsg, fetchStart, Nothing, ex)
+                    item.Finalise(webUserName, startTicks, Nothing, ex)
 
                 Finally
 
@@ -193,7 +193,7 @@ Public Class API
 
                     conn.Dispose()
 
-                    da.Dispose()
+                    adapter.Dispose()
 
                 End Try
 
@@ -228,8 +228,8 @@ Public Class API
 
     Public Function Save(DeliveryCostTypeID As Integer?, DeliveryMethodID As Integer?, DeliveryMethodName As String, FlatCost As Decimal?, IsActive As Boolean, PackingCostUpTo12Item As Decimal?, PackingCostUpTo1Item As Decimal?, PackingCostUpTo3Item As Decimal?, PackingCostUpTo6Item As Decimal?, ShippingCostFirstBatch As Decimal?, ShippingCostSubsequentBatch As Decimal?) As ProcResult
 
-        Dim params As New List(Of SqlParameter)
-        Dim errMsg As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -237,23 +237,23 @@ Public Class API
         ' instead of being recorded in a ProcResult.
         Try
 
-            params.Add(ParameterHelper.CreateParameter("DeliveryCostTypeID", SqlDbType.Int, ParameterDirection.Input, DeliveryCostTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("DeliveryCostTypeID", SqlDbType.Int, ParameterDirection.Input, DeliveryCostTypeID))
             ' InputOutput so the procedure can hand back the row's ID, which is read back after
             ' the call.
-            params.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryMethodID))
-            params.Add(ParameterHelper.CreateParameter("DeliveryMethodName", SqlDbType.VarChar, ParameterDirection.Input, DeliveryMethodName))
-            params.Add(ParameterHelper.CreateParameter("FlatCost", SqlDbType.Money, ParameterDirection.Input, FlatCost))
-            params.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-            params.Add(ParameterHelper.CreateParameter("PackingCostUpTo12Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo12Item))
-            params.Add(ParameterHelper.CreateParameter("PackingCostUpTo1Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo1Item))
-            params.Add(ParameterHelper.CreateParameter("PackingCostUpTo3Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo3Item))
-            params.Add(ParameterHelper.CreateParameter("PackingCostUpTo6Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo6Item))
-            params.Add(ParameterHelper.CreateParameter("ShippingCostFirstBatch", SqlDbType.Money, ParameterDirection.Input, ShippingCostFirstBatch))
-            params.Add(ParameterHelper.CreateParameter("ShippingCostSubsequentBatch", SqlDbType.Money, ParameterDirection.Input, ShippingCostSubsequentBatch))
+            parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryMethodID))
+            parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodName", SqlDbType.VarChar, ParameterDirection.Input, DeliveryMethodName))
+            parameters.Add(ParameterHelper.CreateParameter("FlatCost", SqlDbType.Money, ParameterDirection.Input, FlatCost))
+            parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            parameters.Add(ParameterHelper.CreateParameter("PackingCostUpTo12Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo12Item))
+            parameters.Add(ParameterHelper.CreateParameter("PackingCostUpTo1Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo1Item))
+            parameters.Add(ParameterHelper.CreateParameter("PackingCostUpTo3Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo3Item))
+            parameters.Add(ParameterHelper.CreateParameter("PackingCostUpTo6Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo6Item))
+            parameters.Add(ParameterHelper.CreateParameter("ShippingCostFirstBatch", SqlDbType.Money, ParameterDirection.Input, ShippingCostFirstBatch))
+            parameters.Add(ParameterHelper.CreateParameter("ShippingCostSubsequentBatch", SqlDbType.Money, ParameterDirection.Input, ShippingCostSubsequentBatch))
 
-            Dim pResult As New ProcResult With {.ProcName = "usp_SaveDeliveryMethod",
+            Dim result As New ProcResult With {.ProcName = "usp_SaveDeliveryMethod",
                                                 .RootName = "DeliveryMethod",
-                                                .Parameters = params,
+                                                .Parameters = parameters,
                                                 .ProcType = Constants.Enums.ProcType.SAVE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
@@ -261,7 +261,7 @@ Public Class API
             Dim conn As New Framework.Connection
 
             Dim cmd As SqlCommand
-            Dim saveStart As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
@@ -273,26 +273,26 @@ Public Class API
 
                 cmd = New SqlCommand With {.Connection = conn.Conn,
                                            .CommandType = CommandType.StoredProcedure,
-                                           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17421),
-                                           .CommandText = pResult.ProcName}
+                                           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryMethod),
+                                           .CommandText = result.ProcName}
 
-                cmd.Parameters.AddRange(params.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
                 ' If no ID comes back, the general Catch records the failure and ReturnValue stays
                 ' unset.
                 If cmd.Parameters("@DeliveryMethodID").Value Is DBNull.Value Then Throw New Exception("No value was returned for DeliveryMethodID")
-                pResult.ReturnValue = DirectCast(cmd.Parameters("@DeliveryMethodID").Value, Integer?)
+                result.ReturnValue = DirectCast(cmd.Parameters("@DeliveryMethodID").Value, Integer?)
 
-                pResult.Finalise(errMsg, saveStart)
+                result.Finalise(webUserName, startTicks)
 
-            Catch sEx As SqlException
+            Catch sqlEx As SqlException
 
-                pResult.Finalise(errMsg, saveStart, Nothing, Nothing, sEx)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
             Catch ex As Exception
 
-                pResult.Finalise(errMsg, saveStart, Nothing, ex)
+                result.Finalise(webUserName, startTicks, Nothing, ex)
 
             Finally
 
@@ -304,7 +304,7 @@ Public Class API
 
             End Try
 
-            Return pResult
+            Return result
 
         Finally
 
@@ -327,18 +327,18 @@ Public Class API
 
     Public Function Delete(DeliveryMethodID As Integer?) As ProcResult
 
-        Dim params As New List(Of SqlParameter)
-        Dim errMsg As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
 
-            params.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
+            parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
 
-            Dim pResult As New ProcResult With {.ProcName = "usp_DeleteDeliveryMethod",
+            Dim result As New ProcResult With {.ProcName = "usp_DeleteDeliveryMethod",
                                                 .RootName = "DeliveryMethod",
-                                                .Parameters = params,
+                                                .Parameters = parameters,
                                                 .ProcType = Constants.Enums.ProcType.DELETE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
@@ -346,7 +346,7 @@ Public Class API
             Dim conn As New Framework.Connection
 
             Dim cmd As SqlCommand
-            Dim deleteStart As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
@@ -358,21 +358,21 @@ Public Class API
 
                 cmd = New SqlCommand With {.Connection = conn.Conn,
                                            .CommandType = CommandType.StoredProcedure,
-                                           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17419),
-                                           .CommandText = pResult.ProcName}
+                                           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryMethod),
+                                           .CommandText = result.ProcName}
 
-                cmd.Parameters.AddRange(params.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
-                pResult.Finalise(errMsg, deleteStart)
+                result.Finalise(webUserName, startTicks)
 
-            Catch sEx As SqlException
+            Catch sqlEx As SqlException
 
-                pResult.Finalise(errMsg, deleteStart, Nothing, Nothing, sEx)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
             Catch ex As Exception
 
-                pResult.Finalise(errMsg, deleteStart, Nothing, ex)
+                result.Finalise(webUserName, startTicks, Nothing, ex)
 
             Finally
 
@@ -385,7 +385,7 @@ Public Class API
 
             End Try
 
-            Return pResult
+            Return result
 
         Finally
 

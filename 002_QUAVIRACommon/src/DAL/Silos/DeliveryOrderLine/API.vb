@@ -39,7 +39,7 @@ Namespace DAL.Silos.DeliveryOrderLine
       cacheEntry.RootName = "DeliveryOrderLine"
       cacheEntry.RootDisplayName = "DeliveryOrderLine"
 
-      Dim errorMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
@@ -79,10 +79,10 @@ Namespace DAL.Silos.DeliveryOrderLine
           cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine)
 
           Dim conn As Connection = New Connection
-          Dim selectCmd As SqlCommand
+          Dim cmd As SqlCommand
           Dim adapter As SqlDataAdapter = New SqlDataAdapter
           Dim newMasterData As DataTable = New DataTable
-          Dim timeExecStart As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           'set up the cacheitem parameters
           cacheEntry.Parameters = cacheEntry.SQLParameters
@@ -94,17 +94,17 @@ Namespace DAL.Silos.DeliveryOrderLine
 
             If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-              selectCmd = New SqlCommand()
-              With selectCmd
+              cmd = New SqlCommand()
+              With cmd
                 .Connection = conn.Conn
                 .CommandType = CommandType.StoredProcedure
                 .CommandTimeout = cacheEntry.QueryTimeout
                 .CommandText = cacheEntry.ProcName
               End With
 
-              selectCmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
+              cmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
 
-              adapter.SelectCommand = selectCmd
+              adapter.SelectCommand = cmd
 
               ' Load mode suspends notifications, index upkeep and constraints during Fill and
               ' restores them at EndLoadData.
@@ -127,7 +127,7 @@ Namespace DAL.Silos.DeliveryOrderLine
               ' Reached only after a successful fill, so a failed read never adds to the cache.
               Me.CacheItemList.Add(cacheEntry)
 
-              cacheEntry.Finalise(errorMsg, timeExecStart)
+              cacheEntry.Finalise(webUserName, startTicks)
 
             Else
               ' Sends the connection message to the general handler, so it ends up in Finalise
@@ -135,13 +135,13 @@ Namespace DAL.Silos.DeliveryOrderLine
               Throw New Exception(conn.ConnectionError)
             End If
 
-          Catch exSql As SqlException
+          Catch sqlEx As SqlException
             ' Handled before the general Exception because it is more specific. It goes to a
             ' different Finalise argument.
-            cacheEntry.Finalise(errorMsg, timeExecStart, , , exSql)
+            cacheEntry.Finalise(webUserName, startTicks, , , sqlEx)
 
           Catch ex As Exception
-            cacheEntry.Finalise(errorMsg, timeExecStart, , ex)
+            cacheEntry.Finalise(webUserName, startTicks, , ex)
           Finally
             If conn IsNot Nothing Then
               conn.CloseConn()
@@ -216,43 +216,43 @@ Namespace DAL.Silos.DeliveryOrderLine
                            ) As ProcResult
 
       ' Errors are recorded on the ProcResult and not thrown to the caller.
-      Dim parameterlist As New List(Of SqlParameter)
-      Dim errorMsg As String = Nothing
+      Dim parameters As New List(Of SqlParameter)
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
         'Add parameters for each required field.
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("ApproxWeight", SqlDbType.Decimal, ParameterDirection.Input, ApproxWeight))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("CollectionDate", SqlDbType.Date, ParameterDirection.Input, CollectionDate))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("CollectionLocation", SqlDbType.VarChar, ParameterDirection.Input, CollectionLocation))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryLocation", SqlDbType.VarChar, ParameterDirection.Input, DeliveryLocation))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ApproxWeight", SqlDbType.Decimal, ParameterDirection.Input, ApproxWeight))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("CollectionDate", SqlDbType.Date, ParameterDirection.Input, CollectionDate))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("CollectionLocation", SqlDbType.VarChar, ParameterDirection.Input, CollectionLocation))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryLocation", SqlDbType.VarChar, ParameterDirection.Input, DeliveryLocation))
         ' InputOutput lets a Nothing ID ask the procedure to create a line. The procedure writes
         ' the new or existing ID back here.
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryOrderLineID))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryServiceLevelID", SqlDbType.Int, ParameterDirection.Input, DeliveryServiceLevelID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryOrderLineID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryServiceLevelID", SqlDbType.Int, ParameterDirection.Input, DeliveryServiceLevelID))
         ' Money type keeps prices in SQL Server's fixed money scale.
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("LinePrice", SqlDbType.Money, ParameterDirection.Input, LinePrice))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("NoOfCases", SqlDbType.Int, ParameterDirection.Input, NoOfCases))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("NoOfPallets", SqlDbType.Int, ParameterDirection.Input, NoOfPallets))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("Note", SqlDbType.VarChar, ParameterDirection.Input, Note))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("RedsExcVAT", SqlDbType.Money, ParameterDirection.Input, RedsExcVAT))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("RelatedPurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderID))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("ReleaseCode", SqlDbType.VarChar, ParameterDirection.Input, ReleaseCode))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduledDeliveryDate", SqlDbType.Date, ParameterDirection.Input, ScheduledDeliveryDate))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("LinePrice", SqlDbType.Money, ParameterDirection.Input, LinePrice))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("NoOfCases", SqlDbType.Int, ParameterDirection.Input, NoOfCases))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("NoOfPallets", SqlDbType.Int, ParameterDirection.Input, NoOfPallets))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Note", SqlDbType.VarChar, ParameterDirection.Input, Note))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RedsExcVAT", SqlDbType.Money, ParameterDirection.Input, RedsExcVAT))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RelatedPurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ReleaseCode", SqlDbType.VarChar, ParameterDirection.Input, ReleaseCode))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduledDeliveryDate", SqlDbType.Date, ParameterDirection.Input, ScheduledDeliveryDate))
 
 
-        Dim pResult As New ProcResult
-        pResult.ProcName = "usp_SaveDeliveryOrderLine"
-        pResult.RootName = "DeliveryOrderLine"
-        pResult.Parameters = parameterlist
-        pResult.ProcType = Enums.ProcType.SAVE
+        Dim result As New ProcResult
+        result.ProcName = "usp_SaveDeliveryOrderLine"
+        result.RootName = "DeliveryOrderLine"
+        result.Parameters = parameters
+        result.ProcType = Enums.ProcType.SAVE
 
         RENNONOR.ShowDALHourGlass?.Invoke
 
         Dim conn As New Connection
-        Dim command As SqlCommand
-        Dim timeExecStart As Long = DateTime.Now.Ticks
+        Dim cmd As SqlCommand
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
           ' Moves a failed connection into the general handler, so it is reported through
@@ -261,33 +261,33 @@ Namespace DAL.Silos.DeliveryOrderLine
             Throw New Exception(conn.ConnectionError)
           End If
 
-          command = New SqlCommand
-          With command
+          cmd = New SqlCommand
+          With cmd
             .Connection = conn.Conn
             .CommandType = CommandType.StoredProcedure
             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryOrderLine)
-            .CommandText = pResult.ProcName
+            .CommandText = result.ProcName
           End With
 
-          command.Parameters.AddRange(parameterlist.ToArray)
-          command.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
           ' A missing output ID counts as failure, so ReturnValue is set only when an ID came
           ' back.
-          If command.Parameters("@DeliveryOrderLineID").Value Is DBNull.Value Then
+          If cmd.Parameters("@DeliveryOrderLineID").Value Is DBNull.Value Then
             Throw New Exception("No value was returned for DeliveryOrderLineID")
           Else
-            pResult.ReturnValue = command.Parameters("@DeliveryOrderLineID").Value
+            result.ReturnValue = cmd.Parameters("@DeliveryOrderLineID").Value
           End If
 
           'checks for success / failure
-          pResult.Finalise(errorMsg, timeExecStart)
+          result.Finalise(webUserName, startTicks)
 
-        Catch exSQL As SqlException
-          pResult.Finalise(errorMsg, timeExecStart, , , exSQL)
+        Catch sqlEx As SqlException
+          result.Finalise(webUserName, startTicks, , , sqlEx)
 
         Catch ex As Exception
-          pResult.Finalise(errorMsg, timeExecStart, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
           ' Runs in Finally, so related cache is cleared even when the save fails, and later reads
@@ -300,7 +300,7 @@ Namespace DAL.Silos.DeliveryOrderLine
           conn.Dispose()
         End Try
 
-        Return pResult
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke
@@ -318,51 +318,51 @@ Namespace DAL.Silos.DeliveryOrderLine
     Public Function Delete(ByVal DeliveryOrderLineID As Integer?) As ProcResult
 
       ' Input only; a Nothing ID is passed on to the procedure unchanged.
-      Dim parameterlist As New List(Of SqlParameter)
-      Dim errorMsg As String = Nothing
+      Dim parameters As New List(Of SqlParameter)
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
         'Add parameters for each required field.
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.Input, DeliveryOrderLineID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.Input, DeliveryOrderLineID))
 
 
-        Dim pResult As New ProcResult
-        pResult.ProcName = "usp_DeleteDeliveryOrderLine"
-        pResult.RootName = "DeliveryOrderLine"
-        pResult.Parameters = parameterlist
-        pResult.ProcType = Enums.ProcType.DELETE
+        Dim result As New ProcResult
+        result.ProcName = "usp_DeleteDeliveryOrderLine"
+        result.RootName = "DeliveryOrderLine"
+        result.Parameters = parameters
+        result.ProcType = Enums.ProcType.DELETE
 
         RENNONOR.ShowDALHourGlass?.Invoke
 
         Dim conn As New Connection
-        Dim command As SqlCommand
-        Dim timeExecStart As Long = DateTime.Now.Ticks
+        Dim cmd As SqlCommand
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(conn.ConnectionError)
           End If
 
-          command = New SqlCommand
-          With command
+          cmd = New SqlCommand
+          With cmd
             .Connection = conn.Conn
             .CommandType = CommandType.StoredProcedure
             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryOrderLine)
-            .CommandText = pResult.ProcName
+            .CommandText = result.ProcName
           End With
 
-          command.Parameters.AddRange(parameterlist.ToArray)
-          command.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
           'checks for success / failure
-          pResult.Finalise(errorMsg, timeExecStart)
+          result.Finalise(webUserName, startTicks)
 
-        Catch exSQL As SqlException
-          pResult.Finalise(errorMsg, timeExecStart, , , exSQL)
+        Catch sqlEx As SqlException
+          result.Finalise(webUserName, startTicks, , , sqlEx)
 
         Catch ex As Exception
-          pResult.Finalise(errorMsg, timeExecStart, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
           ' Runs in Finally, so related cache is cleared whether or not the delete succeeded.
@@ -374,7 +374,7 @@ Namespace DAL.Silos.DeliveryOrderLine
           conn.Dispose()
         End Try
 
-        Return pResult
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke

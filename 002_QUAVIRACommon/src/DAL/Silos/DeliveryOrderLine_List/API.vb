@@ -49,7 +49,7 @@ Public Class API
         l_CacheItem.RootName = "DeliveryOrderLine_List"
         l_CacheItem.RootDisplayName = "DeliveryOrderLine_List"
 
-        Dim l_CacheItemID As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Set before any cache or database work, so a cache hit also counts as activity.
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -95,15 +95,15 @@ Public Class API
 
                 l_CacheItem.CacheItemID = DateTime.Now.Ticks
                 ' The timeout, the expiry and the row cap all read the same settings key.
-                l_CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15614)
-                l_CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15614)
-                l_CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15614)
+                l_CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine_List)
+                l_CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine_List)
+                l_CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine_List)
 
-                Dim l_Conn As New Connection
+                Dim conn As New Connection
                 Dim cmd As SqlCommand
                 Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
-                Dim l_DALStartDateTime As Long = DateTime.Now.Ticks     'We use this to get namingy consistent Event Logging time entries
+                Dim startTicks As Long = DateTime.Now.Ticks     'We use this to get namingy consistent Event Logging time entries
 
                 l_CacheItem.Parameters = l_CacheItem.SQLParameters
 
@@ -111,13 +111,13 @@ Public Class API
 
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If Not l_Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(l_Conn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     cmd = New SqlCommand()
 
-                    cmd.Connection = l_Conn.Conn
+                    cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = l_CacheItem.QueryTimeout
                     cmd.CommandText = l_CacheItem.ProcName
@@ -144,19 +144,19 @@ Public Class API
                     ' never cached, so the next call queries again.
                     CacheItemList.Add(l_CacheItem)
 
-                    l_CacheItem.Finalise(l_CacheItemID, l_DALStartDateTime, Nothing, Nothing, Nothing, False)
+                    l_CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
                     ' Errors are recorded on the item through Finalise rather than thrown; callers
                     ' check Success.
-                    l_CacheItem.Finalise(l_CacheItemID, l_DALStartDateTime, Nothing, Nothing, sqlEx, False)
+                    l_CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    l_CacheItem.Finalise(l_CacheItemID, l_DALStartDateTime, Nothing, ex, Nothing, False)
+                    l_CacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If l_Conn IsNot Nothing Then
-                        l_Conn.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    l_Conn.Dispose()
+                    conn.Dispose()
                     adapter.Dispose()
                 End Try
 

@@ -32,7 +32,7 @@ Namespace DAL.Silos.DeliveryStatus
                 .RootName = "DeliveryStatus",
                 .RootDisplayName = "DeliveryStatus"
                 }
-            Dim sqlExecutesAt As String = Nothing
+            Dim webUserName As String = Nothing
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
@@ -57,16 +57,16 @@ Namespace DAL.Silos.DeliveryStatus
                     'No valid CacheItem found, so build a new one...
                     newCacheItem.CacheItemID = Date.Now.Ticks
                     ' One setting id feeds the timeout, expiry and row limit.
-                    newCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(85)
-                    newCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(85)
-                    newCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(85)
+                    newCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryStatus)
+                    newCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryStatus)
+                    newCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryStatus)
 
                     Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
-                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
 
-                    Dim sqlExecutedAt = Date.Now.Ticks
+                    Dim startTicks = Date.Now.Ticks
                     newCacheItem.Parameters = newCacheItem.SQLParameters
                     Try
                         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -85,12 +85,12 @@ Namespace DAL.Silos.DeliveryStatus
                             }
                         cmd.Parameters.AddRange(newCacheItem.SQLParameters.ToArray)
 
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
 
                         ' Suspends notifications, index upkeep and constraint checks during Fill;
                         ' EndLoadData turns them back on.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         'If MaxRows has been specified, then trim as necessary
@@ -107,18 +107,18 @@ Namespace DAL.Silos.DeliveryStatus
                         ' Added only after the fill and trim succeed.
                         CacheItemList.Add(newCacheItem)
 
-                        newCacheItem.Finalise(sqlExecutesAt, sqlExecutedAt, Nothing, Nothing, Nothing, False)
+                        newCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-                    Catch sqlX As SqlClient.SqlException
-                        newCacheItem.Finalise(sqlExecutesAt, sqlExecutedAt, Nothing, Nothing, sqlX, False)
+                    Catch sqlEx As SqlClient.SqlException
+                        newCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
-                    Catch x As Exception
-                        newCacheItem.Finalise(sqlExecutesAt, sqlExecutedAt, Nothing, x, Nothing, False)
+                    Catch ex As Exception
+                        newCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     'If the SqlCall fails, return the CacheItem immediately...

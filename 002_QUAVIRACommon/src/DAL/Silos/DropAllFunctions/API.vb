@@ -27,53 +27,53 @@ Namespace DAL.Silos.DropAllFunctions
     End Property
 
     Public Function Execute() As ProcResult
-      Dim ParamList As New List(Of SqlParameter)
-      Dim ProcError As String = Nothing
+      Dim parameters As New List(Of SqlParameter)
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
-        Dim tmpProcResult As New ProcResult With {.ProcName = "usp_Admin_ProcessDropAllFunctions", .RootName = "DropAllFunctions",
-          .Parameters = ParamList, .ProcType = Enums.ProcType.PROCESS}
+        Dim result As New ProcResult With {.ProcName = "usp_Admin_ProcessDropAllFunctions", .RootName = "DropAllFunctions",
+          .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
 
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim MyConnection As New Connection
-        Dim MyCommand As New SqlCommand
-        Dim ExecutionTicks = DateTime.Now.Ticks
+        Dim conn As New Connection
+        Dim cmd As New SqlCommand
+        Dim startTicks = DateTime.Now.Ticks
         Try
           ' A fresh buffer per call keeps messages from an earlier run out of this result.
           _infoMessage = New Text.StringBuilder
-          If Not MyConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(MyConnection.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
-          MyCommand.Connection = MyConnection.Conn
-          MyCommand.CommandType = System.Data.CommandType.StoredProcedure
-          MyCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17301)
-          MyCommand.CommandText = tmpProcResult.ProcName
-          MyCommand.Parameters.AddRange(ParamList.ToArray)
+          cmd.Connection = conn.Conn
+          cmd.CommandType = System.Data.CommandType.StoredProcedure
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessDropAllFunctions)
+          cmd.CommandText = result.ProcName
+          cmd.Parameters.AddRange(parameters.ToArray)
           ' The handler is attached before ExecuteNonQuery so that server messages raised by the
           ' procedure are captured.
-          AddHandler MyCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
-          MyCommand.ExecuteNonQuery()
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          cmd.ExecuteNonQuery()
           'Check for success
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, Nothing, False)
-        Catch sex As SqlException
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sex, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+        Catch sqlEx As SqlException
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           ' Set on the failure paths too, so messages printed before an error still reach the
           ' caller.
-          tmpProcResult.Information = _infoMessage
+          result.Information = _infoMessage
           ' Connection is only assigned after OpenConn succeeds, so it is Nothing when the open
           ' failed.
-          If MyCommand.Connection IsNot Nothing Then RemoveHandler MyCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           ' Runs whether the procedure succeeded or not.
           CacheExpiry.ExpireProcessRelatedCache()
-          If MyConnection IsNot Nothing Then MyConnection.CloseConn()
-          MyConnection.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
         End Try
-        Return tmpProcResult
+        Return result
       Finally
         ' The hourglass is hidden on every path, including when Finalise throws.
         RENNONOR.HideDALHourGlass?.Invoke()

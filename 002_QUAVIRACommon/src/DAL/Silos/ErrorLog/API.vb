@@ -107,30 +107,30 @@ Namespace DAL.Silos.ErrorLog
         If tmpCacheItem.MasterData Is Nothing Then
           'No prior cache found
           tmpCacheItem.CacheItemID = DateTime.Now.Ticks
-          tmpCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(4121)
-          tmpCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(4121)
-          tmpCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(4121)
+          tmpCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetErrorLog)
+          tmpCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetErrorLog)
+          tmpCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetErrorLog)
 
           'Run process
-          Dim MyConnection As New Connection
-          Dim MyCommand As SqlCommand
-          Dim MyAdapter As New SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlCommand
+          Dim adapter As New SqlDataAdapter
           Dim tmpMasterDataTable = New DataTable
           Dim ExecutionTicks = DateTime.Now.Ticks
           tmpCacheItem.Parameters = tmpCacheItem.SQLParameters
 
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If Not MyConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(MyConnection.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
-            MyCommand = New SqlCommand With {.Connection = MyConnection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = tmpCacheItem.QueryTimeout, .CommandText = tmpCacheItem.ProcName}
-            MyCommand.Parameters.AddRange(tmpCacheItem.SQLParameters.ToArray)
-            MyAdapter.SelectCommand = MyCommand
+            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = tmpCacheItem.QueryTimeout, .CommandText = tmpCacheItem.ProcName}
+            cmd.Parameters.AddRange(tmpCacheItem.SQLParameters.ToArray)
+            adapter.SelectCommand = cmd
             ' BeginLoadData suspends notifications, index upkeep and constraints during Fill.
             ' EndLoadData restores them.
             tmpMasterDataTable.BeginLoadData()
-            MyAdapter.Fill(tmpMasterDataTable)
+            adapter.Fill(tmpMasterDataTable)
             tmpMasterDataTable.EndLoadData()
             'Check MaxRows if set & cull excess results
             Dim RowCount = tmpMasterDataTable.Rows.Count
@@ -145,14 +145,14 @@ Namespace DAL.Silos.ErrorLog
             ' Only a completed fetch is cached, so failed runs never enter the list.
             CacheItemList.Add(tmpCacheItem)
             tmpCacheItem.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, Nothing, False)
-          Catch sex As SqlException
-            tmpCacheItem.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sex, False)
+          Catch sqlEx As SqlException
+            tmpCacheItem.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
             tmpCacheItem.Finalise(ProcError, ExecutionTicks, Nothing, ex, Nothing, False)
           Finally
-            If MyConnection IsNot Nothing Then MyConnection.CloseConn()
-            MyConnection.Dispose()
-            MyAdapter.Dispose()
+            If conn IsNot Nothing Then conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed run is returned as it is, without filtering and without the max-rows handler.
@@ -174,51 +174,51 @@ Namespace DAL.Silos.ErrorLog
 
     Public Function Save(ErrorLogID As Integer?, ErrorNo As Integer?, ErrorText As String, ErrorTypeID As Integer?, EventName As String,
                          ExecutionTime As Integer?, ParameterText As String, WebUserName As String) As ProcResult
-      Dim ParamList As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
       Dim ProcError As String = Nothing
 
       Try
         ' ErrorLogID is both sent and read back. The value the procedure leaves in it becomes
         ' ReturnValue.
-        ParamList.Add(ParameterHelper.CreateParameter("ErrorLogID", SqlDbType.Int, ParameterDirection.InputOutput, ErrorLogID))
-        ParamList.Add(ParameterHelper.CreateParameter("ErrorNo", SqlDbType.Int, ParameterDirection.Input, ErrorNo))
-        ParamList.Add(ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, ErrorText))
-        ParamList.Add(ParameterHelper.CreateParameter("ErrorTypeID", SqlDbType.Int, ParameterDirection.Input, ErrorTypeID))
-        ParamList.Add(ParameterHelper.CreateParameter("EventName", SqlDbType.VarChar, ParameterDirection.Input, EventName))
-        ParamList.Add(ParameterHelper.CreateParameter("ExecutionTime", SqlDbType.Int, ParameterDirection.Input, ExecutionTime))
-        ParamList.Add(ParameterHelper.CreateParameter("ParameterText", SqlDbType.VarChar, ParameterDirection.Input, ParameterText))
-        ParamList.Add(ParameterHelper.CreateParameter("WebUserName", SqlDbType.VarChar, ParameterDirection.Input, WebUserName))
+        parameters.Add(ParameterHelper.CreateParameter("ErrorLogID", SqlDbType.Int, ParameterDirection.InputOutput, ErrorLogID))
+        parameters.Add(ParameterHelper.CreateParameter("ErrorNo", SqlDbType.Int, ParameterDirection.Input, ErrorNo))
+        parameters.Add(ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, ErrorText))
+        parameters.Add(ParameterHelper.CreateParameter("ErrorTypeID", SqlDbType.Int, ParameterDirection.Input, ErrorTypeID))
+        parameters.Add(ParameterHelper.CreateParameter("EventName", SqlDbType.VarChar, ParameterDirection.Input, EventName))
+        parameters.Add(ParameterHelper.CreateParameter("ExecutionTime", SqlDbType.Int, ParameterDirection.Input, ExecutionTime))
+        parameters.Add(ParameterHelper.CreateParameter("ParameterText", SqlDbType.VarChar, ParameterDirection.Input, ParameterText))
+        parameters.Add(ParameterHelper.CreateParameter("WebUserName", SqlDbType.VarChar, ParameterDirection.Input, WebUserName))
 
-        Dim tmpProcResult As New ProcResult With {.ProcName = "usp_System_SaveErrorLog", .RootName = "ErrorLog",
-          .Parameters = ParamList, .ProcType = Enums.ProcType.SAVE}
+        Dim result As New ProcResult With {.ProcName = "usp_System_SaveErrorLog", .RootName = "ErrorLog",
+          .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
 
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim MyConnection As New Connection
+        Dim conn As New Connection
         Dim ExecutionTicks = DateTime.Now.Ticks
         Try
-          If Not MyConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(MyConnection.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
-          Dim MyCommand As New SqlCommand With {.Connection = MyConnection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(4122), .CommandText = tmpProcResult.ProcName}
-          MyCommand.Parameters.AddRange(ParamList.ToArray)
-          MyCommand.ExecuteNonQuery()
+          Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveErrorLog), .CommandText = result.ProcName}
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
           'Check for success then set ReturnValue
-          If MyCommand.Parameters("@ErrorLogID").Value Is DBNull.Value Then
+          If cmd.Parameters("@ErrorLogID").Value Is DBNull.Value Then
             Throw New Exception("No value was returned for ErrorLogID")
           End If
-          tmpProcResult.ReturnValue = DirectCast(MyCommand.Parameters("@ErrorLogID").Value, Integer?)
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, Nothing, False)
-        Catch sex As SqlException
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sex, False)
+          result.ReturnValue = DirectCast(cmd.Parameters("@ErrorLogID").Value, Integer?)
+          result.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, Nothing, False)
+        Catch sqlEx As SqlException
+          result.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, ex, Nothing, False)
+          result.Finalise(ProcError, ExecutionTicks, Nothing, ex, Nothing, False)
         Finally
           ' Caches are cleared even when the save failed, since this runs in Finally.
           CacheExpiry.ExpireSaveRelatedCache()
-          If MyConnection IsNot Nothing Then MyConnection.CloseConn()
-          MyConnection.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
         End Try
-        Return tmpProcResult
+        Return result
       Finally
         ' The hourglass is hidden on every path, including when building the parameters throws.
         RENNONOR.HideDALHourGlass?.Invoke()

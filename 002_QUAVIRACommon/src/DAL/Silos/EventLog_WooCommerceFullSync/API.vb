@@ -35,7 +35,7 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
                 .RootName = "EventLog_WooCommerceFullSync",
                 .RootDisplayName = "EventLog_WooCommerceFullSync"
             }
-            Dim exemessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -53,30 +53,30 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
                 Next
                 If processrslt.MasterData Is Nothing Then
                     processrslt.CacheItemID = DateTime.Now.Ticks
-                    processrslt.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18109)
-                    processrslt.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18109)
-                    processrslt.MaxRows = RENNONOR.DataLayer.GetMaxRows(18109)
-                    Dim DataBaseConn As New Connection
-                    Dim sqlCmd As SqlCommand
-                    Dim sqlDA As New SqlDataAdapter
+                    processrslt.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetEventLog_WooCommerceFullSync)
+                    processrslt.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetEventLog_WooCommerceFullSync)
+                    processrslt.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetEventLog_WooCommerceFullSync)
+                    Dim conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim sqlDT As New DataTable
-                    Dim exeDuration = DateTime.Now.Ticks
+                    Dim startTicks = DateTime.Now.Ticks
                     processrslt.Parameters = processrslt.SQLParameters
                     Try
                         ' Shown only when the database is hit; the outer Finally hides it on every
                         ' path.
                         RENNONOR.ShowDALHourGlass?.Invoke()
-                        If Not DataBaseConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DataBaseConn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                        sqlCmd = New SqlCommand
-                        sqlCmd.Connection = DataBaseConn.Conn
-                        sqlCmd.CommandType = CommandType.StoredProcedure
-                        sqlCmd.CommandTimeout = processrslt.QueryTimeout
-                        sqlCmd.CommandText = processrslt.ProcName
-                        sqlCmd.Parameters.AddRange(processrslt.SQLParameters.ToArray)
-                        sqlDA.SelectCommand = sqlCmd
+                        cmd = New SqlCommand
+                        cmd.Connection = conn.Conn
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.CommandTimeout = processrslt.QueryTimeout
+                        cmd.CommandText = processrslt.ProcName
+                        cmd.Parameters.AddRange(processrslt.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
                         sqlDT.BeginLoadData()
-                        sqlDA.Fill(sqlDT)
+                        adapter.Fill(sqlDT)
                         sqlDT.EndLoadData()
                         Dim _actualrows = sqlDT.Rows.Count
                         ' E.g. 500 rows with MaxRows 200 keeps the first 200 and sets IsMaxRows. A
@@ -88,16 +88,16 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
                         processrslt.MasterData = sqlDT
                         ' Only a successful fill is cached.
                         CacheItemList.Add(processrslt)
-                        processrslt.Finalise(exemessage, exeDuration, , , , False)
+                        processrslt.Finalise(webUserName, startTicks, , , , False)
 
                     Catch ex As SqlException
-                        processrslt.Finalise(exemessage, exeDuration, , , ex, False)
+                        processrslt.Finalise(webUserName, startTicks, , , ex, False)
                     Catch ex As Exception
-                        processrslt.Finalise(exemessage, exeDuration, , ex, , False)
+                        processrslt.Finalise(webUserName, startTicks, , ex, , False)
                     Finally
-                        If DataBaseConn IsNot Nothing Then DataBaseConn.CloseConn()
-                        DataBaseConn.Dispose()
-                        sqlDA.Dispose()
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
+                        adapter.Dispose()
 
                     End Try
 
@@ -130,9 +130,9 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
 
-                Dim sParams As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                Return sParams
+                Return parameters
 
             End Get
         End Property

@@ -24,7 +24,7 @@ Namespace DAL.Silos.Location
 
     Public Function [Get](Optional ByVal IsActive As Boolean = False, Optional ByVal IsHeadOffice As Boolean = False, Optional ByVal LocationID As Integer? = Nothing, Optional ByVal IsWWAgency As Boolean = False) As CacheItem
       Dim cacheItem As New CacheItem(IsActive, IsHeadOffice, LocationID, IsWWAgency) With {.ProcName = "usp_GetLocation", .RootName = "Location", .RootDisplayName = "Location"}
-      Dim AuditLogID As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' This is recorded even when the result comes from the cache.
       RENNONOR.LastActivityDateTime = DateTime.Now
@@ -71,16 +71,16 @@ Namespace DAL.Silos.Location
 
           ' setup cache params
           cacheItem.CacheItemID = DateTime.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(88)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(88)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(88)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLocation)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation)
 
           ' setup sql params
-          Dim dbConnection As New Connection
-          Dim cmdSQL As SqlCommand
-          Dim adpSQL As New SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlCommand
+          Dim adapter As New SqlDataAdapter
           Dim dstSQL As New DataTable
-          Dim SQLTicks As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           ' copy the latest values to the sql param objects
           cacheItem.Parameters = cacheItem.SQLParameters
@@ -91,16 +91,16 @@ Namespace DAL.Silos.Location
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             ' open the connection and create the data adapter and table
-            If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-            cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
-            cmdSQL.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+            cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
-            adpSQL.SelectCommand = cmdSQL
+            adapter.SelectCommand = cmd
 
             ' Fill the datatable
             dstSQL.BeginLoadData()
-            adpSQL.Fill(dstSQL)
+            adapter.Fill(dstSQL)
             dstSQL.EndLoadData()
 
             ' Track if the max rows value for the procedure has been exceeded
@@ -120,16 +120,16 @@ Namespace DAL.Silos.Location
             CacheItemList.Add(cacheItem)
 
             ' update the cache item and the query audit
-            cacheItem.Finalise(AuditLogID, SQLTicks)
+            cacheItem.Finalise(webUserName, startTicks)
 
           Catch ex As SqlException
-            cacheItem.Finalise(AuditLogID, SQLTicks, sQLException:=ex)
+            cacheItem.Finalise(webUserName, startTicks, sQLException:=ex)
           Catch ex As Exception
-            cacheItem.Finalise(AuditLogID, SQLTicks, exception:=ex)
+            cacheItem.Finalise(webUserName, startTicks, exception:=ex)
           Finally
-            dbConnection?.CloseConn()
-            dbConnection.Dispose()
-            adpSQL.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed lookup returns before ApplyLinq and the max rows handler. It was never added
@@ -149,129 +149,129 @@ Namespace DAL.Silos.Location
     End Function
 
     Public Function Save(ByVal AddressText As String, ByVal ContactText As String, ByVal DefaultStockLocationID As Integer?, ByVal DepartmentCode As String, ByVal IsActive As Boolean, ByVal LocationID As Integer?, ByVal LocationName As String, ByVal LocationTypeID As Integer?, ByVal RemoteServerID As Integer?, ByVal SortOrder As Integer?, ByVal SupplierID As Integer?) As ProcResult
-      Dim saveParams As New List(Of SqlParameter)
-      Dim AuditLogID As String = Nothing
+      Dim parameters As New List(Of SqlParameter)
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
 
         ' create the sql parameters
-        saveParams.Add(ParameterHelper.CreateParameter("AddressText", SqlDbType.VarChar, ParameterDirection.Input, AddressText))
-        saveParams.Add(ParameterHelper.CreateParameter("ContactText", SqlDbType.VarChar, ParameterDirection.Input, ContactText))
-        saveParams.Add(ParameterHelper.CreateParameter("DefaultStockLocationID", SqlDbType.Int, ParameterDirection.Input, DefaultStockLocationID))
-        saveParams.Add(ParameterHelper.CreateParameter("DepartmentCode", SqlDbType.VarChar, ParameterDirection.Input, DepartmentCode))
-        saveParams.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+        parameters.Add(ParameterHelper.CreateParameter("AddressText", SqlDbType.VarChar, ParameterDirection.Input, AddressText))
+        parameters.Add(ParameterHelper.CreateParameter("ContactText", SqlDbType.VarChar, ParameterDirection.Input, ContactText))
+        parameters.Add(ParameterHelper.CreateParameter("DefaultStockLocationID", SqlDbType.Int, ParameterDirection.Input, DefaultStockLocationID))
+        parameters.Add(ParameterHelper.CreateParameter("DepartmentCode", SqlDbType.VarChar, ParameterDirection.Input, DepartmentCode))
+        parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
         ' InputOutput lets a caller pass no value for a new location and receive the id the
         ' procedure assigns.
-        saveParams.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.InputOutput, LocationID))
-        saveParams.Add(ParameterHelper.CreateParameter("LocationName", SqlDbType.VarChar, ParameterDirection.Input, LocationName))
-        saveParams.Add(ParameterHelper.CreateParameter("LocationTypeID", SqlDbType.Int, ParameterDirection.Input, LocationTypeID))
-        saveParams.Add(ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.Input, RemoteServerID))
-        saveParams.Add(ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
-        saveParams.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-        Dim saveResult As New ProcResult With {.ProcName = "usp_SaveLocation", .RootName = "Location", .Parameters = saveParams, .ProcType = Enums.ProcType.SAVE}
+        parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.InputOutput, LocationID))
+        parameters.Add(ParameterHelper.CreateParameter("LocationName", SqlDbType.VarChar, ParameterDirection.Input, LocationName))
+        parameters.Add(ParameterHelper.CreateParameter("LocationTypeID", SqlDbType.Int, ParameterDirection.Input, LocationTypeID))
+        parameters.Add(ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.Input, RemoteServerID))
+        parameters.Add(ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
+        parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+        Dim result As New ProcResult With {.ProcName = "usp_SaveLocation", .RootName = "Location", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
 
         ' inform any linked UIs that data access is starting
         RENNONOR.ShowDALHourGlass?.Invoke()
 
-        Dim dbConnection As New Connection
-        Dim cmdSQL As SqlCommand
-        Dim SQLTicks As Long = DateTime.Now.Ticks
+        Dim conn As New Connection
+        Dim cmd As SqlCommand
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
 
           ' open the connection and create the procedure command object
-          If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
-          cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(301), .CommandText = saveResult.ProcName}
-          cmdSQL.Parameters.AddRange(saveParams.ToArray)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+          cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveLocation), .CommandText = result.ProcName}
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           ' execute the procedure
-          cmdSQL.ExecuteNonQuery()
+          cmd.ExecuteNonQuery()
 
           ' get the value for any output parameters that have been explicitly identified
-          If cmdSQL.Parameters("@LocationID").Value Is DBNull.Value Then
+          If cmd.Parameters("@LocationID").Value Is DBNull.Value Then
             ' A missing id is treated as a failed save. The general catch records it, and the
             ' caller sees it only through the returned result.
             Throw New Exception("No value was returned for LocationID")
           Else
-            saveResult.ReturnValue = CType(cmdSQL.Parameters("@LocationID").Value, Integer?)
+            result.ReturnValue = CType(cmd.Parameters("@LocationID").Value, Integer?)
           End If
 
           ' update the process result and write to the query audit
-          saveResult.Finalise(AuditLogID, SQLTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          saveResult.Finalise(AuditLogID, SQLTicks, sQLException:=ex)
+          result.Finalise(webUserName, startTicks, sQLException:=ex)
         Catch ex As Exception
-          saveResult.Finalise(AuditLogID, SQLTicks, exception:=ex)
+          result.Finalise(webUserName, startTicks, exception:=ex)
         Finally
 
           ' Expire RelatedTo Cache
           CacheExpiry.ExpireSaveRelatedCache()
 
           ' dispose of any resources
-          dbConnection?.CloseConn()
-          dbConnection.Dispose()
+          conn?.CloseConn()
+          conn.Dispose()
         End Try
 
         ' SQL and other errors are recorded on the result rather than rethrown, so callers must
         ' check it for success.
-        Return saveResult
+        Return result
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()
       End Try
     End Function
 
     Public Function Delete(ByVal LocationID As Integer?) As ProcResult
-      Dim deleteParams As New List(Of SqlParameter)
-      Dim AuditLogID As String = Nothing
+      Dim parameters As New List(Of SqlParameter)
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
 
         ' create the sql parameters
-        deleteParams.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+        parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
         ' Errors from the procedure are recorded on this result rather than rethrown, so callers
         ' must check it.
-        Dim deleteResult As New ProcResult With {.ProcName = "usp_DeleteLocation", .RootName = "Location", .Parameters = deleteParams, .ProcType = Enums.ProcType.DELETE}
+        Dim result As New ProcResult With {.ProcName = "usp_DeleteLocation", .RootName = "Location", .Parameters = parameters, .ProcType = Enums.ProcType.DELETE}
 
         ' inform any linked UIs that data access is starting
         RENNONOR.ShowDALHourGlass?.Invoke()
 
-        Dim dbConnection As New Connection
-        Dim cmdSQL As SqlCommand
-        Dim SQLTicks As Long = DateTime.Now.Ticks
+        Dim conn As New Connection
+        Dim cmd As SqlCommand
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
 
           ' open the connection and create the procedure command object
-          If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
-          cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17), .CommandText = deleteResult.ProcName}
-          cmdSQL.Parameters.AddRange(deleteParams.ToArray)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+          cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteLocation), .CommandText = result.ProcName}
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           ' execute the procedure
-          cmdSQL.ExecuteNonQuery()
+          cmd.ExecuteNonQuery()
 
           ' update the process result and write to the query audit
-          deleteResult.Finalise(AuditLogID, SQLTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          deleteResult.Finalise(AuditLogID, SQLTicks, sQLException:=ex)
+          result.Finalise(webUserName, startTicks, sQLException:=ex)
         Catch ex As Exception
-          deleteResult.Finalise(AuditLogID, SQLTicks, exception:=ex)
+          result.Finalise(webUserName, startTicks, exception:=ex)
         Finally
 
           ' Expire RelatedTo Cache
           CacheExpiry.ExpireDeleteRelatedCache()
 
           ' dispose of any resources
-          dbConnection?.CloseConn()
-          dbConnection.Dispose()
+          conn?.CloseConn()
+          conn.Dispose()
         End Try
 
-        Return deleteResult
+        Return result
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()
       End Try

@@ -31,7 +31,7 @@ Namespace DAL.Silos.Location_List
     Public Function [Get](Optional DBSearchText As String = Nothing, Optional IsActive As Boolean = False, Optional LocationTypeID As Integer? = Nothing) As CacheItem
       Dim lrsp As CacheItem
       Dim lrs As CacheItem = New CacheItem(DBSearchText, IsActive, LocationTypeID) With {.ProcName = "usp_GetLocation_List", .RootName = "Location_List", .RootDisplayName = "Location_List"}
-      Dim cnnErr As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         'Handle any expired results
@@ -63,23 +63,23 @@ Namespace DAL.Silos.Location_List
           'Call API
           lrs.CacheItemID = Date.Now.Ticks
           ' The same setting ID supplies the timeout, the cache expiry and the row cap.
-          lrs.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(89)
-          lrs.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(89)
-          lrs.MaxRows = RENNONOR.DataLayer.GetMaxRows(89)
-          Dim appDBConn As Connection = New Connection()
-          Dim SQLComm As SqlCommand
-          Dim DataAdapt As SqlDataAdapter = New SqlDataAdapter()
+          lrs.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLocation_List)
+          lrs.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation_List)
+          lrs.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation_List)
+          Dim conn As Connection = New Connection()
+          Dim cmd As SqlCommand
+          Dim adapter As SqlDataAdapter = New SqlDataAdapter()
           Dim apiData As DataTable = New DataTable()
-          Dim startDate As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
           lrs.Parameters = lrs.SQLParameters()
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If Not appDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(appDBConn.ConnectionError)
-            SQLComm = New SqlCommand() With {.Connection = appDBConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = lrs.QueryTimeout, .CommandText = lrs.ProcName}
-            SQLComm.Parameters.AddRange(lrs.SQLParameters.ToArray())
-            DataAdapt.SelectCommand = SQLComm
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+            cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = lrs.QueryTimeout, .CommandText = lrs.ProcName}
+            cmd.Parameters.AddRange(lrs.SQLParameters.ToArray())
+            adapter.SelectCommand = cmd
             apiData.BeginLoadData()
-            DataAdapt.Fill(apiData)
+            adapter.Fill(apiData)
             apiData.EndLoadData()
             Dim rowCount As Integer = apiData.Rows.Count
             ' For example, with MaxRows 500 and 620 rows returned, the first 500 are kept and
@@ -90,15 +90,15 @@ Namespace DAL.Silos.Location_List
             End If
             lrs.MasterData = apiData
             CacheItemList.Add(lrs)
-            lrs.Finalise(cnnErr, startDate, Nothing, Nothing, Nothing, False)
+            lrs.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlex As SqlException
-            lrs.Finalise(cnnErr, startDate, Nothing, Nothing, sqlex, False)
+            lrs.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            lrs.Finalise(cnnErr, startDate, Nothing, ex, Nothing, False)
+            lrs.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            appDBConn?.CloseConn()
-            appDBConn.Dispose()
-            DataAdapt.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
           ' Returning here still runs the outer Finally, so the hourglass is hidden on failure
           ' too.

@@ -40,7 +40,7 @@ Namespace DAL.Silos.Movement
 
       End With
 
-      Dim AppName As String = Nothing
+      Dim webUserName As String = Nothing
 
       Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -87,25 +87,25 @@ Namespace DAL.Silos.Movement
         If newItem.MasterData Is Nothing Then
 
           newItem.CacheItemID = Date.Now.Ticks
-          newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(91)
-          newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(91)
-          newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(91)
+          newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement)
+          newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement)
+          newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement)
 
-          Dim dbOperator As New Framework.Connection
+          Dim conn As New Framework.Connection
           Dim cmd As SqlClient.SqlCommand
-          Dim da As New SqlClient.SqlDataAdapter
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
-          Dim sqlStart As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           newItem.Parameters = newItem.SQLParameters
 
           Try
             Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-            If Not dbOperator.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbOperator.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
             cmd = New SqlClient.SqlCommand With {
-              .Connection = dbOperator.Conn,
+              .Connection = conn.Conn,
               .CommandType = System.Data.CommandType.StoredProcedure,
               .CommandTimeout = newItem.QueryTimeout,
               .CommandText = newItem.ProcName
@@ -113,10 +113,10 @@ Namespace DAL.Silos.Movement
 
             cmd.Parameters.AddRange(newItem.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             Dim rowCount As Integer = dt.Rows.Count
@@ -133,16 +133,16 @@ Namespace DAL.Silos.Movement
             ' Only a successful load reaches this point, so failures are never cached.
             CacheItemList.Add(newItem)
 
-            newItem.Finalise(AppName, sqlStart)
+            newItem.Finalise(webUserName, startTicks)
 
           Catch ex As SqlClient.SqlException
-            newItem.Finalise(AppName, sqlStart, sqlException:=ex)
+            newItem.Finalise(webUserName, startTicks, sqlException:=ex)
           Catch ex As Exception
-            newItem.Finalise(AppName, sqlStart, exception:=ex)
+            newItem.Finalise(webUserName, startTicks, exception:=ex)
           Finally
-            dbOperator?.CloseConn()
-            dbOperator.Dispose()
-            da.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           If Not newItem.Success Then Return newItem

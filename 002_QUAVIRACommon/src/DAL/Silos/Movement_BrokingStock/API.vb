@@ -39,7 +39,7 @@ Public Class API
             cacheResult.ProcName = "usp_GetMovement_BrokingStock"
             cacheResult.RootName = "Movement_BrokingStock"
             cacheResult.RootDisplayName = "Movement_BrokingStock"
-        Dim errMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -93,37 +93,37 @@ Public Class API
                 'Data not available in cache, so get from DB
                 cacheResult.CacheItemID = Date.Now.Ticks
                 ' All three limits are looked up with the same key.
-                cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(6570)
-                cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(6570)
-                cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(6570)
+                cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_BrokingStock)
+                cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_BrokingStock)
+                cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_BrokingStock)
 
-                Dim db As New Connection()
+                Dim conn As New Connection()
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
 
                 MasterData = New DataTable
-                Dim procStartTicks As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 cacheResult.Parameters = cacheResult.SQLParameters
 
                 Try
 
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(db.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     cmd = New SqlCommand() With {
-                        .Connection = db.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = cacheResult.QueryTimeout,
                         .CommandText = cacheResult.ProcName
                     }
 
                     cmd.Parameters.AddRange(cacheResult.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' BeginLoadData turns off notifications, index upkeep and constraints during
                     ' the fill, and EndLoadData turns them back on.
                     MasterData.BeginLoadData()
-                    da.Fill(MasterData)
+                    adapter.Fill(MasterData)
                     MasterData.EndLoadData()
 
 
@@ -139,16 +139,16 @@ Public Class API
                     cacheResult.MasterData = MasterData
                     ' Only a completed fill reaches this line, so a failed query is never cached.
                     CacheItemList.Add(cacheResult)
-                    cacheResult.Finalise(errMessage, procStartTicks, Nothing, Nothing, Nothing, False)
+                    cacheResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlex As SqlException
-                    cacheResult.Finalise(errMessage, procStartTicks, Nothing, Nothing, sqlex, False)
+                    cacheResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
                 Catch ex As Exception
-                    cacheResult.Finalise(errMessage, procStartTicks, Nothing, ex, Nothing, False)
+                    cacheResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If db IsNot Nothing Then db.CloseConn()
-                    db.Dispose()
-                    da.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed result is returned as it stands, without filtering.
                 If Not cacheResult.Success Then

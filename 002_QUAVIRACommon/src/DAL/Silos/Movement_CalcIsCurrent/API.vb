@@ -32,7 +32,7 @@ Public Class API
 
         ' The procedure takes no parameters; the empty list is still stored on the result.
         Dim parameters As New List(Of SqlParameter)
-        Dim errMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -47,20 +47,20 @@ Public Class API
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            Dim db As New Connection()
+            Dim conn As New Connection()
             Dim cmd As New SqlCommand()
-            Dim procStartTicks As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
 
             Try
 
                 ' Messages the procedure prints while it runs are collected here and returned as
                 ' result.Information.
                 _infoMessage = New StringBuilder
-                If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(db.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                cmd.Connection = db.Conn
+                cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(220)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_CalcIsCurrent)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray)
                 ' The handler is attached before execution so that every message raised during the
@@ -68,12 +68,12 @@ Public Class API
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 
-                result.Finalise(errMessage, procStartTicks, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch sqlex As SqlException
-                result.Finalise(errMessage, procStartTicks, Nothing, Nothing, sqlex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
             Catch ex As Exception
-                result.Finalise(errMessage, procStartTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 result.Information = _infoMessage
                 ' The handler is detached before the connection is closed.
@@ -83,8 +83,8 @@ Public Class API
                 ' fails or times out.
                 CacheExpiry.ExpireProcessRelatedCache()
 
-                If db IsNot Nothing Then db.CloseConn()
-                db.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return result

@@ -30,7 +30,7 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
 				cacheItemToReturn.ProcName = "usp_GetMovement_DiscontinuationStock"
 			cacheItemToReturn.RootName = "Movement_DiscontinuationStock"
 			cacheItemToReturn.RootDisplayName = "Movement_DiscontinuationStock"
-			Dim CheckCreatedDateTime As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
@@ -111,32 +111,32 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
 				If cacheItemToReturn.MasterData Is Nothing Then
           cacheItemToReturn.CacheItemID = Date.Now.Ticks
           ' Timeout, expiry and row limit share one key.
-          cacheItemToReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(6360)
-          cacheItemToReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(6360)
-          cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(6360)
+          cacheItemToReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_DiscontinuationStock)
+          cacheItemToReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_DiscontinuationStock)
+          cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_DiscontinuationStock)
 
           Dim conn As New Framework.Connection
-          Dim sqlCN As SqlClient.SqlCommand
-          Dim da As New SqlClient.SqlDataAdapter
+          Dim cmd As SqlClient.SqlCommand
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
-          Dim GetItemsStartTicks As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
           cacheItemToReturn.Parameters = cacheItemToReturn.SQLParameters
 
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
             If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
 
-            sqlCN = New SqlClient.SqlCommand
-            sqlCN.Connection = conn.Conn
-            sqlCN.CommandType = CommandType.StoredProcedure
-            sqlCN.CommandTimeout = cacheItemToReturn.QueryTimeout
-            sqlCN.CommandText = cacheItemToReturn.ProcName
-            sqlCN.Parameters.AddRange(cacheItemToReturn.SQLParameters.ToArray)
-            da.SelectCommand = sqlCN
+            cmd = New SqlClient.SqlCommand
+            cmd.Connection = conn.Conn
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.CommandTimeout = cacheItemToReturn.QueryTimeout
+            cmd.CommandText = cacheItemToReturn.ProcName
+            cmd.Parameters.AddRange(cacheItemToReturn.SQLParameters.ToArray)
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
             ' Rows beyond MaxRows are dropped and the item is flagged. A MaxRows of 0 keeps
             ' an empty table with the same columns.
@@ -148,15 +148,15 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
 
             ' Only successful loads reach the cache.
             CacheItemList.Add(cacheItemToReturn)
-            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, Nothing, Nothing, False)
+            cacheItemToReturn.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlEX As SqlClient.SqlException
-            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, Nothing, sqlEX, False)
+            cacheItemToReturn.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEX, False)
           Catch ex As Exception
-            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, ex, Nothing, False)
+            cacheItemToReturn.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             conn?.CloseConn()
             conn.Dispose()
-            da.Dispose()
+            adapter.Dispose()
           End Try
 
           If cacheItemToReturn.Success = False Then Return cacheItemToReturn

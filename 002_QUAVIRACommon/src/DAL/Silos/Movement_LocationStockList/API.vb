@@ -37,7 +37,7 @@ Public Class API
     result.ProcName = "usp_GetMovement_LocationStockList"
     result.RootName = "Movement_LocationStockList"
     result.RootDisplayName = "Movement_LocationStockList"
-    Dim tempUserID As String = Nothing
+    Dim webUserName As String = Nothing
 
     Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -75,15 +75,15 @@ Public Class API
         result.CacheItemID = DateTime.Now.Ticks
 
         ' All three settings use the same key; change them together.
-        result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17946)
-        result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17946)
-        result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17946)
+        result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_LocationStockList)
+        result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_LocationStockList)
+        result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_LocationStockList)
 
-        Using conn As New Framework.Connection, da As New SqlClient.SqlDataAdapter
+        Using conn As New Framework.Connection, adapter As New SqlClient.SqlDataAdapter
           Dim cmd As SqlClient.SqlCommand
           Dim dt As New DataTable
 
-          Dim startDate As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           result.Parameters = result.SQLParameters
 
@@ -104,9 +104,9 @@ Public Class API
             cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
             '' Execute query.
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' Trim the number of rows to the maximum specified, otherwise the system could run out of memory!
@@ -121,11 +121,11 @@ Public Class API
             CacheItemList.Add(result)
 
             ' Finalise data access operation.
-            result.Finalise(tempUserID, startDate, Nothing, Nothing, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch ex As SqlClient.SqlException
-            result.Finalise(tempUserID, startDate, Nothing, Nothing, ex, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            result.Finalise(tempUserID, startDate, Nothing, ex, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then
               conn.CloseConn()
@@ -165,11 +165,11 @@ Public Class CacheItem
 
   Public Overloads ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim result As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
-      result.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
+      parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
 
-      Return result
+      Return parameters
     End Get
   End Property
 
@@ -178,11 +178,11 @@ Public Class CacheItem
   ''' </summary>
   Public Overloads ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
     Get
-      Dim result As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
-      result.AddRange(SQLParameters)
+      parameters.AddRange(SQLParameters)
 
-      Return result
+      Return parameters
     End Get
   End Property
 

@@ -34,7 +34,7 @@ Public Class API
     result.ProcName = "usp_GetMovement_LocationStock_DutyPaidList"
     result.RootName = "Movement_LocationStock_DutyPaidList"
     result.RootDisplayName = "Movement_LocationStock_DutyPaidList"
-    Dim tempUserID As String = Nothing
+    Dim webUserName As String = Nothing
 
     Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -171,15 +171,15 @@ Public Class API
         result.CacheItemID = DateTime.Now.Ticks
 
         ' All three settings use the same key; change them together.
-        result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17945)
-        result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17945)
-        result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17945)
+        result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_LocationStock_DutyPaidList)
+        result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_LocationStock_DutyPaidList)
+        result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_LocationStock_DutyPaidList)
 
-        Using conn As New Framework.Connection, da As New SqlClient.SqlDataAdapter
+        Using conn As New Framework.Connection, adapter As New SqlClient.SqlDataAdapter
           Dim cmd As SqlClient.SqlCommand
           Dim dt As New DataTable
 
-          Dim startDate As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           result.Parameters = result.SQLParameters
 
@@ -200,9 +200,9 @@ Public Class API
             cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
             '' Execute query.
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' Trim the number of rows to the maximum specified, otherwise the system could run out of memory!
@@ -217,11 +217,11 @@ Public Class API
             CacheItemList.Add(result)
 
             ' Finalise data access operation.
-            result.Finalise(tempUserID, startDate, Nothing, Nothing, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch ex As SqlClient.SqlException
-            result.Finalise(tempUserID, startDate, Nothing, Nothing, ex, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            result.Finalise(tempUserID, startDate, Nothing, ex, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then
               conn.CloseConn()

@@ -33,19 +33,19 @@ Public Class API
 
     Public Function Execute(Optional SalesOrderID As Int32? = Nothing) As ProcResult
 
-        Dim params As New List(Of System.Data.SqlClient.SqlParameter)()
-        Dim errorMessage As String = Nothing
+        Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)()
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             ' Create parameters
-            params.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
             Dim result As New ProcResult With {
                 .ProcName = "usp_ProcessMovement_PopulateSalesOrderStock",
                 .RootName = "Movement_PopulateSalesOrderStock",
-                .Parameters = params,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.PROCESS
             }
 
@@ -53,7 +53,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection()
             Dim cmd As New SqlCommand()
-            Dim startTime As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 _infoMessage = New StringBuilder()
@@ -61,20 +61,20 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13165)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PopulateSalesOrderStock)
                 cmd.CommandText = result.ProcName
-                cmd.Parameters.AddRange(params.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 ' Execute the command
                 cmd.ExecuteNonQuery()
-                result.Finalise(errorMessage, startTime)
+                result.Finalise(webUserName, startTicks)
 
             Catch ex As SqlException
-                result.Finalise(errorMessage, startTime, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                result.Finalise(errorMessage, startTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 result.Information = _infoMessage
                 If Not cmd.Connection Is Nothing Then

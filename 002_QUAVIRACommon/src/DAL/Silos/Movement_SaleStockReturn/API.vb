@@ -38,7 +38,7 @@ Namespace DAL.Silos.Movement_SaleStockReturn
 
             Dim procResult As QUAVIRA.Common.DAL.Framework.ProcResult
             Dim parameters = New List(Of SqlParameter)
-            Dim startDate As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Recorded before the connection is tried, so a failed call still counts as activity.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -72,29 +72,29 @@ Namespace DAL.Silos.Movement_SaleStockReturn
 
                     cmd.Connection = connection.Conn
                     cmd.CommandType = System.Data.CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(227)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_SaleStockReturn)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' Attached before the command runs so that messages the procedure raises are
                     ' collected.
-                    AddHandler CType(cmd.Connection, System.Data.SqlClient.SqlConnection).InfoMessage, AddressOf Proc_InfoMessage
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()
                     ' No exception is passed on success. SqlException and other errors go to
                     ' separate arguments below.
-                    procResult.Finalise(startDate, startTicks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(startDate, startTicks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(startDate, startTicks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Set in Finally so that messages gathered before a failure are still
                     ' returned.
                     procResult.Information = _infoMessage
                     ' Detached so the SqlConnection no longer calls back into this instance.
-                    If Not cmd.Connection Is Nothing Then RemoveHandler CType(cmd.Connection, System.Data.SqlClient.SqlConnection).InfoMessage, AddressOf Proc_InfoMessage
+                    If Not cmd.Connection Is Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     ' Runs after success and failure alike, so cached lists are dropped whenever
                     ' the process was attempted.

@@ -33,7 +33,7 @@ Public Class API
 	Public Function Execute(Optional ByVal ClientID As Nullable(Of Integer) = Nothing, Optional ByVal Notes As String = Nothing, Optional ByVal ProductID As Nullable(Of Integer) = Nothing, Optional ByVal StockLocationID As Nullable(Of Integer) = Nothing, Optional ByVal StockQty As Nullable(Of Decimal) = Nothing, Optional ByVal StockTypeID As Nullable(Of Integer) = Nothing) As ProcResult
 
 		Dim Parameters As New List(Of SqlClient.SqlParameter)
-		Dim record As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
 			Parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
@@ -48,16 +48,16 @@ Public Class API
 
 			RENNONOR.ShowDALHourGlass?.Invoke
 
-			Dim client As New Framework.Connection
+			Dim conn As New Framework.Connection
 			Dim cmd As New SqlClient.SqlCommand
-			Dim requestStart As Long = DateTime.Now.Ticks
+			Dim startTicks As Long = DateTime.Now.Ticks
 			_infoMessage = New StringBuilder
 			Try
 				' A failed open throws here so the general Catch records the connection error.
-				If client.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(client.ConnectionError)
-				cmd.Connection = client.Conn
+				If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
+				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
-				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(228)
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockAdd)
 				cmd.CommandText = Result.ProcName
 				cmd.Parameters.AddRange(Parameters.ToArray)
 				' Attached before execution so PRINT and low-severity messages raised by the
@@ -73,19 +73,19 @@ Public Class API
 					Result.ReturnValue = DirectCast(cmd.Parameters("@ProductID").Value, Integer?)
 				End If
 
-				Result.Finalise(record, requestStart, Nothing, Nothing, Nothing, False)
+				Result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
-				Result.Finalise(record, requestStart, Nothing, Nothing, ex, False)
+				Result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				Result.Finalise(record, requestStart, Nothing, ex, Nothing, False)
+				Result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				Result.Information = _infoMessage
 				' Detached before closing so the connection keeps no reference to this instance.
 				If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				CacheExpiry.ExpireProcessRelatedCache
-				If client IsNot Nothing Then client.CloseConn()
-				client.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 			End Try
 
 			Return Result

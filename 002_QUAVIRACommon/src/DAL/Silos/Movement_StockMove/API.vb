@@ -41,7 +41,7 @@ Public Class API
 
 		Dim Parameters As New List(Of SqlClient.SqlParameter)
 		' Stays Nothing for the whole call and is passed unchanged to every Finalise.
-		Dim PreviousProcName As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
@@ -58,7 +58,7 @@ Public Class API
 			Parameters.Add(Helpers.ParameterHelper.CreateParameter("ToStockLocationID", SqlDbType.Int, ParameterDirection.Input, ToStockLocationID))
 
 			'Set the return object...
-			Dim retObject As New ProcResult With { _
+			Dim result As New ProcResult With { _
 				.ProcName = "usp_ProcessMovement_StockMove", _
 				.RootName = "Movement_StockMove", _
 				.Parameters = Parameters, _
@@ -69,80 +69,80 @@ Public Class API
 			If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
 			'Create a new connection and an instance of a command object...
-			Dim oDBConn As New Connection
-			Dim oDBComm As New SqlClient.SqlCommand
+			Dim conn As New Connection
+			Dim cmd As New SqlClient.SqlCommand
 
 			'Get ticks in order to start a stopwatch for timing the process...
-			Dim milliseconds As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
 
 				_infoMessage = New StringBuilder
 				'Try opening the connection...
-				If Not oDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					' Turns an open failure into an exception so the general catch records the
 					' connection error text in the result.
-					Throw New Exception(oDBConn.ConnectionError)
+					Throw New Exception(conn.ConnectionError)
 				End If
 
 				'Set the command for execution...
-				oDBComm.Connection = oDBConn.Conn
-				oDBComm.CommandType = CommandType.StoredProcedure
-				oDBComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(230)
-				oDBComm.CommandText = retObject.ProcName
+				cmd.Connection = conn.Conn
+				cmd.CommandType = CommandType.StoredProcedure
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockMove)
+				cmd.CommandText = result.ProcName
 
 				'Add the parameter collection...
-				oDBComm.Parameters.AddRange(Parameters.ToArray())
+				cmd.Parameters.AddRange(Parameters.ToArray())
 
 				'Add the info message delegate...
 				' The handler writes to an instance field, so two calls on the same instance must
 				' not overlap.
-				AddHandler oDBComm.Connection.InfoMessage, New System.Data.SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+				AddHandler cmd.Connection.InfoMessage, New System.Data.SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
 
 				'Execute the stored procedure...
-				oDBComm.ExecuteNonQuery()
+				cmd.ExecuteNonQuery()
 
 				'GET THE OUTPUT PARAMETER VALUE(S)...
-				If oDBComm.Parameters("@ProductID").Value Is DBNull.Value Then
+				If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
 					' A NULL output becomes Nothing instead of failing the conversion to Integer?.
-					retObject.ReturnValue = Nothing
+					result.ReturnValue = Nothing
 				Else
-					retObject.ReturnValue = CType(oDBComm.Parameters("@ProductID").Value, Integer?)
+					result.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
 				End If
 
 				'Finalise the result...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
 
 				'Finalise the result with any error...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
 			Catch ex As Exception
 
 				'Finalise the result with any error...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 			Finally
 
 				'Set the proc info message...
-				retObject.Information = _infoMessage
+				result.Information = _infoMessage
 
 				'Remove the info message delegate (if we have a connection)
-				If oDBComm.Connection IsNot Nothing Then RemoveHandler oDBComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+				If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 				'Expire the cache irrespective of what happens with the SP...
 				CacheExpiry.ExpireProcessRelatedCache()
 
 				'Safely close and dispose of the connection...
-				If oDBConn IsNot Nothing Then oDBConn.CloseConn()
-				oDBConn.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 
 			End Try
 
 			' Also reached after a failure in the inner block, so callers must check the result
 			' for errors. A failure while building the parameters still throws.
-			Return retObject
+			Return result
 
 		Finally
 

@@ -40,7 +40,7 @@ Public Class API
 
 		Dim Parameters As New List(Of SqlClient.SqlParameter)
 		' Never assigned after this, so every Finalise receives Nothing.
-		Dim PreviousProcName As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
@@ -55,7 +55,7 @@ Public Class API
 			Parameters.Add(Helpers.ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
 
 			'Set the return object...
-			Dim retObject As New ProcResult With { _
+			Dim result As New ProcResult With { _
 				.ProcName = "usp_ProcessMovement_StockScrap", _
 				.RootName = "Movement_StockScrap", _
 				.Parameters = Parameters, _
@@ -66,80 +66,80 @@ Public Class API
 			If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
 			'Create a new connection and an instance of a command object...
-			Dim oDBConn As New Connection
-			Dim oDBComm As New SqlClient.SqlCommand
+			Dim conn As New Connection
+			Dim cmd As New SqlClient.SqlCommand
 
 			'Get ticks in order to start a stopwatch for timing the process...
-			Dim milliseconds As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
 
 				_infoMessage = New StringBuilder
 				'Try opening the connection...
-				If Not oDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					' Throwing sends an open failure to the general catch, which records it in the
 					' result.
-					Throw New Exception(oDBConn.ConnectionError)
+					Throw New Exception(conn.ConnectionError)
 				End If
 
 				'Set the command for execution...
-				oDBComm.Connection = oDBConn.Conn
-				oDBComm.CommandType = CommandType.StoredProcedure
-				oDBComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(231)
-				oDBComm.CommandText = retObject.ProcName
+				cmd.Connection = conn.Conn
+				cmd.CommandType = CommandType.StoredProcedure
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockScrap)
+				cmd.CommandText = result.ProcName
 
 				'Add the parameter collection...
-				oDBComm.Parameters.AddRange(Parameters.ToArray())
+				cmd.Parameters.AddRange(Parameters.ToArray())
 
 				'Add the info message delegate...
 				' Messages go into an instance field, so one instance must not run two calls at
 				' once.
-				AddHandler oDBComm.Connection.InfoMessage, New System.Data.SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+				AddHandler cmd.Connection.InfoMessage, New System.Data.SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
 
 				'Execute the stored procedure...
-				oDBComm.ExecuteNonQuery()
+				cmd.ExecuteNonQuery()
 
 				'GET THE OUTPUT PARAMETER VALUE(S)...
-				If oDBComm.Parameters("@ProductID").Value Is DBNull.Value Then
+				If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
 					' A NULL output is returned as Nothing.
-					retObject.ReturnValue = Nothing
+					result.ReturnValue = Nothing
 				Else
-					retObject.ReturnValue = CType(oDBComm.Parameters("@ProductID").Value, Integer?)
+					result.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
 				End If
 
 				'Finalise the result...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
 
 				'Finalise the result with any error...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
 			Catch ex As Exception
 
 				'Finalise the result with any error...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 			Finally
 
 				'Set the proc info message...
-				retObject.Information = _infoMessage
+				result.Information = _infoMessage
 
 				'Remove the info message delegate (if we have a connection)
-				If oDBComm.Connection IsNot Nothing Then RemoveHandler oDBComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+				If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 				'Expire the cache irrespective of what happens with the SP...
 				CacheExpiry.ExpireProcessRelatedCache()
 
 				'Safely close and dispose of the connection...
-				If oDBConn IsNot Nothing Then oDBConn.CloseConn()
-				oDBConn.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 
 			End Try
 
 			' Returned after failures in the inner block too, so callers must check the result. An
 			' exception while building the parameters still escapes.
-			Return retObject
+			Return result
 
 		Finally
 

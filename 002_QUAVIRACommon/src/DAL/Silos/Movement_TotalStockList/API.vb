@@ -36,7 +36,7 @@ Public Class API
         Dim NewCache As New CacheItem(DBSearchText, FilterSupplierID, FilterSupplierQuoteID, HasDutyPaidStock, IsActive, IsBiodynamic, IsDutyPaidStockRequired, IsFineWine, IsOrganic, IsRecentLowDutyPaidStock, IsSparkling, IsStockItem, IsVegan, IsVegetarian, ProductCategoryID, ProductID, ProductSubCategoryID, ProductTagID, ProductTypeID, Vintage, ProducerID, IsAgency, IsVindies) With {.ProcName = "usp_GetMovement_TotalStockList", .RootName = "Movement_TotalStockList", .RootDisplayName = "Movement_TotalStockList"}
 
         'check cache
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -111,17 +111,17 @@ Public Class API
 
                 ' The ID is the creation time in ticks.
                 NewCache.CacheItemID = DateTime.Now.Ticks
-                NewCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17948)
-                NewCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17948)
-                NewCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(17948)
+                NewCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_TotalStockList)
+                NewCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_TotalStockList)
+                NewCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_TotalStockList)
 
                 Dim Conn As New Connection
                 Dim Cmd As SqlCommand
-                Dim SDA As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim DT As New DataTable
 
                 ' Start time in ticks, passed to Finalise for timing.
-                Dim SW As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 NewCache.Parameters = NewCache.SQLParameters
 
                 Try
@@ -139,12 +139,12 @@ Public Class API
                     }
 
                     Cmd.Parameters.AddRange(NewCache.SQLParameters.ToArray())
-                    SDA.SelectCommand = Cmd
+                    adapter.SelectCommand = Cmd
 
                     ' Suspends notifications and constraint checks while the adapter fills the
                     ' table.
                     DT.BeginLoadData()
-                    SDA.Fill(DT)
+                    adapter.Fill(DT)
                     DT.EndLoadData()
 
                     Dim NewMaxRows As Integer = DT.Rows.Count
@@ -162,16 +162,16 @@ Public Class API
                     ' cached.
                     CacheItemList.Add(NewCache)
 
-                    NewCache.Finalise(errorMessage, SW)
+                    NewCache.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    NewCache.Finalise(errorMessage, SW, , , ex)
+                    NewCache.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    NewCache.Finalise(errorMessage, SW, , ex)
+                    NewCache.Finalise(webUserName, startTicks, , ex)
                 Finally
                     If Conn IsNot Nothing Then Conn.CloseConn()
                     Conn.Dispose()
-                    SDA.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' On failure, the item is returned with its error details and without the

@@ -42,7 +42,7 @@ Public Class API
             ci.ProcName = "usp_GetMovement_WineSearcherReport"
             ci.RootName = "Movement_WineSearcherReport"
             ci.RootDisplayName = "Movement_WineSearcherReport"
-            Dim exceptionGUID As String = Nothing
+            Dim webUserName As String = Nothing
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
             Try
                 'Loop through CacheItemList & remove any Expired entries.
@@ -139,7 +139,7 @@ Public Class API
                     'Create & open a database connection.
                     Dim conn = New Framework.Connection()
                     'Create the SQL Statement & Data Adapter.
-                    Dim cmd As SqlClient.SqlCommand, adp = New SqlClient.SqlDataAdapter()
+                    Dim cmd As SqlClient.SqlCommand, adapter = New SqlClient.SqlDataAdapter()
                     'Create a new data table.
                     Dim dt = New DataTable()
                     'Set up the AuditLog object for execution timing stats.
@@ -156,10 +156,10 @@ Public Class API
                         'Build the SQL Statement & Data Adapter.
                         cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = ci.QueryTimeout, .CommandText = ci.ProcName}
                         cmd.Parameters.AddRange(ci.SQLParameters.ToArray())
-                        adp.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         'Fill the Data Table.
                         dt.BeginLoadData()
-                        adp.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         Dim tableRows = dt.Rows.Count
                         Dim setting = ci.MaxRows
@@ -176,15 +176,15 @@ Public Class API
                         ' Reached only after a successful fill, so failed queries never enter the
                         ' cache.
                         CacheItemList.Add(ci)
-                        ci.Finalise(exceptionGUID, start, Nothing, Nothing, Nothing, False)
+                        ci.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlClient.SqlException
-                        ci.Finalise(exceptionGUID, start, Nothing, Nothing, ex, False)
+                        ci.Finalise(webUserName, start, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        ci.Finalise(exceptionGUID, start, Nothing, ex, Nothing, False)
+                        ci.Finalise(webUserName, start, Nothing, ex, Nothing, False)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
-                        adp.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' Failed results return unfiltered.
                     If Not ci.Success Then Return ci

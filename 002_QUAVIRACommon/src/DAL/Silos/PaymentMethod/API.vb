@@ -37,7 +37,7 @@ Public Class API
         requestCacheItem.ProcName = "usp_GetPaymentMethod"
         requestCacheItem.RootName = "PaymentMethod"
         requestCacheItem.RootDisplayName = "PaymentMethod"
-        Dim requestError As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
@@ -87,12 +87,12 @@ Public Class API
             If requestCacheItem.MasterData Is Nothing Then
                 requestCacheItem.CacheItemID = Date.Now.Ticks
                 ' All three settings are looked up with the same key.
-                requestCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(97)
-                requestCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(97)
-                requestCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(97)
+                requestCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPaymentMethod)
+                requestCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPaymentMethod)
+                requestCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPaymentMethod)
                 Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim dataAdapter As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim responseDataTable As New DataTable
                 Dim startTicks As Long = DateTime.Now.Ticks
                 requestCacheItem.Parameters = requestCacheItem.SQLParameters
@@ -108,10 +108,10 @@ Public Class API
                                                          .CommandTimeout = requestCacheItem.QueryTimeout,
                                                          .CommandText = requestCacheItem.ProcName}
                     cmd.Parameters.AddRange(requestCacheItem.SQLParameters.ToArray)
-                    dataAdapter.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' Load mode suspends notifications and constraint checks while Fill adds rows.
                     responseDataTable.BeginLoadData()
-                    dataAdapter.Fill(responseDataTable)
+                    adapter.Fill(responseDataTable)
                     responseDataTable.EndLoadData()
                     Dim rowCount As Integer = responseDataTable.Rows.Count
 
@@ -127,25 +127,25 @@ Public Class API
                     ' without data as a miss.
                     requestCacheItem.MasterData = responseDataTable
                     CacheItemList.Add(requestCacheItem)
-                    requestCacheItem.Finalise(requestError,
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               Nothing,
                                               Nothing,
                                               False)
 
-                Catch thisException As SqlClient.SqlException
-                    requestCacheItem.Finalise(requestError,
+                Catch sqlEx As SqlClient.SqlException
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               Nothing,
-                                              thisException,
+                                              sqlEx,
                                               False)
-                Catch logicException As Exception
-                    requestCacheItem.Finalise(requestError,
+                Catch ex As Exception
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
-                                              logicException,
+                                              ex,
                                               Nothing,
                                               False)
                 Finally
@@ -153,7 +153,7 @@ Public Class API
                     ' either way.
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    dataAdapter.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed fetch is returned unfiltered. The outer Finally still runs.

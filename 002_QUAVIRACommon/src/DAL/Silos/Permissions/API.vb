@@ -35,7 +35,7 @@ Public Class API
         requestCacheItem.ProcName = "usp_Permissions_GetPermissions"
         requestCacheItem.RootName = "Permissions"
         requestCacheItem.RootDisplayName = "Permissions"
-        Dim requestError As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
@@ -73,12 +73,12 @@ Public Class API
             If requestCacheItem.MasterData Is Nothing Then
                 requestCacheItem.CacheItemID = Date.Now.Ticks
                 ' All three settings are looked up with the same key.
-                requestCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(721)
-                requestCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(721)
-                requestCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(721)
+                requestCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetPermissions)
+                requestCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetPermissions)
+                requestCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetPermissions)
                 Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim dataAdapter As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim responseDataTable As New DataTable
                 Dim startTicks As Long = DateTime.Now.Ticks
                 requestCacheItem.Parameters = requestCacheItem.SQLParameters
@@ -94,9 +94,9 @@ Public Class API
                                                          .CommandTimeout = requestCacheItem.QueryTimeout,
                                                          .CommandText = requestCacheItem.ProcName}
                     cmd.Parameters.AddRange(requestCacheItem.SQLParameters.ToArray)
-                    dataAdapter.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     responseDataTable.BeginLoadData()
-                    dataAdapter.Fill(responseDataTable)
+                    adapter.Fill(responseDataTable)
                     responseDataTable.EndLoadData()
                     Dim rowCount As Integer = responseDataTable.Rows.Count
 
@@ -110,31 +110,31 @@ Public Class API
                     ' MasterData must be set before Add, because the lookup at 327 relies on it.
                     requestCacheItem.MasterData = responseDataTable
                     CacheItemList.Add(requestCacheItem)
-                    requestCacheItem.Finalise(requestError,
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               Nothing,
                                               Nothing,
                                               False)
 
-                Catch thisException As SqlClient.SqlException
-                    requestCacheItem.Finalise(requestError,
+                Catch sqlEx As SqlClient.SqlException
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               Nothing,
-                                              thisException,
+                                              sqlEx,
                                               False)
-                Catch logicException As Exception
-                    requestCacheItem.Finalise(requestError,
+                Catch ex As Exception
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
-                                              logicException,
+                                              ex,
                                               Nothing,
                                               False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    dataAdapter.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed fetch is returned unfiltered.

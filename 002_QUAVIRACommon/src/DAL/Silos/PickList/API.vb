@@ -47,7 +47,7 @@ Namespace DAL.Silos.PickList
             itemCache.ProcName = "usp_GetPickList"
             itemCache.RootName = "PickList"
             itemCache.RootDisplayName = "PickList"
-            Dim MethodName As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Set the last API activity timestamp (for app IFDLE operations e.g. @Version back office checking)
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -60,13 +60,13 @@ Namespace DAL.Silos.PickList
                 '-------------------------------------
                 For i As Integer = 1 To CacheItemList.Count
                     Dim taken As CacheItem = Nothing
-                    If CacheItemList.TryTake(taken) AndAlso CDate(taken.ExpiryDateTime) > Date.Now Then CacheItemList.Add(taken)
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
 
                 'Check if an identical call has already been made and is cached. If so, use it.
                 '-----------------------------------------------------------------------------
-                For Each item In (From cacheEntry In CacheItemList Order By CDate(cacheEntry.ExpiryDateTime) Descending)
+                For Each item In (From cacheEntry In CacheItemList Order By cacheEntry.ExpiryDateTime Descending)
                     If item.IsMaxRows Then 'Can service any call for these parameters regardless of if rows are maxed
                         If GeneralHelpers.ExactMatch(item.PickListID, PickListID) Then
                             itemCache = item
@@ -89,20 +89,20 @@ Namespace DAL.Silos.PickList
                     itemCache.CacheItemID = Date.Now.Ticks
                     ' Timeout, cache lifetime and row cap are all read with the same key, so they
                     ' stay consistent for this silo.
-                    itemCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(603)
-                    itemCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(603)
-                    itemCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(603)
+                    itemCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPickList)
+                    itemCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPickList)
+                    itemCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPickList)
 
 
                     'Do lookup
                     '=========
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
                     ' Ticks at the start are passed to Finalise, which records the duration
                     ' against them.
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     ' SQLParameters builds new SqlParameter objects on every read. A SqlParameter
                     ' can belong to only one parameter collection, so Parameters and the command
                     ' each get their own set.
@@ -114,11 +114,11 @@ Namespace DAL.Silos.PickList
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                         cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = itemCache.QueryTimeout, .CommandText = itemCache.ProcName}
                         cmd.Parameters.AddRange(itemCache.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' BeginLoadData suspends notifications and index upkeep while Fill loads
                         ' the rows. EndLoadData restores them.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
 
@@ -137,18 +137,18 @@ Namespace DAL.Silos.PickList
                         ' the next call retries.
                         itemCache.MasterData = dt
                         CacheItemList.Add(itemCache) 'Add all cache to cache list
-                        itemCache.Finalise(MethodName, startTime)
+                        itemCache.Finalise(webUserName, startTicks)
 
-                    Catch sex As SqlException
+                    Catch sqlEx As SqlException
                         ' SqlException must be caught before Exception so it reaches Finalise as
                         ' sqlEx.
-                        itemCache.Finalise(MethodName, startTime, sqlException:=sex)
+                        itemCache.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                     Catch ex As Exception
-                        itemCache.Finalise(MethodName, startTime, exception:=ex)
+                        itemCache.Finalise(webUserName, startTicks, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     'Successful? Return the result
@@ -179,26 +179,26 @@ Namespace DAL.Silos.PickList
 
             'Init
             '=====
-            Dim ParamList As New List(Of SqlParameter)
-            Dim MethodName As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
 
             'Set the last API activity timestamp (for app IFDLE operations e.g. @Version back office checking)
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="FromLocationID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=FromLocationID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="FromLocationID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=FromLocationID))
                 ' InputOutput so the procedure can return the saved PickListID in the same
                 ' parameter.
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.InputOutput, value:=PickListID))
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PopulateWithSuggestion", sqlType:=SqlDbType.Bit, direction:=ParameterDirection.Input, value:=PopulateWithSuggestion))
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="StockTypeID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=StockTypeID))
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="ToLocationID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=ToLocationID))
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="Notes", sqlType:=SqlDbType.VarChar, direction:=ParameterDirection.Input, value:=Notes))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.InputOutput, value:=PickListID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="PopulateWithSuggestion", sqlType:=SqlDbType.Bit, direction:=ParameterDirection.Input, value:=PopulateWithSuggestion))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="StockTypeID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=StockTypeID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="ToLocationID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=ToLocationID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="Notes", sqlType:=SqlDbType.VarChar, direction:=ParameterDirection.Input, value:=Notes))
 
 
                 'Set the ProcResult
                 '===================
-                Dim ProcResult As New ProcResult With {.ProcName = "usp_SavePickList", .RootName = "PickList", .Parameters = ParamList, .ProcType = ProcType.SAVE}
+                Dim ProcResult As New ProcResult With {.ProcName = "usp_SavePickList", .RootName = "PickList", .Parameters = parameters, .ProcType = ProcType.SAVE}
 
 
                 'Execute the save procedure
@@ -206,11 +206,11 @@ Namespace DAL.Silos.PickList
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(605), .CommandText = ProcResult.ProcName}
-                    cmd.Parameters.AddRange(ParamList.ToArray)
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePickList), .CommandText = ProcResult.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
                     'Returned Dataset validation
@@ -220,12 +220,12 @@ Namespace DAL.Silos.PickList
                     ' holds a returned id.
                     ProcResult.ReturnValue = cmd.Parameters("@PickListID").Value
 
-                    ProcResult.Finalise(MethodName, startTime)
+                    ProcResult.Finalise(webUserName, startTicks)
 
-                Catch sex As SqlException
-                    ProcResult.Finalise(MethodName, startTime, sqlException:=sex)
+                Catch sqlEx As SqlException
+                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                 Catch ex As Exception
-                    ProcResult.Finalise(MethodName, startTime, exception:=ex)
+                    ProcResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' Runs in Finally, so the related caches are emptied whether the save
                     ' succeeded or failed.
@@ -252,40 +252,40 @@ Namespace DAL.Silos.PickList
 
             'Init
             '=====
-            Dim ParamList As New List(Of SqlParameter)
-            Dim MethodName As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
 
             'Set the last API activity timestamp (for app IFDLE operations e.g. @Version back office checking)
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
 
 
                 'Set the ProcResult
                 '===================
-                Dim ProcResult As New ProcResult With {.ProcName = "usp_DeletePickList", .RootName = "PickList", .Parameters = ParamList, .ProcType = ProcType.DELETE}
+                Dim ProcResult As New ProcResult With {.ProcName = "usp_DeletePickList", .RootName = "PickList", .Parameters = parameters, .ProcType = ProcType.DELETE}
 
                 'Execute the Save SP
                 '===================
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(607), .CommandText = ProcResult.ProcName}
-                    cmd.Parameters.AddRange(ParamList.ToArray)
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeletePickList), .CommandText = ProcResult.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
                     'Returned Dataset validation
                     '===========================
-                    ProcResult.Finalise(MethodName, startTime)
+                    ProcResult.Finalise(webUserName, startTicks)
 
-                Catch sex As SqlException
-                    ProcResult.Finalise(MethodName, startTime, sqlException:=sex)
+                Catch sqlEx As SqlException
+                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                 Catch ex As Exception
-                    ProcResult.Finalise(MethodName, startTime, exception:=ex)
+                    ProcResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' Like the save, this clears the related caches on success and failure alike.
                     CacheExpiry.ExpireDeleteRelatedCache()
@@ -356,17 +356,17 @@ Namespace DAL.Silos.PickList
         ''' </summary>
         Public Overloads ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                params.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
+                Return parameters
             End Get
         End Property
 
         Public Overloads ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
-                Dim params As New List(Of SqlParameter)
-                params.AddRange(SQLParameters)
-                Return params
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

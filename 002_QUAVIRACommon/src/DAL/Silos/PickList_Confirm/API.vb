@@ -43,18 +43,18 @@ Namespace DAL.Silos.PickList_Confirm
 
             'Init
             '=====
-            Dim ParamList As New List(Of SqlParameter)
-            Dim MethodName As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
 
             'Set the last API activity timestamp (for app IFDLE operations e.g. @Version back office checking)
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
 
                 'Set the ProcResult
                 '===================
-                Dim ProcResult As New ProcResult With {.ProcName = "usp_ProcessPickList_Confirm", .RootName = "PickList_Confirm", .Parameters = ParamList, .ProcType = ProcType.PROCESS}
+                Dim ProcResult As New ProcResult With {.ProcName = "usp_ProcessPickList_Confirm", .RootName = "PickList_Confirm", .Parameters = parameters, .ProcType = ProcType.PROCESS}
 
                 'Execute the Save SP
                 '===================
@@ -63,15 +63,15 @@ Namespace DAL.Silos.PickList_Confirm
                 ' Created up front, unlike the other silos, so the Finally can test cmd.Connection
                 ' even when opening the connection fails.
                 Dim cmd As New SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     _infoMessage = New StringBuilder()
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(606)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPickList_Confirm)
                     cmd.CommandText = ProcResult.ProcName
-                    cmd.Parameters.AddRange(ParamList.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     'Handler needs to go where cmd Is instantiated
                     ' SqlConnection raises InfoMessage for PRINT and low-severity messages. The
@@ -82,12 +82,12 @@ Namespace DAL.Silos.PickList_Confirm
 
                     'Returned Dataset validation
                     '===========================
-                    ProcResult.Finalise(MethodName, startTime)
+                    ProcResult.Finalise(webUserName, startTicks)
 
-                Catch sex As SqlException
-                    ProcResult.Finalise(MethodName, startTime, sqlException:=sex)
+                Catch sqlEx As SqlException
+                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                 Catch ex As Exception
-                    ProcResult.Finalise(MethodName, startTime, exception:=ex)
+                    ProcResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' Set in Finally so messages printed before an error still reach the caller.
                     ProcResult.Information = _infoMessage

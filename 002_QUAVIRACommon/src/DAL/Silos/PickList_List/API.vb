@@ -39,7 +39,7 @@ Namespace DAL.Silos.PickList_List
                 .RootName = "PickList_List",
                 .RootDisplayName = "PickList_List"
             }
-            Dim errorString As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Recorded on every call, including cache hits.
             RENNONOR.LastActivityDateTime = Now
@@ -95,16 +95,16 @@ Namespace DAL.Silos.PickList_List
                 If item.MasterData Is Nothing Then
                     item.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row cap are read on each fetch, never on a cache hit.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18409)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18409)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18409)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPickList_List)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPickList_List)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPickList_List)
 
                     Dim connection As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter, dt As New DataTable
+                    Dim adapter As New SqlDataAdapter, dt As New DataTable
 
                     'start execution timer here
-                    Dim sw = DateTime.Now.Ticks
+                    Dim startTicks = DateTime.Now.Ticks
 
                     item.Parameters = item.SQLParameters
                     Try
@@ -121,9 +121,9 @@ Namespace DAL.Silos.PickList_List
                             .CommandText = item.ProcName
                         }
                         cmd.Parameters.AddRange(item.SQLParameters.ToArray())
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         'check for maxrows condition
@@ -138,16 +138,16 @@ Namespace DAL.Silos.PickList_List
                         ' leaves the cache unchanged.
                         CacheItemList.Add(item)
 
-                        item.Finalise(errorString, sw)
+                        item.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlException
-                        item.Finalise(errorString, sw, Nothing, Nothing, ex)
+                        item.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                     Catch ex As Exception
-                        item.Finalise(errorString, sw, Nothing, ex)
+                        item.Finalise(webUserName, startTicks, Nothing, ex)
                     Finally
                         connection?.CloseConn()
                         connection.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' On failure the unfiltered item is returned as it is.
                     If Not item.Success Then Return item

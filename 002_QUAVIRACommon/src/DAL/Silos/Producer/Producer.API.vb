@@ -39,7 +39,7 @@ Public Class API
         item.ProcName = "usp_GetProducer"
         item.RootName = "Producer"
         item.RootDisplayName = "Producer"
-        Dim User As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -71,35 +71,35 @@ Public Class API
                 ' Ticks count 100-nanosecond intervals, giving each new cache entry a time-based
                 ' ID.
                 item.CacheItemID = Date.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(102)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(102)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(102)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProducer)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProducer)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProducer)
 
                 'Get this item from the database
-                Dim cn1 As New Connection
-                Dim cmd1 As SqlCommand
-                Dim da1 As New SqlDataAdapter
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim dt1 As New DataTable
-                Dim ProcStartTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 item.Parameters = item.SQLParameters
 
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
-                    If Not cn1.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(cn1.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    cmd1 = New SqlCommand With {
-                               .Connection = cn1.Conn,
+                    cmd = New SqlCommand With {
+                               .Connection = conn.Conn,
                                .CommandType = CommandType.StoredProcedure,
                                .CommandTimeout = item.QueryTimeout,
                                .CommandText = item.ProcName
                            }
-                    cmd1.Parameters.AddRange(item.SQLParameters.ToArray)
-                    da1.SelectCommand = cmd1
+                    cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+                    adapter.SelectCommand = cmd
 
                     dt1.BeginLoadData()
-                    da1.Fill(dt1)
+                    adapter.Fill(dt1)
                     dt1.EndLoadData()
 
                     'Check whether the DataTable satifies MaxRows
@@ -115,18 +115,18 @@ Public Class API
                     ' Added to the cache only after a successful fill, so failed lookups are never
                     ' cached and are retried on the next call.
                     CacheItemList.Add(item)
-                    item.Finalise(User, ProcStartTime)
+                    item.Finalise(webUserName, startTicks)
 
                 Catch sqlex As SqlException
-                    item.Finalise(User, ProcStartTime, Nothing, Nothing, sqlex)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex)
                 Catch ex As Exception
-                    item.Finalise(User, ProcStartTime, Nothing, ex)
+                    item.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
-                    If cn1 IsNot Nothing Then
-                        cn1.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    cn1.Dispose()
-                    da1.Dispose()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed lookup returns here and never reaches the max-rows handler.
                 If Not item.Success Then
@@ -149,56 +149,56 @@ Public Class API
     ''' Errors are recorded on the result, not thrown.
     ''' </summary>
     Public Function Save(IsActive As Boolean, ProducerID As Integer?, ProducerName As String, Notes As String) As ProcResult
-        Dim sqlparams As New List(Of SqlParameter)
-        Dim User As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
             ' InputOutput so the procedure can write back the ProducerID, which becomes the
             ' ReturnValue.
-            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.InputOutput, ProducerID))
-            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ProducerName", SqlDbType.VarChar, ParameterDirection.Input, ProducerName))
-            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.InputOutput, ProducerID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ProducerName", SqlDbType.VarChar, ParameterDirection.Input, ProducerName))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
 
-            Dim proc As New ProcResult With {.ProcName = "usp_SaveProducer", .RootName = "Producer", .Parameters = sqlparams, .ProcType = ProcType.SAVE}
+            Dim result As New ProcResult With {.ProcName = "usp_SaveProducer", .RootName = "Producer", .Parameters = parameters, .ProcType = ProcType.SAVE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim cn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand
-            Dim ProcStartTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
 
             Try
-                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(cn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
                 cmd = New SqlCommand With {
-                    .Connection = cn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(306),
-                    .CommandText = proc.ProcName
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProducer),
+                    .CommandText = result.ProcName
                 }
-                cmd.Parameters.AddRange(sqlparams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' Without this check the cast below would throw a less specific error when the
                 ' procedure leaves the output empty.
                 If cmd.Parameters("@ProducerID").Value Is DBNull.Value Then
                     Throw New Exception("No value was returned for ProducerID")
                 Else
-                    proc.ReturnValue = CType(cmd.Parameters("@ProducerID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@ProducerID").Value, Integer?)
                 End If
-                proc.Finalise(User, ProcStartTime)
+                result.Finalise(webUserName, startTicks)
             Catch sqlex As SqlException
-                proc.Finalise(User, ProcStartTime, Nothing, Nothing, sqlex)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex)
             Catch ex As Exception
-                proc.Finalise(User, ProcStartTime, Nothing, ex)
+                result.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' Runs in Finally, so related cached data is cleared even when the save fails.
                 CacheExpiry.ExpireSaveRelatedCache()
-                If cn IsNot Nothing Then cn.CloseConn()
-                cn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
-            Return proc
+            Return result
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try
@@ -208,45 +208,45 @@ Public Class API
     ''' Deletes a producer. Errors are recorded on the returned result, not thrown.
     ''' </summary>
     Public Function Delete(ProducerID As Integer?) As ProcResult
-        Dim sqlparams As New List(Of SqlParameter)
-        Dim User As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
 
-            Dim proc As New ProcResult With {.ProcName = "usp_DeleteProducer", .RootName = "Producer", .Parameters = sqlparams, .ProcType = ProcType.DELETE}
+            Dim result As New ProcResult With {.ProcName = "usp_DeleteProducer", .RootName = "Producer", .Parameters = parameters, .ProcType = ProcType.DELETE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim cn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand
-            Dim ProcStartTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
 
             Try
-                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(cn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
                 cmd = New SqlCommand With {
-                    .Connection = cn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20),
-                    .CommandText = proc.ProcName
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProducer),
+                    .CommandText = result.ProcName
                 }
-                cmd.Parameters.AddRange(sqlparams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
-                proc.Finalise(User, ProcStartTime)
+                result.Finalise(webUserName, startTicks)
             Catch sqlex As SqlException
-                proc.Finalise(User, ProcStartTime, Nothing, Nothing, sqlex)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex)
             Catch ex As Exception
-                proc.Finalise(User, ProcStartTime, Nothing, ex)
+                result.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' Runs in Finally, so related cached data is cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
-                If cn IsNot Nothing Then cn.CloseConn()
-                cn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
-            Return proc
+            Return result
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try

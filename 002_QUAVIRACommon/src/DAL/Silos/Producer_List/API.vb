@@ -27,7 +27,7 @@ Namespace DAL.Silos.Producer_List
       oCacheItem.ProcName = "usp_GetProducer_List"
       oCacheItem.RootName = "Producer_List"
       oCacheItem.RootDisplayName = "Producer_List"
-      Dim ErrMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
@@ -60,15 +60,15 @@ Namespace DAL.Silos.Producer_List
         ' MasterData is still Nothing only when no cached item matched.
         If oCacheItem.MasterData Is Nothing Then
           oCacheItem.CacheItemID = DateTime.Now.Ticks
-          oCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16331)
-          oCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16331)
-          oCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16331)
+          oCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProducer_List)
+          oCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProducer_List)
+          oCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProducer_List)
 
-          Dim oConnection As New Connection()
-          Dim oSqlAdaptor As New SqlClient.SqlDataAdapter
+          Dim conn As New Connection()
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim oDT As New DataTable
-          Dim oSqlCommand As SqlClient.SqlCommand
-          Dim StartLoad As Long = DateTime.Now.Ticks
+          Dim cmd As SqlClient.SqlCommand
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           oCacheItem.Parameters = oCacheItem.SQLParameters
 
@@ -77,20 +77,20 @@ Namespace DAL.Silos.Producer_List
 
             ' OpenConn reports failure by its return value; throwing routes that failure into the
             ' Finalise handlers below.
-            If Not oConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(oConnection.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-            oSqlCommand = New SqlClient.SqlCommand
-            With oSqlCommand
-              .Connection = oConnection.Conn
+            cmd = New SqlClient.SqlCommand
+            With cmd
+              .Connection = conn.Conn
               .CommandType = CommandType.StoredProcedure
               .CommandTimeout = oCacheItem.QueryTimeout
               .CommandText = oCacheItem.ProcName
               .Parameters.AddRange(oCacheItem.SQLParameters.ToArray)
             End With
 
-            oSqlAdaptor.SelectCommand = oSqlCommand
+            adapter.SelectCommand = cmd
             oDT.BeginLoadData()
-            oSqlAdaptor.Fill(oDT)
+            adapter.Fill(oDT)
             oDT.EndLoadData()
 
             Dim RowCount As Integer = oDT.Rows.Count
@@ -104,18 +104,18 @@ Namespace DAL.Silos.Producer_List
             oCacheItem.MasterData = oDT  'master data has the full list of items
 
             CacheItemList.Add(oCacheItem)
-            oCacheItem.Finalise(ErrMsg, StartLoad, Nothing, Nothing, Nothing, False)
+            oCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-          Catch sex As SqlClient.SqlException
-            oCacheItem.Finalise(ErrMsg, StartLoad, Nothing, Nothing, sex, False)
+          Catch sqlEx As SqlClient.SqlException
+            oCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
           Catch ex As Exception
-            oCacheItem.Finalise(ErrMsg, StartLoad, Nothing, ex, Nothing, False)
+            oCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
           Finally
-            oConnection?.CloseConn()
-            oConnection.Dispose()
-            oSqlAdaptor.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
           ' A failed load is returned without filtering and without the MaxRows event.
           If oCacheItem.Success = False Then Return oCacheItem

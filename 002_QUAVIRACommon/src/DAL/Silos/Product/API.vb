@@ -35,7 +35,7 @@ Public Class API
 		nci.RootName = "Product"
 		nci.RootDisplayName = "Product"
 
-		Dim ErrorInfo As String = Nothing
+		Dim webUserName As String = Nothing
 
 		' Activity is stamped before the cache lookup, so cache hits also count as activity.
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -66,15 +66,15 @@ Public Class API
 				' The ID comes from the clock ticks. Two items created within the same tick would
 				' share an ID, and CacheExists still reports True for it.
 				nci.CacheItemID = Date.Now.Ticks
-				nci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(103)
-				nci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(103)
-				nci.MaxRows = RENNONOR.DataLayer.GetMaxRows(103)
+				nci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct)
+				nci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct)
+				nci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct)
 
-				Dim dataLayerConn As New Connection
-				Dim sqlCmd As SqlCommand
-				Dim da As New SqlDataAdapter
+				Dim conn As New Connection
+				Dim cmd As SqlCommand
+				Dim adapter As New SqlDataAdapter
 				Dim dt As New DataTable
-				Dim timerCounter As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 
 				nci.Parameters = nci.SQLParameters
 
@@ -84,20 +84,20 @@ Public Class API
 
 					' A failed open is raised as an exception so that Finalise records the
 					' connection error on the result.
-					If Not dataLayerConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayerConn.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-					sqlCmd = New SqlCommand With {
-						.Connection = dataLayerConn.Conn,
+					cmd = New SqlCommand With {
+						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
 						.CommandTimeout = nci.QueryTimeout,
 						.CommandText = nci.ProcName
 						}
-					sqlCmd.Parameters.AddRange(nci.SQLParameters.ToArray)
+					cmd.Parameters.AddRange(nci.SQLParameters.ToArray)
 
-					da.SelectCommand = sqlCmd
+					adapter.SelectCommand = cmd
 
 					dt.BeginLoadData
-					da.Fill(dt)
+					adapter.Fill(dt)
 					dt.EndLoadData
 
 					Dim rowsReturned As Integer = dt.Rows.Count
@@ -116,16 +116,16 @@ Public Class API
 					' served from the cache.
 					CacheItemList.Add(nci)
 
-					nci.Finalise(ErrorInfo, timerCounter, Nothing)
+					nci.Finalise(webUserName, startTicks, Nothing)
 
 				Catch ex As SqlException
-					nci.Finalise(ErrorInfo, timerCounter, Nothing, , ex)
+					nci.Finalise(webUserName, startTicks, Nothing, , ex)
 				Catch ex As Exception
-					nci.Finalise(ErrorInfo, timerCounter, Nothing, ex)
+					nci.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
-					If dataLayerConn IsNot Nothing Then dataLayerConn.CloseConn()
-					dataLayerConn.Dispose()
-					da.Dispose()
+					If conn IsNot Nothing Then conn.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 
 				' Failures return before HandleDALIsMaxRows runs, and the outer Finally still
@@ -185,35 +185,35 @@ Public Class API
 		'@VATTypeID int - Input
 		'@Vintage int - Input
 
-		Dim sqlParams As New List(Of SqlParameter)
+		Dim parameters As New List(Of SqlParameter)
 
-		Dim ErrorInfo As String = Nothing
+		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
-			sqlParams.Add(ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
-			sqlParams.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductCode", SqlDbType.VarChar, ParameterDirection.Input, ProductCode))
+			parameters.Add(ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
+			parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+			parameters.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductCode", SqlDbType.VarChar, ParameterDirection.Input, ProductCode))
 			' ProductID is sent in and read back after the call, and the value read back becomes
 			' ReturnValue.
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductName", SqlDbType.VarChar, ParameterDirection.Input, ProductName))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductStrength", SqlDbType.Decimal, ParameterDirection.Input, ProductStrength))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductVolume", SqlDbType.Decimal, ParameterDirection.Input, ProductVolume))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductWeight", SqlDbType.Decimal, ParameterDirection.Input, ProductWeight))
-			sqlParams.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
-			sqlParams.Add(ParameterHelper.CreateParameter("VATTypeID", SqlDbType.Int, ParameterDirection.Input, VATTypeID))
-			sqlParams.Add(ParameterHelper.CreateParameter("Vintage", SqlDbType.Int, ParameterDirection.Input, Vintage))
+			parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductName", SqlDbType.VarChar, ParameterDirection.Input, ProductName))
+			parameters.Add(ParameterHelper.CreateParameter("ProductStrength", SqlDbType.Decimal, ParameterDirection.Input, ProductStrength))
+			parameters.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductVolume", SqlDbType.Decimal, ParameterDirection.Input, ProductVolume))
+			parameters.Add(ParameterHelper.CreateParameter("ProductWeight", SqlDbType.Decimal, ParameterDirection.Input, ProductWeight))
+			parameters.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
+			parameters.Add(ParameterHelper.CreateParameter("VATTypeID", SqlDbType.Int, ParameterDirection.Input, VATTypeID))
+			parameters.Add(ParameterHelper.CreateParameter("Vintage", SqlDbType.Int, ParameterDirection.Input, Vintage))
 
-			Dim _ProcResult As New ProcResult With {
+			Dim result As New ProcResult With {
 				.ProcName = "usp_SaveProduct",
 				.RootName = "Product",
-				.Parameters = sqlParams,
+				.Parameters = parameters,
 				.ProcType = ProcType.SAVE
 				}
 
@@ -221,21 +221,21 @@ Public Class API
 			' the outer Finally still calls Hide.
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim dataLayerConn As New Connection
+			Dim conn As New Connection
 			Dim cmd As SqlCommand
-			Dim timerCounter As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
-				If Not dataLayerConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayerConn.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
 				cmd = New SqlCommand With {
-					.Connection = dataLayerConn.Conn,
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(307),
-					.CommandText = _ProcResult.ProcName
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct),
+					.CommandText = result.ProcName
 				}
 
-				cmd.Parameters.AddRange(sqlParams.ToArray)
+				cmd.Parameters.AddRange(parameters.ToArray)
 				cmd.ExecuteNonQuery()
 
 				' Add any output variables to the .ReturnValue property if required
@@ -244,27 +244,27 @@ Public Class API
 					' success without an ID.
 					Throw New Exception("No value was returned for ProductID")
 				Else
-					_ProcResult.ReturnValue = cmd.Parameters("@ProductID").Value
+					result.ReturnValue = cmd.Parameters("@ProductID").Value
 				End If
 
-				_ProcResult.Finalise(ErrorInfo, timerCounter, Nothing)
+				result.Finalise(webUserName, startTicks, Nothing)
 
 			Catch ex As SqlException
-				_ProcResult.Finalise(ErrorInfo, timerCounter, , , ex)
+				result.Finalise(webUserName, startTicks, , , ex)
 
 			Catch ex As Exception
-				_ProcResult.Finalise(ErrorInfo, timerCounter, , ex)
+				result.Finalise(webUserName, startTicks, , ex)
 
 			Finally
 				' Save-related cache is expired in Finally, so it runs even when the save fails.
 				CacheExpiry.ExpireSaveRelatedCache()
 
-				If dataLayerConn IsNot Nothing Then dataLayerConn.CloseConn()
-				dataLayerConn.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 
 			End Try
 
-			Return _ProcResult
+			Return result
 
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()
@@ -277,61 +277,61 @@ Public Class API
 
 		'@ProductID int - Input
 
-		Dim sqlParams As New List(Of SqlParameter)
+		Dim parameters As New List(Of SqlParameter)
 
-		Dim ErrorInfo As String = Nothing
+		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
 
-			Dim _ProcResult As New ProcResult With {
+			Dim result As New ProcResult With {
 				.ProcName = "usp_DeleteProduct",
 				.RootName = "Product",
-				.Parameters = sqlParams,
+				.Parameters = parameters,
 				.ProcType = ProcType.DELETE
 				}
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim dataLayerConn As New Connection
+			Dim conn As New Connection
 			Dim cmd As SqlCommand
-			Dim timerCounter As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
-				If Not dataLayerConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayerConn.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
 				cmd = New SqlCommand With {
-					.Connection = dataLayerConn.Conn,
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21),
-					.CommandText = _ProcResult.ProcName
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProduct),
+					.CommandText = result.ProcName
 					}
 
-				cmd.Parameters.AddRange(sqlParams.ToArray)
+				cmd.Parameters.AddRange(parameters.ToArray)
 
 				cmd.ExecuteNonQuery()
 
-				_ProcResult.Finalise(ErrorInfo, timerCounter, Nothing)
+				result.Finalise(webUserName, startTicks, Nothing)
 
 			Catch ex As SqlException
-				_ProcResult.Finalise(ErrorInfo, timerCounter, , , ex)
+				result.Finalise(webUserName, startTicks, , , ex)
 
 			Catch ex As Exception
-				_ProcResult.Finalise(ErrorInfo, timerCounter, , ex)
+				result.Finalise(webUserName, startTicks, , ex)
 
 			Finally
 				' Delete-related cache is expired in Finally, so it runs even when the delete
 				' fails.
 				CacheExpiry.ExpireDeleteRelatedCache()
 
-				If dataLayerConn IsNot Nothing Then dataLayerConn.CloseConn()
-				dataLayerConn.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 
 			End Try
 
-			Return _ProcResult
+			Return result
 
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()

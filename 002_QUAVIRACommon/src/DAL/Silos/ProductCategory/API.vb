@@ -37,7 +37,7 @@ Namespace DAL.Silos.ProductCategory
 			ci.RootName = "ProductCategory"
 			ci.RootDisplayName = "ProductCategory" 'RootName
 
-			Dim logItemID As String = Nothing
+			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -92,13 +92,13 @@ Namespace DAL.Silos.ProductCategory
 
 					' CacheExists looks items up by this value.
 					ci.CacheItemID = DateTime.Now.Ticks ' Set unique ID
-					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(5293)
-					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(5293)
-					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(5293)
+					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductCategory)
+					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductCategory)
+					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductCategory)
 
 					Dim conn As New Connection
 					Dim cmd As SqlCommand
-					Dim da As New SqlDataAdapter
+					Dim adapter As New SqlDataAdapter
 					Dim dt As New DataTable
 
 					Dim startTicks As Long = DateTime.Now.Ticks
@@ -123,10 +123,10 @@ Namespace DAL.Silos.ProductCategory
 
 						cmd.Parameters.AddRange(ci.SQLParameters.ToArray)
 
-						da.SelectCommand = cmd
+						adapter.SelectCommand = cmd
 
 						dt.BeginLoadData()
-						da.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 
 						Dim totRows As Integer = dt.Rows.Count
@@ -145,16 +145,16 @@ Namespace DAL.Silos.ProductCategory
 						' queries the database again.
 						CacheItemList.Add(ci)
 
-						ci.Finalise(logItemID, startTicks, Nothing, Nothing, Nothing, False)
+						ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 					Catch ex As SqlException
-						ci.Finalise(logItemID, startTicks, Nothing, Nothing, ex, False)
+						ci.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 					Catch ex As Exception
-						ci.Finalise(logItemID, startTicks, Nothing, ex, Nothing, False)
+						ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()
-						da.Dispose()
+						adapter.Dispose()
 					End Try
 
 					' A failed item goes back unfiltered and uncached, with its error recorded by
@@ -181,8 +181,8 @@ Namespace DAL.Silos.ProductCategory
 
 		Public Function Save(ProductCategoryID As Integer?, ProductCategoryName As String, ProductTypeID As Integer?) As ProcResult
 
-			Dim params As New List(Of SqlParameter)
-			Dim logItemID As String = Nothing
+			Dim parameters As New List(Of SqlParameter)
+			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -190,14 +190,14 @@ Namespace DAL.Silos.ProductCategory
 
 				' InputOutput lets the procedure hand back the category ID, which is read after
 				' execution.
-				params.Add(CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.InputOutput, ProductCategoryID))
-				params.Add(CreateParameter("ProductCategoryName", SqlDbType.VarChar, ParameterDirection.Input, ProductCategoryName))
-				params.Add(CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+				parameters.Add(CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.InputOutput, ProductCategoryID))
+				parameters.Add(CreateParameter("ProductCategoryName", SqlDbType.VarChar, ParameterDirection.Input, ProductCategoryName))
+				parameters.Add(CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
 
 				Dim result As New ProcResult With {
 					.ProcName = "usp_SaveProductCategory",
 					.RootName = "ProductCategory",
-					.Parameters = params,
+					.Parameters = parameters,
 					.ProcType = Enums.ProcType.SAVE
 				}
 
@@ -216,11 +216,11 @@ Namespace DAL.Silos.ProductCategory
 					cmd = New SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(5295),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductCategory),
 						.CommandText = result.ProcName
 					}
 
-					cmd.Parameters.AddRange(params.ToArray)
+					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 
 					' If the procedure returns no ID, the general handler below records the save
@@ -231,12 +231,12 @@ Namespace DAL.Silos.ProductCategory
 
 					result.ReturnValue = DirectCast(cmd.Parameters("@ProductCategoryID").Value, Integer?)
 
-					result.Finalise(logItemID, startTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
-					result.Finalise(logItemID, startTicks, Nothing, Nothing, ex, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					result.Finalise(logItemID, startTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs whether or not the save succeeded, so related cache is dropped either
 					' way.
@@ -255,19 +255,19 @@ Namespace DAL.Silos.ProductCategory
 
 		Public Function Delete(ProductCategoryID As Integer?) As ProcResult
 
-			Dim params As New List(Of SqlParameter)
-			Dim logItemID As String = Nothing
+			Dim parameters As New List(Of SqlParameter)
+			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
 			Try
 
-				params.Add(CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
+				parameters.Add(CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
 
 				Dim result As New ProcResult With {
 					.ProcName = "usp_DeleteProductCategory",
 					.RootName = "ProductCategory",
-					.Parameters = params,
+					.Parameters = parameters,
 					.ProcType = Enums.ProcType.DELETE
 				}
 
@@ -286,19 +286,19 @@ Namespace DAL.Silos.ProductCategory
 					cmd = New SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(5291),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductCategory),
 						.CommandText = result.ProcName
 					}
 
-					cmd.Parameters.AddRange(params.ToArray)
+					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 
-					result.Finalise(logItemID, startTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
-					result.Finalise(logItemID, startTicks, Nothing, Nothing, ex, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					result.Finalise(logItemID, startTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs whether or not the delete succeeded, so related cache is dropped either
 					' way.

@@ -36,7 +36,7 @@ Namespace DAL.Silos.ProductItemCost_List
             cacheItem.RootName = "ProductItemCost_List"
             cacheItem.RootDisplayName = "ProductItemCost_List"
 
-            Dim errorText As String = Nothing
+            Dim webUserName As String = Nothing
 
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -74,13 +74,13 @@ Namespace DAL.Silos.ProductItemCost_List
 
                     ' Ticks give the new entry its ID. One tick is 100 ns.
                     cacheItem.CacheItemID = Date.Now.Ticks
-                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17179)
-                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17179)
-                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17179)
+                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductItemCost_List)
+                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductItemCost_List)
+                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductItemCost_List)
 
                     Dim conn As Connection = New Connection
                     Dim cmd As SqlCommand
-                    Dim da As SqlDataAdapter = New SqlDataAdapter
+                    Dim adapter As SqlDataAdapter = New SqlDataAdapter
                     Dim dt As DataTable = New DataTable
                     Dim startTicks As Long = Date.Now.Ticks
 
@@ -110,12 +110,12 @@ Namespace DAL.Silos.ProductItemCost_List
                         ' A fresh set is needed because a SqlParameter can belong to only one
                         ' SqlParameterCollection.
                         cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
 
                         ' Suspends notifications, index upkeep and constraint checks while Fill
                         ' loads rows.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         Dim rowCount As Integer = dt.Rows.Count
@@ -132,17 +132,17 @@ Namespace DAL.Silos.ProductItemCost_List
                         ' and the next call retries the database.
                         Me.CacheItemList.Add(cacheItem)
 
-                        cacheItem.Finalise(errorText, startTicks, Nothing, Nothing, Nothing, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
-                        cacheItem.Finalise(errorText, startTicks, Nothing, Nothing, ex, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        cacheItem.Finalise(errorText, startTicks, Nothing, ex, Nothing, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then
                             conn.CloseConn()
                         End If
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed item is returned at once, uncached, and the max-rows handler is
                     ' skipped.

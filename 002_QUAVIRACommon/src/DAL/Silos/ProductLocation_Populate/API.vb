@@ -31,19 +31,19 @@ Namespace DAL.Silos.ProductLocation_Populate
             (Optional ProductID As Integer? = Nothing _
             ) As ProcResult
 
-            Dim sqlParameters As List(Of SqlParameter) = New List(Of SqlParameter)
-            Dim errorText As String = Nothing
+            Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
 
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
 
-                sqlParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter(
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter(
                 "ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
 
                 Execute = New ProcResult With {
                     .ProcName = "usp_ProcessProductLocation_Populate",
                     .RootName = "ProductLocation_Populate",
-                    .Parameters = sqlParameters,
+                    .Parameters = parameters,
                     .ProcType = Enums.ProcType.PROCESS
                 }
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -64,9 +64,9 @@ Namespace DAL.Silos.ProductLocation_Populate
                     End If
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15896)
+                    cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProductLocation_Populate)
                     cmd.CommandText = Execute.ProcName
-                    cmd.Parameters.AddRange(sqlParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' Attached before ExecuteNonQuery so that PRINT and low-severity RAISERROR
                     ' output from the procedure is collected.
@@ -74,11 +74,11 @@ Namespace DAL.Silos.ProductLocation_Populate
 
                     cmd.ExecuteNonQuery()
 
-                    Execute.Finalise(errorText, startTicks, Nothing, Nothing, Nothing, False)
+                    Execute.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
-                    Execute.Finalise(errorText, startTicks, Nothing, Nothing, ex, False)
+                    Execute.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    Execute.Finalise(errorText, startTicks, Nothing, ex, Nothing, False)
+                    Execute.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Set in Finally so that messages gathered before an error are still returned.
                     Execute.Information = _infoMessage

@@ -53,7 +53,7 @@ Public Class API
         CacheItem.ProcName = "usp_GetProductPrice"
         CacheItem.RootName = "ProductPrice"
         CacheItem.RootDisplayName = "ProductPrice"
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
@@ -82,13 +82,13 @@ Public Class API
 
                 ' set cache data
                 CacheItem.CacheItemID = DateTime.Now.Ticks
-                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(108)
-                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(108)
-                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(108)
+                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductPrice)
+                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductPrice)
+                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice)
 
                 Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable()
 
                 Dim startTicks As Long = DateTime.Now.Ticks
@@ -106,11 +106,11 @@ Public Class API
                     .CommandText = CacheItem.ProcName
                 }
                     cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' BeginLoadData suspends notifications, index upkeep and constraint checks
                     ' during Fill, and EndLoadData restores them.
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     Dim rowCount As Integer = dt.Rows.Count
@@ -127,16 +127,16 @@ Public Class API
                     ' next call.
                     CacheItemList.Add(CacheItem)
 
-                    CacheItem.Finalise(ErrorMsg, startTicks)
+                    CacheItem.Finalise(webUserName, startTicks)
 
-                Catch se As SqlException
-                    CacheItem.Finalise(ErrorMsg, startTicks, sqlException:=se)
+                Catch sqlEx As SqlException
+                    CacheItem.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                 Catch ex As Exception
-                    CacheItem.Finalise(ErrorMsg, startTicks, exception:=ex)
+                    CacheItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     conn?.CloseConn()
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed load returns here, without the max-rows handler.
                 If Not CacheItem.Success Then Return CacheItem
@@ -162,20 +162,20 @@ Public Class API
 
     Public Function Save(ByVal ClientTypeID As Integer?, ByVal ProductID As Integer?, ByVal StockTypeID As Integer?, ByVal ItemPrice As Decimal?, ByVal ProductPriceID As Integer?) As ProcResult
 
-        Dim SQLParameters As New List(Of SqlParameter)()
-        Dim ErrorMsg As String = Nothing
+        Dim parameters As New List(Of SqlParameter)()
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
-            SQLParameters.Add(ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+            parameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
             ' Sent as SQL money, which keeps four decimal places.
-            SQLParameters.Add(ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
+            parameters.Add(ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
             ' InputOutput so the procedure can hand back the ID of the saved row.
-            SQLParameters.Add(ParameterHelper.CreateParameter("ProductPriceID", SqlDbType.Int, ParameterDirection.InputOutput, ProductPriceID))
+            parameters.Add(ParameterHelper.CreateParameter("ProductPriceID", SqlDbType.Int, ParameterDirection.InputOutput, ProductPriceID))
 
-            Dim result As New ProcResult() With {.ProcName = "usp_SaveProductPrice", .RootName = "ProductPrice", .Parameters = SQLParameters, .ProcType = Enums.ProcType.SAVE}
+            Dim result As New ProcResult() With {.ProcName = "usp_SaveProductPrice", .RootName = "ProductPrice", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim cmd As SqlCommand
@@ -187,10 +187,10 @@ Public Class API
                 cmd = New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(308),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductPrice),
                 .CommandText = result.ProcName
             }
-                cmd.Parameters.AddRange(SQLParameters.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
                 cmd.ExecuteNonQuery()
                 ' A missing output ID is thrown into the generic Catch, so ReturnValue is only set
                 ' when the procedure supplied an ID.
@@ -199,11 +199,11 @@ Public Class API
                 Else
                     result.ReturnValue = cmd.Parameters("@ProductPriceID").Value
                 End If
-                result.Finalise(ErrorMsg, StartTicks)
-            Catch se As SqlException
-                result.Finalise(ErrorMsg, StartTicks, sqlException:=se)
+                result.Finalise(webUserName, StartTicks)
+            Catch sqlEx As SqlException
+                result.Finalise(webUserName, StartTicks, sqlException:=sqlEx)
             Catch ex As Exception
-                result.Finalise(ErrorMsg, StartTicks, exception:=ex)
+                result.Finalise(webUserName, StartTicks, exception:=ex)
             Finally
                 ' In Finally so related caches are cleared even when the save fails.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -222,14 +222,14 @@ Public Class API
 
     Public Function Delete(ByVal ProductPriceID As Integer?) As ProcResult
 
-        Dim SQLParameters As New List(Of SqlParameter)()
-        Dim ErrorMsg As String = Nothing
+        Dim parameters As New List(Of SqlParameter)()
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
-            SQLParameters.Add(ParameterHelper.CreateParameter("ProductPriceID", SqlDbType.Int, ParameterDirection.Input, ProductPriceID))
+            parameters.Add(ParameterHelper.CreateParameter("ProductPriceID", SqlDbType.Int, ParameterDirection.Input, ProductPriceID))
 
-            Dim result As New ProcResult() With {.ProcName = "usp_DeleteProductPrice", .RootName = "ProductPrice", .Parameters = SQLParameters, .ProcType = Enums.ProcType.DELETE}
+            Dim result As New ProcResult() With {.ProcName = "usp_DeleteProductPrice", .RootName = "ProductPrice", .Parameters = parameters, .ProcType = Enums.ProcType.DELETE}
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim cmd As SqlCommand
@@ -241,16 +241,16 @@ Public Class API
                 cmd = New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(22),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductPrice),
                 .CommandText = result.ProcName
             }
-                cmd.Parameters.AddRange(SQLParameters.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
                 cmd.ExecuteNonQuery()
-                result.Finalise(ErrorMsg, StartTicks)
-            Catch se As SqlException
-                result.Finalise(ErrorMsg, StartTicks, sqlException:=se)
+                result.Finalise(webUserName, StartTicks)
+            Catch sqlEx As SqlException
+                result.Finalise(webUserName, StartTicks, sqlException:=sqlEx)
             Catch ex As Exception
-                result.Finalise(ErrorMsg, StartTicks, exception:=ex)
+                result.Finalise(webUserName, StartTicks, exception:=ex)
             Finally
                 ' In Finally so related caches are cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -35,23 +35,23 @@ Namespace DAL.Silos.ProductPriceImport
                               RowNo As Integer?,
                               ItemPrice As Decimal?,
                               ProductPriceID As Integer?) As Framework.ProcResult
-            Dim output As New Framework.ProcResult
-            Dim parColl As New System.Collections.Generic.List(Of SqlParameter)
-            Dim CacheName As String = Nothing
+            Dim result As New Framework.ProcResult
+            Dim parameters As New System.Collections.Generic.List(Of SqlParameter)
+            Dim webUserName As String = Nothing
             ' Set before anything else, so a failed save still counts as activity.
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
-                parColl.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("isValid", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, isValid))
-                parColl.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ErrorMessage", System.Data.SqlDbType.VarChar, System.Data.ParameterDirection.Input, ErrorMessage))
-                parColl.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("RowNo", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, RowNo))
-                parColl.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ItemPrice", System.Data.SqlDbType.Money, System.Data.ParameterDirection.Input, ItemPrice))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("isValid", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, isValid))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ErrorMessage", System.Data.SqlDbType.VarChar, System.Data.ParameterDirection.Input, ErrorMessage))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("RowNo", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, RowNo))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ItemPrice", System.Data.SqlDbType.Money, System.Data.ParameterDirection.Input, ItemPrice))
                 ' InputOutput, so the stored procedure can send back the id of the record it
                 ' saved.
-                parColl.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductPriceID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductPriceID))
-                output = New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveProductPriceImport",
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductPriceID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductPriceID))
+                result = New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveProductPriceImport",
                                                                       .RootName = "ProductPriceImport",
-                                                          .Parameters = parColl,
+                                                          .Parameters = parameters,
                                                           .ProcType = Constants.Enums.ProcType.SAVE}
 
                 ' The null-conditional call does nothing when no handler is assigned. The outer
@@ -59,30 +59,30 @@ Namespace DAL.Silos.ProductPriceImport
                 Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Framework.Connection()
                 Dim cmd As SqlCommand
-                Dim Start = DateTime.Now.Ticks
+                Dim startTicks = DateTime.Now.Ticks
 
                 Try
                     ' A failed open becomes an exception here, so the general Catch records the
                     ' connection error in the result.
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password()) Then Throw New System.Exception(conn.ConnectionError)
 
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(309), .CommandText = output.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductPriceImport), .CommandText = result.ProcName}
 
-                    cmd.Parameters.AddRange(parColl.ToArray())
+                    cmd.Parameters.AddRange(parameters.ToArray())
                     cmd.ExecuteNonQuery()
 
                     ' A NULL id is treated as a failed save. The thrown exception is caught below
                     ' and recorded, not passed to the caller.
                     If cmd.Parameters("@ProductPriceID").Value Is System.DBNull.Value Then Throw New System.Exception("No value was returned for ProductPriceID")
-                    output.ReturnValue = CType(cmd.Parameters("@ProductPriceID").Value, System.Nullable(Of Integer))
-                    output.Finalise(CacheName, Start)
+                    result.ReturnValue = CType(cmd.Parameters("@ProductPriceID").Value, System.Nullable(Of Integer))
+                    result.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
                     ' SqlException must stay ahead of the general Catch, because it goes into a
                     ' different Finalise argument.
-                    output.Finalise(CacheName, Start, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As System.Exception
-                    output.Finalise(CacheName, Start, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' Runs in Finally, so the import caches are cleared even when the save failed.
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -90,7 +90,7 @@ Namespace DAL.Silos.ProductPriceImport
                     conn.Dispose()
                 End Try
 
-                Return output
+                Return result
 
             Finally
                 Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()

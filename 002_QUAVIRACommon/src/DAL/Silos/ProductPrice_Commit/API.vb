@@ -44,7 +44,7 @@ Namespace DAL.Silos.ProductPrice_Commit
       ' Stays empty because the proc takes no parameters and commits whatever price changes are
       ' already staged.
       Dim SQLParameters As New Generic.List(Of SqlClient.SqlParameter)
-      Dim timeOutOverride As String = Nothing
+      Dim webUserName As String = Nothing
       ' Set on entry, so a call that fails still counts as activity.
       RENNONOR.LastActivityDateTime = Date.Now
       Try
@@ -60,7 +60,7 @@ Namespace DAL.Silos.ProductPrice_Commit
         Dim cmd As New SqlClient.SqlCommand
         ' Taken before the connection opens, so the elapsed time passed to Finalise includes
         ' opening it.
-        Dim ticks As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
         Try
           _infoMessage = New Text.StringBuilder
           ' open the connection
@@ -72,7 +72,7 @@ Namespace DAL.Silos.ProductPrice_Commit
           ' set up the stored procedure call
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(242)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProductPrice_Commit)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(SQLParameters.ToArray)
           ' Attached before the proc runs, so every server message it raises ends up in
@@ -81,13 +81,13 @@ Namespace DAL.Silos.ProductPrice_Commit
           ' execute the proc
           cmd.ExecuteNonQuery()
           ' finalise
-          result.Finalise(timeOutOverride, ticks, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch sqlEx As SqlClient.SqlException
           ' return it with the exception details
-          result.Finalise(timeOutOverride, ticks, Nothing, Nothing, sqlEx, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
           ' return it with the exception details
-          result.Finalise(timeOutOverride, ticks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           result.Information = _infoMessage
           If cmd.Connection IsNot Nothing Then

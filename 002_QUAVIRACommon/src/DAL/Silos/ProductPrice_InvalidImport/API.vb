@@ -41,7 +41,7 @@ Namespace DAL.Silos.ProductPrice_InvalidImport
         .RootName = "ProductPrice_InvalidImport"
         .RootDisplayName = "ProductPrice_InvalidImport"
       End With
-      Dim errormessage As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         'remove expired items from the cache list
@@ -59,20 +59,20 @@ Namespace DAL.Silos.ProductPrice_InvalidImport
           With cacheitem
             .CacheItemID = Date.Now.Ticks
             ' The settings for this silo are read on each fill, so changes apply to the next fill.
-            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(1946)
-            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(1946)
-            .MaxRows = RENNONOR.DataLayer.GetMaxRows(1946)
+            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductPrice_InvalidImport)
+            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductPrice_InvalidImport)
+            .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice_InvalidImport)
           End With
-          Dim connx As New Connection, daap As New SqlDataAdapter, dtbl As New DataTable
-          Dim cmd As SqlCommand, starttime As Long = Date.Now.Ticks
+          Dim conn As New Connection, adapter As New SqlDataAdapter, dtbl As New DataTable
+          Dim cmd As SqlCommand, startTicks As Long = Date.Now.Ticks
           cacheitem.Parameters = cacheitem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke
-            If Not connx.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connx.ConnectionError)
-            cmd = New SqlCommand() With {.Connection = connx.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheitem.QueryTimeout, .CommandText = cacheitem.ProcName}
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+            cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheitem.QueryTimeout, .CommandText = cacheitem.ProcName}
             cmd.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
-            daap.SelectCommand = cmd
-            dtbl.BeginLoadData() : daap.Fill(dtbl) : dtbl.EndLoadData()
+            adapter.SelectCommand = cmd
+            dtbl.BeginLoadData() : adapter.Fill(dtbl) : dtbl.EndLoadData()
             Dim rowcount = dtbl.Rows.Count
             ' A Nothing MaxRows leaves the table uncapped. Otherwise the rows beyond the cap are
             ' dropped and IsMaxRows is set.
@@ -83,13 +83,13 @@ Namespace DAL.Silos.ProductPrice_InvalidImport
             cacheitem.MasterData = dtbl
             ' Cached only after a successful fill, so failures are not reused.
             CacheItemList.Add(cacheitem)
-            cacheitem.Finalise(errormessage, starttime, Nothing, Nothing, Nothing, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlex As SqlException
-            cacheitem.Finalise(errormessage, starttime, Nothing, Nothing, sqlex, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            cacheitem.Finalise(errormessage, starttime, Nothing, ex, Nothing, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            connx?.CloseConn : connx.Dispose : daap.Dispose
+            conn?.CloseConn : conn.Dispose : adapter.Dispose
           End Try
           ' Failures are returned before the max-rows handler runs.
           If Not cacheitem.Success Then Return cacheitem

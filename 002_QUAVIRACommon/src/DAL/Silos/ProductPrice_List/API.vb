@@ -47,7 +47,7 @@ Namespace DAL.Silos.ProductPrice_List
         .RootName = "ProductPrice_List"
         .RootDisplayName = "ProductPrice_List"
       End With
-      Dim errormessage As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         'remove expired items from the cache list
@@ -141,22 +141,22 @@ Namespace DAL.Silos.ProductPrice_List
             .CacheItemID = Date.Now.Ticks
             ' Timeout, expiry and row cap are read on each fill, so a changed setting applies to
             ' the next fill.
-            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18420)
-            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18420)
-            .MaxRows = RENNONOR.DataLayer.GetMaxRows(18420)
+            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductPrice_List)
+            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductPrice_List)
+            .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice_List)
           End With
-          Dim connx As New Connection, daap As New SqlDataAdapter, dtbl As New DataTable
-          Dim cmd As SqlCommand, starttime As Long = Date.Now.Ticks
+          Dim conn As New Connection, adapter As New SqlDataAdapter, dtbl As New DataTable
+          Dim cmd As SqlCommand, startTicks As Long = Date.Now.Ticks
           cacheitem.Parameters = cacheitem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke
-            If Not connx.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connx.ConnectionError)
-            cmd = New SqlCommand() With {.Connection = connx.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheitem.QueryTimeout, .CommandText = cacheitem.ProcName}
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+            cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheitem.QueryTimeout, .CommandText = cacheitem.ProcName}
             cmd.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
-            daap.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             ' BeginLoadData suspends notifications and constraint checks while Fill loads the
             ' rows.
-            dtbl.BeginLoadData() : daap.Fill(dtbl) : dtbl.EndLoadData()
+            dtbl.BeginLoadData() : adapter.Fill(dtbl) : dtbl.EndLoadData()
             Dim rowcount = dtbl.Rows.Count
             ' MaxRows is nullable. When it is Nothing, the comparison is not True, so nothing is
             ' capped. Example: 5000 rows with a cap of 1000 keeps the first 1000 and flags the
@@ -169,16 +169,16 @@ Namespace DAL.Silos.ProductPrice_List
             ' The item is added only after a successful fill, so a failure leaves the cache
             ' unchanged.
             CacheItemList.Add(cacheitem)
-            cacheitem.Finalise(errormessage, starttime, Nothing, Nothing, Nothing, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlex As SqlException
             ' Exceptions are not rethrown. Finalise gets them in a slot by type, and callers check
             ' Success.
-            cacheitem.Finalise(errormessage, starttime, Nothing, Nothing, sqlex, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            cacheitem.Finalise(errormessage, starttime, Nothing, ex, Nothing, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             ' Closes the connection and disposes the adapter whether or not the fill succeeded.
-            connx?.CloseConn : connx.Dispose : daap.Dispose
+            conn?.CloseConn : conn.Dispose : adapter.Dispose
           End Try
           ' A failed item is returned without filtering or the max-rows handler.
           If Not cacheitem.Success Then Return cacheitem

@@ -72,7 +72,7 @@ Public Class API
             REM occur.
             REM =====================================
 
-            Dim MethodError As String = Nothing
+            Dim webUserName As String = Nothing
 
             REM =====================================
             REM UPDATE THE LAST ACTIVITY INDICATOR
@@ -156,9 +156,9 @@ Public Class API
                     _CacheItem.CacheItemID = Date.Now.Ticks
                     ' All three settings are read with the same key, so timeout, lifetime and row
                     ' limit are looked up together.
-                    _CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(1947)
-                    _CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(1947)
-                    _CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(1947)
+                    _CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductPrice_validImport)
+                    _CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductPrice_validImport)
+                    _CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice_validImport)
 
                     REM =====================================
                     REM CALL THE STORED PROCEDURE
@@ -172,7 +172,7 @@ Public Class API
                     Dim cmd As SqlClient.SqlCommand
                     ' Declared before the inner Try so the Finally can dispose it whether the load
                     ' succeeds or fails.
-                    Dim SQLAdapter As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
 
                     REM =====================================
@@ -230,7 +230,7 @@ Public Class API
                         REM EXECUTE PROCEDURE
                         REM =====================================
 
-                        SQLAdapter.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
 
                         REM =====================================
                         REM ADD THE DATA
@@ -240,7 +240,7 @@ Public Class API
                         ' BeginLoadData suspends notifications, index upkeep and constraint checks
                         ' during the fill. EndLoadData turns them back on and can raise a
                         ' ConstraintException, which the general Catch records.
-                        SQLAdapter.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         REM =====================================
@@ -276,7 +276,7 @@ Public Class API
                         REM FINALISE THIS PROCESS
                         REM =====================================
 
-                        _CacheItem.Finalise(MethodError, startTicks)
+                        _CacheItem.Finalise(webUserName, startTicks)
 
                     Catch sqlEx As SqlException
                         REM =====================================
@@ -285,7 +285,7 @@ Public Class API
                         REM With a sql exception error
                         REM =====================================
 
-                        _CacheItem.Finalise(MethodError, startTicks, Nothing, Nothing, sqlEx)
+                        _CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
                     Catch ex As Exception
                         REM =====================================
@@ -294,7 +294,7 @@ Public Class API
                         REM With a server error
                         REM =====================================
 
-                        _CacheItem.Finalise(MethodError, startTicks, Nothing, ex)
+                        _CacheItem.Finalise(webUserName, startTicks, Nothing, ex)
 
                     Finally
                         REM =====================================
@@ -304,7 +304,7 @@ Public Class API
                         ' The DataTable is not disposed here; on success it stays attached to the
                         ' cached item as MasterData.
                         conn.Dispose()
-                        SQLAdapter.Dispose()
+                        adapter.Dispose()
 
                     End Try
 

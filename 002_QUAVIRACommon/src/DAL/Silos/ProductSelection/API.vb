@@ -37,7 +37,7 @@ Namespace DAL.Silos.ProductSelection
             cacheItemFromGet.ProcName = "usp_GetProductSelection"
             cacheItemFromGet.RootName = "ProductSelection"
             cacheItemFromGet.RootDisplayName = "ProductSelection"
-            Dim exceptionMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' track last activity for the api
             RENNONOR.LastActivityDateTime = Date.Now
@@ -122,17 +122,17 @@ Namespace DAL.Silos.ProductSelection
                     cacheItemFromGet.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row cap are read on each load, so changed settings apply
                     ' to the next load.
-                    cacheItemFromGet.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(111)
-                    cacheItemFromGet.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(111)
-                    cacheItemFromGet.MaxRows = RENNONOR.DataLayer.GetMaxRows(111)
+                    cacheItemFromGet.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductSelection)
+                    cacheItemFromGet.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductSelection)
+                    cacheItemFromGet.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductSelection)
 
-                    Dim dbConnection As New Connection
-                    Dim dbCommand As SqlCommand
-                    Dim dbDataAdapter As New SqlDataAdapter
+                    Dim conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim adapter As New SqlDataAdapter
                     Dim dbDataTable As New DataTable
 
                     ' track performance
-                    Dim dbStartMs As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
 
                     ' assign parameters
                     cacheItemFromGet.Parameters = cacheItemFromGet.SQLParameters
@@ -142,19 +142,19 @@ Namespace DAL.Silos.ProductSelection
                         RENNONOR.ShowDALHourGlass?.Invoke()
 
                         ' open db connection
-                        If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then : Throw New Exception(dbConnection.ConnectionError) : End If
-                        dbCommand = New SqlCommand With {
-                            .Connection = dbConnection.Conn,
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then : Throw New Exception(conn.ConnectionError) : End If
+                        cmd = New SqlCommand With {
+                            .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = cacheItemFromGet.QueryTimeout,
                             .CommandText = cacheItemFromGet.ProcName
                         }
-                        dbCommand.Parameters.AddRange(cacheItemFromGet.SQLParameters.ToArray)
-                        dbDataAdapter.SelectCommand = dbCommand
+                        cmd.Parameters.AddRange(cacheItemFromGet.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
 
                         ' load and process results
                         dbDataTable.BeginLoadData()
-                        dbDataAdapter.Fill(dbDataTable)
+                        adapter.Fill(dbDataTable)
                         ' EndLoadData re-enables the constraints suspended by BeginLoadData and
                         ' throws if the filled rows violate them.
                         dbDataTable.EndLoadData()
@@ -175,20 +175,20 @@ Namespace DAL.Silos.ProductSelection
                         CacheItemList.Add(cacheItemFromGet)
 
                         ' finalise the get
-                        cacheItemFromGet.Finalise(exceptionMessage, dbStartMs)
+                        cacheItemFromGet.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlException
                         ' SqlException must be caught before Exception, because it derives from
                         ' it. It is passed in its own Finalise slot.
-                        cacheItemFromGet.Finalise(exceptionMessage, dbStartMs, , , ex)
+                        cacheItemFromGet.Finalise(webUserName, startTicks, , , ex)
                     Catch ex As Exception
-                        cacheItemFromGet.Finalise(exceptionMessage, dbStartMs, , ex)
+                        cacheItemFromGet.Finalise(webUserName, startTicks, , ex)
                     Finally
                         ' close the connection
-                        If dbConnection IsNot Nothing Then : dbConnection.CloseConn()
+                        If conn IsNot Nothing Then : conn.CloseConn()
                         End If
-                        dbConnection.Dispose()
-                        dbDataAdapter.Dispose()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     ' if the get was not successful, then return the Get with the Success <> true, LastException and ExceptionMessage values set
@@ -230,85 +230,85 @@ Namespace DAL.Silos.ProductSelection
 
 
             ' populate ProcResult params
-            Dim params As New List(Of SqlParameter)
-            Dim exceptionMessage As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
 
             ' track last activity for the api
             RENNONOR.LastActivityDateTime = Date.Now
 
             Try
 
-                params.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-                params.Add(ParameterHelper.CreateParameter("LongTastingNote", SqlDbType.VarChar, ParameterDirection.Input, LongTastingNote))
+                parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+                parameters.Add(ParameterHelper.CreateParameter("LongTastingNote", SqlDbType.VarChar, ParameterDirection.Input, LongTastingNote))
                 ' The value is read back as @ProductID after execution, so its direction must stay
                 ' InputOutput.
-                params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
-                params.Add(ParameterHelper.CreateParameter("ProductName", SqlDbType.VarChar, ParameterDirection.Input, ProductName))
-                params.Add(ParameterHelper.CreateParameter("ShortTastingNote", SqlDbType.VarChar, ParameterDirection.Input, ShortTastingNote))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductName", SqlDbType.VarChar, ParameterDirection.Input, ProductName))
+                parameters.Add(ParameterHelper.CreateParameter("ShortTastingNote", SqlDbType.VarChar, ParameterDirection.Input, ShortTastingNote))
 
-                Dim procResultToReturn As New ProcResult With {
+                Dim result As New ProcResult With {
                 .ProcName = "usp_SaveProductSelection",
                 .RootName = "ProductSelection",
-                .Parameters = params,
+                .Parameters = parameters,
                 .ProcType = Enums.ProcType.SAVE
             }
 
                 ' show the hourglass
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim dbConnection As New Connection
-                Dim dbCommand As SqlCommand
-                Dim dbStartMs As Long = Date.Now.Ticks
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
+                Dim startTicks As Long = Date.Now.Ticks
 
 
                 Try
                     ' open the database
-                    If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConnection.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    dbCommand = New SqlCommand With {
-                    .Connection = dbConnection.Conn,
+                    cmd = New SqlCommand With {
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(310),
-                    .CommandText = procResultToReturn.ProcName
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSelection),
+                    .CommandText = result.ProcName
                 }
 
-                    dbCommand.Parameters.AddRange(params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' save the data
-                    dbCommand.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     ' if an ID was passed or created assign it
-                    If dbCommand.Parameters("@ProductID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
                         ' Throwing here routes a missing ID through the same Finalise path as
                         ' database errors.
                         Throw New Exception("No value was returned for ProductID")
                     Else
-                        procResultToReturn.ReturnValue = dbCommand.Parameters("@ProductID").Value
+                        result.ReturnValue = cmd.Parameters("@ProductID").Value
                     End If
 
                     ' finalise the procResult
-                    procResultToReturn.Finalise(exceptionMessage, dbStartMs)
+                    result.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    procResultToReturn.Finalise(exceptionMessage, dbStartMs, , , ex)
+                    result.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    procResultToReturn.Finalise(exceptionMessage, dbStartMs, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' in all cases:
                     ' expire the relevant cache
                     CacheExpiry.ExpireSaveRelatedCache()
 
                     ' close the connection
-                    If dbConnection IsNot Nothing Then
-                        dbConnection.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    dbConnection.Dispose()
+                    conn.Dispose()
                 End Try
 
                 ' return the procResult
-                Return procResultToReturn
+                Return result
 
             Finally
                 ' hide the hourglass in the event of success or failure

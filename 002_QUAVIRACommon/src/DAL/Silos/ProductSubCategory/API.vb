@@ -40,7 +40,7 @@ Namespace DAL.Silos.ProductSubCategory
             cacheItem.RootName = "ProductSubCategory"
             cacheItem.RootDisplayName = "ProductSubCategory"
 
-            Dim additionalFlags As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
@@ -94,10 +94,10 @@ Namespace DAL.Silos.ProductSubCategory
                     cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductSubCategory)
 
                     Dim conn As New DAL.Framework.Connection
-                    Dim command As SqlClient.SqlCommand
+                    Dim cmd As SqlClient.SqlCommand
                     Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim queryStartTicks As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -108,9 +108,9 @@ Namespace DAL.Silos.ProductSubCategory
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                             Throw New Exception(conn.ConnectionError)
                         Else
-                            command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
-                            command.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                            adapter.SelectCommand = command
+                            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+                            cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+                            adapter.SelectCommand = cmd
 
                             dt.BeginLoadData()
                             adapter.Fill(dt)
@@ -133,17 +133,17 @@ Namespace DAL.Silos.ProductSubCategory
                             ' never cached.
                             CacheItemList.Add(cacheItem)
 
-                            cacheItem.Finalise(additionalFlags, queryStartTicks)
+                            cacheItem.Finalise(webUserName, startTicks)
 
                         End If
 
                     Catch ex As SqlClient.SqlException
 
-                        cacheItem.Finalise(additionalFlags, queryStartTicks, SqlException:=ex)
+                        cacheItem.Finalise(webUserName, startTicks, SqlException:=ex)
 
                     Catch ex As Exception
 
-                        cacheItem.Finalise(additionalFlags, queryStartTicks, Exception:=ex)
+                        cacheItem.Finalise(webUserName, startTicks, Exception:=ex)
 
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
@@ -181,25 +181,25 @@ Namespace DAL.Silos.ProductSubCategory
 
         Public Function Save(ProductCategoryID As Integer?, ProductSubCategoryID As Integer?, ProductSubCategoryName As String) As DAL.Framework.ProcResult
 
-            Dim params As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             Dim result As DAL.Framework.ProcResult
-            Dim additionalFlags As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
 
-                params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
                 ' The procedure writes the sub-category ID back through this parameter, and it is
                 ' read after ExecuteNonQuery.
-                params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.InputOutput, ProductSubCategoryID))
-                params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryName", SqlDbType.VarChar, ParameterDirection.Input, ProductSubCategoryName))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.InputOutput, ProductSubCategoryID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryName", SqlDbType.VarChar, ParameterDirection.Input, ProductSubCategoryName))
 
-                result = New DAL.Framework.ProcResult With {.ProcName = "usp_SaveProductSubCategory", .RootName = "ProductSubCategory", .Parameters = params, .ProcType = DAL.Constants.Enums.ProcType.SAVE}
+                result = New DAL.Framework.ProcResult With {.ProcName = "usp_SaveProductSubCategory", .RootName = "ProductSubCategory", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.SAVE}
 
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
-                Dim command As SqlClient.SqlCommand
-                Dim queryStartTicks As Long = DateTime.Now.Ticks
+                Dim cmd As SqlClient.SqlCommand
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
@@ -207,31 +207,31 @@ Namespace DAL.Silos.ProductSubCategory
                         Throw New Exception(conn.ConnectionError)
                     Else
 
-                        command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSubCategory), .CommandText = result.ProcName}
-                        command.Parameters.AddRange(params.ToArray)
+                        cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSubCategory), .CommandText = result.ProcName}
+                        cmd.Parameters.AddRange(parameters.ToArray)
 
-                        command.ExecuteNonQuery()
+                        cmd.ExecuteNonQuery()
 
                         ' A missing output ID is treated as a failure. The exception goes to the
                         ' general Catch, so the result reports an error and is not thrown to the
                         ' caller.
-                        If command.Parameters("@ProductSubCategoryID").Value Is DBNull.Value Then
+                        If cmd.Parameters("@ProductSubCategoryID").Value Is DBNull.Value Then
                             Throw New Exception("No value was returned for ProductSubCategoryID")
                         Else
-                            result.ReturnValue = CType(command.Parameters("@ProductSubCategoryID").Value, Integer?)
+                            result.ReturnValue = CType(cmd.Parameters("@ProductSubCategoryID").Value, Integer?)
                         End If
 
-                        result.Finalise(additionalFlags, queryStartTicks)
+                        result.Finalise(webUserName, startTicks)
 
                     End If
 
                 Catch ex As SqlClient.SqlException
 
-                    result.Finalise(additionalFlags, queryStartTicks, SqlException:=ex)
+                    result.Finalise(webUserName, startTicks, SqlException:=ex)
 
                 Catch ex As Exception
 
-                    result.Finalise(additionalFlags, queryStartTicks, Exception:=ex)
+                    result.Finalise(webUserName, startTicks, Exception:=ex)
 
                 Finally
                     ' The cache is expired even when the save fails, so later reads go back to the
@@ -255,21 +255,21 @@ Namespace DAL.Silos.ProductSubCategory
 
         Public Function Delete(ProductSubCategoryID As Integer?) As DAL.Framework.ProcResult
 
-            Dim params As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             Dim result As DAL.Framework.ProcResult
-            Dim additionalFlags As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
 
-                params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
 
-                result = New DAL.Framework.ProcResult With {.ProcName = "usp_DeleteProductSubCategory", .RootName = "ProductSubCategory", .Parameters = params, .ProcType = DAL.Constants.Enums.ProcType.DELETE}
+                result = New DAL.Framework.ProcResult With {.ProcName = "usp_DeleteProductSubCategory", .RootName = "ProductSubCategory", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.DELETE}
 
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
-                Dim command As SqlClient.SqlCommand
-                Dim queryStartTicks As Long = DateTime.Now.Ticks
+                Dim cmd As SqlClient.SqlCommand
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
@@ -277,22 +277,22 @@ Namespace DAL.Silos.ProductSubCategory
                         Throw New Exception(conn.ConnectionError)
                     Else
 
-                        command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductSubCategory), .CommandText = result.ProcName}
-                        command.Parameters.AddRange(params.ToArray)
+                        cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductSubCategory), .CommandText = result.ProcName}
+                        cmd.Parameters.AddRange(parameters.ToArray)
 
-                        command.ExecuteNonQuery()
+                        cmd.ExecuteNonQuery()
 
-                        result.Finalise(additionalFlags, queryStartTicks)
+                        result.Finalise(webUserName, startTicks)
 
                     End If
 
                 Catch ex As SqlClient.SqlException
 
-                    result.Finalise(additionalFlags, queryStartTicks, SqlException:=ex)
+                    result.Finalise(webUserName, startTicks, SqlException:=ex)
 
                 Catch ex As Exception
 
-                    result.Finalise(additionalFlags, queryStartTicks, Exception:=ex)
+                    result.Finalise(webUserName, startTicks, Exception:=ex)
 
                 Finally
                     ' The cache is expired even when the delete fails.

@@ -57,7 +57,7 @@ Namespace DAL.Silos.ProductTag
             cacheItem.RootDisplayName = "ProductTag"
 
             ' Specify UI procedures
-            Dim UIProcs As String = Nothing
+            Dim webUserName As String = Nothing
             ' Activity time is stamped on cache hits as well as on queries.
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -95,9 +95,9 @@ Namespace DAL.Silos.ProductTag
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
-                    Dim da As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim startDate As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     'Load dynamic sql parameters from procedure meta data
                     cacheItem.Parameters = cacheItem.SQLParameters
@@ -122,9 +122,9 @@ Namespace DAL.Silos.ProductTag
                         cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
                         ' Execute procedure, fill data table
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         'Check if rows returned exceeds maximum allowed
@@ -145,17 +145,17 @@ Namespace DAL.Silos.ProductTag
                         CacheItemList.Add(cacheItem)
 
                         'Finalise proc result
-                        cacheItem.Finalise(UIProcs, startDate)
+                        cacheItem.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlException
-                        cacheItem.Finalise(UIProcs, startDate, sqlException:=ex)
+                        cacheItem.Finalise(webUserName, startTicks, sqlException:=ex)
                     Catch ex As Exception
-                        cacheItem.Finalise(UIProcs, startDate, exception:=ex)
+                        cacheItem.Finalise(webUserName, startTicks, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
 
-                        da.Dispose()
+                        adapter.Dispose()
 
                     End Try
 
@@ -196,22 +196,22 @@ Namespace DAL.Silos.ProductTag
 
 
             'Initialise SQL parameters
-            Dim SQLParameters As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
 
             'Register input parameter values
-            Dim UIProcs As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
                 ' The lookup further down uses "@ProductTagID", so the name CreateParameter
                 ' produces must match it exactly.
-                SQLParameters.Add(ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.InputOutput, ProductTagID))
-                SQLParameters.Add(ParameterHelper.CreateParameter("ProductTagName", SqlDbType.VarChar, ParameterDirection.Input, ProductTagName))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.InputOutput, ProductTagID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTagName", SqlDbType.VarChar, ParameterDirection.Input, ProductTagName))
 
                 'Instantiate proc result object
                 Dim procResult As New ProcResult With {.ProcName = "usp_SaveProductTag",
                                                          .RootName = "ProductTag",
-                                                         .Parameters = SQLParameters,
+                                                         .Parameters = parameters,
                                                          .ProcType = Constants.Enums.ProcType.SAVE}
 
                 ' Show HourGlass if assigned (may be called from ISP service thru DAL Facade)
@@ -219,7 +219,7 @@ Namespace DAL.Silos.ProductTag
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startDate As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 'Open conection and execute procedure
                 Try
@@ -236,7 +236,7 @@ Namespace DAL.Silos.ProductTag
                                                .CommandText = procResult.ProcName}
 
                     ' Create sql parameters
-                    cmd.Parameters.AddRange(SQLParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' Execute procedure
                     cmd.ExecuteNonQuery()
@@ -250,12 +250,12 @@ Namespace DAL.Silos.ProductTag
                     End If
 
                     'Finalise proc result
-                    procResult.Finalise(UIProcs, startDate)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    procResult.Finalise(UIProcs, startDate, sqlException:=ex)
+                    procResult.Finalise(webUserName, startTicks, sqlException:=ex)
                 Catch ex As Exception
-                    procResult.Finalise(UIProcs, startDate, exception:=ex)
+                    procResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     'Expire cache
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -286,19 +286,19 @@ Namespace DAL.Silos.ProductTag
 
 
             'Initialise SQL parameters
-            Dim SQLParameters As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
 
             'Register input parameter values
-            Dim UIProcs As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                SQLParameters.Add(ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.Input, ProductTagID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.Input, ProductTagID))
 
                 'Instantiate proc result object
                 Dim procResult As New ProcResult With {.ProcName = "usp_DeleteProductTag",
                                                          .RootName = "ProductTag",
-                                                         .Parameters = SQLParameters,
+                                                         .Parameters = parameters,
                                                          .ProcType = Constants.Enums.ProcType.DELETE}
 
                 ' Show HourGlass if assigned (may be called from ISP service thru DAL Facade)
@@ -306,7 +306,7 @@ Namespace DAL.Silos.ProductTag
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startDate As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 'Open conection and execute procedure
                 Try
@@ -323,18 +323,18 @@ Namespace DAL.Silos.ProductTag
                                                .CommandText = procResult.ProcName}
 
                     ' Create sql parameters
-                    cmd.Parameters.AddRange(SQLParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' Execute procedure
                     cmd.ExecuteNonQuery()
 
                     'Finalise proc result
-                    procResult.Finalise(UIProcs, startDate)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    procResult.Finalise(UIProcs, startDate, sqlException:=ex)
+                    procResult.Finalise(webUserName, startTicks, sqlException:=ex)
                 Catch ex As Exception
-                    procResult.Finalise(UIProcs, startDate, exception:=ex)
+                    procResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     'Expire cache
                     CacheExpiry.ExpireDeleteRelatedCache()
@@ -405,7 +405,7 @@ Namespace DAL.Silos.ProductTag
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim p As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
                 '0. Check to ensure all mandatory parameters are supplied
                 'None
@@ -416,7 +416,7 @@ Namespace DAL.Silos.ProductTag
                 '2.Check max length of optional string parameters
                 'None
 
-                Return p
+                Return parameters
             End Get
         End Property
 
@@ -426,7 +426,7 @@ Namespace DAL.Silos.ProductTag
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
 
-                Dim p As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
                 '0. Check to ensure all mandatory parameters are supplied
                 'None
@@ -435,9 +435,9 @@ Namespace DAL.Silos.ProductTag
                 'None
 
                 'Add sql parameters
-                p.AddRange(SQLParameters)
+                parameters.AddRange(SQLParameters)
 
-                Return p
+                Return parameters
             End Get
         End Property
 #End Region

@@ -46,8 +46,8 @@ Public Class API
 		defaultItem.RootName = "ProductTagItem"
 		defaultItem.RootDisplayName = "ProductTagItem"
 
-		Dim debugData As String = Nothing
-		Dim timerStart As Long
+		Dim webUserName As String = Nothing
+		Dim startTicks As Long
 
 		'**********************************************************************************
 		'** Check to see if required data has been cached and return if it has
@@ -87,18 +87,18 @@ Public Class API
 
 				' Ticks serve as the cache ID, which ties the ID to the creation time.
 				defaultItem.CacheItemID = DateTime.Now.Ticks
-				defaultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(114)
-				defaultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(114)
-				defaultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(114)
+				defaultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductTagItem)
+				defaultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductTagItem)
+				defaultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductTagItem)
 
-				Dim DataController As New Connection
+				Dim conn As New Connection
 
 				Dim cmd As SqlCommand
-				Dim da As New SqlDataAdapter
+				Dim adapter As New SqlDataAdapter
 				Dim dt As New DataTable
 
 				'Time the proc
-				timerStart = DateTime.Now.Ticks
+				startTicks = DateTime.Now.Ticks
 				' SQLParameters builds a fresh list on every read, so the command below gets its
 				' own SqlParameter objects. A SqlParameter can belong to only one collection.
 				defaultItem.Parameters = defaultItem.SQLParameters
@@ -109,18 +109,18 @@ Public Class API
 					RENNONOR.ShowDALHourGlass?.Invoke()
 
 					'Open the connection
-					If Not DataController.OpenConn(
+					If Not conn.OpenConn(
 							_appDbCredentials.Server,
 							_appDbCredentials.Database,
 							_appDbCredentials.UserName,
 							_appDbCredentials.Password
 						) Then
-						Throw New Exception(DataController.ConnectionError)
+						Throw New Exception(conn.ConnectionError)
 					End If
 
 					'Init the sql command and add the parameters
 					cmd = New SqlCommand
-					cmd.Connection = DataController.Conn
+					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
 					cmd.CommandTimeout = defaultItem.QueryTimeout
 					cmd.CommandText = defaultItem.ProcName
@@ -128,12 +128,12 @@ Public Class API
 
 					'Execute the command and place the results into a DataTable. If there are results
 					'then pick them up into the reader
-					da.SelectCommand = cmd
+					adapter.SelectCommand = cmd
 					' BeginLoadData suspends notifications, index upkeep and constraints during
 					' Fill. EndLoadData turns them back on and can throw if rows break a
 					' constraint.
 					dt.BeginLoadData()
-					da.Fill(dt)
+					adapter.Fill(dt)
 					dt.EndLoadData()
 
 					'Check for max rows and take only the top x rows
@@ -152,18 +152,18 @@ Public Class API
 					CacheItemList.Add(defaultItem)
 
 					'Finalise proc result
-					defaultItem.Finalise(debugData,timerStart,Nothing,Nothing,Nothing,False)
+					defaultItem.Finalise(webUserName,startTicks,Nothing,Nothing,Nothing,False)
 
-				Catch sex As SqlException
+				Catch sqlEx As SqlException
 					' SqlException is caught first so it lands in its own argument of Finalise.
-					defaultItem.Finalise(debugData,timerStart,Nothing,Nothing,sex,False)
+					defaultItem.Finalise(webUserName,startTicks,Nothing,Nothing,sqlEx,False)
 				Catch ex As Exception
-					defaultItem.Finalise(debugData,timerStart,Nothing,ex,Nothing,False)
+					defaultItem.Finalise(webUserName,startTicks,Nothing,ex,Nothing,False)
 				Finally
 					' Runs on success and on failure so the connection is always closed.
-					If DataController IsNot Nothing Then DataController.CloseConn()
-					DataController.Dispose()
-					da.Dispose()
+					If conn IsNot Nothing Then conn.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 
 				'If the proc failed return the result with the error log messages
@@ -198,10 +198,10 @@ Public Class API
 		) As ProcResult
 
 		'Init the result object
-		Dim params As New List(Of SqlParameter)
+		Dim parameters As New List(Of SqlParameter)
 		Dim result As ProcResult
-		Dim debugData As String = Nothing
-		Dim timerStart As Long
+		Dim webUserName As String = Nothing
+		Dim startTicks As Long
 
 		'Set last activity time
 		RENNONOR.LastActivityDateTime = DateTime.Now
@@ -209,45 +209,45 @@ Public Class API
 		'Put a try block around everthing so we can be sure the hour glass will be taken off the screen
 		Try
 			'Parameters
-			params.Add(ParameterHelper.CreateParameter("ProductID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductID))
-			params.Add(ParameterHelper.CreateParameter("ProductTagID",Data.SqlDbType.Int,Data.ParameterDirection.InputOutput,ProductTagID))
-			params.Add(ParameterHelper.CreateParameter("SortOrder",Data.SqlDbType.Int,Data.ParameterDirection.Input,SortOrder))
+			parameters.Add(ParameterHelper.CreateParameter("ProductID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductTagID",Data.SqlDbType.Int,Data.ParameterDirection.InputOutput,ProductTagID))
+			parameters.Add(ParameterHelper.CreateParameter("SortOrder",Data.SqlDbType.Int,Data.ParameterDirection.Input,SortOrder))
 
 			'The result obj holds all the info about the db proc
 			result = New ProcResult() With {
 				.ProcName = "usp_SaveProductTagItem",
 				.RootName = "ProductTagItem",
-				.Parameters = params,
+				.Parameters = parameters,
 				.ProcType = Enums.ProcType.SAVE
 			}
 
 			'Put an hourglass on the screen
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim dc As New Connection, cmd As SqlCommand
+			Dim conn As New Connection, cmd As SqlCommand
 
 			'Time the proc
-			timerStart = DateTime.Now.Ticks
+			startTicks = DateTime.Now.Ticks
 
 			' The Finally below clears the related caches even when the command fails or the
 			' connection never opens.
 			Try
-				If Not dc.OpenConn(
+				If Not conn.OpenConn(
 						_appDbCredentials.Server,
 						_appDbCredentials.Database,
 						_appDbCredentials.UserName,
 						_appDbCredentials.Password
 					) Then
-					Throw New Exception(dc.ConnectionError)
+					Throw New Exception(conn.ConnectionError)
 				End If
 
 				'Add the parameters to the cmd object
 				cmd = New SqlCommand
-				cmd.Connection = dc.Conn
+				cmd.Connection = conn.Conn
 				cmd.CommandType = Data.CommandType.StoredProcedure
-				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(313)
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductTagItem)
 				cmd.CommandText = result.ProcName
-				cmd.Parameters.AddRange(params.ToArray)
+				cmd.Parameters.AddRange(parameters.ToArray)
 
 				'Execute the command
 				cmd.ExecuteNonQuery()
@@ -260,17 +260,17 @@ Public Class API
 					result.ReturnValue = CType(cmd.Parameters("@ProductTagID").Value,Integer?)
 				End If
 
-				result.Finalise(debugData,timerStart,Nothing,Nothing,Nothing,False)
-			Catch sex As SqlException
-				result.Finalise(debugData,timerStart,Nothing,Nothing,sex,False)
+				result.Finalise(webUserName,startTicks,Nothing,Nothing,Nothing,False)
+			Catch sqlEx As SqlException
+				result.Finalise(webUserName,startTicks,Nothing,Nothing,sqlEx,False)
 			Catch ex As Exception
-				result.Finalise(debugData,timerStart,Nothing,ex,Nothing,False)
+				result.Finalise(webUserName,startTicks,Nothing,ex,Nothing,False)
 			Finally
 				'Expire any cached data which could have been affected by the Save
 				CacheExpiry.ExpireSaveRelatedCache()
 
-				If dc IsNot Nothing Then dc.CloseConn()
-				dc.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 			End Try
 
 			'Return any new data added during the save
@@ -292,10 +292,10 @@ Public Class API
 		) As ProcResult
 
 		'Init the result object
-		Dim params As New List(Of SqlParameter)
+		Dim parameters As New List(Of SqlParameter)
 		Dim result As ProcResult
-		Dim debugData As String = Nothing
-		Dim timerStart As Long
+		Dim webUserName As String = Nothing
+		Dim startTicks As Long
 
 		'Set last activity time
 		RENNONOR.LastActivityDateTime = DateTime.Now
@@ -303,59 +303,59 @@ Public Class API
 		'Put a try block around everthing so we can be sure the hour glass will be taken off the screen
 		Try
 			'Parameters
-			params.Add(ParameterHelper.CreateParameter("ProductID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductID))
-			params.Add(ParameterHelper.CreateParameter("ProductTagID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductTagID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductTagID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductTagID))
 
 			'The result obj holds all the info about the db proc
 			result = New ProcResult() With {
 				.ProcName = "usp_DeleteProductTagItem",
 				.RootName = "ProductTagItem",
-				.Parameters = params,
+				.Parameters = parameters,
 				.ProcType = Enums.ProcType.DELETE
 			}
 
 			'Put an hourglass on the screen
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim dc As New Connection, cmd As SqlCommand
+			Dim conn As New Connection, cmd As SqlCommand
 
 			'Time the proc
-			timerStart = DateTime.Now.Ticks
+			startTicks = DateTime.Now.Ticks
 
 			' The Finally below clears the related caches whether or not the delete succeeded.
 			Try
 				'Open the connection
-				If Not dc.OpenConn(
+				If Not conn.OpenConn(
 						_appDbCredentials.Server,
 						_appDbCredentials.Database,
 						_appDbCredentials.UserName,
 						_appDbCredentials.Password
 					) Then
-					Throw New Exception(dc.ConnectionError)
+					Throw New Exception(conn.ConnectionError)
 				End If
 
 				'Add the parameters to the cmd object
 				cmd = New SqlCommand
-				cmd.Connection = dc.Conn
+				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
-				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(25)
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductTagItem)
 				cmd.CommandText = result.ProcName
-				cmd.Parameters.AddRange(params.ToArray)
+				cmd.Parameters.AddRange(parameters.ToArray)
 
 				'Execute the command
 				cmd.ExecuteNonQuery()
 
-				result.Finalise(debugData,timerStart,Nothing,Nothing,Nothing,False)
-			Catch sex As SqlException
-				result.Finalise(debugData,timerStart,Nothing,Nothing,sex,False)
+				result.Finalise(webUserName,startTicks,Nothing,Nothing,Nothing,False)
+			Catch sqlEx As SqlException
+				result.Finalise(webUserName,startTicks,Nothing,Nothing,sqlEx,False)
 			Catch ex As Exception
-				result.Finalise(debugData,timerStart,Nothing,ex,Nothing,False)
+				result.Finalise(webUserName,startTicks,Nothing,ex,Nothing,False)
 			Finally
 				'Expire any cached data which could have been affected by the Delete
 				CacheExpiry.ExpireDeleteRelatedCache()
 
-				If dc IsNot Nothing Then dc.CloseConn()
-				dc.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 			End Try
 
 			'Return any new data added during the delete

@@ -41,7 +41,7 @@ Namespace DAL.Silos.ProductType
                 .RootName = "ProductType"
                 .RootDisplayName = "ProductType"
             End With
-            Dim currentSPName As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
 
@@ -80,12 +80,12 @@ Namespace DAL.Silos.ProductType
                     ' The ID comes from the clock ticks when the item is loaded. CacheExists looks
                     ' items up by this ID.
                     item.CacheItemID = Date.Now.Ticks
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(115)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(115)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(115)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductType)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductType)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductType)
 
-                    Dim conn As New Framework.Connection, sqlComm As SqlCommand, sqlDataAdapter As New SqlDataAdapter, dt As New DataTable
-                    Dim startTick As Long = Date.Now.Ticks
+                    Dim conn As New Framework.Connection, cmd As SqlCommand, sqlDataAdapter As New SqlDataAdapter, dt As New DataTable
+                    Dim startTicks As Long = Date.Now.Ticks
                     item.Parameters = item.SQLParameters
 
                     Try
@@ -93,14 +93,14 @@ Namespace DAL.Silos.ProductType
                         RENNONOR.ShowDALHourGlass?.Invoke()
 
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                        sqlComm = New SqlCommand With {
+                        cmd = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = item.QueryTimeout,
                             .CommandText = item.ProcName
                         }
-                        sqlComm.Parameters.AddRange(item.SQLParameters.ToArray)
-                        sqlDataAdapter.SelectCommand = sqlComm
+                        cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+                        sqlDataAdapter.SelectCommand = cmd
 
                         '' fill datatable
                         dt.BeginLoadData()
@@ -121,12 +121,12 @@ Namespace DAL.Silos.ProductType
                         ' line leaves the cache unchanged.
                         CacheItemList.Add(item)
 
-                        item.Finalise(currentSPName, startTick, Nothing, Nothing, Nothing, False)
+                        item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        item.Finalise(currentSPName, startTick, Nothing, Nothing, ex, False)
+                        item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        item.Finalise(currentSPName, startTick, Nothing, ex, Nothing, False)
+                        item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
@@ -163,57 +163,57 @@ Namespace DAL.Silos.ProductType
         ''' </summary>
         Public Function [Save](DefaultClientBatchSize As Integer?, DefaultDeliveryLeadTime As Integer?, DefaultSupplierBatchSize As Integer?, IsStockItem As Boolean, ProductTypeID As Integer?, ProductTypeName As String, SortOrder As Integer?) As ProcResult
 
-            Dim myParameters As New List(Of SqlParameter)
-            Dim currentSPName As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
 
-                myParameters.Add(ParameterHelper.CreateParameter("DefaultClientBatchSize", SqlDbType.Int, ParameterDirection.Input, DefaultClientBatchSize))
-                myParameters.Add(ParameterHelper.CreateParameter("DefaultDeliveryLeadTime", SqlDbType.Int, ParameterDirection.Input, DefaultDeliveryLeadTime))
-                myParameters.Add(ParameterHelper.CreateParameter("DefaultSupplierBatchSize", SqlDbType.Int, ParameterDirection.Input, DefaultSupplierBatchSize))
-                myParameters.Add(ParameterHelper.CreateParameter("IsStockItem", SqlDbType.Bit, ParameterDirection.Input, IsStockItem))
+                parameters.Add(ParameterHelper.CreateParameter("DefaultClientBatchSize", SqlDbType.Int, ParameterDirection.Input, DefaultClientBatchSize))
+                parameters.Add(ParameterHelper.CreateParameter("DefaultDeliveryLeadTime", SqlDbType.Int, ParameterDirection.Input, DefaultDeliveryLeadTime))
+                parameters.Add(ParameterHelper.CreateParameter("DefaultSupplierBatchSize", SqlDbType.Int, ParameterDirection.Input, DefaultSupplierBatchSize))
+                parameters.Add(ParameterHelper.CreateParameter("IsStockItem", SqlDbType.Bit, ParameterDirection.Input, IsStockItem))
                 ' This is InputOutput so the procedure can hand back the ID of the saved row.
-                myParameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.InputOutput, ProductTypeID))
-                myParameters.Add(ParameterHelper.CreateParameter("ProductTypeName", SqlDbType.VarChar, ParameterDirection.Input, ProductTypeName))
-                myParameters.Add(ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.InputOutput, ProductTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTypeName", SqlDbType.VarChar, ParameterDirection.Input, ProductTypeName))
+                parameters.Add(ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
 
                 Dim procResult As New ProcResult With {
                     .ProcName = "usp_SaveProductType",
                     .RootName = "ProductType",
-                    .Parameters = myParameters,
+                    .Parameters = parameters,
                     .ProcType = Enums.ProcType.SAVE
                 }
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim conn As New Framework.Connection, sqlComm As SqlCommand, startTick As Long = Date.Now.Ticks
+                Dim conn As New Framework.Connection, cmd As SqlCommand, startTicks As Long = Date.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    sqlComm = New SqlCommand With {
+                    cmd = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductType),
                             .CommandText = procResult.ProcName
                         }
-                    sqlComm.Parameters.AddRange(myParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    sqlComm.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     ' This must match the name CreateParameter gave the parameter. A DBNull output
                     ' goes to the general Exception handler and marks the result as failed.
-                    If sqlComm.Parameters("@ProductTypeID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@ProductTypeID").Value Is DBNull.Value Then
                         Throw New Exception("No value was returned for ProductTypeID")
                     Else
-                        procResult.ReturnValue = DirectCast(sqlComm.Parameters("@ProductTypeID").Value, Integer?)
+                        procResult.ReturnValue = DirectCast(cmd.Parameters("@ProductTypeID").Value, Integer?)
                     End If
 
-                    procResult.Finalise(currentSPName, startTick, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(currentSPName, startTick, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(currentSPName, startTick, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' This runs in Finally, so related caches are expired even when the save fails
                     ' or no ID comes back.
@@ -240,42 +240,42 @@ Namespace DAL.Silos.ProductType
         ''' </summary>
         Public Function [Delete](ProductTypeID As Integer?) As ProcResult
 
-            Dim myParameters As New List(Of SqlParameter)
-            Dim currentSPName As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
 
-                myParameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
 
                 Dim procResult As New ProcResult With {
                     .ProcName = "usp_DeleteProductType",
                     .RootName = "ProductType",
-                    .Parameters = myParameters,
+                    .Parameters = parameters,
                     .ProcType = Enums.ProcType.DELETE
                 }
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim conn As New Framework.Connection, sqlComm As SqlCommand, startTick As Long = Date.Now.Ticks
+                Dim conn As New Framework.Connection, cmd As SqlCommand, startTicks As Long = Date.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    sqlComm = New SqlCommand With {
+                    cmd = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductType),
                             .CommandText = procResult.ProcName
                         }
-                    sqlComm.Parameters.AddRange(myParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    sqlComm.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
-                    procResult.Finalise(currentSPName, startTick, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(currentSPName, startTick, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(currentSPName, startTick, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Related caches are expired whether or not the delete succeeded.
                     CacheExpiry.ExpireDeleteRelatedCache()

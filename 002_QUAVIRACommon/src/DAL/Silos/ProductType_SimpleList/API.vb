@@ -44,7 +44,7 @@ Public Class API
     cacheItem.RootName = "ProductType_SimpleList"
     cacheItem.RootDisplayName = "ProductType_SimpleList"
 
-    Dim errormess As String = Nothing
+    Dim webUserName As String = Nothing
 
     'update last activity time to prevent automated log off
     RENNONOR.LastActivityDateTime = Date.Now
@@ -85,23 +85,23 @@ Public Class API
         cacheItem.CacheItemID = Date.Now.Ticks
 
         'get the connection
-        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15528)
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductType_SimpleList)
 
         'get the cache expiry time (this is also the refresh schedule)
-        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15528)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductType_SimpleList)
 
         'get the maximum row return restriction
-        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15528)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductType_SimpleList)
 
         'get the data
         Dim Conn As New QUAVIRA.Common.DAL.Framework.Connection
 
         Dim Cmd As SqlClient.SqlCommand
-        Dim sda As New SqlClient.SqlDataAdapter
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim DT As New DataTable
 
         'Performance monitoring
-        Dim guid As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
         cacheItem.Parameters = cacheItem.SQLParameters
 
         Try
@@ -116,9 +116,9 @@ Public Class API
           Cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
           'run command
-          sda.SelectCommand = Cmd
+          adapter.SelectCommand = Cmd
           DT.BeginLoadData()
-          sda.Fill(DT)
+          adapter.Fill(DT)
           DT.EndLoadData()
 
           ''handle maximum row restriction
@@ -137,17 +137,17 @@ Public Class API
           CacheItemList.Add(cacheItem)
 
           'log performance of successful refresh
-          cacheItem.Finalise(errormess, guid)
+          cacheItem.Finalise(webUserName, startTicks)
 
         Catch ex As SqlClient.SqlException
 
           'log performance of failed refresh
-          cacheItem.Finalise(errormess, guid, , , ex)
+          cacheItem.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
 
           'log performance of failed refresh
-          cacheItem.Finalise(errormess, guid, , ex)
+          cacheItem.Finalise(webUserName, startTicks, , ex)
 
         Finally
 
@@ -155,7 +155,7 @@ Public Class API
           If Conn IsNot Nothing Then Conn.CloseConn()
           ' There is no Using block here, so the connection is disposed explicitly after closing.
           Conn.Dispose()
-          sda.Dispose()
+          adapter.Dispose()
 
         End Try
 

@@ -56,7 +56,7 @@ Public Class API
 		result.ProcName = "usp_GetProduct_AgedStockReport"
 		result.RootName = "Product_AgedStockReport"
 		result.RootDisplayName = "Product_AgedStockReport"
-		Dim err As String = Nothing
+		Dim webUserName As String = Nothing
 
 		' Activity time is stamped on every call, cache hits included.
 		RENNONOR.LastActivityDateTime = DateTime.Now
@@ -165,35 +165,35 @@ Public Class API
 
 				' Creation ticks are the id that CacheExists looks up.
 				result.CacheItemID = DateTime.Now.Ticks
-				result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(104)
-				result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(104)
-				result.MaxRows = RENNONOR.DataLayer.GetMaxRows(104)
+				result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_AgedStockReport)
+				result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_AgedStockReport)
+				result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_AgedStockReport)
 
-				Dim cn As New Framework.Connection
+				Dim conn As New Framework.Connection
 				Dim cmd As SqlCommand
-				Dim ap As New SqlDataAdapter
+				Dim adapter As New SqlDataAdapter
 				Dim dt As New DataTable
-				Dim start_ticks As Long = DateTime.Now.Ticks
+				Dim startTicks As Long = DateTime.Now.Ticks
 
 				result.Parameters = result.SQLParameters
 
 				Try
 					ShowDALHourGlass?.Invoke()
 
-					If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
 					cmd = New SqlCommand With {
-						.Connection = cn.Conn,
+						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
 						.CommandTimeout = result.QueryTimeout,
 						.CommandText = result.ProcName
 					}
 					cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
-					ap.SelectCommand = cmd
+					adapter.SelectCommand = cmd
 
 					dt.BeginLoadData()
-					ap.Fill(dt)
+					adapter.Fill(dt)
 					dt.EndLoadData()
 					Dim rowCount As Integer = dt.Rows.Count
 
@@ -208,16 +208,16 @@ Public Class API
 					' Added only after a successful fill, so failed loads are never cached.
 					CacheItemList.Add(result)
 
-					result.Finalise(err, start_ticks)
+					result.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlException
-					result.Finalise(err, start_ticks, Nothing, Nothing, ex)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
 				Catch ex As Exception
-					result.Finalise(err, start_ticks, Nothing, ex)
+					result.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
-					cn?.CloseConn()
-					cn.Dispose()
-					ap.Dispose()
+					conn?.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 
 				' A failed load is returned as is, without filtering.

@@ -52,7 +52,7 @@ Namespace DAL.Silos.Product_ByClientID
             tempCacheItem.ProcName = "usp_GetProduct_ByClientID"
             tempCacheItem.RootName = "Product_ByClientID"
             tempCacheItem.RootDisplayName = "Product_ByClientID"
-            Dim CorrelationId As String = Nothing
+            Dim webUserName As String = Nothing
 
 
             ' Updated on every call, including calls answered from the cache.
@@ -100,9 +100,9 @@ Namespace DAL.Silos.Product_ByClientID
                     ' Ticks are 100-nanosecond units. Two loads in the same tick get the same ID,
                     ' and CacheExists still reports True for it.
                     tempCacheItem.CacheItemID = DateTime.Now.Ticks
-                    tempCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17777)
-                    tempCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17777)
-                    tempCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17777)
+                    tempCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_ByClientID)
+                    tempCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_ByClientID)
+                    tempCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_ByClientID)
 
 
                     Dim connection As New Connection
@@ -110,7 +110,7 @@ Namespace DAL.Silos.Product_ByClientID
                     Dim SqlCommand As SqlClient.SqlCommand
                     Dim dt As New DataTable
                     ' Start time of the load, passed to Finalise on success and on failure.
-                    Dim StartTick As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     tempCacheItem.Parameters = tempCacheItem.SQLParameters
 
 
@@ -144,15 +144,15 @@ Namespace DAL.Silos.Product_ByClientID
                         Me.CacheItemList.Add(tempCacheItem)
 
 
-                        tempCacheItem.Finalise(CorrelationId, StartTick, , , , False)
+                        tempCacheItem.Finalise(webUserName, startTicks, , , , False)
 
 
-                    Catch ex0 As SqlClient.SqlException
+                    Catch sqlEx As SqlClient.SqlException
                         ' Errors go to Finalise instead of propagating, so the caller gets the
                         ' item back rather than an exception.
-                        tempCacheItem.Finalise(CorrelationId, StartTick, , , ex0, False)
+                        tempCacheItem.Finalise(webUserName, startTicks, , , sqlEx, False)
                     Catch ex As Exception
-                        tempCacheItem.Finalise(CorrelationId, StartTick, , ex, , False)
+                        tempCacheItem.Finalise(webUserName, startTicks, , ex, , False)
                     Finally
                         If connection IsNot Nothing Then connection.CloseConn()
                         connection.Dispose()

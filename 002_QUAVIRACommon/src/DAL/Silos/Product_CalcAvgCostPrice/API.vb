@@ -24,7 +24,7 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
     Public Function Execute(Optional ByVal ProductID As Nullable(Of Integer) = Nothing,
                             Optional ByVal IsOvernight As Boolean = False) As DAL.Framework.ProcResult
       Dim parameters As New List(Of SqlClient.SqlParameter)
-      Dim exception As String = Nothing
+      Dim webUserName As String = Nothing
       Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
       Try
@@ -36,48 +36,48 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
 
         ' Shown inside the outer Try, so the outer Finally always hides it again.
         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim dbConn As New DAL.Framework.Connection
-        Dim command As New SqlClient.SqlCommand
+        Dim conn As New DAL.Framework.Connection
+        Dim cmd As New SqlClient.SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
           _infoMessage = New StringBuilder
           'Open database connection
-          If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) _
-            Then Throw New Exception(dbConn.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) _
+            Then Throw New Exception(conn.ConnectionError)
 
-          command.Connection = dbConn.Conn
-          command.CommandType = CommandType.StoredProcedure
-          command.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(240)
-          command.CommandText = result.ProcName
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProduct_CalcAvgCostPrice)
+          cmd.CommandText = result.ProcName
 
           'For update/insert, we don't need to load any recordset from the db
-          command.Parameters.AddRange(parameters.ToArray)
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           'Use info message approach to capture error message and return as exception
           ' Attached before ExecuteNonQuery so messages printed while the process runs are
           ' collected.
-          AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-          command.ExecuteNonQuery()
+          cmd.ExecuteNonQuery()
 
-          result.Finalise(exception, startTicks)
+          result.Finalise(webUserName, startTicks)
         Catch sqlEx As SqlClient.SqlException
-          result.Finalise(exception, startTicks, sqlException:=sqlEx)
+          result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          result.Finalise(exception, startTicks, exception:=ex)
+          result.Finalise(webUserName, startTicks, exception:=ex)
         Finally
           ' Assigned in Finally, so messages printed before an error still reach the caller.
           result.Information = _infoMessage
           ' Connection is still Nothing if opening failed before it was assigned, hence the check.
-          If command.Connection IsNot Nothing Then RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           'For the benefit of the cache maintenance
           CacheExpiry.ExpireProcessRelatedCache()
 
-          If dbConn IsNot Nothing Then dbConn.CloseConn()
-          dbConn.Dispose()
-          command.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
+          cmd.Dispose()
         End Try
         Return result
       Finally

@@ -67,7 +67,7 @@ Public Class API
     item.RootName = "Product_FlagList"
     item.RootDisplayName = "Product_FlagList"
 
-    Dim ErrorSource As String = Nothing
+    Dim webUserName As String = Nothing
 
     ' This is updated on every call, including cache hits.
     RENNONOR.LastActivityDateTime = Date.Now
@@ -184,11 +184,11 @@ Public Class API
       If item.MasterData Is Nothing Then
         ' The ID comes from the clock, so two items created in the same tick get the same ID.
         item.CacheItemID = Date.Now.Ticks
-        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16395)
-        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16395)
-        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16395)
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_FlagList)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_FlagList)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_FlagList)
 
-        Using cn As New Connection, da As New SqlDataAdapter
+        Using conn As New Connection, adapter As New SqlDataAdapter
           Dim cmd As SqlCommand
           Dim dt As New DataTable
 
@@ -204,17 +204,17 @@ Public Class API
 
             ' This exception is handled by the general catch below, and the connection is still
             ' closed in Finally.
-            If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
             ' Initialise the SqlCommand.
-            cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure,
+            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = item.QueryTimeout, .CommandText = item.ProcName}
             cmd.Parameters.AddRange(item.SQLParameters.ToArray())
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             ' Make the DataTable load data as efficiently as possible (this helps with very large DataTables).
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             Dim TotalRows As Integer = dt.Rows.Count
@@ -229,21 +229,21 @@ Public Class API
             ' Items are added only after a successful fill, so failed queries are never cached.
             CacheItemList.Add(item)
 
-            item.Finalise(ErrorSource, startTicks)
+            item.Finalise(webUserName, startTicks)
 
           Catch e As SqlException
 
             ' A data exception occurred.
-            item.Finalise(ErrorSource, startTicks, exception:=e)
+            item.Finalise(webUserName, startTicks, exception:=e)
 
           Catch e As Exception
 
             ' A general exception occurred.
-            item.Finalise(ErrorSource, startTicks, exception:=e)
+            item.Finalise(webUserName, startTicks, exception:=e)
 
           Finally
 
-            cn.CloseConn()
+            conn.CloseConn()
           End Try
 
         End Using

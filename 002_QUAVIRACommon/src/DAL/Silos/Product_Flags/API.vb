@@ -35,11 +35,11 @@ Namespace DAL.Silos.Product_Flags
       ''' </summary>
       Public Function Save(ByVal IsAgency As Boolean, ByVal IsBiodynamic As Boolean, ByVal IsFineWine As Boolean, ByVal IsOrganic As Boolean, ByVal IsSparkling As Boolean, ByVal IsVegan As Boolean, ByVal IsVegetarian As Boolean, ByVal IsVindies As Boolean, ByVal ProductID As System.Nullable(Of Integer), ByVal IsPending As Boolean) As ProcResult
 
-         Dim procR As ProcResult
+         Dim result As ProcResult
 
          'Make the parameter list
-         Dim paramList As New List(Of System.Data.SqlClient.SqlParameter)
-         Dim userName As String = Nothing
+         Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)
+         Dim webUserName As String = Nothing
 
          ' Stamped before any work, so a failed save still counts as activity.
          QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
@@ -47,60 +47,60 @@ Namespace DAL.Silos.Product_Flags
          Try
 
             'Add the search parameters
-            paramList.Add(ParameterHelper.CreateParameter("IsAgency", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsAgency))
-            paramList.Add(ParameterHelper.CreateParameter("IsBiodynamic", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsBiodynamic))
-            paramList.Add(ParameterHelper.CreateParameter("IsFineWine", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsFineWine))
-            paramList.Add(ParameterHelper.CreateParameter("IsOrganic", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsOrganic))
-            paramList.Add(ParameterHelper.CreateParameter("IsSparkling", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsSparkling))
-            paramList.Add(ParameterHelper.CreateParameter("IsVegan", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVegan))
-            paramList.Add(ParameterHelper.CreateParameter("IsVegetarian", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVegetarian))
-            paramList.Add(ParameterHelper.CreateParameter("IsVindies", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVindies))
+            parameters.Add(ParameterHelper.CreateParameter("IsAgency", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsAgency))
+            parameters.Add(ParameterHelper.CreateParameter("IsBiodynamic", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsBiodynamic))
+            parameters.Add(ParameterHelper.CreateParameter("IsFineWine", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsFineWine))
+            parameters.Add(ParameterHelper.CreateParameter("IsOrganic", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsOrganic))
+            parameters.Add(ParameterHelper.CreateParameter("IsSparkling", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsSparkling))
+            parameters.Add(ParameterHelper.CreateParameter("IsVegan", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVegan))
+            parameters.Add(ParameterHelper.CreateParameter("IsVegetarian", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVegetarian))
+            parameters.Add(ParameterHelper.CreateParameter("IsVindies", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVindies))
             ' InputOutput so the proc can send the product id back; it is read from this parameter
             ' after the call.
-            paramList.Add(ParameterHelper.CreateParameter("ProductID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductID))
-            paramList.Add(ParameterHelper.CreateParameter("IsPending", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsPending))
+            parameters.Add(ParameterHelper.CreateParameter("ProductID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductID))
+            parameters.Add(ParameterHelper.CreateParameter("IsPending", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsPending))
 
-            procR = New ProcResult() With {.ProcName = "usp_SaveProduct_Flags", .RootName = "Product_Flags", .Parameters = paramList, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
+            result = New ProcResult() With {.ProcName = "usp_SaveProduct_Flags", .RootName = "Product_Flags", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
 
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim Connection As New QUAVIRA.Common.DAL.Framework.Connection
-            Dim SQLComm As System.Data.SqlClient.SqlCommand
+            Dim cmd As System.Data.SqlClient.SqlCommand
 
             'time it
-            Dim startDT As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
                'Open the connection
                If Not Connection.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then
-                  ' Thrown so the general catch records the connection error in procR like any
+                  ' Thrown so the general catch records the connection error in result like any
                   ' other failure.
                   Throw New Exception(Connection.ConnectionError)
                End If
 
                'Create a command object to run the stored proc
-               SQLComm = New System.Data.SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Flags), .CommandText = procR.ProcName}
-               SQLComm.Parameters.AddRange(paramList.ToArray)
+               cmd = New System.Data.SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Flags), .CommandText = result.ProcName}
+               cmd.Parameters.AddRange(parameters.ToArray)
 
                'Run the proc
-               SQLComm.ExecuteNonQuery()
+               cmd.ExecuteNonQuery()
 
                ' A missing id is treated as a failure, so a result without an id never reaches
                ' Finalise as a success.
-               If SQLComm.Parameters("@ProductID").Value Is DBNull.Value Then
+               If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
                   Throw New Exception("No value was returned for ProductID")
                Else
-                  procR.ReturnValue = CType(SQLComm.Parameters("@ProductID").Value, Integer?)
+                  result.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
                End If
 
-               procR.Finalise(userName, startDT, Nothing, Nothing, Nothing, False)
+               result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-            Catch dbex As System.Data.SqlClient.SqlException
+            Catch sqlEx As System.Data.SqlClient.SqlException
                ' Database errors go to Finalise in a separate argument from other exceptions.
-               procR.Finalise(userName, startDT, Nothing, Nothing, dbex, False)
+               result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-               procR.Finalise(userName, startDT, Nothing, ex, Nothing, False)
+               result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                'Only use one finally or other code will be run first (ie. popup exception messages)
                CacheExpiry.ExpireSaveRelatedCache()
@@ -108,7 +108,7 @@ Namespace DAL.Silos.Product_Flags
                Connection.Dispose()
             End Try
 
-            Return procR
+            Return result
 
          Finally
             ' Runs even when building the parameters throws before the hourglass was shown. Errors

@@ -35,7 +35,7 @@ Public Class API
         .RootDisplayName = "Product_LabelList"
       End With
 
-      Dim format As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -57,16 +57,16 @@ Public Class API
         If cacheItem.MasterData Is Nothing Then
 
           cacheItem.CacheItemID = Date.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17915)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17915)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17915)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_LabelList)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_LabelList)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_LabelList)
 
           Dim conn As New Connection()
           Dim cmd As SqlClient.SqlCommand
-          Dim adaptor As New SqlClient.SqlDataAdapter
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
-          Dim logUsage As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -84,10 +84,10 @@ Public Class API
             }
 
             cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            adaptor.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            adaptor.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' With MaxRows 500 and 650 rows returned, the first 500 are kept and IsMaxRows is set.
@@ -99,16 +99,16 @@ Public Class API
             cacheItem.MasterData = dt
             ' Added only after a successful fill, so a failed query leaves nothing in the cache.
             CacheItemList.Add(cacheItem)
-            cacheItem.Finalise(format, logUsage)
+            cacheItem.Finalise(webUserName, startTicks)
 
           Catch ex As SqlClient.SqlException
-            cacheItem.Finalise(format, logUsage, Nothing, Nothing, ex)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
           Catch ex As Exception
-            cacheItem.Finalise(format, logUsage, Nothing, ex)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, ex)
           Finally
             conn?.CloseConn()
             conn.Dispose()
-            adaptor.Dispose()
+            adapter.Dispose()
           End Try
 
           ' On failure the item is returned at once and the row-limit handler is skipped.
@@ -144,9 +144,9 @@ Public Class API
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
 
       Get
-        Dim result As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
 
-        Return result
+        Return parameters
 
       End Get
 
@@ -155,11 +155,11 @@ Public Class API
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
 
       Get
-        Dim result As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
 
-        result.AddRange(SQLParameters)
+        parameters.AddRange(SQLParameters)
 
-        Return result
+        Return parameters
 
       End Get
 

@@ -72,7 +72,7 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
         .RootDisplayName = "Product_List"
       End With
 
-      Dim format As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -178,16 +178,16 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
         If cacheItem.MasterData Is Nothing Then
 
           cacheItem.CacheItemID = Date.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(106)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(106)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(106)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_List)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_List)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_List)
 
           Dim conn As New Connection()
           Dim cmd As SqlClient.SqlCommand
-          Dim adaptor As New SqlClient.SqlDataAdapter
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
-          Dim logUsage As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -205,10 +205,10 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
             }
 
             cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            adaptor.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            adaptor.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' With MaxRows 500 and 650 rows returned, the first 500 are kept and IsMaxRows is set.
@@ -221,16 +221,16 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
             cacheItem.MasterData = dt
             ' Added only after a successful fill, so a failed query leaves nothing in the cache.
             CacheItemList.Add(cacheItem)
-            cacheItem.Finalise(format, logUsage)
+            cacheItem.Finalise(webUserName, startTicks)
 
           Catch ex As SqlClient.SqlException
-            cacheItem.Finalise(format, logUsage, Nothing, Nothing, ex)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
           Catch ex As Exception
-            cacheItem.Finalise(format, logUsage, Nothing, ex)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, ex)
           Finally
             conn?.CloseConn()
             conn.Dispose()
-            adaptor.Dispose()
+            adapter.Dispose()
           End Try
 
           ' On failure the item is returned at once, without ApplyLinq or the row-limit handler.

@@ -76,7 +76,7 @@ Namespace DAL.Silos.Product_Search
             NewCacheItem.ProcName = "usp_GetProduct_Search"
             NewCacheItem.RootName = "Product_Search"
             NewCacheItem.RootDisplayName = "Product_Search"
-            Dim UserName As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' This is set before the cache lookup, so a cache hit still counts as activity.
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -168,15 +168,15 @@ Namespace DAL.Silos.Product_Search
 
                     ' These three settings are read only on a cache miss, and they are kept on the
                     ' item.
-                    NewCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(1892)
-                    NewCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(1892)
-                    NewCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(1892)
+                    NewCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_Search)
+                    NewCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_Search)
+                    NewCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_Search)
 
                     Dim Conn As New Framework.Connection
                     Dim Cmd As SqlClient.SqlCommand
-                    Dim DataAdapter As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim DataTable As New DataTable
-                    Dim StartMs As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     NewCacheItem.Parameters = NewCacheItem.SQLParameters
                     Try
                         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -193,11 +193,11 @@ Namespace DAL.Silos.Product_Search
                                 .CommandText = NewCacheItem.ProcName
                             }
                         Cmd.Parameters.AddRange(NewCacheItem.SQLParameters.ToArray)
-                        DataAdapter.SelectCommand = Cmd
+                        adapter.SelectCommand = Cmd
                         ' This suspends notifications, index upkeep and constraints while the rows
                         ' load.
                         DataTable.BeginLoadData()
-                        DataAdapter.Fill(DataTable)
+                        adapter.Fill(DataTable)
                         DataTable.EndLoadData()
 
                         Dim RecCount As Integer = DataTable.Rows.Count
@@ -218,18 +218,18 @@ Namespace DAL.Silos.Product_Search
                         ' Only a fill that completes is cached. A failed search is never added to
                         ' the list.
                         CacheItemList.Add(NewCacheItem)
-                        NewCacheItem.Finalise(UserName, StartMs)
+                        NewCacheItem.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlClient.SqlException
-                        NewCacheItem.Finalise(UserName, StartMs, , , ex)
+                        NewCacheItem.Finalise(webUserName, startTicks, , , ex)
 
                     Catch ex As Exception
-                        NewCacheItem.Finalise(UserName, StartMs, , ex)
+                        NewCacheItem.Finalise(webUserName, startTicks, , ex)
 
                     Finally
                         If Conn IsNot Nothing Then Conn.CloseConn()
                         Conn.Dispose()
-                        DataAdapter.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     ' A failed item is returned without ApplyLinq filtering.

@@ -47,7 +47,7 @@ Public Class API
                 .RootDisplayName = "Product_SimpleList"
         }
 
-        Dim spName As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -94,36 +94,36 @@ Public Class API
             If cacheEntry.MasterData Is Nothing Then
 
                 cacheEntry.CacheItemID = DateTime.Now.Ticks
-                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(107)
-                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(107)
-                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(107)
+                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_SimpleList)
+                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_SimpleList)
+                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_SimpleList)
 
-                Dim cn = New Connection
+                Dim conn = New Connection
                 Dim cmd As SqlCommand
-                Dim da = New SqlDataAdapter
+                Dim adapter = New SqlDataAdapter
                 Dim dt = New DataTable
-                Dim spStart As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 cacheEntry.Parameters = cacheEntry.SQLParameters
                 Try
 
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(cn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     cmd = New SqlCommand With {
-                        .Connection = cn.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = cacheEntry.QueryTimeout,
                         .CommandText = cacheEntry.ProcName
                     }
                     cmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray())
 
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
 
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     Dim count As Integer = dt.Rows.Count
@@ -140,16 +140,16 @@ Public Class API
                     ' call.
                     CacheItemList.Add(cacheEntry)
 
-                    cacheEntry.Finalise(spName, spStart, Nothing, Nothing, Nothing, False)
+                    cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    cacheEntry.Finalise(spName, spStart, Nothing, Nothing, ex, False)
+                    cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    cacheEntry.Finalise(spName, spStart, Nothing, ex, Nothing, False)
+                    cacheEntry.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If cn IsNot Nothing Then cn.CloseConn()
-                    cn.Dispose()
-                    da.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed load is returned unfiltered and without data, for the caller to read

@@ -45,7 +45,7 @@ Public Class API
     ci.RootName = "PurchaseOrder"
     ci.RootDisplayName = "PurchaseOrder"
 
-    Dim errMsg As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
@@ -91,22 +91,22 @@ Public Class API
         ' stamps the same tick.
         ci.CacheItemID = DateTime.Now.Ticks
         ' Timeout, expiry and row limit are all read with the same key, so they change together.
-        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(117)
-        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(117)
-        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(117)
+        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder)
+        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder)
+        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder)
 
-        Dim cn As New DAL.Framework.Connection, cmd As Data.SqlClient.SqlCommand
+        Dim conn As New DAL.Framework.Connection, cmd As Data.SqlClient.SqlCommand
         Dim da As New Data.SqlClient.SqlDataAdapter, dt As New Data.DataTable
-        Dim sqlStartTime As Int64 = DateTime.Now.Ticks
+        Dim startTicks As Int64 = DateTime.Now.Ticks
 
         ci.Parameters = ci.SQLParameters
         Try
           RENNONOR.ShowDALHourGlass?.Invoke()
           ' A failed open becomes a general exception, so it is recorded through Finalise like any
           ' other failure.
-          If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
           cmd = New Data.SqlClient.SqlCommand With {
-            .Connection = cn.Conn,
+            .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = ci.QueryTimeout,
             .CommandText = ci.ProcName}
@@ -129,17 +129,17 @@ Public Class API
           ci.MasterData = dt
           CacheItemList.Add(ci)
 
-          ci.Finalise(errMsg, sqlStartTime)
+          ci.Finalise(webUserName, startTicks)
 
         Catch sqlEx As Data.SqlClient.SqlException
-          ci.Finalise(errMsg, sqlStartTime, sqlException:=sqlEx)
+          ci.Finalise(webUserName, startTicks, sqlException:=sqlEx)
 
         Catch ex As Exception
-          ci.Finalise(errMsg, sqlStartTime, exception:=ex)
+          ci.Finalise(webUserName, startTicks, exception:=ex)
 
         Finally
-          cn?.CloseConn()
-          cn.Dispose()
+          conn?.CloseConn()
+          conn.Dispose()
           da.Dispose()
 
         End Try
@@ -185,7 +185,7 @@ Public Class API
       ) As DAL.Framework.ProcResult
 
     Dim pp As New List(Of Data.SqlClient.SqlParameter)
-    Dim errMsg As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
@@ -206,7 +206,7 @@ Public Class API
       pp.Add(CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
       pp.Add(CreateParameter("SupplierNote", SqlDbType.VarChar, ParameterDirection.Input, SupplierNote))
 
-      Dim pr As New DAL.Framework.ProcResult With {
+      Dim result As New DAL.Framework.ProcResult With {
         .ProcName = "usp_SavePurchaseOrder",
         .RootName = "PurchaseOrder",
         .Parameters = pp,
@@ -214,17 +214,17 @@ Public Class API
         }
 
       RENNONOR.ShowDALHourGlass?.Invoke()
-      Dim cn As New DAL.Framework.Connection
+      Dim conn As New DAL.Framework.Connection
       Dim cmd As Data.SqlClient.SqlCommand
-      Dim sqlStartTime As Int64 = DateTime.Now.Ticks
+      Dim startTicks As Int64 = DateTime.Now.Ticks
       Try
-        If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
         cmd = New Data.SqlClient.SqlCommand With {
-            .Connection = cn.Conn,
+            .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(316),
-            .CommandText = pr.ProcName
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePurchaseOrder),
+            .CommandText = result.ProcName
           }
         cmd.Parameters.AddRange(pp.ToArray)
 
@@ -233,25 +233,25 @@ Public Class API
         If cmd.Parameters("@PurchaseOrderID").Value Is DBNull.Value Then
           Throw New Exception("No value was returned for PurchaseOrderID")
         Else
-          pr.ReturnValue = DirectCast(cmd.Parameters("@PurchaseOrderID").Value, Int32?)
+          result.ReturnValue = DirectCast(cmd.Parameters("@PurchaseOrderID").Value, Int32?)
         End If
-        pr.Finalise(errMsg, sqlStartTime)
+        result.Finalise(webUserName, startTicks)
 
       Catch sqlEx As Data.SqlClient.SqlException
-        pr.Finalise(errMsg, sqlStartTime, sqlException:=sqlEx)
+        result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
 
       Catch ex As Exception
-        pr.Finalise(errMsg, sqlStartTime, exception:=ex)
+        result.Finalise(webUserName, startTicks, exception:=ex)
 
       Finally
         ' In Finally, so related caches are expired whether the save succeeded or failed.
         CacheExpiry.ExpireSaveRelatedCache()
-        cn?.CloseConn()
-        cn.Dispose()
+        conn?.CloseConn()
+        conn.Dispose()
 
       End Try
 
-      Return pr
+      Return result
 
     Finally
 

@@ -45,7 +45,7 @@ Public Class API
 		ci.ProcName = "usp_GetPurchaseOrderCreditLine"
 		ci.RootName = "PurchaseOrderCreditLine"
 		ci.RootDisplayName = "PurchaseOrderCreditLine"
-		Dim qpm As String = Nothing
+		Dim webUserName As String = Nothing
 		LastActivityDateTime = Now
 		Try
 
@@ -83,12 +83,12 @@ Public Class API
 			If ci.MasterData Is Nothing Then
 				' This tick value becomes the ID that CacheExists looks up.
 				ci.CacheItemID = Now.Ticks
-				ci.QueryTimeout = DataLayer.GetQueryTimeout(121)
-				ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(121)
-				ci.MaxRows = DataLayer.GetMaxRows(121)
-				Dim dbConnection As New QUAVIRA.Common.DAL.Framework.Connection
+				ci.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
+				ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
+				ci.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
+				Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
 				Dim cmd As SqlCommand
-				Dim dataAdapter As New SqlDataAdapter
+				Dim adapter As New SqlDataAdapter
 				Dim dt As New DataTable
 				Dim startTicks As Long = Now.Ticks
 				ci.Parameters = ci.SQLParameters
@@ -97,20 +97,20 @@ Public Class API
 
 					' OpenConn reports failure by returning False. Throwing here sends the
 					' connection error through the general catch into Finalise.
-					If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						Throw New Exception(dbConnection.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New Exception(conn.ConnectionError)
 					End If
 
 					cmd = New SqlCommand() With {
-						.Connection = dbConnection.Conn,
+						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
 						.CommandTimeout = ci.QueryTimeout,
 						.CommandText = ci.ProcName
 					}
 					cmd.Parameters.AddRange(ci.SQLParameters.ToArray())
-					dataAdapter.SelectCommand = cmd
+					adapter.SelectCommand = cmd
 					dt.BeginLoadData()
-					dataAdapter.Fill(dt)
+					adapter.Fill(dt)
 					dt.EndLoadData()
 
 					Dim dtRowCount As Integer = dt.Rows.Count
@@ -127,18 +127,18 @@ Public Class API
 
 					' Only a successful fetch is cached. A failed one is retried on the next call.
 					CacheItemList.Add(ci)
-					ci.Finalise(qpm, startTicks, Nothing, Nothing, Nothing, False)
+					ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
 					' Errors are recorded on ci rather than thrown. SqlException and other
 					' exceptions go into separate Finalise arguments.
-					ci.Finalise(qpm, startTicks, Nothing, Nothing, ex, False)
+					ci.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					ci.Finalise(qpm, startTicks, Nothing, ex, Nothing, False)
+					ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					dbConnection?.CloseConn()
-					dbConnection.Dispose()
-					dataAdapter.Dispose()
+					conn?.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 
 				End Try
 
@@ -173,7 +173,7 @@ Public Class API
 		) As ProcResult
 
 		Dim parameters As New List(Of SqlParameter)
-		Dim qpm As String = Nothing
+		Dim webUserName As String = Nothing
 		LastActivityDateTime = Now
 		Try
 			parameters.Add(ParameterHelper.CreateParameter("CreditItemPrice", SqlDbType.Money, ParameterDirection.Input, CreditItemPrice))
@@ -189,7 +189,7 @@ Public Class API
 			parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
 			parameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
 
-			Dim pr As New ProcResult With {
+			Dim result As New ProcResult With {
 				.ProcName = "usp_SavePurchaseOrderCreditLine",
 				.RootName = "PurchaseOrderCreditLine",
 				.Parameters = parameters,
@@ -197,42 +197,42 @@ Public Class API
 			}
 
 			ShowDALHourGlass?.Invoke
-			Dim dbConnection As New QUAVIRA.Common.DAL.Framework.Connection
+			Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
 			Dim startTicks As Long = Now.Ticks
 			Dim cmd As SqlCommand
 			Try
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				End If
 
 				cmd = New SqlCommand() With {
-					.Connection = dbConnection.Conn,
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = DataLayer.GetQueryTimeout(317),
-					.CommandText = pr.ProcName
+					.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePurchaseOrderCreditLine),
+					.CommandText = result.ProcName
 				}
 				cmd.Parameters.AddRange(parameters.ToArray())
 				cmd.ExecuteNonQuery()
 
 				' A missing ID counts as a failed save and is recorded through the general catch.
 				If cmd.Parameters("@PurchaseOrderCreditLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderCreditLineID")
-				pr.ReturnValue = CType(cmd.Parameters("@PurchaseOrderCreditLineID").Value, Integer?)
+				result.ReturnValue = CType(cmd.Parameters("@PurchaseOrderCreditLineID").Value, Integer?)
 
-				pr.Finalise(qpm, startTicks, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlException
-				pr.Finalise(qpm, startTicks, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				pr.Finalise(qpm, startTicks, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Runs whether the save succeeded or failed, so related caches are cleared even
 				' after an error.
 				CacheExpiry.ExpireSaveRelatedCache()
-				dbConnection?.CloseConn()
-				dbConnection.Dispose()
+				conn?.CloseConn()
+				conn.Dispose()
 			End Try
 
-			Return pr
+			Return result
 		Finally
 			HideDALHourGlass?.Invoke
 		End Try
@@ -244,13 +244,13 @@ Public Class API
 		) As ProcResult
 
 		Dim parameters As New List(Of SqlParameter)
-		Dim qpm As String = Nothing
+		Dim webUserName As String = Nothing
 		LastActivityDateTime = Now
 		Try
 
 			parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderCreditLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderCreditLineID))
 
-			Dim pr As New ProcResult With {
+			Dim result As New ProcResult With {
 				.ProcName = "usp_DeletePurchaseOrderCreditLine",
 				.RootName = "PurchaseOrderCreditLine",
 				.Parameters = parameters,
@@ -258,38 +258,38 @@ Public Class API
 			}
 
 			ShowDALHourGlass?.Invoke
-			Dim dbConnection As New QUAVIRA.Common.DAL.Framework.Connection
+			Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
 			Dim startTicks As Long = Now.Ticks
 			Dim cmd As SqlCommand
 			Try
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				End If
 
 				cmd = New SqlCommand() With {
-					.Connection = dbConnection.Conn,
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = DataLayer.GetQueryTimeout(29),
-					.CommandText = pr.ProcName
+					.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeletePurchaseOrderCreditLine),
+					.CommandText = result.ProcName
 				}
 				cmd.Parameters.AddRange(parameters.ToArray())
 				cmd.ExecuteNonQuery()
 
-				pr.Finalise(qpm, startTicks, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlException
-				pr.Finalise(qpm, startTicks, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				pr.Finalise(qpm, startTicks, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Runs whether the delete succeeded or failed, so related caches are cleared even
 				' after an error.
 				CacheExpiry.ExpireDeleteRelatedCache()
-				dbConnection?.CloseConn()
-				dbConnection.Dispose()
+				conn?.CloseConn()
+				conn.Dispose()
 			End Try
 
-			Return pr
+			Return result
 		Finally
 			HideDALHourGlass?.Invoke
 		End Try

@@ -48,8 +48,8 @@ Partial Public Class API
         CacheItem.RootName = "PurchaseOrderLine"
         CacheItem.RootDisplayName = "PurchaseOrderLine"
 
-        ' define enderror
-        Dim enderror As String = Nothing
+        ' define webUserName
+        Dim webUserName As String = Nothing
 
         ' This is set before the cache lookup, so a cache hit also counts as activity.
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -95,17 +95,17 @@ Partial Public Class API
 
                 ' set attributes
                 CacheItem.CacheItemID = DateTime.Now.Ticks
-                CacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(122)
-                CacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(122)
-                CacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(122)
+                CacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine)
+                CacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine)
+                CacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine)
 
                 ' define infrastructure
                 Dim conn As New Framework.Connection
-                Dim sqlCmd As SqlClient.SqlCommand
-                Dim dataAdapter As New SqlClient.SqlDataAdapter
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim data As New DataTable
                 ' Taken before the connection opens, so the logged duration includes connect time.
-                Dim logStartTicks As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' Kept on the item for Finalise. The command gets its own list from a second read
                 ' of SQLParameters, because a SqlParameter can belong to only one parameter
@@ -121,17 +121,17 @@ Partial Public Class API
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     ' create stored procedure command
-                    sqlCmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = CacheItem.QueryTimeout, .CommandText = CacheItem.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = CacheItem.QueryTimeout, .CommandText = CacheItem.ProcName}
 
                     ' add parameters
-                    sqlCmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                    cmd.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
 
                     ' execute query
-                    dataAdapter.SelectCommand = sqlCmd
+                    adapter.SelectCommand = cmd
                     ' Suspends notifications, index upkeep and constraint checks while Fill loads
                     ' the rows.
                     data.BeginLoadData()
-                    dataAdapter.Fill(data)
+                    adapter.Fill(data)
                     data.EndLoadData()
 
                     ' handle IsMaxRows
@@ -150,19 +150,19 @@ Partial Public Class API
                     CacheItemList.Add(CacheItem)
 
                     ' finalise cache item
-                    CacheItem.Finalise(enderror, logStartTicks)
+                    CacheItem.Finalise(webUserName, startTicks)
 
                 Catch SqlEx As SqlClient.SqlException
                     ' finalise cache item
-                    CacheItem.Finalise(enderror, logStartTicks, Nothing, Nothing, SqlEx)
+                    CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx)
                 Catch ex As Exception
                     ' finalise cache item
-                    CacheItem.Finalise(enderror, logStartTicks, Nothing, ex)
+                    CacheItem.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' close connection
                     If Not conn Is Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    dataAdapter.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' An exception before CacheItemList.Add leaves the item out of the cache, so the

@@ -36,7 +36,7 @@ Public Class API
                          ) As CacheItem
 
         Dim cacheItemInstance As New CacheItem(PurchaseOrderNo,ProductID,OrderStatusID,ProducerID) With {.ProcName = "usp_GetPurchaseOrderLine_AnalysisList", .RootName = "PurchaseOrderLine_AnalysisList", .RootDisplayName = "PurchaseOrderLine_AnalysisList"}
-        Dim linqException As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -86,19 +86,19 @@ Public Class API
             If cacheItemInstance.MasterData Is Nothing Then
 
                 cacheItemInstance.CacheItemID = DateTime.Now.Ticks
-                cacheItemInstance.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16567)
-                cacheItemInstance.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16567)
-                cacheItemInstance.MaxRows = RENNONOR.DataLayer.GetMaxRows(16567)
+                cacheItemInstance.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_AnalysisList)
+                cacheItemInstance.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_AnalysisList)
+                cacheItemInstance.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_AnalysisList)
 
 
 
-                    Dim dbconnection as new connection()
+                    Dim conn as new connection()
 
                     Dim cmd As SqlClient.SqlCommand
-                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
 
-                    Dim spStartTime = DateTime.Now.Ticks
+                    Dim startTicks = DateTime.Now.Ticks
 
                     cacheItemInstance.Parameters = cacheItemInstance.SQLParameters
 
@@ -106,19 +106,19 @@ Public Class API
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
 
-                        If Not dbconnection.OpenConn(_appDbCredentials.Server,
+                        If Not conn.OpenConn(_appDbCredentials.Server,
                                                   _appDbCredentials.Database,
                                                  _appDbCredentials.UserName,
                                                      _appDbCredentials.Password) Then
-                            Throw New Exception(dbconnection.ConnectionError)
+                            Throw New Exception(conn.ConnectionError)
                         End If
-                        cmd = New SqlClient.SqlCommand With {.Connection = dbconnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItemInstance.QueryTimeout}
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItemInstance.QueryTimeout}
                         cmd.CommandText = cacheItemInstance.ProcName
                         cmd.Parameters.AddRange(cacheItemInstance.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
 
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
 
                         Dim rowCount = dt.Rows.Count
@@ -135,16 +135,16 @@ Public Class API
                         ' Reached only after Fill succeeds, so a failed load is never cached.
                         CacheItemList.Add(cacheItemInstance)
 
-                        cacheItemInstance.Finalise(linqException, spStartTime, Nothing, Nothing, Nothing, False)
+                        cacheItemInstance.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        cacheItemInstance.Finalise(linqException, spStartTime, Nothing, Nothing, ex, False)
+                        cacheItemInstance.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        cacheItemInstance.Finalise(linqException, spStartTime, Nothing, ex, Nothing, False)
+                        cacheItemInstance.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
-                        If dbconnection IsNot Nothing Then dbconnection.CloseConn()
-                        dbconnection.Dispose
-                        da.Dispose
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose
+                        adapter.Dispose
                     End Try
 
                     ' On failure the unfiltered item is returned with the error passed to

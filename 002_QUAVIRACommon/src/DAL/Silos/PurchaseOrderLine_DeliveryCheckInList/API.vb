@@ -39,7 +39,7 @@ Public Class API
                                                                                                                                           .RootDisplayName = "PurchaseOrderLine_DeliveryCheckInList"}
 
     'reset the Last Activity variable used for logging
-    Dim TracLogStorageSeq As String = Nothing : RENNONOR.LastActivityDateTime = System.DateTime.Now
+    Dim webUserName As String = Nothing : RENNONOR.LastActivityDateTime = System.DateTime.Now
 
     'show the hourglass
     Try
@@ -86,23 +86,23 @@ AndAlso item.DeliveryToDate.ExactMatch(DeliveryToDate) Then
 
         'if we are still here, then we need to call the stored procedure
         result.CacheItemID = System.DateTime.Now.Ticks
-        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18886)
-        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18886)
-        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18886)
-        Dim _let As New Framework.Connection
-        Dim sqlCmd As SqlClient.SqlCommand
-        Dim ad As New SqlClient.SqlDataAdapter
+        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryCheckInList)
+        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryCheckInList)
+        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryCheckInList)
+        Dim conn As New Framework.Connection
+        Dim cmd As SqlClient.SqlCommand
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As New System.Data.DataTable
-        Dim TracLogStartTicks As Long = System.DateTime.Now.Ticks
+        Dim startTicks As Long = System.DateTime.Now.Ticks
         result.Parameters = result.SQLParameters
         Try
           RENNONOR.ShowDALHourGlass?.Invoke
-          If Not _let.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New System.Exception(_let.ConnectionError)
-          sqlCmd = New SqlClient.SqlCommand With {.Connection = _let.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
-          sqlCmd.Parameters.AddRange(result.SQLParameters.ToArray)
-          ad.SelectCommand = sqlCmd
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New System.Exception(conn.ConnectionError)
+          cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+          cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+          adapter.SelectCommand = cmd
           dt.BeginLoadData()
-          ad.Fill(dt)
+          adapter.Fill(dt)
           dt.EndLoadData()
 
           'check if we have more rows than max
@@ -121,18 +121,18 @@ AndAlso item.DeliveryToDate.ExactMatch(DeliveryToDate) Then
           CacheItemList.Add(result)
 
           'finalise the result
-          result.Finalise(TracLogStorageSeq, TracLogStartTicks)
+          result.Finalise(webUserName, startTicks)
 
-        Catch ex_OR As SqlClient.SqlException
+        Catch sqlEx As SqlClient.SqlException
           ' Failed queries are finalised but never reach the cache, so the next call queries
           ' again.
-          result.Finalise(TracLogStorageSeq, TracLogStartTicks, sqlException:=ex_OR)
-        Catch ex_SY As Exception
-          result.Finalise(TracLogStorageSeq, TracLogStartTicks, exception:=ex_SY)
+          result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
+        Catch ex As Exception
+          result.Finalise(webUserName, startTicks, exception:=ex)
         Finally
-          If _let IsNot Nothing Then _let.CloseConn()
-          _let.Dispose()
-          ad.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
+          adapter.Dispose()
         End Try
 
         If Not result.Success Then Return result

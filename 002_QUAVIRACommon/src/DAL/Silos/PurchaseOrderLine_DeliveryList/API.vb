@@ -41,7 +41,7 @@ Public Class API
 		resultItem.ProcName = "usp_GetPurchaseOrderLine_DeliveryList"
 		resultItem.RootName = "PurchaseOrderLine_DeliveryList"
 		resultItem.RootDisplayName = "PurchaseOrderLine_DeliveryList"
-		Dim errorMessage As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Now
 
 		Try
@@ -79,12 +79,12 @@ Public Class API
 				' one.
 				resultItem.CacheItemID = Now.Ticks
 				' Timeout, expiry and row limit are all looked up with the same key.
-				resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15281)
-				resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15281)
-				resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15281)
+				resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryList)
+				resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryList)
+				resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryList)
 
 				Dim connection As New Connection
-				Dim command As SqlCommand
+				Dim cmd As SqlCommand
 				Dim adapter As New SqlDataAdapter
 				Dim dataTable As New DataTable
 				Dim startTicks As Long = Now.Ticks
@@ -97,14 +97,14 @@ Public Class API
 							Throw New Exception(connection.ConnectionError)
 						End If
 
-						command = New SqlCommand With {
+						cmd = New SqlCommand With {
 							.Connection = connection.Conn,
 							.CommandType = CommandType.StoredProcedure,
 							.CommandTimeout = resultItem.QueryTimeout,
 							.CommandText = resultItem.ProcName
 						}
-						command.Parameters.AddRange(resultItem.SQLParameters.ToArray)
-						adapter.SelectCommand = command
+						cmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
+						adapter.SelectCommand = cmd
 
 						dataTable.BeginLoadData()
 						adapter.Fill(dataTable)
@@ -121,12 +121,12 @@ Public Class API
 						resultItem.MasterData = dataTable
 						' Only reached when the fill succeeded; failed fetches are never cached.
 						CacheItemList.Add(resultItem)
-						resultItem.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+						resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 					Catch ex As SqlException
-						resultItem.Finalise(errorMessage, startTicks, Nothing, Nothing, ex, False)
+						resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 					Catch ex As Exception
-						resultItem.Finalise(errorMessage, startTicks, Nothing, ex, Nothing, False)
+						resultItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 					End Try
 				Finally
 					If connection IsNot Nothing Then connection.CloseConn()

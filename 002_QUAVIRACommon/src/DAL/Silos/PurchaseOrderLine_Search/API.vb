@@ -46,7 +46,7 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
             'If the field/column is the same as alias then it is probably a root
             outputItem.RootName = "PurchaseOrderLine_Search"
             outputItem.RootDisplayName = "PurchaseOrderLine_Search"
-            Dim ErrorText As String = Nothing
+            Dim webUserName As String = Nothing
             ' Set on every call, including calls served from the cache.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -93,24 +93,24 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
                 ' Reached only when no cached item matched.
                 If outputItem.MasterData Is Nothing Then
                     outputItem.CacheItemID = DateTime.Now.Ticks
-                    outputItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(124)
-                    outputItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(124)
-                    outputItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(124)
+                    outputItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Search)
+                    outputItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Search)
+                    outputItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Search)
 
-                    Dim _DBConnection As New QUAVIRA.Common.DAL.Framework.Connection
-                    Dim command As SqlCommand
+                    Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+                    Dim cmd As SqlCommand
                     Dim adapter As New SqlDataAdapter
                     Dim MasterData As New DataTable
-                    Dim ActivityTicks As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     outputItem.Parameters = outputItem.SQLParameters
                     Try
                         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
 
-                        If _DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            command = New SqlCommand() With {.Connection = _DBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = outputItem.QueryTimeout, .CommandText = outputItem.ProcName}
-                            command.Parameters.AddRange(outputItem.SQLParameters.ToArray)
-                            adapter.SelectCommand = command
+                        If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = outputItem.QueryTimeout, .CommandText = outputItem.ProcName}
+                            cmd.Parameters.AddRange(outputItem.SQLParameters.ToArray)
+                            adapter.SelectCommand = cmd
 
 
                             MasterData.BeginLoadData()
@@ -125,22 +125,22 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
                             ' Only a load that got this far is cached; failed loads are never
                             ' added.
                             CacheItemList.Add(outputItem)
-                            outputItem.Finalise(ErrorText, ActivityTicks, Nothing, Nothing, Nothing, False)
+                            outputItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                         Else
                             ' Raised so that the general catch records ConnectionError through
                             ' Finalise.
-                            Throw (New System.Exception(_DBConnection.ConnectionError))
+                            Throw (New System.Exception(conn.ConnectionError))
                         End If
 
                     Catch ex As SqlException
-                        outputItem.Finalise(ErrorText, ActivityTicks, Nothing, Nothing, ex, False)
+                        outputItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                     Catch ex As System.Exception
-                        outputItem.Finalise(ErrorText, ActivityTicks, Nothing, ex, Nothing, False)
+                        outputItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                     Finally
-                        If _DBConnection IsNot Nothing Then _DBConnection.CloseConn()
-                        _DBConnection.Dispose()
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
                         adapter.Dispose()
                     End Try
                     ' A failed load returns here, before the max-rows handler and ApplyLinq.

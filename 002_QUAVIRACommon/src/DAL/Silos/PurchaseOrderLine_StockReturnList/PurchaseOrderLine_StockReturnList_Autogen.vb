@@ -48,7 +48,7 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
       cacheEntry.RootName = "PurchaseOrderLine_StockReturnList"
       cacheEntry.RootDisplayName = "PurchaseOrderLine_StockReturnList"
 
-      Dim sql As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
 
       Try
@@ -107,37 +107,37 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
         If cacheEntry.MasterData Is Nothing Then
           ' The id is the tick count, so two fetches in the same tick share an id.
           cacheEntry.CacheItemID = Date.Now.Ticks
-          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20375)
-          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20375)
-          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(20375)
+          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_StockReturnList)
+          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_StockReturnList)
+          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_StockReturnList)
 
-          Dim sqlConn As New Framework.Connection
-          Dim DA As New SqlDataAdapter
+          Dim conn As New Framework.Connection
+          Dim adapter As New SqlDataAdapter
           Dim DT As New DataTable
-          Dim ts As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
           cacheEntry.Parameters = cacheEntry.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             ' Any connection failure becomes an exception and goes through the general Catch
             ' below.
-            If Not sqlConn.OpenConn(_appDbCredentials.Server,
+            If Not conn.OpenConn(_appDbCredentials.Server,
                                     _appDbCredentials.Database,
                                     _appDbCredentials.UserName,
                                     _appDbCredentials.Password) Then
 
-              Throw New Exception(sqlConn.ConnectionError)
+              Throw New Exception(conn.ConnectionError)
             End If
 
-            Dim c As New SqlCommand With {.Connection = sqlConn.Conn,
+            Dim cmd As New SqlCommand With {.Connection = conn.Conn,
                                         .CommandType = CommandType.StoredProcedure,
                                         .CommandTimeout = cacheEntry.QueryTimeout,
                                         .CommandText = cacheEntry.ProcName}
-            c.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
-            DA.SelectCommand = c
+            cmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
+            adapter.SelectCommand = cmd
 
             DT.BeginLoadData()
-            DA.Fill(DT)
+            adapter.Fill(DT)
             DT.EndLoadData()
             Dim rowCount = DT.Rows.Count
             ' Example: MaxRows 500 and 620 rows returned keeps the first 500 and sets IsMaxRows.
@@ -151,18 +151,18 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
             ' next call retries.
             CacheItemList.Add(cacheEntry)
 
-            cacheEntry.Finalise(sql, ts, Nothing, Nothing, Nothing, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlException
-            cacheEntry.Finalise(sql, ts, Nothing, Nothing, ex, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            cacheEntry.Finalise(sql, ts, Nothing, ex, Nothing, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            If sqlConn IsNot Nothing Then
-              sqlConn.CloseConn()
+            If conn IsNot Nothing Then
+              conn.CloseConn()
             End If
-            sqlConn.Dispose()
-            DA.Dispose()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed fetch skips the max-rows handler and the filtering.
@@ -209,13 +209,13 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
           As List(Of SqlParameter)
 
             Get
-                Dim pL As New List(Of SqlParameter)
+                Dim parameters As New List(Of SqlParameter)
 
-                pL.Add(Helpers.ParameterHelper.CreateParameter("OrderFromDate", SqlDbType.Date, ParameterDirection.Input, OrderFromDate))
-                pL.Add(Helpers.ParameterHelper.CreateParameter("OrderToDate", SqlDbType.Date, ParameterDirection.Input, OrderToDate))
-                pL.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo))
-                pL.Add(Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-                Return pL
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("OrderFromDate", SqlDbType.Date, ParameterDirection.Input, OrderFromDate))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("OrderToDate", SqlDbType.Date, ParameterDirection.Input, OrderToDate))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+                Return parameters
 
             End Get
 
@@ -224,9 +224,9 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
         Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
 
             Get
-                Dim pL As New List(Of SqlParameter)
-                pL.AddRange(SQLParameters)
-                Return pL
+                Dim parameters As New List(Of SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
 
         End Property

@@ -39,7 +39,7 @@ Public Class API
     ci.RootName = "PurchaseOrderStatus"
     ci.RootDisplayName = "PurchaseOrderStatus"
 
-    Dim errMsg As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
@@ -87,20 +87,20 @@ Public Class API
         ' The ID comes from the clock, so two loads in the same tick share it.
         ci.CacheItemID = DateTime.Now.Ticks
         ' Timeout, expiry and row limit share one key.
-        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(13367)
-        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(13367)
-        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(13367)
+        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderStatus)
+        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderStatus)
+        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderStatus)
 
-        Dim cn As New DAL.Framework.Connection, cmd As Data.SqlClient.SqlCommand
+        Dim conn As New DAL.Framework.Connection, cmd As Data.SqlClient.SqlCommand
         Dim da As New Data.SqlClient.SqlDataAdapter, dt As New Data.DataTable
-        Dim sqlStartTime As Int64 = DateTime.Now.Ticks
+        Dim startTicks As Int64 = DateTime.Now.Ticks
 
         ci.Parameters = ci.SQLParameters
         Try
           RENNONOR.ShowDALHourGlass?.Invoke()
-          If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
           cmd = New Data.SqlClient.SqlCommand With {
-            .Connection = cn.Conn,
+            .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = ci.QueryTimeout,
             .CommandText = ci.ProcName}
@@ -124,17 +124,17 @@ Public Class API
           ' Do NOT add the user option data to the cache
           '-----------------------------------------------------------
           '
-          ci.Finalise(errMsg, sqlStartTime)
+          ci.Finalise(webUserName, startTicks)
 
         Catch sqlEx As Data.SqlClient.SqlException
-          ci.Finalise(errMsg, sqlStartTime, sqlException:=sqlEx)
+          ci.Finalise(webUserName, startTicks, sqlException:=sqlEx)
 
         Catch ex As Exception
-          ci.Finalise(errMsg, sqlStartTime, exception:=ex)
+          ci.Finalise(webUserName, startTicks, exception:=ex)
 
         Finally
-          cn?.CloseConn()
-          cn.Dispose()
+          conn?.CloseConn()
+          conn.Dispose()
           da.Dispose()
 
         End Try

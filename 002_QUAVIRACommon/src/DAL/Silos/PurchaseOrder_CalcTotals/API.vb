@@ -44,7 +44,7 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
     Public Function Execute(Optional PurchaseOrderID As Integer? = Nothing, Optional SalesOrderID As Integer? = Nothing) As Framework.ProcResult
 
       Dim parameters As New List(Of SqlParameter)
-      Dim fileName As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' Recorded before anything else, so the activity time moves even when the call fails.
       RENNONOR.LastActivityDateTime = Date.Now
@@ -60,7 +60,7 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
 
         Dim conn As New Connection
         Dim cmd As New SqlCommand
-        Dim start As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
 
@@ -76,7 +76,7 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
 
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(244)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_CalcTotals)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
 
@@ -86,15 +86,15 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
 
           cmd.ExecuteNonQuery()
 
-          result.Finalise(fileName, start, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
 
-          result.Finalise(fileName, start, Nothing, Nothing, ex, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
         Catch ex As Exception
 
-          result.Finalise(fileName, start, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
         Finally
 

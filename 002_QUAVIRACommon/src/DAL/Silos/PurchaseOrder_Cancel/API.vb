@@ -29,29 +29,29 @@ Public Class API
     ''' </summary>
     Public Function Execute(Optional ByVal PurchaseOrderID As Integer? = Nothing) As Framework.ProcResult
         
-        Dim _fiParameters As New List(Of SqlClient.SqlParameter)
-        Dim _json As String = Nothing
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        Dim webUserName As String = Nothing
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         
         Try
         
-            _fiParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
-            Dim _procResult As New Framework.ProcResult
+            Dim result As New Framework.ProcResult
 
-            With _procResult
+            With result
 
                 .ProcName = "usp_ProcessPurchaseOrder_Cancel"
                 .RootName = "PurchaseOrder_Cancel"
-                .Parameters = _fiParameters
+                .Parameters = parameters
                 .ProcType = Constants.Enums.ProcType.PROCESS
 
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             
-                Dim ConnObj As New DAL.Framework.Connection
-                Dim cmdObj As New SqlClient.SqlCommand
-                Dim _startTime As Long = Date.Now.Ticks
+                Dim conn As New DAL.Framework.Connection
+                Dim cmd As New SqlClient.SqlCommand
+                Dim startTicks As Long = Date.Now.Ticks
 
                 ' Assigned before the handler is attached, so messages raised during
                 ' ExecuteNonQuery have a builder to go into.
@@ -59,33 +59,33 @@ Public Class API
 
                 Try
                 
-                    If Not ConnObj.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' Thrown only so the general Catch below reports a failed open through
                         ' Finalise.
-                        Throw New Exception(ConnObj.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     Else
                         
-                        cmdObj.Connection = ConnObj.Conn
-                        cmdObj.CommandType = CommandType.StoredProcedure
-                        cmdObj.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(13371)
-                        cmdObj.CommandText = .ProcName
-                        cmdObj.Parameters.AddRange(_fiParameters.ToArray)
+                        cmd.Connection = conn.Conn
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Cancel)
+                        cmd.CommandText = .ProcName
+                        cmd.Parameters.AddRange(parameters.ToArray)
                 
-                        AddHandler cmdObj.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                        AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     
-                        cmdObj.ExecuteNonQuery()
+                        cmd.ExecuteNonQuery()
 
-                        .Finalise(_json, _startTime, Nothing, Nothing, Nothing, False)
+                        .Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     End If
             
                 Catch sqlEx As SqlClient.SqlException
                 
-                    .Finalise(_json, _startTime, Nothing, Nothing, sqlEx, False)
+                    .Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
                 Catch ex As Exception
 
-                    .Finalise(_json, _startTime, Nothing, ex, Nothing, False)
+                    .Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
 
@@ -94,19 +94,19 @@ Public Class API
                 
                     ' Detached so later use of the connection no longer appends to this instance's
                     ' builder.
-                    If cmdObj?.Connection IsNot Nothing Then
-                        RemoveHandler cmdObj.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If cmd?.Connection IsNot Nothing Then
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
                 
                     ' Runs even after a failed or partial cancel, so screens reload from the
                     ' database whatever the outcome.
                     CacheExpiry.ExpireProcessRelatedCache()
-                    ConnObj?.CloseConn()
-                    ConnObj.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
 
                 End Try
             
-                Return _procResult
+                Return result
 
             End With
         

@@ -41,22 +41,22 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
     ''' </summary>
     Public Function Execute(Optional PurchaseOrderID As Integer? = Nothing) As ProcResult
 
-      Dim params As New List(Of SqlClient.SqlParameter)
-      Dim result As String = Nothing
+      Dim parameters As New List(Of SqlClient.SqlParameter)
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Now
       Try
 
 #Region "Create parameters"
 
-        params.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+        parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
 #End Region
 
         Dim ProcResult As New ProcResult() With {
             .ProcName = "usp_ProcessPurchaseOrder_Confirm",
             .RootName = "PurchaseOrder_Confirm",
-            .Parameters = params,
+            .Parameters = parameters,
             .ProcType = Constants.Enums.ProcType.PROCESS
          }
 
@@ -64,7 +64,7 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
         Dim conn As New Connection
         Dim cmd As New SqlClient.SqlCommand
         ' Captured before connecting, so the time passed to Finalise includes connection setup.
-        Dim tick As Long = Now.Ticks
+        Dim startTicks As Long = Now.Ticks
         _infoMessage = New Text.StringBuilder
         Try
 
@@ -77,17 +77,17 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
           cmd.Connection = conn.Conn
 
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(246)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Confirm)
           cmd.CommandText = ProcResult.ProcName
-          cmd.Parameters.AddRange(params.ToArray)
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
-          ProcResult.Finalise(result, tick, Nothing, Nothing, Nothing, False)
+          ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch sqlEx As SqlClient.SqlException
-          ProcResult.Finalise(result, tick, Nothing, Nothing, sqlEx, False)
+          ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
-          ProcResult.Finalise(result, tick, Nothing, ex, Nothing, False)
+          ProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           ' Set on success and failure alike, so messages the server sent before an error still
           ' reach the caller.

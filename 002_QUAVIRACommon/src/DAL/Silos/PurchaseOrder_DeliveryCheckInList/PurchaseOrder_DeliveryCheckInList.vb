@@ -72,8 +72,8 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
             newCacheItem.RootName = "PurchaseOrder_DeliveryCheckInList"
             newCacheItem.RootDisplayName = "PurchaseOrder_DeliveryCheckInList"
 
-            ' No session is passed to Finalise for this silo.
-            Const Session As String = Nothing
+            ' No web user name is passed to Finalise for this silo.
+            Const webUserName As String = Nothing
 
             ' Recorded on every call, including calls answered from the cache.
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -158,33 +158,33 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
                     newCacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are read on each database call, all using the
                     ' same key.
-                    newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18885)
-                    newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18885)
-                    newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18885)
+                    newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_DeliveryCheckInList)
+                    newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_DeliveryCheckInList)
+                    newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_DeliveryCheckInList)
 
                     ' Get the requested data from the database
-                    Using sqlConn As New Connection
-                        Dim command As SqlCommand
-                        Dim dataAdapter As New SqlDataAdapter
+                    Using conn As New Connection
+                        Dim cmd As SqlCommand
+                        Dim adapter As New SqlDataAdapter
                         Dim dt As New DataTable
                         ' Taken before the connection opens, so the interval given to Finalise
                         ' includes connecting as well as the query.
-                        Dim qryStartTicks As Int64 = DateTime.Now.Ticks
+                        Dim startTicks As Int64 = DateTime.Now.Ticks
                         newCacheItem.Parameters = newCacheItem.SQLParameters
 
                         Try
                             RENNONOR.ShowDALHourGlass?.Invoke()
                             ' A failed open is turned into an exception so that the catch below
                             ' records it, rather than letting it leave Get.
-                            If Not sqlConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(sqlConn.ConnectionError)
-                            command = New SqlCommand With {.Connection = sqlConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = newCacheItem.QueryTimeout, .CommandText = newCacheItem.ProcName}
-                            command.Parameters.AddRange(newCacheItem.SQLParameters.ToArray)
-                            dataAdapter.SelectCommand = command
+                            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = newCacheItem.QueryTimeout, .CommandText = newCacheItem.ProcName}
+                            cmd.Parameters.AddRange(newCacheItem.SQLParameters.ToArray)
+                            adapter.SelectCommand = cmd
                             ' Suspends index maintenance and constraint checks during Fill.
                             ' EndLoadData re-checks them and can throw, which the general catch
                             ' records.
                             dt.BeginLoadData()
-                            dataAdapter.Fill(dt)
+                            adapter.Fill(dt)
                             dt.EndLoadData()
 
                             ' Have we hit the maximum set ?
@@ -211,18 +211,18 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
 
                             ' Reached only after a successful fill, so failed reads are never
                             ' added to the cache.
-                            newCacheItem.Finalise(Session, qryStartTicks, Nothing, Nothing, Nothing, False)
+                            newCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                         Catch ex As SqlException
                             ' SQL errors go to Finalise in a different argument position from
                             ' other errors.
-                            newCacheItem.Finalise(Session, qryStartTicks, Nothing, Nothing, ex, False)
+                            newCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                         Catch ex As Exception
-                            newCacheItem.Finalise(Session, qryStartTicks, Nothing, ex, Nothing, False)
+                            newCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                         Finally
                             ' Runs whether or not the fill succeeded.
-                            sqlConn.CloseConn()
-                            dataAdapter.Dispose()
+                            conn.CloseConn()
+                            adapter.Dispose()
                         End Try
 
 

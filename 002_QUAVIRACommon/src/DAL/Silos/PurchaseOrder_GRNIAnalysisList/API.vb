@@ -32,7 +32,7 @@ Public Class API
         r.ProcName = "usp_GetPurchaseOrder_GRNIAnalysisList"
         r.RootName = "PurchaseOrder_GRNIAnalysisList"
         r.RootDisplayName = "PurchaseOrder_GRNIAnalysisList"
-        Dim M_OerrMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
@@ -91,10 +91,10 @@ Public Class API
 
                 'Using the DB
                 Dim conn As New Connection
-                Dim iAdapt As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim iTable As New DataTable
                 ' Start time of the query, handed to Finalise.
-                Dim ts = DateTime.Now.Ticks
+                Dim startTicks = DateTime.Now.Ticks
                 r.Parameters = r.SQLParameters
                 Try
                     'Use the connection to the DB
@@ -108,19 +108,19 @@ Public Class API
                             Throw New Exception(conn.ConnectionError)
                         End If
 
-                        Dim icmd As New SqlClient.SqlCommand
-                        icmd.Connection = conn.Conn
-                        icmd.CommandType = CommandType.StoredProcedure
-                        icmd.CommandTimeout = r.QueryTimeout
-                        icmd.CommandText = r.ProcName
+                        Dim cmd As New SqlClient.SqlCommand
+                        cmd.Connection = conn.Conn
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.CommandTimeout = r.QueryTimeout
+                        cmd.CommandText = r.ProcName
 
                         'Add the parameters
-                        icmd.Parameters.AddRange(r.SQLParameters.ToArray)
-                        iAdapt.SelectCommand = icmd
+                        cmd.Parameters.AddRange(r.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
 
                         'And get the data
                         iTable.BeginLoadData()
-                        iAdapt.Fill(iTable)
+                        adapter.Fill(iTable)
                         iTable.EndLoadData()
 
                         'Maximum number of rows exceeded
@@ -134,16 +134,16 @@ Public Class API
                         'Nothing wrong so far
                         'Add to cache
                         CacheItemList.Add(r)
-                        r.Finalise(M_OerrMsg, ts, Nothing, Nothing, Nothing, False)
+                        r.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlClient.SqlException
-                        r.Finalise(M_OerrMsg, ts, Nothing, Nothing, ex, False)
+                        r.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        r.Finalise(M_OerrMsg, ts, Nothing, ex, Nothing, False)
+                        r.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     End Try
                 Finally
                     conn?.CloseConn()
                     conn.Dispose()
-                    iAdapt.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed result skips the max-rows handler and ApplyLinq.

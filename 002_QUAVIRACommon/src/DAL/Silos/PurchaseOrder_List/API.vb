@@ -62,7 +62,7 @@ Namespace DAL.Silos.PurchaseOrder_List
       CacheItem.RootName = "PurchaseOrder_List"
       CacheItem.RootDisplayName = "PurchaseOrder_List"
 
-      Dim ClientString As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now()
       Try
         ' Remove stale cache records
@@ -131,13 +131,13 @@ Namespace DAL.Silos.PurchaseOrder_List
         ' found and the query must run.
         If CacheItem.MasterData Is Nothing Then
           CacheItem.CacheItemID = Date.Now.Ticks
-          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(118)
-          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(118)
-          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(118)
+          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_List)
+          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_List)
+          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_List)
 
           Dim Connection As New Connection
           Dim SQLCommand As SqlCommand
-          Dim SQLAdapter As New SqlDataAdapter
+          Dim adapter As New SqlDataAdapter
           Dim MSMasterData As New DataTable
           Dim StartTicks = Date.Now.Ticks
 
@@ -161,11 +161,11 @@ Namespace DAL.Silos.PurchaseOrder_List
               SQLCommand.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
 
               ' Fill the DataTable with the filtered DBTables(0) data
-              SQLAdapter.SelectCommand = SQLCommand
+              adapter.SelectCommand = SQLCommand
               ' BeginLoadData suspends notifications, index upkeep and constraints while Fill
               ' runs; EndLoadData restores them.
               MSMasterData.BeginLoadData()
-              SQLAdapter.Fill(MSMasterData)
+              adapter.Fill(MSMasterData)
               MSMasterData.EndLoadData()
               Dim DTRowCount = MSMasterData.Rows.Count
               ' MaxRows Nothing means no cap. For example, with MaxRows 500 and 620 rows returned,
@@ -178,16 +178,16 @@ Namespace DAL.Silos.PurchaseOrder_List
 
               ' Add the data to the collection
               Me.CacheItemList.Add(CacheItem)
-              CacheItem.Finalise(ClientString, StartTicks, Nothing, Nothing, Nothing, False)
+              CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, Nothing, False)
             End If
           Catch ex As SqlException
-            CacheItem.Finalise(ClientString, StartTicks, Nothing, Nothing, ex, False)
+            CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            CacheItem.Finalise(ClientString, StartTicks, Nothing, ex, Nothing, False)
+            CacheItem.Finalise(webUserName, StartTicks, Nothing, ex, Nothing, False)
           Finally
             Connection?.CloseConn()
             Connection.Dispose()
-            SQLAdapter.Dispose()
+            adapter.Dispose()
           End Try
 
           ' No point continuing

@@ -24,21 +24,21 @@ Public Class API
     ''' check the result rather than catch.
     ''' </summary>
     Public Function Execute(Optional PurchaseOrderID As Integer? = Nothing) As ProcResult
-        Dim paramList As New List(Of SqlClient.SqlParameter)
-        Dim t As String = Nothing
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        Dim webUserName As String = Nothing
 
         LastActivityDateTime = Date.Now
         Try
             ' initialise the parameters
-            paramList.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+            parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
-            Dim res = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_MarkAsSent", .RootName = "PurchaseOrder_MarkAsSent", .Parameters = paramList, .ProcType = Constants.Enums.ProcType.PROCESS}
+            Dim result = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_MarkAsSent", .RootName = "PurchaseOrder_MarkAsSent", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
             ShowDALHourGlass?.Invoke()
 
             ' open a connection ... don't use a transaction as SPs will create their own
             Dim conn As New Framework.Connection
             Dim cmd As New SqlClient.SqlCommand
-            Dim msStart As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
                 _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -48,24 +48,24 @@ Public Class API
                 End If
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = DataLayer.GetQueryTimeout(248)
-                cmd.CommandText = res.ProcName
-                cmd.Parameters.AddRange(paramList.ToArray)
+                cmd.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_MarkAsSent)
+                cmd.CommandText = result.ProcName
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 ' Collects the informational messages the procedure raises. They are returned in
-                ' res.Information.
+                ' result.Information.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
-                res.Finalise(t, msStart)
+                result.Finalise(webUserName, startTicks)
 
             Catch ex As SqlClient.SqlException
-                res.Finalise(t, msStart, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                res.Finalise(t, msStart, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' Set in Finally so that messages raised before a failure are still returned.
-                res.Information = _infoMessage
+                result.Information = _infoMessage
                 ' cmd.Connection is still Nothing when OpenConn failed, in which case no handler
                 ' was ever added.
                 If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -73,7 +73,7 @@ Public Class API
                 conn?.CloseConn()
                 conn.Dispose()
             End Try
-            Return res
+            Return result
         Finally
             ' The outer Finally hides the hourglass even if building the parameters throws.
             HideDALHourGlass?.Invoke()

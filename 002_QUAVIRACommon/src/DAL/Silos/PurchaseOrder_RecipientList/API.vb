@@ -52,7 +52,7 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
             REM The cache table has columns that can be linq queried
             REM So this silo will be loaded progressively on demand
 
-            Dim tError As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
 
             Try
@@ -89,15 +89,15 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
 
                     REM initialise the CacheItem
                     lCacheItem.CacheItemID = Date.Now.Ticks
-                    lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15660)
-                    lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15660)
-                    lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15660)
-                    Dim lConnection As New Framework.Connection
+                    lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
+                    lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
+                    lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
+                    Dim conn As New Framework.Connection
                     Dim lSqlCommand As Data.SqlClient.SqlCommand
                     Dim lSqlDataAdapter As New Data.SqlClient.SqlDataAdapter
                     Dim lDataTable As New DataTable
 
-                    Dim lStartDateTime As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
                     ' SQLParameters builds a new list on every read, so the command below gets a
                     ' different list from the one stored here.
                     lCacheItem.Parameters = lCacheItem.SQLParameters
@@ -105,11 +105,11 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
                         REM Open connection, create and execute SQL
                         RENNONOR.ShowDALHourGlass?.Invoke()
 
-                        If Not lConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(lConnection.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
                         lSqlCommand = New Data.SqlClient.SqlCommand With {
-                            .Connection = lConnection.Conn,
+                            .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = lCacheItem.QueryTimeout,
                             .CommandText = lCacheItem.ProcName
@@ -132,19 +132,19 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
                         ' and the next call queries again.
                         CacheItemList.Add(lCacheItem)
 
-                        lCacheItem.Finalise(tError, lStartDateTime, Nothing, Nothing, Nothing, False)
+                        lCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-                    Catch tSqlException As SqlClient.SqlException
-                        lCacheItem.Finalise(tError, lStartDateTime, Nothing, Nothing, tSqlException, False)
+                    Catch sqlEx As SqlClient.SqlException
+                        lCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                         ' Exit Try falls through to the Success check below instead of returning
                         ' from inside the handler.
                         Exit Try
-                    Catch tException As Exception
-                        lCacheItem.Finalise(tError, lStartDateTime, Nothing, tException, Nothing, False)
+                    Catch ex As Exception
+                        lCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                         Exit Try
                     Finally
-                        lConnection?.CloseConn()
-                        lConnection.Dispose()
+                        conn?.CloseConn()
+                        conn.Dispose()
                         lSqlDataAdapter.Dispose()
                     End Try
 
@@ -183,17 +183,17 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
 
         Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim lSQLParameters As New List(Of SqlClient.SqlParameter)
-                lSQLParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
-                Return lSQLParameters
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim lLinqParameters As New List(Of SqlClient.SqlParameter)
-                lLinqParameters.AddRange(SQLParameters)
-                Return lLinqParameters
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

@@ -35,7 +35,7 @@ Namespace DAL.Silos.PurchaseOrder_Search
         Public Function [Get](Optional ByVal DBSearchText As String = Nothing, Optional ByVal PurchaseOrderID As Integer? = Nothing, Optional ByVal SupplierID As Integer? = Nothing) As CacheItem
 
             Dim results As New CacheItem(DBSearchText, PurchaseOrderID, SupplierID)
-            Dim infoMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Set the procedures and classes to use
             results.ProcName = "usp_GetPurchaseOrder_Search"
@@ -80,17 +80,17 @@ Namespace DAL.Silos.PurchaseOrder_Search
                     results.CacheItemID = Date.Now.Ticks
 
                     ' Set Cache expiry minutes
-                    results.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(119)
-                    results.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(119)
-                    results.MaxRows = RENNONOR.DataLayer.GetMaxRows(119)
+                    results.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Search)
+                    results.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Search)
+                    results.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Search)
 
                     ' Create the database connection
                     Dim conn As New Framework.Connection
-                    Dim sqlCmd As SqlCommand
+                    Dim cmd As SqlCommand
                     Dim adapter As New SqlDataAdapter
                     Dim sqlDt As New DataTable
                     ' Start time in ticks, handed to Finalise along with the outcome.
-                    Dim startTime As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
 
                     ' Set parameters
                     results.Parameters = results.SQLParameters
@@ -105,19 +105,19 @@ Namespace DAL.Silos.PurchaseOrder_Search
                         End If
 
                         ' Set up the command object used to run the stored procedure
-                        sqlCmd = New SqlCommand
-                        sqlCmd.Connection = conn.Conn
-                        sqlCmd.CommandType = CommandType.StoredProcedure
-                        sqlCmd.CommandTimeout = results.QueryTimeout
+                        cmd = New SqlCommand
+                        cmd.Connection = conn.Conn
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.CommandTimeout = results.QueryTimeout
 
                         ' Set up the stored procedure name
-                        sqlCmd.CommandText = results.ProcName
+                        cmd.CommandText = results.ProcName
 
                         ' Add the parameters produced by the Stored Proc Tool
-                        sqlCmd.Parameters.AddRange(results.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(results.SQLParameters.ToArray)
 
                         ' Issue the stored proc and put the results in a DataTable
-                        adapter.SelectCommand = sqlCmd
+                        adapter.SelectCommand = cmd
                         ' BeginLoadData suspends notifications, index upkeep and constraint checks
                         ' while Fill loads rows; EndLoadData turns them back on.
                         sqlDt.BeginLoadData()
@@ -139,14 +139,14 @@ Namespace DAL.Silos.PurchaseOrder_Search
                         CacheItemList.Add(results)
 
                         ' Process done
-                        results.Finalise(infoMessage, startTime, Nothing, Nothing, Nothing, False)
+                        results.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-                    Catch exSql As System.Data.SqlClient.SqlException
+                    Catch sqlEx As System.Data.SqlClient.SqlException
                         ' SQL errors
-                        results.Finalise(infoMessage, startTime, Nothing, Nothing, exSql, False)
+                        results.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                     Catch ex As Exception
                         ' Other errors
-                        results.Finalise(infoMessage, startTime, Nothing, ex, Nothing, False)
+                        results.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                     Finally
                         ' Always close the DB connection if it's open

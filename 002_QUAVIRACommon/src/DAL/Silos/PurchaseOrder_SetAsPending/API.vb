@@ -35,18 +35,18 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
         ''' </summary>
         Public Function Execute(Optional ByVal PurchaseOrderID As Integer? = Nothing) As ProcResult
 
-            Dim paramList As New List(Of SqlParameter)
-            Dim infoMessage As String = Nothing
-            Dim results As ProcResult
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
+            Dim result As ProcResult
 
             RENNONOR.LastActivityDateTime = Date.Now()
             Try
 
                 ' Add any parameters produced by the Stored Proc Tool
-                paramList.Add(CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+                parameters.Add(CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
                 ' Create the return object and add the parameters
-                results = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_SetAsPending", .RootName = "PurchaseOrder_SetAsPending", .Parameters = paramList, .ProcType = ProcType.PROCESS}
+                result = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_SetAsPending", .RootName = "PurchaseOrder_SetAsPending", .Parameters = parameters, .ProcType = ProcType.PROCESS}
 
                 ' Code to handle a lengthy process
                 RENNONOR.ShowDALHourGlass?.Invoke()
@@ -54,8 +54,8 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                 ' Create the database connection
                 Dim conn As New Framework.Connection
                 ' Created before the Try so that the Finally block can inspect its Connection.
-                Dim sqlCmd As New SqlCommand
-                Dim startTime As Long = Date.Now.Ticks
+                Dim cmd As New SqlCommand
+                Dim startTicks As Long = Date.Now.Ticks
                 Try
 
                     _infoMessage = New Text.StringBuilder
@@ -65,18 +65,18 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                         Throw New Exception(conn.ConnectionError)
                     End If
 
-                    With sqlCmd
+                    With cmd
 
                         ' Set up the command object used to run the stored procedure
                         .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(1465)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_SetAsPending)
 
                         ' Set up the stored procedure name
-                        .CommandText = results.ProcName
+                        .CommandText = result.ProcName
 
                         ' Add the parameters produced by the Stored Proc Tool
-                        .Parameters.AddRange(paramList.ToArray)
+                        .Parameters.AddRange(parameters.ToArray)
 
                         ' Execute the stored proc
                         ' Attached before ExecuteNonQuery so that PRINT and low-severity messages
@@ -86,23 +86,23 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                     End With
 
                     ' Process done
-                    results.Finalise(infoMessage, startTime, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-                Catch exSql As System.Data.SqlClient.SqlException
+                Catch sqlEx As System.Data.SqlClient.SqlException
                     ' SQL errors
-                    results.Finalise(infoMessage, startTime, Nothing, Nothing, exSql, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
                     ' Other errors
-                    results.Finalise(infoMessage, startTime, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' Pass back any info messages from the server
-                    results.Information = _infoMessage
+                    result.Information = _infoMessage
                     ' Connection is still Nothing if opening failed before it was assigned.
                     ' Detaching stops later messages on that connection from reaching this
                     ' instance.
-                    If sqlCmd.Connection IsNot Nothing Then
-                        RemoveHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If cmd.Connection IsNot Nothing Then
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
 
                     ' Runs after both success and failure, so related cached data is expired even
@@ -116,7 +116,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                 End Try
                 ' End of Processing the Db Query
 
-                Return results
+                Return result
             Finally
 
                 ' Always restore the cursor

@@ -61,7 +61,7 @@ Public Class API
     Public Function [Get](Optional OrderFromDate As Date? = Nothing, Optional OrderToDate As Date? = Nothing, Optional DeliveryLocationID As Integer? = Nothing, Optional PurchaseOrderNo As Integer? = Nothing, Optional SupplierID As Integer? = Nothing) As CacheItem
         Dim cacheItem = New CacheItem(OrderFromDate, OrderToDate, DeliveryLocationID, PurchaseOrderNo, SupplierID) With {.ProcName = "usp_GetPurchaseOrder_StockReturnList", .RootName = "PurchaseOrder_StockReturnList", .RootDisplayName = "PurchaseOrder_StockReturnList"}
 
-        Dim errorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         ' This is updated on every call, including calls answered from the cache.
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -117,16 +117,16 @@ Public Class API
                 cacheItem.CacheItemID = Date.Now.Ticks
                 ' All three settings are read under the same key, so they must be kept together
                 ' for this silo.
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15275)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15275)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_StockReturnList)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_StockReturnList)
                 ' If this has no value, the comparison further down is Nothing, which If treats as
                 ' False, so no cap applies.
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15275)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_StockReturnList)
 
 
-                Dim dbConnection As New Connection
+                Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim da As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
 
                 Dim tbl As New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
@@ -141,24 +141,24 @@ Public Class API
                     'Open Database Connection
                     '------------------------------------------------------------------------------------------------------------------------
 
-                    If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
 
                     '------------------------------------------------------------------------------------------------------------------------
                     '   Initialise SQLCommand
                     '------------------------------------------------------------------------------------------------------------------------
-                    cmd = New SqlClient.SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
                     cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
                     '------------------------------------------------------------------------------------------------------------------------
                     '   Populates the DataTable With the data returns from the stored procedure
                     '------------------------------------------------------------------------------------------------------------------------
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' Fill runs with notifications, index upkeep and constraints suspended.
                     ' EndLoadData turns them back on and throws on a violation, which lands in the
                     ' general Catch.
                     tbl.BeginLoadData()
-                    da.Fill(tbl)
+                    adapter.Fill(tbl)
                     tbl.EndLoadData()
 
                     '------------------------------------------------------------------------------------------------------------------------
@@ -178,17 +178,17 @@ Public Class API
                     ' The item is added only after a successful fill. A failed fetch is never
                     ' cached, so the next call tries the database again.
                     CacheItemList.Add(cacheItem)
-                    cacheItem.Finalise(errorMsg, startTicks, Nothing, Nothing, Nothing, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch SqlEx As SqlClient.SqlException
-                    cacheItem.Finalise(errorMsg, startTicks, Nothing, Nothing, SqlEx, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx, False)
                 Catch ex As Exception
-                    cacheItem.Finalise(errorMsg, startTicks, Nothing, ex, Nothing, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' This runs on success and on failure, so the connection is closed either way.
-                    If Not dbConnection Is Nothing Then dbConnection.CloseConn()
-                    dbConnection.Dispose()
-                    da.Dispose()
+                    If Not conn Is Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed item is returned as is, skipping ApplyLinq and the max-rows handler.

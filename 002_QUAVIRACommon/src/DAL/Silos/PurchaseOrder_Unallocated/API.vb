@@ -43,7 +43,7 @@ Public Class API
         result.ProcName = "usp_GetPurchaseOrder_Unallocated"
         result.RootName = "PurchaseOrder_Unallocated"
         result.RootDisplayName = "PurchaseOrder_Unallocated"
-        Dim errMsg As String = Nothing
+        Dim webUserName As String = Nothing
         REM Update Last Activity Date Time (to keep session open)
         RENNONOR.LastActivityDateTime = Date.Now
         ' The outer Finally hides the hour glass on every return path, including cache hits.
@@ -70,30 +70,30 @@ Public Class API
             If result.MasterData Is Nothing Then
                 ' Creation time in ticks becomes the id that CacheExists looks up.
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(120)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(120)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(120)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Unallocated)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Unallocated)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Unallocated)
                 REM Instantiate base DB Objects
-                Dim c As New Connection
+                Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
-                Dim queryStartTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 result.Parameters = result.SQLParameters
                 Try
                     REM Show hour glass
                     RENNONOR.ShowDALHourGlass?.Invoke()
                     REM Open the Connection (using passed credentials and connection string)
-                    If Not c.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(c.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     REM Initialise the command using the connection and set the procedure
-                    cmd = New SqlCommand With {.Connection = c.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
                     REM Add the Parameters to the command
                     cmd.Parameters.AddRange(result.SQLParameters.ToArray)
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' BeginLoadData suspends notifications, index upkeep and constraints while
                     ' Fill loads; EndLoadData restores them.
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
                     REM Cap the data at max rows
                     If dt.Rows.Count > result.MaxRows Then
@@ -105,15 +105,15 @@ Public Class API
                     ' again.
                     CacheItemList.Add(result)
                     REM Finalise the data object
-                    result.Finalise(errMsg, queryStartTime, Nothing, Nothing, Nothing, False)
-                Catch exSQL As SqlException
-                    result.Finalise(errMsg, queryStartTime, Nothing, Nothing, exSQL, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+                Catch sqlEx As SqlException
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(errMsg, queryStartTime, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If Not c Is Nothing Then c.CloseConn()
-                    c.Dispose()
-                    da.Dispose()
+                    If Not conn Is Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed item is returned uncached and skips the max-rows handler.
                 If Not result.Success Then Return result

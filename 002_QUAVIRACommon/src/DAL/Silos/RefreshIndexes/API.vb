@@ -46,7 +46,7 @@ Public Class API
         Dim parameters As New List(Of SqlParameter)
         REM No need to retain data integrity for null parameters - not cached as no parameters
         REM Retrieve the data from the data layer
-        Dim errMsg As String = Nothing
+        Dim webUserName As String = Nothing
         REM Update Last Activity Date Time (to keep session open)
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -61,18 +61,18 @@ Public Class API
             REM Show hour glass
             RENNONOR.ShowDALHourGlass?.Invoke()
             REM Instantiate base DB Objects
-            Dim c As New Connection
+            Dim conn As New Connection
             Dim cmd As New SqlCommand
             REM Set the current time for cache item, query start time, process result and query duration for handling response
-            Dim queryStartTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
                 _infoMessage = New StringBuilder
                 REM Open the Connection (using passed credentials and connection string)
-                If Not c.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(c.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                 REM Initialise the command using the connection and set the procedure 
-                cmd.Connection = c.Conn
+                cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(3539)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessRefreshIndexes)
                 cmd.CommandText = result.ProcName
                 REM Add the Parameters to the command
                 cmd.Parameters.AddRange(parameters.ToArray)
@@ -81,11 +81,11 @@ Public Class API
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
                 REM Finalise the data object
-                result.Finalise(errMsg, queryStartTime, Nothing, Nothing, Nothing, False)
-            Catch exSQL As SqlException
-                result.Finalise(errMsg, queryStartTime, Nothing, Nothing, exSQL, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
+            Catch sqlEx As SqlException
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-                result.Finalise(errMsg, queryStartTime, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 result.Information = _infoMessage
                 ' Detached before the connection closes so the connection keeps no reference to
@@ -93,8 +93,8 @@ Public Class API
                 If Not cmd.Connection Is Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 ' Runs whether or not the procedure succeeded.
                 Cacheexpiry.ExpireProcessRelatedCache()
-                If Not c Is Nothing Then c.CloseConn()
-                c.Dispose()
+                If Not conn Is Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
             Return result
         Finally

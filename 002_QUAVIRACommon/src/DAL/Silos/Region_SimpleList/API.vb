@@ -38,7 +38,7 @@ Namespace DAL.Silos.Region_SimpleList
             cacheItem.RootName = "Region_SimpleList"
             cacheItem.RootDisplayName = "Region_SimpleList"
 
-            Dim strFl As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
@@ -76,15 +76,15 @@ Namespace DAL.Silos.Region_SimpleList
                 ' needed.
                 If cacheItem.MasterData Is Nothing Then
                     cacheItem.CacheItemID = DateTime.Now.Ticks
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20136)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20136)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(20136)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetRegion_SimpleList)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetRegion_SimpleList)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetRegion_SimpleList)
                     Using conn = New QUAVIRA.Common.DAL.Framework.Connection
 
                         Dim sqlDataAdapter = New SqlClient.SqlDataAdapter
                         Dim dataTable = New DataTable
                         Dim cmd As SqlClient.SqlCommand
-                        Dim startTickCount = Date.Now.Ticks
+                        Dim startTicks = Date.Now.Ticks
 
                         cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -123,14 +123,14 @@ Namespace DAL.Silos.Region_SimpleList
                                 ' applied afterwards by ApplyLinq.
                                 CacheItemList.Add(cacheItem)
 
-                                cacheItem.Finalise(strFl, startTickCount)
+                                cacheItem.Finalise(webUserName, startTicks)
 
                             End If
 
-                        Catch exSQL As SqlClient.SqlException
-                            cacheItem.Finalise(strFl, startTickCount,,, exSQL)
+                        Catch sqlEx As SqlClient.SqlException
+                            cacheItem.Finalise(webUserName, startTicks,,, sqlEx)
                         Catch ex As Exception
-                            cacheItem.Finalise(strFl, startTickCount,, ex)
+                            cacheItem.Finalise(webUserName, startTicks,, ex)
                         Finally
                             conn.CloseConn()
                             sqlDataAdapter.Dispose()

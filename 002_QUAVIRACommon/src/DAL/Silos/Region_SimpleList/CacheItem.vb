@@ -1,56 +1,120 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+Imports System.Data
+
 Namespace DAL.Silos.Region_SimpleList
+''' <summary>
+''' Cache entry for the region list. The two filter values go to the stored procedure and are also
+''' used by ApplyLinq to filter cached rows in memory.
+''' </summary>
+Public Class CacheItem
+    Inherits QUAVIRA.Common.DAL.Framework.CacheItem
 
-	Partial Public Class CacheItem
-		Inherits QUAVIRA.Common.DAL.Framework.CacheItem
+#Region "Class Constructors"
 
-        ''' <summary>
-        ''' Filters on ParentRegionID and RegionTypeID only. A null argument skips that test, and a
-        ''' DBNull column fails a test whose argument is set.
-        ''' </summary>
-        Public Function ApplyLinq(ParentRegionID As Integer?, RegionTypeID As Integer?) As CacheItem
-            Dim tempCacheItem = New CacheItem(Me.ParentRegionID, Me.RegionTypeID)
+    Public Sub New()
 
-            tempCacheItem.ParentRegionID = ParentRegionID
-            tempCacheItem.RegionTypeID = RegionTypeID
+    End Sub
 
-            tempCacheItem.CacheItemID = Me.CacheItemID
-            tempCacheItem.CacheExpiryMins = Me.CacheExpiryMins
-            tempCacheItem.ExpiryDateTime = Me.ExpiryDateTime
-            tempCacheItem.ProcName = Me.ProcName
+    Public Sub New(ByVal ParentRegionID As Integer?, ByVal RegionTypeID As Integer?)
 
-            tempCacheItem.RootName = Me.RootName
-            tempCacheItem.RootDisplayName = Me.RootDisplayName
+        Me.ParentRegionID = ParentRegionID
+        Me.RegionTypeID = RegionTypeID
+    End Sub
 
-            tempCacheItem.IsMaxRows = Me.IsMaxRows
+#End Region
+#Region "Class Properties"
 
-            If Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0 Then
-                Dim linqResults As IEnumerable(Of DataRow)
-                Try
-                    linqResults = (From row In Me.MasterData.AsEnumerable
-                                   Where
-                                   If(ParentRegionID Is Nothing, True, If(row.Field(Of Integer?)(Fields.PARENTREGIONID) = ParentRegionID, False)) AndAlso
-                                   If(RegionTypeID Is Nothing, True, If(row.Field(Of Integer?)(Fields.REGIONTYPEID) = RegionTypeID, False))
-                                   Select row)
-                    linqResults = linqResults.ToList()
-                Catch ex As Exception
-                    Throw New Exception("Linq filtering exception for Region_SimpleList", ex)
-                End Try
+    Public Property ParentRegionID As System.Nullable(Of Integer)
+    Public Property RegionTypeID As System.Nullable(Of Integer)
 
-                ' When nothing matches, Clone is used because CopyToDataTable throws on no rows;
-                ' the caller gets the columns with zero rows.
-                If linqResults IsNot Nothing AndAlso linqResults.Count > 0 Then
-                    tempCacheItem.MasterData = linqResults.CopyToDataTable
-                Else
-                    tempCacheItem.MasterData = Me.MasterData.Clone
-                End If
+    Public ReadOnly Property SQLParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
+        Get
+            Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
+
+            parameters.Add(ParameterHelper.CreateParameter("ParentRegionID", SqlDbType.Int, ParameterDirection.Input, Me.ParentRegionID))
+            parameters.Add(ParameterHelper.CreateParameter("RegionTypeID", SqlDbType.Int, ParameterDirection.Input, Me.RegionTypeID))
+
+            Return parameters
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' This always holds the same two parameters as SQLParameters, so the count is 2 and ApplyLinq
+    ''' always takes the filtering branch.
+    ''' </summary>
+    Public ReadOnly Property LinqParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
+        Get
+            Dim parameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter) = New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
+            parameters.AddRange(Me.SQLParameters)
+            Return parameters
+        End Get
+    End Property
+
+#End Region
+#Region "General Methods"
+
+    ''' <summary>
+    ''' Returns a new item that carries this item's cache settings, with MasterData filtered by the
+    ''' given values. This item's MasterData is not changed.
+    ''' </summary>
+    Public Function ApplyLinq(ByVal ParentRegionID As Integer?, ByVal RegionTypeID As Integer?) As CacheItem
+
+        Dim oNewCacheItem As New CacheItem(Me.ParentRegionID, Me.RegionTypeID)
+
+
+        oNewCacheItem.ParentRegionID = ParentRegionID
+        oNewCacheItem.RegionTypeID = RegionTypeID
+
+        oNewCacheItem.CacheItemID = Me.CacheItemID
+        oNewCacheItem.CacheExpiryMins = Me.CacheExpiryMins
+        oNewCacheItem.ExpiryDateTime = Me.ExpiryDateTime
+        oNewCacheItem.ProcName = Me.ProcName
+        oNewCacheItem.RootName = Me.RootName
+        oNewCacheItem.RootDisplayName = Me.RootDisplayName
+        oNewCacheItem.IsMaxRows = Me.IsMaxRows
+        If Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0 Then
+            Dim LinqData As IEnumerable(Of System.Data.DataRow)
+
+            Try
+                ' HACK THIS WITH LINQ HERE
+                LinqData = MasterData.AsEnumerable().Where(Function(row)
+                                                               ' A filter with no value matches every row. A row
+                                                               ' whose column is null never matches a filter that
+                                                               ' has a value. For example, filters (5, Nothing)
+                                                               ' keep every row with PARENTREGIONID 5, whatever its
+                                                               ' type.
+                                                               Return(
+                                                                    (If(
+                                                                    oNewCacheItem.ParentRegionID IsNot Nothing AndAlso oNewCacheItem.ParentRegionID.HasValue = True,
+                                                                    row.Field(Of Integer?)(Fields.PARENTREGIONID) = oNewCacheItem.ParentRegionID,
+                                                                    True)) _
+                                                                    AndAlso (If(oNewCacheItem.RegionTypeID IsNot Nothing AndAlso oNewCacheItem.RegionTypeID.HasValue = True, row.Field(Of Integer?)(Fields.REGIONTYPEID) = oNewCacheItem.RegionTypeID, True))
+                                                                   )
+                                                           End Function).Select(Function(row) row)
+                LinqData = LinqData.ToList()
+                ' end of hack
+            Catch ex As System.Exception
+                Throw New System.Exception("Linq filtering exception for Region_SimpleList", ex)
+            End Try
+
+            ' CopyToDataTable throws on an empty sequence, so when no row matches, an empty clone
+            ' with the same columns is used instead.
+            If LinqData IsNot Nothing AndAlso LinqData.Count > 0 Then
+                oNewCacheItem.MasterData = LinqData.CopyToDataTable()
             Else
-                ' Copy keeps the returned table separate from the cached one.
-                tempCacheItem.MasterData = Me.MasterData.Copy
+                oNewCacheItem.MasterData = MasterData.Clone()
             End If
 
-            Return tempCacheItem
-        End Function
+        Else
+            ' Copy keeps both rows and columns.
+            oNewCacheItem.MasterData = MasterData.Copy()
+        End If
+        Return oNewCacheItem
+    End Function
+#End Region
 
-    End Class
-
+End Class
 End Namespace

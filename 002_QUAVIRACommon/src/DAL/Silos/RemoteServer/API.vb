@@ -38,7 +38,7 @@ Public Class API
             .RootName = "RemoteServer"
             .RootDisplayName = "RemoteServer"
         End With
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
 
@@ -64,7 +64,7 @@ Public Class API
                 objCacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetRemoteServer)
                 objCacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetRemoteServer)
 
-                Dim objConn As New Connection
+                Dim conn As New Connection
                 Dim cmd As SqlCommand
                 Dim Adapter As New SqlDataAdapter
                 Dim dt As New DataTable
@@ -74,11 +74,11 @@ Public Class API
 
                 Try
                     ShowDALHourGlass?.Invoke()
-                    If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(objConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
                     cmd = New SqlCommand With {
-                        .Connection = objConn.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = objCacheItem.QueryTimeout,
                         .CommandText = objCacheItem.ProcName
@@ -95,15 +95,15 @@ Public Class API
                     End If
                     objCacheItem.MasterData = dt
                     CacheItemList.Add(objCacheItem)
-                    objCacheItem.Finalise(ErrorMessage, StartTicks)
+                    objCacheItem.Finalise(webUserName, StartTicks)
 
                 Catch ex As SqlException
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , , ex)
                 Catch ex As Exception
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
-                    If objConn IsNot Nothing Then objConn.CloseConn()
-                    objConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                     Adapter.Dispose()
                 End Try
 
@@ -128,49 +128,49 @@ Public Class API
     Public Function Save(RemoteServerID As Integer?, ServerTypeID As Integer?, RemoteServerName As String, ServerName As String, DisplayName As String,
                          UserName As String, LoginPassword As String, Port As Integer?, IsSecure As Boolean, EmailSignature As String) As ProcResult
 
-        Dim params As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim result As ProcResult
-        Dim additionalFlags As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
 
         Try
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.InputOutput, RemoteServerID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ServerTypeID", SqlDbType.Int, ParameterDirection.Input, ServerTypeID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("RemoteServerName", SqlDbType.VarChar, ParameterDirection.Input, RemoteServerName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ServerName", SqlDbType.VarChar, ParameterDirection.Input, ServerName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("DisplayName", SqlDbType.VarChar, ParameterDirection.Input, DisplayName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("LoginPassword", SqlDbType.VarChar, ParameterDirection.Input, LoginPassword))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("Port", SqlDbType.Int, ParameterDirection.Input, Port))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsSecure", SqlDbType.Bit, ParameterDirection.Input, IsSecure))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("EmailSignature", SqlDbType.VarChar, ParameterDirection.Input, EmailSignature))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.InputOutput, RemoteServerID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ServerTypeID", SqlDbType.Int, ParameterDirection.Input, ServerTypeID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RemoteServerName", SqlDbType.VarChar, ParameterDirection.Input, RemoteServerName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ServerName", SqlDbType.VarChar, ParameterDirection.Input, ServerName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DisplayName", SqlDbType.VarChar, ParameterDirection.Input, DisplayName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("LoginPassword", SqlDbType.VarChar, ParameterDirection.Input, LoginPassword))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Port", SqlDbType.Int, ParameterDirection.Input, Port))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsSecure", SqlDbType.Bit, ParameterDirection.Input, IsSecure))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("EmailSignature", SqlDbType.VarChar, ParameterDirection.Input, EmailSignature))
 
-            result = New ProcResult With {.ProcName = "usp_System_SaveRemoteServer", .RootName = "RemoteServer", .Parameters = params, .ProcType = DAL.Constants.Enums.ProcType.SAVE}
+            result = New ProcResult With {.ProcName = "usp_System_SaveRemoteServer", .RootName = "RemoteServer", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.SAVE}
 
             ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
-            Dim command As SqlCommand
-            Dim queryStartTicks As Long = DateTime.Now.Ticks
+            Dim cmd As SqlCommand
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(conn.ConnectionError)
                 End If
 
-                command = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveRemoteServer), .CommandText = result.ProcName}
-                command.Parameters.AddRange(params.ToArray)
-                command.ExecuteNonQuery()
+                cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveRemoteServer), .CommandText = result.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
 
-                If command.Parameters("@RemoteServerID").Value Is DBNull.Value Then
+                If cmd.Parameters("@RemoteServerID").Value Is DBNull.Value Then
                     Throw New Exception("No value was returned for RemoteServerID")
                 End If
-                result.ReturnValue = CType(command.Parameters("@RemoteServerID").Value, Integer?)
+                result.ReturnValue = CType(cmd.Parameters("@RemoteServerID").Value, Integer?)
 
-                result.Finalise(additionalFlags, queryStartTicks)
+                result.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                result.Finalise(additionalFlags, queryStartTicks, SqlException:=ex)
+                result.Finalise(webUserName, startTicks, SqlException:=ex)
             Catch ex As Exception
-                result.Finalise(additionalFlags, queryStartTicks, Exception:=ex)
+                result.Finalise(webUserName, startTicks, Exception:=ex)
             Finally
                 Dim staleItem As CacheItem = Nothing
                 While CacheItemList.TryTake(staleItem)

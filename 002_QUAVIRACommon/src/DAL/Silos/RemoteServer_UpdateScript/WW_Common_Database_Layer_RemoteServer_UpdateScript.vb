@@ -49,7 +49,7 @@ Public Class API
                                             .RootName = "RemoteServer_UpdateScript",
                                             .RootDisplayName = "RemoteServer_UpdateScript"
                                             }
-        Dim errorText As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         ' Items whose ExpiryDateTime has passed are dropped first. The item with the latest
@@ -76,11 +76,11 @@ Public Class API
                 result.CacheItemID = Date.Now.Ticks
                 ' The query timeout, cache expiry and row limit are all looked up with the same
                 ' key.
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21575)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21575)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(21575)
-                Dim DBConn As New Connection
-                Dim SQLQueryCommand As SqlCommand
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetRemoteServer_UpdateScript)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetRemoteServer_UpdateScript)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetRemoteServer_UpdateScript)
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
                 Dim SQLDataAdapter As New SqlDataAdapter
                 Dim SQLDataTable = New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
@@ -94,17 +94,17 @@ Public Class API
                     RENNONOR.ShowDALHourGlass?.Invoke()
                     ' OpenConn reports failure by returning False. Throwing here sends it to the
                     ' general Catch, so Finalise records ConnectionError.
-                    If Not DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(DBConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    SQLQueryCommand = New SqlCommand With {
-                                                            .Connection = DBConn.Conn,
+                    cmd = New SqlCommand With {
+                                                            .Connection = conn.Conn,
                                                             .CommandType = CommandType.StoredProcedure,
                                                             .CommandTimeout = result.QueryTimeout,
                                                             .CommandText = result.ProcName
                                                             }
-                    SQLQueryCommand.Parameters.AddRange(result.SQLParameters.ToArray())
-                    SQLDataAdapter.SelectCommand = SQLQueryCommand
+                    cmd.Parameters.AddRange(result.SQLParameters.ToArray())
+                    SQLDataAdapter.SelectCommand = cmd
                     SQLDataTable.BeginLoadData()
                     SQLDataAdapter.Fill(SQLDataTable)
                     SQLDataTable.EndLoadData()
@@ -121,14 +121,14 @@ Public Class API
                     ' The item is added only after Fill succeeds, so a failed query is never
                     ' cached and the next call goes back to the database.
                     CacheItemList.Add(result)
-                    result.Finalise(errorText, startTicks)
-                Catch exSQL As SqlException
-                    result.Finalise(errorText, startTicks, , , exSQL)
+                    result.Finalise(webUserName, startTicks)
+                Catch sqlEx As SqlException
+                    result.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
-                    result.Finalise(errorText, startTicks, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
-                    If DBConn IsNot Nothing Then DBConn.CloseConn()
-                    DBConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                     SQLDataAdapter.Dispose()
                 End Try
                 ' Failed results return here, before the max-rows handler runs.

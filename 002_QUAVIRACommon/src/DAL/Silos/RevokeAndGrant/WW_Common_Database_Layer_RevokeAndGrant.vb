@@ -56,9 +56,9 @@ Public Class API
 
 #Region " Define variables "
 
-        Dim processResult As Framework.ProcResult
-        Dim SQLParameters As New List(Of SqlClient.SqlParameter)
-        Dim ErrorText As String = Nothing
+        Dim result As Framework.ProcResult
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        Dim webUserName As String = Nothing
 
 #End Region
 
@@ -66,16 +66,16 @@ Public Class API
 
         Try
 
-            processResult = New Framework.ProcResult With {
+            result = New Framework.ProcResult With {
                                                                 .ProcName = "usp_Permissions_ProcessRevokeAndGrant",
                                                                 .RootName = "RevokeAndGrant",
-                                                                .Parameters = SQLParameters,
+                                                                .Parameters = parameters,
                                                                 .ProcType = Constants.Enums.ProcType.PROCESS
                                                                 }
 
 #Region " Alter database  "
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim dbConn As New Framework.Connection
+            Dim conn As New Framework.Connection
             Dim SQLCommand As New SqlClient.SqlCommand
             Dim startTicks As Long = Date.Now.Ticks
             Try
@@ -85,25 +85,25 @@ Public Class API
                 _infoMessage = New System.Text.StringBuilder
                 ' A False return is turned into an exception so that Finalise records
                 ' ConnectionError like any other failure.
-                If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
-                SQLCommand.Connection = dbConn.Conn
+                SQLCommand.Connection = conn.Conn
                 SQLCommand.CommandType = CommandType.StoredProcedure
-                SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(14451)
-                SQLCommand.CommandText = processResult.ProcName
-                SQLCommand.Parameters.AddRange(SQLParameters.ToArray)
+                SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessRevokeAndGrant)
+                SQLCommand.CommandText = result.ProcName
+                SQLCommand.Parameters.AddRange(parameters.ToArray)
                 AddHandler SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 SQLCommand.ExecuteNonQuery()
-                processResult.Finalise(ErrorText, startTicks)
+                result.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                processResult.Finalise(ErrorText, startTicks, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                processResult.Finalise(ErrorText, startTicks, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' This is set in Finally so that messages sent before a failure are still
                 ' returned.
-                processResult.Information = _infoMessage
+                result.Information = _infoMessage
                 ' Connection is assigned only after a successful open, so it is still Nothing when
                 ' OpenConn failed.
                 If SQLCommand.Connection IsNot Nothing Then
@@ -113,14 +113,14 @@ Public Class API
                 End If
                 ' This runs on both success and failure.
                 CacheExpiry.ExpireProcessRelatedCache()
-                If dbConn IsNot Nothing Then
-                    dbConn.CloseConn()
+                If conn IsNot Nothing Then
+                    conn.CloseConn()
                 End If
-                dbConn.Dispose()
+                conn.Dispose()
             End Try
 #End Region
 
-            Return processResult
+            Return result
 
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()

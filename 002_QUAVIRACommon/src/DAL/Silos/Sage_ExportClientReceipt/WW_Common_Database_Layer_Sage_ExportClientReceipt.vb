@@ -49,7 +49,7 @@ Public Class API
                                             .RootName = "Sage_ExportClientReceipt",
                                             .RootDisplayName = "Sage_ExportClientReceipt"
                                             }
-        Dim errorText As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         ' Only items with MasterData already filled are ever cached, so a hit leaves MasterData
@@ -74,11 +74,11 @@ Public Class API
                 result.CacheItemID = Date.Now.Ticks
                 ' The query timeout, cache expiry and row limit are all looked up with the same
                 ' key.
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(127)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(127)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(127)
-                Dim DBConn As New Connection
-                Dim SQLQueryCommand As SqlCommand
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSage_ExportClientReceipt)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSage_ExportClientReceipt)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSage_ExportClientReceipt)
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
                 Dim SQLDataAdapter As New SqlDataAdapter
                 Dim SQLDataTable = New DataTable
                 Dim startTicks As Long = Date.Now.Ticks
@@ -91,17 +91,17 @@ Public Class API
                     RENNONOR.ShowDALHourGlass?.Invoke()
                     ' A False return becomes an exception, so Finalise records ConnectionError
                     ' through the general Catch.
-                    If Not DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(DBConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    SQLQueryCommand = New SqlCommand With {
-                                                            .Connection = DBConn.Conn,
+                    cmd = New SqlCommand With {
+                                                            .Connection = conn.Conn,
                                                             .CommandType = CommandType.StoredProcedure,
                                                             .CommandTimeout = result.QueryTimeout,
                                                             .CommandText = result.ProcName
                                                             }
-                    SQLQueryCommand.Parameters.AddRange(result.SQLParameters.ToArray())
-                    SQLDataAdapter.SelectCommand = SQLQueryCommand
+                    cmd.Parameters.AddRange(result.SQLParameters.ToArray())
+                    SQLDataAdapter.SelectCommand = cmd
                     SQLDataTable.BeginLoadData()
                     SQLDataAdapter.Fill(SQLDataTable)
                     SQLDataTable.EndLoadData()
@@ -117,16 +117,16 @@ Public Class API
                     ' Only a completed Fill reaches this line, so failures are never cached and
                     ' are retried on the next call.
                     CacheItemList.Add(result)
-                    result.Finalise(errorText, startTicks)
-                Catch exSQL As SqlException
-                    result.Finalise(errorText, startTicks, , , exSQL)
+                    result.Finalise(webUserName, startTicks)
+                Catch sqlEx As SqlException
+                    result.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
-                    result.Finalise(errorText, startTicks, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' These run in Finally, so the connection and adapter are released on every
                     ' path, whether the call succeeds or fails.
-                    If DBConn IsNot Nothing Then DBConn.CloseConn()
-                    DBConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                     SQLDataAdapter.Dispose()
                 End Try
                 ' A failed result returns before the max-rows handler.

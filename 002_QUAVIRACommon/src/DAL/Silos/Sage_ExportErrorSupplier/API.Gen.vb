@@ -46,17 +46,17 @@ Namespace DAL.Silos.Sage_ExportErrorSupplier
 
 
 				' set up parameters and defaults
-				Dim parametersList As New List(Of SqlParameter)
-				Dim preExecMsg As String = Nothing
+				Dim parameters As New List(Of SqlParameter)
+				Dim webUserName As String = Nothing
 
 				' FIRST GENERATION (track changes in template)
-				parametersList.Add(ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, ErrorText))
-				parametersList.Add(ParameterHelper.CreateParameter("ID", SqlDbType.Int, ParameterDirection.Input, ID))
+				parameters.Add(ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, ErrorText))
+				parameters.Add(ParameterHelper.CreateParameter("ID", SqlDbType.Int, ParameterDirection.Input, ID))
 
 				Dim procResult = New Framework.ProcResult() With {
 					.ProcName = "usp_ProcessSage_ExportErrorSupplier",
 					.RootName = "Sage_ExportErrorSupplier",
-					.Parameters = parametersList,
+					.Parameters = parameters,
 					.ProcType = Constants.Enums.ProcType.PROCESS
 				}
 
@@ -79,21 +79,21 @@ Namespace DAL.Silos.Sage_ExportErrorSupplier
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
 					' Each process API reads its own timeout entry from the data layer settings.
-					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(257) ' QueryTimeout - GENERATED FROM fnDALCache
+					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_ExportErrorSupplier) ' QueryTimeout - GENERATED FROM fnDALCache
 
 					' execute stored proc using parameter array
 					cmd.CommandText = procResult.ProcName
-					cmd.Parameters.AddRange(parametersList.ToArray)
+					cmd.Parameters.AddRange(parameters.ToArray)
 
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 					cmd.ExecuteNonQuery()
 
-					procResult.Finalise(preExecMsg, startTicks)
+					procResult.Finalise(webUserName, startTicks)
 				Catch sqlEx As SqlException
-					procResult.Finalise(preExecMsg, startTicks, Nothing, Nothing, sqlEx)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 				Catch ex As Exception
-					procResult.Finalise(preExecMsg, startTicks, Nothing, ex)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
 					' catch info messages
 					procResult.Information = _infoMessage

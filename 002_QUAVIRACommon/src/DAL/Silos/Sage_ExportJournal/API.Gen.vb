@@ -39,7 +39,7 @@ Namespace DAL.Silos.Sage_ExportJournal
 			' common properties
 			RENNONOR.LastActivityDateTime = Date.Now
 
-			Dim preExecMsg As String = Nothing
+			Dim webUserName As String = Nothing
 
 			' The Finally hides the hourglass on every return, including a cache hit where it was
 			' never shown.
@@ -62,14 +62,14 @@ Namespace DAL.Silos.Sage_ExportJournal
 					'do sql stuff, build a data table and load it into the cache
 					item.CacheItemID = Date.Now.Ticks
 					' Timeout, expiry and row limit all come from the same settings entry.
-					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(130)
-					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(130)
-					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(130)
+					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSage_ExportJournal)
+					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSage_ExportJournal)
+					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSage_ExportJournal)
 
 					' execute ....
 					Dim conn As New Framework.Connection
 					Dim cmd As SqlCommand
-					Dim da As New SqlDataAdapter
+					Dim adapter As New SqlDataAdapter
 					Dim dt As New DataTable
 					Dim startTicks As Int64 = Date.Now.Ticks
 
@@ -92,10 +92,10 @@ Namespace DAL.Silos.Sage_ExportJournal
 						cmd.Parameters.AddRange(item.SQLParameters.ToArray)
 
 						' execute stored proc using data adapter
-						da.SelectCommand = cmd
+						adapter.SelectCommand = cmd
 
 						dt.BeginLoadData()
-						da.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 
 						Dim rowCount As Int32 = dt.Rows.Count
@@ -112,15 +112,15 @@ Namespace DAL.Silos.Sage_ExportJournal
 						' add result item to our collection
 						CacheItemList.Add(item)
 
-						item.Finalise(preExecMsg, startTicks)
+						item.Finalise(webUserName, startTicks)
 					Catch sqlEx As SqlException
-						item.Finalise(preExecMsg, startTicks, Nothing, Nothing, sqlEx)
+						item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 					Catch ex As Exception
-						item.Finalise(preExecMsg, startTicks, Nothing, ex)
+						item.Finalise(webUserName, startTicks, Nothing, ex)
 					Finally
 						If conn IsNot Nothing Then conn.CloseConn()
 						conn.Dispose()
-						da.Dispose()
+						adapter.Dispose()
 					End Try
 
 					' A failed load returns its error at once, with no max-rows handling.

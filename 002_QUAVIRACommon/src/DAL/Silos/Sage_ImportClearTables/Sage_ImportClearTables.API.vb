@@ -30,8 +30,7 @@ Namespace DAL.Silos.Sage_ImportClearTables
         ''' </summary>
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Dim exists As Boolean = (From item In Me.CacheItemList Where item.CacheItemID = id).Any()
-                Return exists
+                Return (From item In Me.CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
 #End Region
@@ -47,7 +46,7 @@ Namespace DAL.Silos.Sage_ImportClearTables
         ''' </summary>
         Public Function Execute() As ProcResult
             Dim Parameters As List(Of SqlParameter) = New List(Of SqlParameter)()
-            Dim executionToken As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Ensure that the last activity time is set so we can determine if the app has gone passive.
             RENNONOR.LastActivityDateTime = Date.Now
@@ -66,23 +65,23 @@ Namespace DAL.Silos.Sage_ImportClearTables
                 If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '*** Process database operation *****************************************************************************
-                Dim con As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand = New SqlCommand
                 ' Taken before the connection is opened, so the recorded duration includes
                 ' connecting. Ticks are 100 ns, so one second is 10,000,000 ticks.
-                Dim activityStartTicks As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 Try
                     'Initialise info message handler
                     _infoMessage = New System.Text.StringBuilder
                     ' A failed open is turned into an exception so the general Catch records the
                     ' connection error in the result like any other failure.
-                    If Not con.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         'Throwing an error here will result in the catch block being hit.
-                        Throw New Exception(con.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    cmd.Connection = con.Conn
+                    cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(259)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_ImportClearTables)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(Parameters.ToArray)
 
@@ -91,11 +90,11 @@ Namespace DAL.Silos.Sage_ImportClearTables
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()
-                    result.Finalise(executionToken, activityStartTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch sqlEx As SqlException
-                    result.Finalise(executionToken, activityStartTicks, , , sqlEx, False)
+                    result.Finalise(webUserName, startTicks, , , sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(executionToken, activityStartTicks, , ex, , False)
+                    result.Finalise(webUserName, startTicks, , ex, , False)
                 Finally
                     'Retrieve info messages for result
                     result.Information = _infoMessage
@@ -112,8 +111,8 @@ Namespace DAL.Silos.Sage_ImportClearTables
                     CacheExpiry.ExpireProcessRelatedCache()
 
                     'Close the connection.
-                    If con IsNot Nothing Then con.CloseConn()
-                    con.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
                 '************************* *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** ***
 

@@ -26,8 +26,7 @@ Namespace DAL.Silos.Sage_ImportCustomer
         ''' </summary>
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Dim exists As Boolean = (From item In Me.CacheItemList Where item.CacheItemID = id).Any()
-                Return exists
+                Return (From item In Me.CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
 #End Region
@@ -43,7 +42,7 @@ Namespace DAL.Silos.Sage_ImportCustomer
         ''' </summary>
         Public Function Save(ByVal ACCOUNT_REF As String, ByVal ADDRESS_1 As String, ByVal ADDRESS_2 As String, ByVal ADDRESS_3 As String, ByVal ADDRESS_4 As String, ByVal ADDRESS_5 As String, ByVal BANK_ACCOUNT_NAME As String, ByVal BANK_ACCOUNT_NUMBER As String, ByVal BANK_ADDRESS_1 As String, ByVal BANK_NAME As String, ByVal BANK_SORT_CODE As String, ByVal CONTACT_NAME As String, ByVal COUNTRY_CODE As String, ByVal CREDIT_LIMIT As Double?, ByVal CURRENCY As Short?, ByVal DEF_NOM_CODE As String, ByVal DEF_TAX_CODE As String, ByVal DEPT_NUMBER As Short?, ByVal FAX As String, ByVal NAME As String, ByVal TELEPHONE As String, ByVal TELEPHONE_2 As String, ByVal TERMS_AGREED_FLAG As Short?, ByVal VAT_REG_NUMBER As String) As Framework.ProcResult
             Dim Parameters As List(Of SqlParameter) = New List(Of SqlParameter)()
-            Dim executionToken As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Ensure that the last activity time is set so we can determine if the app has gone passive.
             RENNONOR.LastActivityDateTime = Date.Now
@@ -89,23 +88,23 @@ Namespace DAL.Silos.Sage_ImportCustomer
                 If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '*** Process database save operation ************************************************************************
-                Dim con As New Framework.Connection
+                Dim conn As New Framework.Connection
                 ' Started before the open, so timing covers connecting too. 10,000,000 ticks make
                 ' one second.
-                Dim activityStartTicks As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 Try
                     ' A failed open is thrown so the general Catch stores the connection error in
                     ' the result.
-                    If Not con.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         'Throwing an error here will result in the catch block being hit.
-                        Throw New Exception(con.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
                     ' No InfoMessage handler is attached here, so server messages are not
                     ' collected into the result.
                     Dim cmd As SqlCommand = New SqlCommand With {
-                        .Connection = con.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(322),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSage_ImportCustomer),
                         .CommandText = result.ProcName
                     }
                     cmd.Parameters.AddRange(Parameters.ToArray)
@@ -113,14 +112,14 @@ Namespace DAL.Silos.Sage_ImportCustomer
                     cmd.ExecuteNonQuery()
                     ' This is the success path. The Finally below still expires cache and closes
                     ' the connection on every outcome.
-                    result.Finalise(executionToken, activityStartTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
                     ' Must precede the general Catch, because the first matching Catch wins. SQL
                     ' errors use their own Finalise argument.
-                    result.Finalise(executionToken, activityStartTicks, , , sqlEx, False)
+                    result.Finalise(webUserName, startTicks, , , sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(executionToken, activityStartTicks, , ex, , False)
+                    result.Finalise(webUserName, startTicks, , ex, , False)
                 Finally
 
                     '*** No results to map...  ie: SAVE *********************************************************************
@@ -129,8 +128,8 @@ Namespace DAL.Silos.Sage_ImportCustomer
                     CacheExpiry.ExpireSaveRelatedCache()
 
                     'Close the connection.
-                    If con IsNot Nothing Then con.CloseConn()
-                    con.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
                 '************************* *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** ***
 

@@ -40,15 +40,15 @@ Public Class API
 		Public Function Execute(
 							) As Framework.ProcResult
 
-			Dim params As New List(Of SqlParameter)
-			Dim resultId As String = Nothing
+			Dim parameters As New List(Of SqlParameter)
+			Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
 			Try
 				Dim procResult As New Framework.ProcResult With {
 					.ProcName = "usp_ProcessSage_PopulateExportClientReceipt",
 					.RootName = "Sage_PopulateExportClientReceipt",
-					.Parameters = params,
+					.Parameters = parameters,
 					.ProcType = Constants.Enums.ProcType.PROCESS
 				}
 
@@ -57,7 +57,7 @@ Public Class API
 				Dim conn As New Framework.Connection
 				Dim cmd As New SqlCommand
 				' Taken before the connection opens, so connect time counts in the duration.
-				Dim ticks As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 
 				Try
 					' A fresh buffer per run keeps earlier runs' messages out of Information.
@@ -66,9 +66,9 @@ Public Class API
 
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(260)
+                    cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_PopulateExportClientReceipt)
                     cmd.CommandText = procResult.ProcName
-                    cmd.Parameters.AddRange(params.ToArray())
+                    cmd.Parameters.AddRange(parameters.ToArray())
 
                     ' Collects PRINT output and other informational server messages, which raise
                     ' no exception.
@@ -76,15 +76,15 @@ Public Class API
 
                     cmd.ExecuteNonQuery()
                     ' capture the timing for reporting
-                    procResult.Finalise(resultId, ticks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' Errors are recorded, not rethrown, so callers must check the returned
                     ' ProcResult.
-                    procResult.Finalise(resultId, ticks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
-                    procResult.Finalise(resultId, ticks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     procResult.Information = _infoMessage

@@ -29,9 +29,9 @@ Public Class API
     End Sub
 
     Public Function Execute() As ProcResult
-        Dim params As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim result As ProcResult
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Set unsynchronised "now" so it is just about right to avoid time segments being skipped.
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -40,7 +40,7 @@ Public Class API
             result = New ProcResult With {
                 .ProcName = "usp_ProcessSage_PopulateImportJournal",
                 .RootName = "Sage_PopulateImportJournal",
-                .Parameters = params,
+                .Parameters = parameters,
                 .ProcType = DAL.Constants.Enums.ProcType.PROCESS
             }
             ' This is inside the Try so the outer Finally hides the indicator again, even if
@@ -50,7 +50,7 @@ Public Class API
             Dim conn = New Connection
             Dim cmd = New SqlClient.SqlCommand
             ' Taken before the connection opens, so the recorded duration includes connecting.
-            Dim startedOn = Date.Now.Ticks
+            Dim startTicks = Date.Now.Ticks
             Try
                 _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -62,20 +62,20 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 ' The timeout comes from the data layer rather than the SqlCommand default of 30
                 ' seconds.
-                cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(270)
+                cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_PopulateImportJournal)
                 cmd.CommandText = result.ProcName
-                cmd.Parameters.AddRange(params.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
                 ' Attached before execution so PRINT output and low-severity server messages
                 ' raised during the run are collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
-                result.Finalise(errorMessage, startedOn, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlClient.SqlException
                 ' SQL errors go to Finalise's SQL slot. This Catch must stay ahead of the general
                 ' one, which would otherwise take them.
-                result.Finalise(errorMessage, startedOn, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                result.Finalise(errorMessage, startedOn, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 result.Information = _infoMessage
                 If cmd.Connection IsNot Nothing Then

@@ -35,7 +35,7 @@ Public Class API
         ReturnItem.ProcName = "usp_GetSalesOrder"
         ReturnItem.RootName = "SalesOrder"
         ReturnItem.RootDisplayName = "SalesOrder"
-        Dim iDebug As String = Nothing
+        Dim webUserName As String = Nothing
         ' Updated on every call, cache hits included.
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -67,26 +67,26 @@ Public Class API
                 ' ID.
                 ReturnItem.CacheItemID = Date.Now.Ticks
                 ' Settings are read on each miss, so changes apply to the next load.
-                ReturnItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(135)
-                ReturnItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(135)
-                ReturnItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(135)
-                Dim sc As New Connection
-                Dim sqlComm As SqlCommand
+                ReturnItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder)
+                ReturnItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder)
+                ReturnItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder)
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
                 Dim adapter As New SqlDataAdapter
                 Dim ListData As New DataTable
-                Dim StartTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 ReturnItem.Parameters = ReturnItem.SQLParameters
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
-                    If sc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        sqlComm = New SqlCommand With {
-                            .Connection = sc.Conn,
+                    If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        cmd = New SqlCommand With {
+                            .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = ReturnItem.QueryTimeout,
                             .CommandText = ReturnItem.ProcName
                         }
-                        sqlComm.Parameters.AddRange(ReturnItem.SQLParameters.ToArray)
-                        adapter.SelectCommand = sqlComm
+                        cmd.Parameters.AddRange(ReturnItem.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
 
                         ' Suspends notifications and constraint checks while the adapter fills the
                         ' table.
@@ -103,22 +103,22 @@ Public Class API
                         ReturnItem.MasterData = ListData
                         ' Only a successful fill reaches here, so failed loads are never cached.
                         CacheItemList.Add(ReturnItem)
-                        ReturnItem.Finalise(iDebug, StartTime, Nothing, Nothing, Nothing, False)
+                        ReturnItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Else
-                        Throw New Exception(sc.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
                 Catch ex As SqlException
                     ' SQL and general exceptions go to different Finalise arguments; keep that
                     ' split when adding handlers.
-                    ReturnItem.Finalise(iDebug, StartTime, Nothing, Nothing, ex, False)
+                    ReturnItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    ReturnItem.Finalise(iDebug, StartTime, Nothing, ex, Nothing, False)
+                    ReturnItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
-                    If sc IsNot Nothing Then
-                        sc.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    sc.Dispose()
+                    conn.Dispose()
                     adapter.Dispose()
 
                 End Try
@@ -145,7 +145,7 @@ Public Class API
     ''' </summary>
     Public Function Save(ClientID As Integer?, DefaultDiscPercent As Decimal?, DeliveryExcVAT As Decimal?, DeliveryLocationID As Integer?, DispatchLocationID As Integer?, InvoiceDueDate As Date?, SaleByUID As Integer?, SaleLocationID As Integer?, SalesOrderID As Integer?, SellingClientID As Integer?, StockTypeID As Integer?, WooCommerceID As Integer?, WooCommerceNo As Integer?, DeliveryIncVAT As Decimal?, ClientPORef As String, InvoiceAddressID As Integer?, OrderContactID As Integer?) As ProcResult
         Dim Parameters As New List(Of SqlParameter)
-        Dim iDebug As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             Parameters.Add(CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
@@ -167,7 +167,7 @@ Public Class API
             Parameters.Add(CreateParameter("ClientPORef", SqlDbType.VarChar, ParameterDirection.Input, ClientPORef))
             Parameters.Add(CreateParameter("InvoiceAddressID", SqlDbType.Int, ParameterDirection.Input, InvoiceAddressID))
             Parameters.Add(CreateParameter("OrderContactID", SqlDbType.Int, ParameterDirection.Input, OrderContactID))
-            Dim ReturnItem As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_SaveSalesOrder",
                 .RootName = "SalesOrder",
                 .Parameters = Parameters,
@@ -176,40 +176,40 @@ Public Class API
             ' Shown only after the parameters are built; the outer Finally hides it even if
             ' building fails first.
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim sc As New Connection
-            Dim sqlComm As SqlCommand
-            Dim StartTime As Long = Date.Now.Ticks
+            Dim conn As New Connection
+            Dim cmd As SqlCommand
+            Dim startTicks As Long = Date.Now.Ticks
             Try
-                If sc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    sqlComm = New SqlCommand With {
-                        .Connection = sc.Conn,
+                If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    cmd = New SqlCommand With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(326),
-                        .CommandText = ReturnItem.ProcName
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrder),
+                        .CommandText = result.ProcName
                     }
-                    sqlComm.Parameters.AddRange(Parameters.ToArray)
-                    sqlComm.ExecuteNonQuery()
+                    cmd.Parameters.AddRange(Parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     ' DBNull means the procedure gave no order number; this counts as a failure
                     ' even though the command ran.
-                    If sqlComm.Parameters("@SalesOrderID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then
                         Throw New Exception("No value was returned for SalesOrderID")
                     End If
-                    ReturnItem.ReturnValue = sqlComm.Parameters("@SalesOrderID").Value
-                    ReturnItem.Finalise(iDebug, StartTime, Nothing, Nothing, Nothing, False)
+                    result.ReturnValue = cmd.Parameters("@SalesOrderID").Value
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Else
-                    Throw New Exception(sc.ConnectionError)
+                    Throw New Exception(conn.ConnectionError)
                 End If
             Catch ex As SqlException
-                ReturnItem.Finalise(iDebug, StartTime, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                ReturnItem.Finalise(iDebug, StartTime, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs whether or not the save succeeded, before the connection is closed.
                 CacheExpiry.ExpireSaveRelatedCache()
-                If sc IsNot Nothing Then sc.CloseConn()
-                sc.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
-            Return ReturnItem
+            Return result
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try

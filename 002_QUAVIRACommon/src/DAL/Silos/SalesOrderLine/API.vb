@@ -23,7 +23,7 @@ Public Class API
 		res.ProcName = "usp_GetSalesOrderLine"
 		res.RootName = "SalesOrderLine"
 		res.RootDisplayName = "SalesOrderLine"
-		Dim info As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = System.DateTime.Now
 
 		Try
@@ -60,27 +60,27 @@ Public Class API
 				res.CacheItemID = System.DateTime.Now.Ticks
 				' Timeout, expiry and row limit are read from the data layer on each miss, so the
 				' settings current at that time apply to the new item.
-				res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(142)
-				res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(142)
-				res.MaxRows = RENNONOR.DataLayer.GetMaxRows(142)
-				Dim dbConnection As New Framework.Connection
-				Dim dbCmd As SqlClient.SqlCommand
-				Dim dbDataAdaptor As New SqlClient.SqlDataAdapter
+				res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine)
+				res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine)
+				res.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine)
+				Dim conn As New Framework.Connection
+				Dim cmd As SqlClient.SqlCommand
+				Dim adapter As New SqlClient.SqlDataAdapter
 				Dim dbDataTbl As New DataTable
-				Dim startProcedureRuntime As Long = System.DateTime.Now.Ticks
+				Dim startTicks As Long = System.DateTime.Now.Ticks
 				res.Parameters = res.SQLParameters
 
 				Try
 					RENNONOR.ShowDALHourGlass?.Invoke()
 
-					If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-					dbCmd = New SqlClient.SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = res.QueryTimeout, .CommandText = res.ProcName}
-					dbCmd.Parameters.AddRange(res.SQLParameters.ToArray)
-					dbDataAdaptor.SelectCommand = dbCmd
+					cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = res.QueryTimeout, .CommandText = res.ProcName}
+					cmd.Parameters.AddRange(res.SQLParameters.ToArray)
+					adapter.SelectCommand = cmd
 
 					dbDataTbl.BeginLoadData()
-					dbDataAdaptor.Fill(dbDataTbl)
+					adapter.Fill(dbDataTbl)
 					dbDataTbl.EndLoadData()
 					' Rows beyond MaxRows are dropped, so an item flagged IsMaxRows holds only the
 					' first MaxRows rows.
@@ -91,15 +91,15 @@ Public Class API
 
 					res.MasterData = dbDataTbl
 					CacheItemList.Add(res)
-					res.Finalise(info, startProcedureRuntime, Nothing, Nothing, Nothing, False)
+					res.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlClient.SqlException
-					res.Finalise(info, startProcedureRuntime, Nothing, Nothing, ex, False)
+					res.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					res.Finalise(info, startProcedureRuntime, Nothing, ex, Nothing, False)
+					res.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					dbConnection?.CloseConn()
-					dbConnection.Dispose()
-					dbDataAdaptor.Dispose()
+					conn?.CloseConn()
+					conn.Dispose()
+					adapter.Dispose()
 				End Try
 				If Not res.Success Then Return res
 			End If
@@ -116,45 +116,45 @@ Public Class API
 	End Function
 
 	Public Function Delete(ByVal SalesOrderLineID As Integer?) As Framework.ProcResult
-		Dim params As New List(Of SqlClient.SqlParameter)
-		Dim info As String = Nothing
+		Dim parameters As New List(Of SqlClient.SqlParameter)
+		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = System.DateTime.Now
 
 		Try
 			' A Nothing ID is passed through as the parameter value; nothing here checks it.
-			params.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
+			parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
 
-			Dim res As New Framework.ProcResult With {.ProcName = "usp_DeleteSalesOrderLine", .RootName = "SalesOrderLine", .Parameters = params, .ProcType = Constants.Enums.ProcType.DELETE}
+			Dim result As New Framework.ProcResult With {.ProcName = "usp_DeleteSalesOrderLine", .RootName = "SalesOrderLine", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim dbConnection As New Framework.Connection
-			Dim dbCmd As SqlClient.SqlCommand
-			Dim startProcedureRuntime As Long = System.DateTime.Now.Ticks
+			Dim conn As New Framework.Connection
+			Dim cmd As SqlClient.SqlCommand
+			Dim startTicks As Long = System.DateTime.Now.Ticks
 
 			Try
 
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-				dbCmd = New SqlClient.SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(34), .CommandText = res.ProcName}
-				dbCmd.Parameters.AddRange(params.ToArray)
-				dbCmd.ExecuteNonQuery()
+				cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSalesOrderLine), .CommandText = result.ProcName}
+				cmd.Parameters.AddRange(parameters.ToArray)
+				cmd.ExecuteNonQuery()
 
-				res.Finalise(info, startProcedureRuntime, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
-				res.Finalise(info, startProcedureRuntime, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				res.Finalise(info, startProcedureRuntime, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Runs in Finally, so the related caches are expired whether the delete succeeds
 				' or fails.
 				CacheExpiry.ExpireDeleteRelatedCache()
 
-				dbConnection?.CloseConn()
-				dbConnection.Dispose()
+				conn?.CloseConn()
+				conn.Dispose()
 			End Try
 
-			Return res
+			Return result
 		Finally
 			' Hides the hourglass even when building the parameter fails before it is shown.
 			RENNONOR.HideDALHourGlass?.Invoke()

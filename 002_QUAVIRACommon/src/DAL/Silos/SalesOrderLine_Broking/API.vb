@@ -28,33 +28,33 @@ Public Class API
 	End Sub
 
     Public Function Save(BatchSize As Integer?, BrokingItemPrice As Decimal?, ItemPrice As Decimal?, ItemQty As Decimal?, Notes As String, ProductID As Integer?, SalesOrderID As Integer?, SalesOrderLineID As Integer?) As ProcResult
-		Dim params As New List(Of SqlClient.SqlParameter)
-		Dim cacheKey As String = Nothing
+		Dim parameters As New List(Of SqlClient.SqlParameter)
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 		Try
-			params.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
-			params.Add(ParameterHelper.CreateParameter("BrokingItemPrice", SqlDbType.Money, ParameterDirection.Input, BrokingItemPrice))
-			params.Add(ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
-			params.Add(ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
-			params.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-			params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-			params.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+			parameters.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
+			parameters.Add(ParameterHelper.CreateParameter("BrokingItemPrice", SqlDbType.Money, ParameterDirection.Input, BrokingItemPrice))
+			parameters.Add(ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
+			parameters.Add(ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
+			parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+			parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+			parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 			' InputOutput, so the line id goes in with the call and the procedure's value is read
 			' back from it after execution.
-			params.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderLineID))
+			parameters.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderLineID))
 
-			Dim procRes = New ProcResult With{.ProcName = "usp_SaveSalesOrderLine_Broking", .RootName = "SalesOrderLine_Broking", .Parameters = params, .ProcType = Enums.ProcType.SAVE}
+			Dim result = New ProcResult With{.ProcName = "usp_SaveSalesOrderLine_Broking", .RootName = "SalesOrderLine_Broking", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
 			Using conn As New Connection
 				Dim cmd As SqlCommand
-				Dim debugTicks As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 				Try
 					' A failed open is thrown so the catch blocks below record it in the result
 					' like any other error.
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15704), .CommandText = procRes.ProcName}
-					cmd.Parameters.AddRange(params.ToArray)
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_Broking), .CommandText = result.ProcName}
+					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 
 					' A null id is turned into a failure, so ReturnValue is only ever set from a
@@ -63,21 +63,21 @@ Public Class API
 						Throw New Exception("No value was returned for SalesOrderLineID")
 					End If
 
-					procRes.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, Integer?)
-					procRes.Finalise(cacheKey, debugTicks, Nothing, Nothing, Nothing, False)
+					result.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, Integer?)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch SqlEx As SqlException
 					' Errors are recorded in the result rather than rethrown, so callers must
 					' check the returned ProcResult.
-					procRes.Finalise(cacheKey, debugTicks, Nothing, Nothing, SqlEx, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx, False)
 				Catch ex As Exception
-					procRes.Finalise(cacheKey, debugTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs in Finally, so the related caches are cleared after a failed save as
 					' well as a successful one.
 					CacheExpiry.ExpireSaveRelatedCache()
 					conn?.CloseConn()
 				End Try
-				Return procRes
+				Return result
 			End Using
 		Finally
 			' The outer Finally hides the hourglass even if building the parameters throws.

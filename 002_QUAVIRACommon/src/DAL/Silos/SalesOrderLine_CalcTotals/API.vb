@@ -29,20 +29,20 @@ Public Class API
 	End Sub
 
     Public Function Execute(Optional SalesOrderID As Integer? = Nothing) As ProcResult
-		Dim params As New List(Of SqlClient.SqlParameter)
-		Dim cacheKey As String = Nothing
+		Dim parameters As New List(Of SqlClient.SqlParameter)
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 		Try
-			params.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+			parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
-			Dim procRes = New ProcResult With{.ProcName = "usp_ProcessSalesOrderLine_CalcTotals", .RootName = "SalesOrderLine_CalcTotals", .Parameters = params, .ProcType = Enums.ProcType.PROCESS}
+			Dim result = New ProcResult With{.ProcName = "usp_ProcessSalesOrderLine_CalcTotals", .RootName = "SalesOrderLine_CalcTotals", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
 			Using conn As New Connection
 				' Created before the open so the Finally block can test cmd.Connection, which
 				' stays Nothing when the open fails.
 				Dim cmd As New SqlCommand
-				Dim debugTicks As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 				Try
 					' Builder is an instance field, replaced on each run so messages from an
 					' earlier call are not carried over.
@@ -50,9 +50,9 @@ Public Class API
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
-					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(278)
-					cmd.CommandText = procRes.ProcName
-					cmd.Parameters.AddRange(params.ToArray)
+					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrderLine_CalcTotals)
+					cmd.CommandText = result.ProcName
+					cmd.Parameters.AddRange(parameters.ToArray)
 
 					' Attached before execution so messages raised while the procedure runs are
 					' captured.
@@ -60,13 +60,13 @@ Public Class API
 
 					cmd.ExecuteNonQuery()
 
-					procRes.Finalise(cacheKey, debugTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch SqlEx As SqlException
-					procRes.Finalise(cacheKey, debugTicks, Nothing, Nothing, SqlEx, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx, False)
 				Catch ex As Exception
-					procRes.Finalise(cacheKey, debugTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					procRes.Information = _infoMessage
+					result.Information = _infoMessage
 					' Detached only when a connection was assigned.
 					If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -74,7 +74,7 @@ Public Class API
 
 					conn?.CloseConn()
 				End Try
-				Return procRes
+				Return result
 			End Using
 		Finally
 			RENNONOR.HideDALHourGlass?.Invoke()

@@ -24,7 +24,7 @@ Public Class API
         result.RootName = "SalesOrderLine_GridList"
         result.RootDisplayName = "SalesOrderLine_GridList"
 
-        Dim LastChangedRowVersion As String = Nothing
+        Dim webUserName As String = Nothing
 
             ' Set on every call, whether the result comes from the cache or the database.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -61,15 +61,15 @@ Public Class API
                     result.CacheItemID = DateTime.Now.Ticks
                     ' The timeout, the expiry and the row cap are all read with the same settings
                     ' key.
-                    result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15278)
-                    result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15278)
-                    result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15278)
+                    result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_GridList)
+                    result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_GridList)
+                    result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_GridList)
 
                     Dim conn As New DAL.Framework.Connection
-                    Dim Command As SqlClient.SqlCommand
-                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim cmd As SqlClient.SqlCommand
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim StartDateTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     result.Parameters = result.SQLParameters
                     Try
                         If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
@@ -79,15 +79,15 @@ Public Class API
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                             Throw New Exception(conn.ConnectionError)
                         Else
-                            Command = New SqlClient.SqlCommand() With {.Connection = conn.Conn _
+                            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn _
                                         , .CommandType = CommandType.StoredProcedure _
                                         , .CommandTimeout = result.QueryTimeout _
                                         , .CommandText = result.ProcName _
                                     }
-                            Command.Parameters.AddRange(result.SQLParameters.ToArray)
-                            da.SelectCommand = Command
+                            cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+                            adapter.SelectCommand = cmd
                             dt.BeginLoadData()
-                            da.Fill(dt)
+                            adapter.Fill(dt)
                             dt.EndLoadData()
                             ' Check Max Rows
                             Dim RowsCount As Integer = dt.Rows.Count
@@ -103,18 +103,18 @@ Public Class API
                             result.MasterData = dt
                             ' Only a successful fill is added, so failed loads are never cached.
                             CacheItemList.Add(result)
-                            result.Finalise(LastChangedRowVersion, StartDateTime, Nothing, Nothing, Nothing, False)
+                            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                         End If
                     Catch ex As SqlClient.SqlException
                         ' Nothing is rethrown here. Callers must check Success on the returned
                         ' item.
-                        result.Finalise(LastChangedRowVersion, StartDateTime, Nothing, Nothing, ex, False)
+                        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        result.Finalise(LastChangedRowVersion, StartDateTime, Nothing, ex, Nothing, False)
+                        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed result skips max-rows handling, but the outer Finally still hides
                     ' the hourglass.

@@ -55,7 +55,7 @@ Public Class API
         cacheItem.ProcName = "usp_GetSalesOrderLine_List"
         cacheItem.RootName = "SalesOrderLine_List"
         cacheItem.RootDisplayName = "SalesOrderLine_List"
-        Dim errorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         ' Updated on every call, whether the result comes from the cache or from the database.
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
@@ -142,16 +142,16 @@ Public Class API
                 ' CacheExists looks items up by this tick-based ID.
                 cacheItem.CacheItemID = DateTime.Now.Ticks
                 ' All three settings are read with the same key.
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(143)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(143)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(143)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_List)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_List)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_List)
 
                 'Use data adapter to load data
-                Dim cn As New Framework.Connection
-                Dim sqlCmd As SqlClient.SqlCommand
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
                 Dim sqlDataAdapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim processingStartTimer As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 'Add all params
                 cacheItem.Parameters = cacheItem.SQLParameters
@@ -161,19 +161,19 @@ Public Class API
                     RENNONOR.ShowDALHourGlass?.Invoke                   'show hour glass
                     ' OpenConn reports failure by returning False. The error text is rethrown so
                     ' the Catch blocks below record it through Finalise.
-                    If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(cn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
 
                     'Populte the data table
-                    sqlCmd = New SqlClient.SqlCommand
-                    sqlCmd.Connection = cn.Conn
-                    sqlCmd.CommandType = CommandType.StoredProcedure
-                    sqlCmd.CommandTimeout = cacheItem.QueryTimeout
-                    sqlCmd.CommandText = cacheItem.ProcName
-                    sqlCmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                    sqlDataAdapter.SelectCommand = sqlCmd
+                    cmd = New SqlClient.SqlCommand
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = cacheItem.QueryTimeout
+                    cmd.CommandText = cacheItem.ProcName
+                    cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+                    sqlDataAdapter.SelectCommand = cmd
                     dt.BeginLoadData()
                     sqlDataAdapter.Fill(dt)
                     dt.EndLoadData()
@@ -194,18 +194,18 @@ Public Class API
                     'Add to cache sollection
                     Me.CacheItemList.Add(cacheItem)
 
-                    cacheItem.Finalise(errorMsg, processingStartTimer)
+                    cacheItem.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlClient.SqlException
                     ' SQL errors go to a different Finalise argument than other exceptions.
-                    cacheItem.Finalise(errorMsg, processingStartTimer, Nothing, Nothing, ex)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
 
                 Catch ex As Exception
-                    cacheItem.Finalise(errorMsg, processingStartTimer, Nothing, ex)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, ex)
 
                 Finally
-                    cn?.CloseConn()
-                    cn.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
                     sqlDataAdapter.Dispose()
                 End Try
 

@@ -28,7 +28,7 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
       result.ProcName = "usp_GetSalesOrderLine_LookUpInfo"
       result.RootName = "SalesOrderLine_LookUpInfo"
       result.RootDisplayName = "SalesOrderLine_LookUpInfo"
-      Dim message As String = Nothing
+      Dim webUserName As String = Nothing
       ' Stamped on every call, cache hits included.
       QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
       Try
@@ -57,9 +57,9 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
         If result.MasterData Is Nothing Then
           result.CacheItemID = DateTime.Now.Ticks
           ' All three settings are read with the same key; change them together.
-          result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(144)
-          result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(144)
-          result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(144)
+          result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_LookUpInfo)
+          result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_LookUpInfo)
+          result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_LookUpInfo)
           Dim conn As New Framework.Connection()
           Dim cmd As SqlClient.SqlCommand
           Dim adapter As New SqlClient.SqlDataAdapter()
@@ -89,11 +89,11 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
             result.MasterData = table
             ' Only successful loads are cached, so a failed load is retried on the next call.
             CacheItemList.Add(result)
-            result.Finalise(message, startTicks, Nothing, Nothing, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch ex As SqlClient.SqlException
-            result.Finalise(message, startTicks, Nothing, Nothing, ex, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            result.Finalise(message, startTicks, Nothing, ex, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then conn.CloseConn()
             conn.Dispose()
@@ -124,10 +124,10 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
 
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim parms As New List(Of SqlClient.SqlParameter)
-        parms.Add(Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-        parms.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-        Return parms
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+        Return parameters
       End Get
     End Property
 
@@ -136,9 +136,9 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
     ''' </summary>
     Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
       Get
-        Dim parms As New List(Of SqlClient.SqlParameter)
-        parms.AddRange(SQLParameters)
-        Return parms
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        parameters.AddRange(SQLParameters)
+        Return parameters
       End Get
     End Property
 

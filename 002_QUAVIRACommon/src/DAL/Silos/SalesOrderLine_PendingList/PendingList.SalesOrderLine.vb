@@ -28,7 +28,7 @@ Namespace DAL.Silos.SalesOrderLine_PendingList
       result.ProcName = "usp_GetSalesOrderLine_PendingList"
       result.RootName = "SalesOrderLine_PendingList"
       result.RootDisplayName = "SalesOrderLine_PendingList"
-      Dim message As String = Nothing
+      Dim webUserName As String = Nothing
       QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
       Try
         For i As Integer = 1 To CacheItemList.Count
@@ -62,10 +62,10 @@ Namespace DAL.Silos.SalesOrderLine_PendingList
         ' Only an unmatched new result lacks MasterData.
         If result.MasterData Is Nothing Then
           result.CacheItemID = DateTime.Now.Ticks
-          result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17121)
-          result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17121)
+          result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_PendingList)
+          result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_PendingList)
           ' The same key is used for timeout, expiry and row cap.
-          result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17121)
+          result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_PendingList)
           Dim conn As New Framework.Connection()
           Dim cmd As SqlClient.SqlCommand
           Dim adapter As New SqlClient.SqlDataAdapter()
@@ -91,11 +91,11 @@ Namespace DAL.Silos.SalesOrderLine_PendingList
             result.MasterData = table
             ' Cached only on success; a failure is reloaded on the next call.
             CacheItemList.Add(result)
-            result.Finalise(message, startTicks, Nothing, Nothing, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch ex As SqlClient.SqlException
-            result.Finalise(message, startTicks, Nothing, Nothing, ex, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            result.Finalise(message, startTicks, Nothing, ex, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then conn.CloseConn()
             conn.Dispose()

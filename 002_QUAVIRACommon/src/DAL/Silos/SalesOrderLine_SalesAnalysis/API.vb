@@ -76,7 +76,7 @@ Public Class API
         ci.RootName = "SalesOrderLine_SalesAnalysis"
         ci.RootDisplayName = "SalesOrderLine_SalesAnalysis"
 
-        Dim from As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Updated on every call, including ones answered from the cache.
         RENNONOR.LastActivityDateTime = Date.Now
@@ -207,15 +207,15 @@ Public Class API
                 ci.CacheItemID = Date.Now.Ticks
                 ' The timeout, expiry and row limit are read on each fresh fetch, so changed
                 ' settings apply to the next uncached request.
-                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(145)
-                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(145)
-                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(145)
+                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_SalesAnalysis)
+                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_SalesAnalysis)
+                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_SalesAnalysis)
 
                 Dim conn As New Framework.Connection
                 Dim SQLCommand As SqlClient.SqlCommand
                 Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim started As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 ci.Parameters = ci.SQLParameters
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
@@ -253,13 +253,13 @@ Public Class API
                     ' Items enter the list only after MasterData is set.
                     Me.CacheItemList.Add(ci)
 
-                    ci.Finalise(from, started, Nothing, Nothing, Nothing, False)
+                    ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
                     ' SQL errors go in their own Finalise argument, apart from other exceptions.
-                    ci.Finalise(from, started, Nothing, Nothing, ex, False)
+                    ci.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    ci.Finalise(from, started, Nothing, ex, Nothing, False)
+                    ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()

@@ -27,7 +27,7 @@ Namespace DAL.Silos.SalesOrderLine_Search
             searchItem.ProcName = "usp_GetSalesOrderLine_Search"
             searchItem.RootName = "SalesOrderLine_Search"
             searchItem.RootDisplayName = "SalesOrderLine_Search"
-            Dim procName$ = Nothing
+            Dim webUserName$ = Nothing
 
             ' Updated on every call, whether the cache answers it or not.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -78,14 +78,14 @@ Namespace DAL.Silos.SalesOrderLine_Search
                 If searchItem.MasterData Is Nothing Then
 
                     searchItem.CacheItemID = DateTime.Now.Ticks
-                    searchItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(147)
-                    searchItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(147)
-                    searchItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(147)
+                    searchItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_Search)
+                    searchItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_Search)
+                    searchItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_Search)
 
                     Dim connection As New DAL.Framework.Connection
                     Dim dap As New Data.SqlClient.SqlDataAdapter
                     Dim dataTable As New DataTable
-                    Dim methodTicks = DateTime.Now.Ticks
+                    Dim startTicks = DateTime.Now.Ticks
 
                     searchItem.Parameters = searchItem.SQLParameters
 
@@ -127,12 +127,12 @@ Namespace DAL.Silos.SalesOrderLine_Search
 
                         ' Reached only after a successful fill, so a failed fetch is never cached.
                         CacheItemList.Add(searchItem)
-                        searchItem.Finalise(procName, methodTicks)
+                        searchItem.Finalise(webUserName, startTicks)
 
                     Catch ex As Data.SqlClient.SqlException
-                        searchItem.Finalise(procName, methodTicks, , , ex)
+                        searchItem.Finalise(webUserName, startTicks, , , ex)
                     Catch ex As Exception
-                        searchItem.Finalise(procName, methodTicks, , ex)
+                        searchItem.Finalise(webUserName, startTicks, , ex)
                     Finally
                         If connection IsNot Nothing Then connection.CloseConn()
                         connection.Dispose()

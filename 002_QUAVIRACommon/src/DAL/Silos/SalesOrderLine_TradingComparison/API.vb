@@ -98,7 +98,7 @@ Public Class API
         Item.ProcName = "usp_GetSalesOrderLine_TradingComparison"
         Item.RootName = "SalesOrderLine_TradingComparison"
         Item.RootDisplayName = "SalesOrderLine_TradingComparison"
-        Dim ExceptionMsg As String = Nothing
+        Dim webUserName As String = Nothing
         ' Updated on every call, cache hits included.
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -204,15 +204,15 @@ Public Class API
 
                 ' Enrich with custom cache settings from data layer, or use default settings from API if none found
                 Item.CacheItemID = Date.Now.Ticks
-                Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(148)
-                Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(148)
+                Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_TradingComparison)
+                Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_TradingComparison)
                 ' MaxRows is nullable; when it is Nothing, the row-limit comparison below
                 ' evaluates to Nothing, which If treats as False, so nothing is capped.
-                Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(148)
+                Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_TradingComparison)
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
                 ' Taken before the connection opens, so the timing passed to Finalise covers both
                 ' open and fill.
@@ -249,11 +249,11 @@ Public Class API
                     cmd.Parameters.AddRange(Item.SQLParameters.ToArray)
 
                     ' Retrieve the data into a DataTable
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
                     ' Suspends notifications, index upkeep and constraint checks while Fill loads
                     ' rows; EndLoadData applies them again.
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     Dim rowCount = dt.Rows.Count
@@ -275,18 +275,18 @@ Public Class API
                     ' Save the cache item
                     CacheItemList.Add(Item)
 
-                    Item.Finalise(ExceptionMsg, startTicks, Nothing, Nothing, Nothing, False)
+                    Item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' SQL errors go in the fifth argument and other errors in the fourth, keeping
                     ' the two kinds apart.
-                    Item.Finalise(ExceptionMsg, startTicks, Nothing, Nothing, ex, False)
+                    Item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    Item.Finalise(ExceptionMsg, startTicks, Nothing, ex, Nothing, False)
+                    Item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed fetch is returned unfiltered and is not in the cache.

@@ -45,7 +45,7 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
 
       Dim parameters As New List(Of SqlParameter)
 
-      Dim cacheItemId As String = Nothing
+      Dim webUserName As String = Nothing
 
       QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -63,7 +63,7 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
         RENNONOR.ShowDALHourGlass?.Invoke()
 
         Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
-        Dim command As New SqlCommand
+        Dim cmd As New SqlCommand
 
         Dim startTime As Long = DateTime.Now.Ticks
 
@@ -76,31 +76,31 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
             Throw New Exception(conn.ConnectionError)
           End If
 
-          command.Connection = conn.Conn
-          command.CommandType = CommandType.StoredProcedure
-          command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(555)
-          command.CommandText = result.ProcName
-          command.Parameters.AddRange(parameters.ToArray)
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_AddToClientInvoiceSummary)
+          cmd.CommandText = result.ProcName
+          cmd.Parameters.AddRange(parameters.ToArray)
 
-          AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
-          command.ExecuteNonQuery()
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          cmd.ExecuteNonQuery()
 
           ' ReturnValue is never set on this path; success is recorded only through Finalise.
-          result.Finalise(cacheItemId,
+          result.Finalise(webUserName,
                                 startTime,
                                 Nothing,
                                 Nothing,
                                 Nothing,
                                 False)
         Catch sqlEx As SqlException
-          result.Finalise(cacheItemId,
+          result.Finalise(webUserName,
                                 startTime,
                                 Nothing,
                                 Nothing,
                                 sqlEx,
                                 False)
         Catch ex As Exception
-          result.Finalise(cacheItemId,
+          result.Finalise(webUserName,
                                 startTime,
                                 Nothing,
                                 ex,
@@ -108,9 +108,9 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
                                 False)
         Finally
           result.Information = _infoMessage
-          If command.Connection IsNot Nothing Then
+          If cmd.Connection IsNot Nothing Then
             ' Detached so later messages on this connection don't reach this instance.
-            RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+            RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           End If
           ' Cache expiry runs even when the procedure failed.
           CacheExpiry.ExpireProcessRelatedCache()

@@ -42,13 +42,13 @@ Public Class API
         Optional ByVal SalesOrderID As Integer? = Nothing
     ) As ProcResult
 
-        Dim inputParamList As New List(Of SqlClient.SqlParameter)
-        Dim paramAtty As String = Nothing
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             'Setup input params
-            inputParamList.Add(ParameterHelper.CreateParameter(
+            parameters.Add(ParameterHelper.CreateParameter(
             "SalesOrderID",
             SqlDbType.Int,
             ParameterDirection.Input,
@@ -56,10 +56,10 @@ Public Class API
             ))
 
 
-            Dim proc As New ProcResult With {
+            Dim result As New ProcResult With {
                 .ProcName = "usp_ProcessSalesOrder_Cancel",
                 .RootName = "SalesOrder_Cancel",
-                .Parameters = inputParamList,
+                .Parameters = parameters,
                 .ProcType = Enums.ProcType.PROCESS
             }
 
@@ -69,7 +69,7 @@ Public Class API
             Dim conn As New Connection
             Dim cmd As New SqlClient.SqlCommand
             ' Taken before the connection opens, so the recorded timing includes connect time.
-            Dim started As Int64 = DateTime.Now.Ticks
+            Dim startTicks As Int64 = DateTime.Now.Ticks
             Try
 
                 ' Reset on each call; as a field it is shared by every call on this instance.
@@ -82,28 +82,28 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15675)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_Cancel)
 
-                cmd.CommandText = proc.ProcName
-                cmd.Parameters.AddRange(inputParamList.ToArray)
+                cmd.CommandText = result.ProcName
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 ' Attached before execution so server messages raised during the run are
                 ' collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
-                proc.Finalise(paramAtty, started)
+                result.Finalise(webUserName, startTicks)
 
             Catch ex As SqlClient.SqlException
 
-                proc.Finalise(paramAtty, started, sqlException:=ex)
+                result.Finalise(webUserName, startTicks, sqlException:=ex)
 
             Catch ex As Exception
 
-                proc.Finalise(paramAtty, started, exception:=ex)
+                result.Finalise(webUserName, startTicks, exception:=ex)
 
             Finally
                 ' Set in Finally so messages gathered before a failure are still returned.
-                proc.Information = _infoMessage
+                result.Information = _infoMessage
                 ' Connection is still Nothing here when the open failed before it was assigned.
                 If cmd.Connection IsNot Nothing Then
                     RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -117,7 +117,7 @@ Public Class API
                 conn.Dispose()
             End Try
 
-            Return proc
+            Return result
         Finally
             ' this should only kick off if hideDALHourGlass isn't ''Nothing''
             RENNONOR.HideDALHourGlass?.Invoke()

@@ -40,7 +40,7 @@ Public Class API
     currentCacheItem.RootName = "SalesOrder_ClientInvoiceSummaryList"
     currentCacheItem.RootDisplayName = "SalesOrder_ClientInvoiceSummaryList"
 
-    Dim strSQLAdditionalInfo As String = Nothing
+    Dim webUserName As String = Nothing
 
     QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
     Try
@@ -89,37 +89,37 @@ Public Class API
       If currentCacheItem.MasterData Is Nothing Then
         currentCacheItem.CacheItemID = Date.Now.Ticks
         ' All three settings are read with the same key.
-        currentCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15257)
-        currentCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15257)
-        currentCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15257)
+        currentCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryList)
+        currentCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryList)
+        currentCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryList)
 
         ' load data from database
-        Dim appConnection As New QUAVIRA.Common.DAL.Framework.Connection
-        Dim command As SqlCommand
-        Dim dataAdapter As New SqlDataAdapter
+        Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+        Dim cmd As SqlCommand
+        Dim adapter As New SqlDataAdapter
         Dim MasterDataTable As New DataTable
-        Dim ProcStartDateTime As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         currentCacheItem.Parameters = currentCacheItem.SQLParameters
 
         Try
           QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
           ' A failed open becomes an exception so the general Catch reports it through Finalise.
-          If Not appConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(appConnection.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
 
-          command = New SqlCommand With {
-            .Connection = appConnection.Conn,
+          cmd = New SqlCommand With {
+            .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = currentCacheItem.QueryTimeout,
             .CommandText = currentCacheItem.ProcName
           }
-          command.Parameters.AddRange(currentCacheItem.SQLParameters.ToArray)
+          cmd.Parameters.AddRange(currentCacheItem.SQLParameters.ToArray)
 
-          dataAdapter.SelectCommand = command
+          adapter.SelectCommand = cmd
           MasterDataTable.BeginLoadData()
-          dataAdapter.Fill(MasterDataTable)
+          adapter.Fill(MasterDataTable)
           MasterDataTable.EndLoadData()
 
           Dim RowCount As Integer = MasterDataTable.Rows.Count
@@ -133,19 +133,19 @@ Public Class API
 
           ' Only a successful fill reaches the cache; a failure never does.
           CacheItemList.Add(currentCacheItem)
-          currentCacheItem.Finalise(strSQLAdditionalInfo, ProcStartDateTime, Nothing, Nothing, Nothing, False)
+          currentCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-        Catch odbcEx As SqlException
-          currentCacheItem.Finalise(strSQLAdditionalInfo, ProcStartDateTime, Nothing, Nothing, odbcEx, False)
+        Catch sqlEx As SqlException
+          currentCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
         Catch ex As Exception
-          currentCacheItem.Finalise(strSQLAdditionalInfo, ProcStartDateTime, Nothing, ex, Nothing, False)
+          currentCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
         Finally
           ' Runs on every path, so the connection is closed even when the fill fails.
-          If appConnection IsNot Nothing Then appConnection.CloseConn()
-          appConnection.Dispose()
-          dataAdapter.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
+          adapter.Dispose()
 
         End Try
 

@@ -32,7 +32,7 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
 
     Function [Get](Optional ClientInvoiceSummaryID As Integer? = Nothing) As QUAVIRA.Common.DAL.Silos.SalesOrder_ClientInvoiceSummaryReport.CacheItem
       Dim resultItem As New QUAVIRA.Common.DAL.Silos.SalesOrder_ClientInvoiceSummaryReport.CacheItem(ClientInvoiceSummaryID)
-      Dim err As String = Nothing
+      Dim webUserName As String = Nothing
       resultItem.ProcName = "usp_GetSalesOrder_ClientInvoiceSummaryReport"
       resultItem.RootName = "SalesOrder_ClientInvoiceSummaryReport"
       resultItem.RootDisplayName = "SalesOrder_ClientInvoiceSummaryReport"
@@ -67,33 +67,33 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
         If resultItem.MasterData Is Nothing Then
           ' The current time in ticks serves as the cache ID.
           resultItem.CacheItemID = System.DateTime.Now.Ticks
-          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15277)
-          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15277)
-          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15277)
-          Dim dal As New Connection
-          Dim sqlCmd As SqlCommand
-          Dim sqlDA As New SqlDataAdapter
+          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryReport)
+          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryReport)
+          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryReport)
+          Dim conn As New Connection
+          Dim cmd As SqlCommand
+          Dim adapter As New SqlDataAdapter
           Dim sqlDT As New DataTable
 
           Dim startTicks As Long = System.DateTime.Now.Ticks
           resultItem.Parameters = resultItem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If Not dal.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then
-              Throw New System.Exception(dal.ConnectionError)
+            If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then
+              Throw New System.Exception(conn.ConnectionError)
             End If
 
-            sqlCmd = New SqlCommand
-            sqlCmd.Connection = dal.Conn
-            sqlCmd.CommandType = CommandType.StoredProcedure
-            sqlCmd.CommandTimeout = resultItem.QueryTimeout
-            sqlCmd.CommandText = resultItem.ProcName
+            cmd = New SqlCommand
+            cmd.Connection = conn.Conn
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.CommandTimeout = resultItem.QueryTimeout
+            cmd.CommandText = resultItem.ProcName
 
-            sqlCmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
+            cmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
 
-            sqlDA.SelectCommand = sqlCmd
+            adapter.SelectCommand = cmd
             sqlDT.BeginLoadData()
-            sqlDA.Fill(sqlDT)
+            adapter.Fill(sqlDT)
             sqlDT.EndLoadData()
 
             Dim totalRowsReturned As Integer = sqlDT.Rows.Count
@@ -109,17 +109,17 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
             ' An exception in OpenConn or Fill jumps past this line, so failed loads are not added
             ' to the cache.
             CacheItemList.Add(resultItem)
-            resultItem.Finalise(err, startTicks, Nothing, Nothing, Nothing, False)
+            resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch ex As SqlException
-            resultItem.Finalise(err, startTicks, Nothing, Nothing, ex, False)
+            resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As System.Exception
-            resultItem.Finalise(err, startTicks, Nothing, ex, Nothing, False)
+            resultItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            If dal IsNot Nothing Then
-              dal.CloseConn()
+            If conn IsNot Nothing Then
+              conn.CloseConn()
             End If
-            dal.Dispose()
-            sqlDA.Dispose()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
           ' On failure the item is returned without calling the max-rows handler.
           If Not resultItem.Success Then
@@ -155,17 +155,17 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
 
     ReadOnly Property SQLParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
       Get
-        Dim sqlParams As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
-        sqlParams.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, Me.ClientInvoiceSummaryID))
-        Return sqlParams
+        Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
+        parameters.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, Me.ClientInvoiceSummaryID))
+        Return parameters
       End Get
     End Property
 
     ReadOnly Property LinqParameters As System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
       Get
-        Dim sqlParams As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
-        sqlParams.AddRange(Me.SQLParameters)
-        Return sqlParams
+        Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)()
+        parameters.AddRange(Me.SQLParameters)
+        Return parameters
       End Get
     End Property
 

@@ -62,7 +62,7 @@ Namespace DAL.Silos.SalesOrder_DispatchList
       item.RootName = "SalesOrder_DispatchList"
       item.RootDisplayName = "SalesOrder_DispatchList"
 
-      Dim sqlCommandText As String = Nothing
+      Dim webUserName As String = Nothing
       LastActivityDateTime = Date.Now
       Try
         'Remove expired cache
@@ -140,35 +140,35 @@ Namespace DAL.Silos.SalesOrder_DispatchList
 
           ' The tick count becomes the ID that CacheExists looks up.
           item.CacheItemID = Date.Now.Ticks
-          item.QueryTimeout = DataLayer.GetQueryTimeout(15256)
-          item.CacheExpiryMins = DataLayer.GetCacheExpiryMins(15256)
-          item.MaxRows = DataLayer.GetMaxRows(15256)
+          item.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_DispatchList)
+          item.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_DispatchList)
+          item.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_DispatchList)
 
-          Dim sqlServerConnection As New Connection
-          Dim sqlCommand1 As SqlClient.SqlCommand
-          Dim masterDataAdapter As New SqlClient.SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlClient.SqlCommand
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim resultTable As New DataTable
-          Dim queryStartTick As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           item.Parameters = item.SQLParameters
           Try
             ShowDALHourGlass?.Invoke()
 
-            If Not sqlServerConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(sqlServerConnection.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
-            sqlCommand1 = New SqlClient.SqlCommand With {
-                      .Connection = sqlServerConnection.Conn,
+            cmd = New SqlClient.SqlCommand With {
+                      .Connection = conn.Conn,
                       .CommandType = CommandType.StoredProcedure,
                       .CommandTimeout = item.QueryTimeout,
                       .CommandText = item.ProcName
                   }
 
-            sqlCommand1.Parameters.AddRange(item.SQLParameters.ToArray)
-            masterDataAdapter.SelectCommand = sqlCommand1
+            cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+            adapter.SelectCommand = cmd
             resultTable.BeginLoadData()
-            masterDataAdapter.Fill(resultTable)
+            adapter.Fill(resultTable)
             resultTable.EndLoadData()
 
             Dim retrievedRows As Integer = resultTable.Rows.Count
@@ -182,20 +182,20 @@ Namespace DAL.Silos.SalesOrder_DispatchList
             item.MasterData = resultTable
             ' Only a load that got this far is cached; a failed query never enters CacheItemList.
             CacheItemList.Add(item)
-            item.Finalise(sqlCommandText, queryStartTick, Nothing, Nothing, Nothing, False)
+            item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch exc As SqlClient.SqlException
             ' Errors are not rethrown. Finalise records them on the item, and the caller checks
             ' Success.
-            item.Finalise(sqlCommandText, queryStartTick, Nothing, Nothing, exc, False)
+            item.Finalise(webUserName, startTicks, Nothing, Nothing, exc, False)
           Catch exc As Exception
-            item.Finalise(sqlCommandText, queryStartTick, Nothing, exc, Nothing, False)
+            item.Finalise(webUserName, startTicks, Nothing, exc, Nothing, False)
           Finally
-            If sqlServerConnection IsNot Nothing Then
-              sqlServerConnection.CloseConn()
+            If conn IsNot Nothing Then
+              conn.CloseConn()
             End If
-            sqlServerConnection.Dispose()
-            masterDataAdapter.Dispose()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed item is returned as it stands, without ApplyLinq.

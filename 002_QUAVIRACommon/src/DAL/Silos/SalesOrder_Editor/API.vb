@@ -44,7 +44,7 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
             .RootName = "SalesOrder_Editor",
             .RootDisplayName = "SalesOrder_Editor"
         }
-    Dim ErrorMessage As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
         'loop through the cache items and remove expired items from the BlockingCollection
@@ -74,27 +74,27 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
             ' Ticks are 100 ns units, so two loads within the same tick get the same ID.
             cacheItem.CacheItemID = Date.Now.Ticks
             ' The same key sets the timeout, the expiry and the row limit.
-            cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15229)
-            cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15229)
-            cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15229)
-            Dim Cn As New Connection, Cmd As SqlCommand, Da As New SqlDataAdapter, Dt As New DataTable
+            cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_Editor)
+            cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_Editor)
+            cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_Editor)
+            Dim conn As New Connection, Cmd As SqlCommand, adapter As New SqlDataAdapter, Dt As New DataTable
             ' Taken before the connection opens, so the timing passed to Finalise includes connect
             ' time.
-            Dim DateTimeQueryStart As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             cacheItem.Parameters = cacheItem.SQLParameters
             Try
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                If Not Cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Cn.ConnectionError)
-                Cmd = New SqlCommand With {.Connection = Cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                Cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
                 ' SQLParameters builds new SqlParameter objects on every read, because one already
                 ' held in cacheItem.Parameters cannot join a second collection.
                 Cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-                Da.SelectCommand = Cmd
+                adapter.SelectCommand = Cmd
                 ' Suspends notifications, index upkeep and constraint checks while the table
                 ' fills.
                 Dt.BeginLoadData()
-                Da.Fill(Dt)
+                adapter.Fill(Dt)
                 Dt.EndLoadData()
                 'get the max row and remove the extra rows add the realised data to the master data
                 If Dt.Rows.Count > cacheItem.MaxRows Then
@@ -106,14 +106,14 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
                 cacheItem.MasterData = Dt
                 ' Added only after a successful fill, so a failed query never enters the cache.
                 CacheItemList.Add(cacheItem)
-                cacheItem.Finalise(ErrorMessage, DateTimeQueryStart, Nothing, Nothing, Nothing, False)
+                cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlClient.SqlException
-                cacheItem.Finalise(ErrorMessage, DateTimeQueryStart, Nothing, Nothing, ex, False)
+                cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                cacheItem.Finalise(ErrorMessage, DateTimeQueryStart, Nothing, ex, Nothing, False)
+                cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
-                Cn?.CloseConn() : Cn?.Dispose()
-                Da?.Dispose()
+                conn?.CloseConn() : conn?.Dispose()
+                adapter?.Dispose()
             End Try
             If Not cacheItem.Success Then Return cacheItem
         End If

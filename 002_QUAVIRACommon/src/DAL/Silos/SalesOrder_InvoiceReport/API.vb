@@ -26,7 +26,7 @@ Public Function [Get](
 	DALCache.ProcName = "usp_GetSalesOrder_InvoiceReport"
 	DALCache.RootName = "SalesOrder_InvoiceReport"
 	DALCache.RootDisplayName = "SalesOrder_InvoiceReport"
-	Dim errorMessage As String = Nothing
+	Dim webUserName As String = Nothing
 	RENNONOR.LastActivityDateTime = System.DateTime.Now
 	Try
 		For i As Integer = 1 To CacheItemList.Count
@@ -49,25 +49,25 @@ Public Function [Get](
 		' Nothing here means no cached entry matched.
 		If DALCache.MasterData Is Nothing Then
 			DALCache.CacheItemID = System.DateTime.Now.Ticks
-			DALCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15798)
-			DALCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15798)
-			DALCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(15798)
-			Dim DBCon As Connection = New Connection
-			Dim SQLCmd As SqlCommand
-			Dim SQLAdp As New SqlDataAdapter
+			DALCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_InvoiceReport)
+			DALCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_InvoiceReport)
+			DALCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_InvoiceReport)
+			Dim conn As Connection = New Connection
+			Dim cmd As SqlCommand
+			Dim adapter As New SqlDataAdapter
 			Dim DT As New DataTable
-			Dim DALCallStart As Long = DateTime.Now.Ticks
+			Dim startTicks As Long = DateTime.Now.Ticks
 			DALCache.Parameters = DALCache.SQLParameters
 			Try
 				RENNONOR.ShowDALHourGlass?.Invoke()
-				If Not DBCon.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DBCon.ConnectionError)
-					SQLCmd = New SqlCommand With {.Connection = DBCon.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DALCache.QueryTimeout, .CommandText = DALCache.ProcName}
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DALCache.QueryTimeout, .CommandText = DALCache.ProcName}
 					' The getter builds fresh SqlParameter objects, separate from those stored in
 					' Parameters.
-					SQLCmd.Parameters.AddRange(DALCache.SQLParameters.ToArray)
-					SQLAdp.SelectCommand = SQLCmd
+					cmd.Parameters.AddRange(DALCache.SQLParameters.ToArray)
+					adapter.SelectCommand = cmd
 					DT.BeginLoadData()
-					SQLAdp.Fill(DT)
+					adapter.Fill(DT)
 					DT.EndLoadData()
 					Dim rowCount As Integer = DT.Rows.Count
 					' When MaxRows is Nothing, nothing is truncated. Example: MaxRows 10 with 14
@@ -79,15 +79,15 @@ Public Function [Get](
 					DALCache.MasterData = DT
 					' Only successful fills are cached.
 					CacheItemList.Add(DALCache)
-					DALCache.Finalise(errorMessage, DALCallStart, Nothing, Nothing, Nothing, False)
+					DALCache.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch sqlEx As SqlException
-				DALCache.Finalise(errorMessage, DALCallStart, Nothing, Nothing, sqlEx, False)
+				DALCache.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 			Catch ex As Exception
-				DALCache.Finalise(errorMessage, DALCallStart, Nothing, ex, Nothing, False)
+				DALCache.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
-				If DBCon IsNot Nothing Then DBCon.CloseConn()
-				DBCon.Dispose()
-				SQLAdp.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
+				adapter.Dispose()
 			End Try
 			If Not DALCache.Success Then Return DALCache
 		End If

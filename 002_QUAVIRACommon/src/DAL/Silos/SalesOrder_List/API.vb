@@ -47,7 +47,7 @@ Public Function [Get](
 	DALCache.ProcName = "usp_GetSalesOrder_List"
 	DALCache.RootName = "SalesOrder_List"
 	DALCache.RootDisplayName = "SalesOrder_List"
-	Dim errorMessage As String = Nothing
+	Dim webUserName As String = Nothing
 	RENNONOR.LastActivityDateTime = System.DateTime.Now
 	Try
 		For i As Integer = 1 To CacheItemList.Count
@@ -73,25 +73,25 @@ Public Function [Get](
 		If DALCache.MasterData Is Nothing Then
 			' The tick count at creation is the ID that CacheExists looks up.
 			DALCache.CacheItemID = System.DateTime.Now.Ticks
-			DALCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(136)
-			DALCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(136)
-			DALCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(136)
-			Dim DBCON As Connection = New Connection
-			Dim SQLCmd As SqlCommand
-			Dim SQLAdp As New SqlDataAdapter
+			DALCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_List)
+			DALCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_List)
+			DALCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_List)
+			Dim conn As Connection = New Connection
+			Dim cmd As SqlCommand
+			Dim adapter As New SqlDataAdapter
 			Dim DT As New DataTable
-			Dim DALCallStart As Long = DateTime.Now.Ticks
+			Dim startTicks As Long = DateTime.Now.Ticks
 			DALCache.Parameters = DALCache.SQLParameters
 			Try
 				RENNONOR.ShowDALHourGlass?.Invoke()
-				If Not DBCon.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DBCon.ConnectionError)
-					SQLCmd = New SqlCommand With {.Connection = DBCon.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DALCache.QueryTimeout, .CommandText = DALCache.ProcName}
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DALCache.QueryTimeout, .CommandText = DALCache.ProcName}
 					' The getter builds new SqlParameter objects on each call, and a SqlParameter
 					' cannot belong to two parameter collections.
-					SQLCmd.Parameters.AddRange(DALCache.SQLParameters.ToArray)
-					SQLAdp.SelectCommand = SQLCmd
+					cmd.Parameters.AddRange(DALCache.SQLParameters.ToArray)
+					adapter.SelectCommand = cmd
 					DT.BeginLoadData()
-					SQLAdp.Fill(DT)
+					adapter.Fill(DT)
 					DT.EndLoadData()
 					Dim rowCount As Integer = DT.Rows.Count
 					' When MaxRows is Nothing this comparison is not True, so nothing is cut.
@@ -104,15 +104,15 @@ Public Function [Get](
 					' Only successful fills are cached, so a failed query is retried on the next
 					' call.
 					CacheItemList.Add(DALCache)
-					DALCache.Finalise(errorMessage, DALCallStart, Nothing, Nothing, Nothing, False)
+					DALCache.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch sqlEx As SqlException
-				DALCache.Finalise(errorMessage, DALCallStart, Nothing, Nothing, sqlEx, False)
+				DALCache.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 			Catch ex As Exception
-				DALCache.Finalise(errorMessage, DALCallStart, Nothing, ex, Nothing, False)
+				DALCache.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
-				If DBCon IsNot Nothing Then DBCon.CloseConn()
-				DBCon.Dispose()
-				SQLAdp.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
+				adapter.Dispose()
 			End Try
 			' A failed call returns unfiltered, without the max-rows handler.
 			If Not DALCache.Success Then Return DALCache

@@ -100,7 +100,7 @@ Public Class API
         response.ProcName = "usp_GetSalesOrder_Report"
         response.RootName = "SalesOrder_Report"
         response.RootDisplayName = "SalesOrder_Report"
-        Dim SqlError As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -131,9 +131,9 @@ Public Class API
                 response.CacheItemID = Date.Now.Ticks
                 ' The query timeout, expiry and row cap are all read per load with the same key,
                 ' so they stay consistent for one entry.
-                response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16752)
-                response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16752)
-                response.MaxRows = RENNONOR.DataLayer.GetMaxRows(16752)
+                response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_Report)
+                response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_Report)
+                response.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_Report)
                 Dim connection As New Framework.Connection
                 Dim sqlCommand As SqlCommand
                 Dim sqlDataAdapter As New SqlDataAdapter
@@ -176,14 +176,14 @@ Public Class API
                     response.MasterData = dataTable
                     'Add table to cache
                     CacheItemList.Add(response)
-                    response.Finalise(SqlError, startTicks)
+                    response.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
                     ' SqlException must be caught before Exception. It goes into a different
                     ' Finalise argument than other errors, keeping them distinguishable.
-                    response.Finalise(SqlError, startTicks, , , ex)
+                    response.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    response.Finalise(SqlError, startTicks, , ex)
+                    response.Finalise(webUserName, startTicks, , ex)
                 Finally
                     connection?.CloseConn()
                     connection.Dispose()

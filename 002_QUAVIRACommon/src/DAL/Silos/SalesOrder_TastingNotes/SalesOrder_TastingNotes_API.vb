@@ -103,7 +103,7 @@ Public Class API
         response.ProcName = "usp_GetSalesOrder_TastingNotes"
         response.RootName = "SalesOrder_TastingNotes"
         response.RootDisplayName = "SalesOrder_TastingNotes"
-        Dim SqlError As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -133,9 +133,9 @@ Public Class API
                 'Populate the parameters for the Cache reference
                 response.CacheItemID = Date.Now.Ticks
                 ' The timeout, expiry minutes and row cap share one key and are read on each load.
-                response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(139)
-                response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(139)
-                response.MaxRows = RENNONOR.DataLayer.GetMaxRows(139)
+                response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_TastingNotes)
+                response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_TastingNotes)
+                response.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_TastingNotes)
                 Dim connection As New Framework.Connection
                 Dim sqlCommand As SqlCommand
                 Dim sqlDataAdapter As New SqlDataAdapter
@@ -176,14 +176,14 @@ Public Class API
                     response.MasterData = dataTable
                     'Add table to cache
                     CacheItemList.Add(response)
-                    response.Finalise(SqlError, startTicks)
+                    response.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
                     ' This Catch must precede the general one. SQL errors fill a separate Finalise
                     ' argument from other exceptions.
-                    response.Finalise(SqlError, startTicks, , , ex)
+                    response.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    response.Finalise(SqlError, startTicks, , ex)
+                    response.Finalise(webUserName, startTicks, , ex)
                 Finally
                     connection?.CloseConn()
                     connection.Dispose()

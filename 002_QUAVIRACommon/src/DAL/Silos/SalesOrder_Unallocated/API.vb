@@ -34,7 +34,7 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
     cacheItem.RootName = "SalesOrder_Unallocated"
     cacheItem.RootDisplayName = "SalesOrder_Unallocated"
 
-    Dim errorMsg As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
 
     Try
@@ -67,14 +67,14 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
     If cacheItem.MasterData Is Nothing Then
 
         cacheItem.CacheItemID = Date.Now.Ticks
-        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(140)
-        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(140)
-        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(140)
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_Unallocated)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_Unallocated)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_Unallocated)
 
         Dim conn As New Connection
 
         Dim cmd As SqlCommand
-        Dim da As New SqlDataAdapter
+        Dim adapter As New SqlDataAdapter
 
         Dim resultsTable As New DataTable
 
@@ -100,9 +100,9 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
 
             cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             resultsTable.BeginLoadData()
-            da.Fill(resultsTable)
+            adapter.Fill(resultsTable)
             resultsTable.EndLoadData()
 
             ' For example, with MaxRows 1000 and 1200 rows fetched, the first 1000 rows are kept
@@ -117,18 +117,18 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
             ' without being stored.
             CacheItemList.Add(cacheItem)
 
-            cacheItem.Finalise(errorMsg, startTicks)
+            cacheItem.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-            cacheItem.Finalise(errorMsg, startTicks, sqlException:=ex)
+            cacheItem.Finalise(webUserName, startTicks, sqlException:=ex)
         Catch ex As Exception
-            cacheItem.Finalise(errorMsg, startTicks, exception:=ex)
+            cacheItem.Finalise(webUserName, startTicks, exception:=ex)
         Finally
             If conn IsNot Nothing Then
                 conn.CloseConn()
             End If
             conn.Dispose()
-            da.Dispose()
+            adapter.Dispose()
         End Try
         ' A failed fetch returns here and skips the max-rows handler.
         If Not cacheItem.Success Then

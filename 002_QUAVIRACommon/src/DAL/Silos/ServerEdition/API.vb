@@ -34,7 +34,7 @@ Public Function [Get]() As CacheItem
     cacheItem.RootName = "ServerEdition"
     cacheItem.RootDisplayName = "ServerEdition"
 
-    Dim errorMsg As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
 
     Try
@@ -55,14 +55,14 @@ Public Function [Get]() As CacheItem
     If cacheItem.MasterData Is Nothing Then
 
         cacheItem.CacheItemID = Date.Now.Ticks
-        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(808)
-        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(808)
-        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(808)
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetServerEdition)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetServerEdition)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetServerEdition)
 
         Dim conn As New Connection
 
         Dim cmd As SqlCommand
-        Dim da As New SqlDataAdapter
+        Dim adapter As New SqlDataAdapter
 
         Dim resultsTable As New DataTable
 
@@ -88,9 +88,9 @@ Public Function [Get]() As CacheItem
 
             cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             resultsTable.BeginLoadData()
-            da.Fill(resultsTable)
+            adapter.Fill(resultsTable)
             resultsTable.EndLoadData()
 
             ' Rows beyond MaxRows are cut. If MaxRows is 0 and any rows come back, an empty table
@@ -104,18 +104,18 @@ Public Function [Get]() As CacheItem
             ' The item is stored before Finalise, and only when the fill succeeded.
             CacheItemList.Add(cacheItem)
 
-            cacheItem.Finalise(errorMsg, startTicks)
+            cacheItem.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-            cacheItem.Finalise(errorMsg, startTicks, sqlException:=ex)
+            cacheItem.Finalise(webUserName, startTicks, sqlException:=ex)
         Catch ex As Exception
-            cacheItem.Finalise(errorMsg, startTicks, exception:=ex)
+            cacheItem.Finalise(webUserName, startTicks, exception:=ex)
         Finally
             If conn IsNot Nothing Then
                 conn.CloseConn()
             End If
             conn.Dispose()
-            da.Dispose()
+            adapter.Dispose()
         End Try
         ' A failed fetch returns without being cached and skips the max-rows handler.
         If Not cacheItem.Success Then

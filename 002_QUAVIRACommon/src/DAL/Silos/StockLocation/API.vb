@@ -46,7 +46,7 @@ Namespace DAL.Silos.StockLocation
       ci.RootName = "StockLocation"
       ci.RootDisplayName = "StockLocation"
 
-      Dim ss As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -96,11 +96,11 @@ Namespace DAL.Silos.StockLocation
           ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockLocation)
           ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockLocation)
           ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockLocation)
-          Dim cn As New QUAVIRA.Common.DAL.Framework.Connection
+          Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
           Dim cmd As SqlClient.SqlCommand
-          Dim sqlDA As New SqlClient.SqlDataAdapter
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
-          Dim MillisecondsStart As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           ci.Parameters = ci.SQLParameters
 
@@ -109,20 +109,20 @@ Namespace DAL.Silos.StockLocation
 
               RENNONOR.ShowDALHourGlass?.Invoke()
 
-              If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                Throw New Exception(cn.ConnectionError)
+              If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                Throw New Exception(conn.ConnectionError)
               End If
 
               cmd = New SqlClient.SqlCommand()
-              cmd.Connection = cn.Conn
+              cmd.Connection = conn.Conn
               cmd.CommandType = CommandType.StoredProcedure
               cmd.CommandTimeout = ci.QueryTimeout
               cmd.CommandText = ci.ProcName
               cmd.Parameters.AddRange(ci.SQLParameters.ToArray())
 
-              sqlDA.SelectCommand = cmd
+              adapter.SelectCommand = cmd
               dt.BeginLoadData()
-              sqlDA.Fill(dt)
+              adapter.Fill(dt)
               dt.EndLoadData()
 
               'data set caps for speed. If we need to know if there is more
@@ -144,21 +144,21 @@ Namespace DAL.Silos.StockLocation
               CacheItemList.Add(ci)
 
               'finalise
-              ci.Finalise(ss, MillisecondsStart)
+              ci.Finalise(webUserName, startTicks)
 
-            Catch pSqlEx As SqlClient.SqlException
+            Catch sqlEx As SqlClient.SqlException
               ' Errors are recorded on the cache item rather than thrown. Callers must check
               ' Success. A failed fetch is never added to the cache.
-              ci.Finalise(ss, MillisecondsStart, sqlException:=pSqlEx)
+              ci.Finalise(webUserName, startTicks, sqlException:=sqlEx)
             Catch ex As Exception
-              ci.Finalise(ss, MillisecondsStart, exception:=ex)
+              ci.Finalise(webUserName, startTicks, exception:=ex)
             End Try
           Finally
             ' Runs whether or not the connection opened, so close and dispose happen on every
             ' path.
-            If cn IsNot Nothing Then cn.CloseConn()
-            cn.Dispose()
-            sqlDA.Dispose()
+            If conn IsNot Nothing Then conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           'do not process if unsuccessful
@@ -190,48 +190,48 @@ Namespace DAL.Silos.StockLocation
     ) As ProcResult
 
       'set params
-      Dim Params As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
-      Dim ss As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
 
-        Params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
         ' InputOutput, so the ID passed in is sent to the procedure and the saved ID is read back
         ' after execution.
-        Params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.InputOutput, StockLocationID))
-        Params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationName", SqlDbType.VarChar, ParameterDirection.Input, StockLocationName))
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.InputOutput, StockLocationID))
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationName", SqlDbType.VarChar, ParameterDirection.Input, StockLocationName))
 
         'create result object
-        Dim apcr As New ProcResult
-        apcr.ProcName = "usp_SaveStockLocation"
-        apcr.RootName = "StockLocation"
-        apcr.Parameters = Params
-        apcr.ProcType = Constants.Enums.ProcType.SAVE
+        Dim result As New ProcResult
+        result.ProcName = "usp_SaveStockLocation"
+        result.RootName = "StockLocation"
+        result.Parameters = parameters
+        result.ProcType = Constants.Enums.ProcType.SAVE
 
         'execute query
         'create connection object
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim cn As New QUAVIRA.Common.DAL.Framework.Connection
+        Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim MillisecondsStart As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         Try
           Try
 
             'open connection
-            If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(cn.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
             'create command
             cmd = New SqlClient.SqlCommand()
-            cmd.Connection = cn.Conn
+            cmd.Connection = conn.Conn
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockLocation)
-            cmd.CommandText = apcr.ProcName
-            cmd.Parameters.AddRange(Params.ToArray())
+            cmd.CommandText = result.ProcName
+            cmd.Parameters.AddRange(parameters.ToArray())
 
             'execute command
             cmd.ExecuteNonQuery()
@@ -241,25 +241,25 @@ Namespace DAL.Silos.StockLocation
             If cmd.Parameters("@StockLocationID").Value Is DBNull.Value Then Throw New Exception("No value was returned for StockLocationID")
             ' The saved StockLocationID comes back through the InputOutput parameter. A DBNull
             ' there is treated as a failed save.
-            apcr.ReturnValue = cmd.Parameters("@StockLocationID").Value
+            result.ReturnValue = cmd.Parameters("@StockLocationID").Value
 
-            apcr.Finalise(ss, MillisecondsStart)
+            result.Finalise(webUserName, startTicks)
 
           Catch sqlEx As SqlClient.SqlException
-            apcr.Finalise(ss, MillisecondsStart, sqlException:=sqlEx)
+            result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
           Catch ex As Exception
-            apcr.Finalise(ss, MillisecondsStart, exception:=ex)
+            result.Finalise(webUserName, startTicks, exception:=ex)
           End Try
         Finally
           ' Related cache is expired whether or not the save succeeded, and before the connection
           ' is closed.
           CacheExpiry.ExpireSaveRelatedCache()
-          If cn IsNot Nothing Then cn.CloseConn()
-          cn.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
         End Try
 
         'return our save data object
-        Return apcr
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()
@@ -275,64 +275,64 @@ Namespace DAL.Silos.StockLocation
     ) As ProcResult
 
       'set params
-      Dim Params As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
-      Dim ss As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
 
-        Params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
 
         'create result object
-        Dim apcr As New ProcResult
-        apcr.ProcName = "usp_DeleteStockLocation"
-        apcr.RootName = "StockLocation"
-        apcr.Parameters = Params
-        apcr.ProcType = Constants.Enums.ProcType.DELETE
+        Dim result As New ProcResult
+        result.ProcName = "usp_DeleteStockLocation"
+        result.RootName = "StockLocation"
+        result.Parameters = parameters
+        result.ProcType = Constants.Enums.ProcType.DELETE
 
         'execute query
         'create connection object
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim cn As New QUAVIRA.Common.DAL.Framework.Connection
+        Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim MillisecondsStart As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         Try
           Try
 
             'open connection
-            If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(cn.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
             'create command
             cmd = New SqlClient.SqlCommand()
-            cmd.Connection = cn.Conn
+            cmd.Connection = conn.Conn
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockLocation)
-            cmd.CommandText = apcr.ProcName
-            cmd.Parameters.AddRange(Params.ToArray())
+            cmd.CommandText = result.ProcName
+            cmd.Parameters.AddRange(parameters.ToArray())
 
             'execute command
             cmd.ExecuteNonQuery()
 
-            apcr.Finalise(ss, MillisecondsStart)
+            result.Finalise(webUserName, startTicks)
 
           Catch sqlEx As SqlClient.SqlException
-            apcr.Finalise(ss, MillisecondsStart, sqlException:=sqlEx)
+            result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
           Catch ex As Exception
-            apcr.Finalise(ss, MillisecondsStart, exception:=ex)
+            result.Finalise(webUserName, startTicks, exception:=ex)
           End Try
         Finally
           ' Related cache is expired whether or not the delete succeeded.
           CacheExpiry.ExpireDeleteRelatedCache()
-          If cn IsNot Nothing Then cn.CloseConn()
-          cn.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
         End Try
 
         'return our delete data object
-        Return apcr
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()

@@ -52,7 +52,7 @@ Namespace DAL.Silos.StockTake
 				.RootDisplayName = "StockTake"
 			End With
 
-			Dim errorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 			' Stamped before the cache lookup, so a cache hit also counts as activity.
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
@@ -87,18 +87,18 @@ Namespace DAL.Silos.StockTake
 					' set, so a cached item never reaches this block.
 					With ciStockTake
 						.CacheItemID = Date.Now.Ticks()
-						.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(150)
-						.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(150)
-						.MaxRows = RENNONOR.DataLayer.GetMaxRows(150)
+						.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockTake)
+						.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockTake)
+						.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockTake)
 					End With
 
 					Dim conn As New Connection
 
-					Dim sqlComm As SqlCommand
-					Dim da As New SqlDataAdapter
+					Dim cmd As SqlCommand
+					Dim adapter As New SqlDataAdapter
 					Dim dt As New DataTable
 
-					Dim procStartTicks As Long = Date.Now.Ticks
+					Dim startTicks As Long = Date.Now.Ticks
 					ciStockTake.Parameters = ciStockTake.SQLParameters
 
 					Try
@@ -111,8 +111,8 @@ Namespace DAL.Silos.StockTake
 						End If
 
 						'Setup command object 
-						sqlComm = New SqlCommand
-						With sqlComm
+						cmd = New SqlCommand
+						With cmd
 							.Connection = conn.Conn
 							.CommandType = CommandType.StoredProcedure
 							.CommandTimeout = ciStockTake.QueryTimeout
@@ -121,13 +121,13 @@ Namespace DAL.Silos.StockTake
 						' SQLParameters builds new SqlParameter objects on each read, so these are
 						' not the ones stored in Parameters. A SqlParameter can belong to only one
 						' collection.
-						sqlComm.Parameters.AddRange(ciStockTake.SQLParameters.ToArray)
+						cmd.Parameters.AddRange(ciStockTake.SQLParameters.ToArray)
 						'Get everything all the data into a data table
-						da.SelectCommand = sqlComm
+						adapter.SelectCommand = cmd
 						' Suspends notifications, index upkeep and constraint checks while Fill
 						' loads; they are applied once at EndLoadData.
 						dt.BeginLoadData()
-						da.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 
 						'Check to see if we reached the max rows or not
@@ -147,17 +147,17 @@ Namespace DAL.Silos.StockTake
 						CacheItemList.Add(ciStockTake)
 
 						'Finished - call finalise routine
-						ciStockTake.Finalise(errorMessage, procStartTicks)
+						ciStockTake.Finalise(webUserName, startTicks)
 
 					Catch sqlEx As SqlException
-						ciStockTake.Finalise(errorMessage, procStartTicks, Nothing, Nothing, sqlEx)
+						ciStockTake.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 					Catch ex As Exception
-						ciStockTake.Finalise(errorMessage, procStartTicks, Nothing, ex)
+						ciStockTake.Finalise(webUserName, startTicks, Nothing, ex)
 					Finally
 						conn?.CloseConn
 						conn.Dispose
-						'should always dispose of the da object
-						da.Dispose
+						'should always dispose of the adapter object
+						adapter.Dispose
 					End Try
 
 					If Not ciStockTake.Success Then
@@ -187,20 +187,20 @@ Namespace DAL.Silos.StockTake
 		 ByVal StockTakeTypeID As Int32?
 		 ) As ProcResult
 
-			Dim params As New List(Of SqlParameter)
-			Dim errorMessage As String = Nothing
+			Dim parameters As New List(Of SqlParameter)
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
-				params.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+				parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
 				' InputOutput: the procedure writes a StockTakeID back into this parameter, and it
 				' becomes ReturnValue.
-				params.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.InputOutput, StockTakeID))
-				params.Add(ParameterHelper.CreateParameter("StockTakeTypeID", SqlDbType.Int, ParameterDirection.Input, StockTakeTypeID))
+				parameters.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.InputOutput, StockTakeID))
+				parameters.Add(ParameterHelper.CreateParameter("StockTakeTypeID", SqlDbType.Int, ParameterDirection.Input, StockTakeTypeID))
 				Dim procResult As New ProcResult With {
 				 .ProcName = "usp_SaveStockTake",
 				 .RootName = "StockTake",
-				 .Parameters = params,
+				 .Parameters = parameters,
 				 .ProcType = Enums.ProcType.SAVE
 				}
 
@@ -208,7 +208,7 @@ Namespace DAL.Silos.StockTake
 
 				Dim conn As New Connection
 				Dim startTicks As Long = Date.Now.Ticks
-				Dim comm As SqlCommand
+				Dim cmd As SqlCommand
 				Try
 					'2: Open DB connection 
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -217,28 +217,28 @@ Namespace DAL.Silos.StockTake
 					End If
 
 					'4: Setup command object (sql stored proc command, parameters) 
-					comm = New SqlCommand
-					With comm
+					cmd = New SqlCommand
+					With cmd
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(330)
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockTake)
 						.CommandText = procResult.ProcName
 					End With
-					comm.Parameters.AddRange(params.ToArray)
-					comm.ExecuteNonQuery()
+					cmd.Parameters.AddRange(parameters.ToArray)
+					cmd.ExecuteNonQuery()
 
 					' The lookup name carries the @ prefix and must match the name CreateParameter
 					' gave. A NULL output is treated as a failed save.
-					If comm.Parameters("@StockTakeID").Value Is DBNull.Value Then
+					If cmd.Parameters("@StockTakeID").Value Is DBNull.Value Then
 						Throw New Exception("No value was returned for StockTakeID")
 					Else
-						procResult.ReturnValue = DirectCast(comm.Parameters("@StockTakeID").Value, Integer?)
+						procResult.ReturnValue = DirectCast(cmd.Parameters("@StockTakeID").Value, Integer?)
 					End If
-					procResult.Finalise(errorMessage, startTicks)
+					procResult.Finalise(webUserName, startTicks)
 				Catch sqlEx As SqlException
-					procResult.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlEx)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 				Catch ex As Exception
-					procResult.Finalise(errorMessage, startTicks, Nothing, ex)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
 					' In Finally, so the caches are cleared whether the save succeeded or failed.
 					CacheExpiry.ExpireSaveRelatedCache()
@@ -257,16 +257,16 @@ Namespace DAL.Silos.StockTake
 #Region "Delete"
 		Public Function Delete(ByVal StockTakeID As Int32?) As ProcResult
 
-			Dim params As New List(Of SqlParameter)
-			Dim errorMessage As String = Nothing
+			Dim parameters As New List(Of SqlParameter)
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
-				params.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.Input, StockTakeID))
+				parameters.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.Input, StockTakeID))
 				Dim procResult As New ProcResult With {
 				 .ProcName = "usp_DeleteStockTake",
 				 .RootName = "StockTake",
-				 .Parameters = params,
+				 .Parameters = parameters,
 				 .ProcType = Enums.ProcType.DELETE
 				}
 
@@ -274,7 +274,7 @@ Namespace DAL.Silos.StockTake
 
 				Dim conn As New Connection
 				Dim startTicks As Long = Date.Now.Ticks
-				Dim comm As SqlCommand
+				Dim cmd As SqlCommand
 				Try
 					'2: Open DB connection 
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -283,21 +283,21 @@ Namespace DAL.Silos.StockTake
 					End If
 
 					'4: Setup command object (sql stored proc command, parameters) 
-					comm = New SqlCommand
-					With comm
+					cmd = New SqlCommand
+					With cmd
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(36)
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockTake)
 						.CommandText = procResult.ProcName
 					End With
-					comm.Parameters.AddRange(params.ToArray)
-					comm.ExecuteNonQuery()
+					cmd.Parameters.AddRange(parameters.ToArray)
+					cmd.ExecuteNonQuery()
 
-					procResult.Finalise(errorMessage, startTicks)
+					procResult.Finalise(webUserName, startTicks)
 				Catch sqlEx As SqlException
-					procResult.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlEx)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 				Catch ex As Exception
-					procResult.Finalise(errorMessage, startTicks, Nothing, ex)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
 					' In Finally, so a failed delete also empties the caches.
 					CacheExpiry.ExpireDeleteRelatedCache()

@@ -46,7 +46,7 @@ Public Class API
             .RootDisplayName = "StockTarget"
         End With
 
-        Dim query As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'clean up the cache, remove expired items
@@ -76,9 +76,9 @@ Public Class API
 
             Dim conn As New Connection
             Dim cmd As SqlCommand
-            Dim da As New SqlDataAdapter
+            Dim adapter As New SqlDataAdapter
             Dim dt As New DataTable
-            Dim startTime As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
         cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -96,10 +96,10 @@ Public Class API
             cmd.CommandTimeout = cacheItem.QueryTimeout
             cmd.CommandText = cacheItem.ProcName
             cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
             ' Rows beyond MaxRows are dropped and the item is flagged, e.g. MaxRows 500 with 620
             ' rows returned keeps the first 500. With MaxRows 0, Take gives no rows and
@@ -112,16 +112,16 @@ Public Class API
             ' Added only after a successful fill, so a failed query is retried on the next call.
             Me.CacheItemList.Add(cacheItem)
 
-            cacheItem.Finalise(query, startTime)
+            cacheItem.Finalise(webUserName, startTicks)
 
         Catch sqlEx As SqlClient.SqlException
-            cacheItem.Finalise(query, startTime, Nothing, Nothing, sqlEx)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
         Catch ex As Exception
-            cacheItem.Finalise(query, startTime, Nothing, ex)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, ex)
         Finally
             conn.CloseConn()
             conn.Dispose()
-            da.Dispose()
+            adapter.Dispose()
         End Try
 
             ' Failures return here, before the max-rows handler runs.
@@ -142,31 +142,31 @@ Public Class API
 
     Public Function Save(ByVal DefaultStockLocationID? As Integer, ByVal LocationID? As Integer, ByVal MaxQty? As Decimal, ByVal MinQty? As Decimal, ByVal ProductID? As Integer, ByVal StockTargetID? As Integer, IsMoveStock As Boolean, ByVal RowVersionID? As Long) As ProcResult
 
-        Dim params As New List(Of SqlParameter)
-        Dim query As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
-            params.Add(ParameterHelper.CreateParameter("DefaultStockLocationID", SqlDbType.Int, ParameterDirection.Input, DefaultStockLocationID))
-            params.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-            params.Add(ParameterHelper.CreateParameter("MaxQty", SqlDbType.Decimal, ParameterDirection.Input, MaxQty))
-            params.Add(ParameterHelper.CreateParameter("MinQty", SqlDbType.Decimal, ParameterDirection.Input, MinQty))
-            params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-            params.Add(ParameterHelper.CreateParameter("StockTargetID", SqlDbType.Int, ParameterDirection.InputOutput, StockTargetID))
-            params.Add(ParameterHelper.CreateParameter("IsMoveStock", SqlDbType.Bit, ParameterDirection.Input, IsMoveStock))
-            params.Add(ParameterHelper.CreateParameter("RowVersionID", SqlDbType.BigInt, ParameterDirection.Input, RowVersionID))
+            parameters.Add(ParameterHelper.CreateParameter("DefaultStockLocationID", SqlDbType.Int, ParameterDirection.Input, DefaultStockLocationID))
+            parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+            parameters.Add(ParameterHelper.CreateParameter("MaxQty", SqlDbType.Decimal, ParameterDirection.Input, MaxQty))
+            parameters.Add(ParameterHelper.CreateParameter("MinQty", SqlDbType.Decimal, ParameterDirection.Input, MinQty))
+            parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+            parameters.Add(ParameterHelper.CreateParameter("StockTargetID", SqlDbType.Int, ParameterDirection.InputOutput, StockTargetID))
+            parameters.Add(ParameterHelper.CreateParameter("IsMoveStock", SqlDbType.Bit, ParameterDirection.Input, IsMoveStock))
+            parameters.Add(ParameterHelper.CreateParameter("RowVersionID", SqlDbType.BigInt, ParameterDirection.Input, RowVersionID))
 
             Dim procResult As New ProcResult With {
                      .ProcName = "usp_SaveStockTarget",
                      .RootName = "StockTarget",
-                     .Parameters = params,
+                     .Parameters = parameters,
                      .ProcType = Enums.ProcType.SAVE
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim cmd As SqlCommand
-            Dim startTime As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -178,19 +178,19 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockTarget)
                 cmd.CommandText = procResult.ProcName
-                cmd.Parameters.AddRange(params.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' StockTargetID is InputOutput and the procedure must set it. A null is reported
                 ' as a failure through Finalise and is not rethrown.
                 If cmd.Parameters("@StockTargetID").Value Is DBNull.Value Then Throw New Exception("No value was returned for StockTargetID")
                 procResult.ReturnValue = cmd.Parameters("@StockTargetID").Value
 
-                procResult.Finalise(query, startTime)
+                procResult.Finalise(webUserName, startTicks)
 
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(query, startTime, Nothing, Nothing, sqlEx)
+                procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(query, startTime, Nothing, ex)
+                procResult.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' In Finally so related cache is cleared even when the save fails. This runs
                 ' before the connection is closed.
@@ -211,24 +211,24 @@ Public Class API
     ''' </summary>
     Public Function Delete(ByVal StockTargetID? As Integer) As ProcResult
 
-        Dim params As New List(Of SqlParameter)
-        Dim query As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
-            params.Add(ParameterHelper.CreateParameter("StockTargetID", SqlDbType.Int, ParameterDirection.Input, StockTargetID))
+            parameters.Add(ParameterHelper.CreateParameter("StockTargetID", SqlDbType.Int, ParameterDirection.Input, StockTargetID))
 
             Dim procResult As New ProcResult With {
                      .ProcName = "usp_DeleteStockTarget",
                      .RootName = "StockTarget",
-                     .Parameters = params,
+                     .Parameters = parameters,
                      .ProcType = Enums.ProcType.DELETE
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim cmd As SqlCommand
-            Dim startTime As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -240,14 +240,14 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockTarget)
                 cmd.CommandText = procResult.ProcName
-                cmd.Parameters.AddRange(params.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
-                procResult.Finalise(query, startTime)
+                procResult.Finalise(webUserName, startTicks)
 
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(query, startTime, Nothing, Nothing, sqlEx)
+                procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(query, startTime, Nothing, ex)
+                procResult.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' In Finally so related cache is cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -46,7 +46,7 @@ Public Class API
       .RootName = "StockType"
       .RootDisplayName = "StockType"
     End With
-    Dim queryErrors As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = DateTime.Now ' used to record the start of a silo access, for tooling such as the API SVCS silo monitor screen etc
 
     Try
@@ -87,15 +87,15 @@ Public Class API
       ' added to the cache.
       If item.MasterData Is Nothing Then
         item.CacheItemID = System.DateTime.Now.Ticks
-        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(154)
-        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(154)
-        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(154)
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockType)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockType)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockType)
 
         Dim conn = New Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim dadapter = New SqlClient.SqlDataAdapter
+        Dim adapter = New SqlClient.SqlDataAdapter
         Dim dtable = New DataTable
-        Dim queryStartDT As Long = Date.Now.Ticks()
+        Dim startTicks As Long = Date.Now.Ticks()
 
         ' use cacheitem sql parameters for basic query (use these afterward for memory query level)
         item.Parameters = item.SQLParameters
@@ -111,11 +111,11 @@ Public Class API
           cmd.Parameters.AddRange(item.SQLParameters.ToArray)
 
           ' execute the query
-          dadapter.SelectCommand = cmd
+          adapter.SelectCommand = cmd
 
           ' ok go and fill the master table
           dtable.BeginLoadData()
-          dadapter.Fill(dtable)
+          adapter.Fill(dtable)
           dtable.EndLoadData()
           ' The full result is fetched, then cut. Example: MaxRows 500 and 620 rows keeps the
           ' first 500 and marks the item as truncated.
@@ -127,18 +127,18 @@ Public Class API
 
           ' finally, add the item to the cache
           CacheItemList.Add(item)
-          item.Finalise(queryErrors, queryStartDT, Nothing, Nothing, Nothing, False)
+          item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
-        Catch ex1 As SqlClient.SqlException
-          item.Finalise(queryErrors, queryStartDT, Nothing, Nothing, ex1, False)
-        Catch ex2 As Exception
-          item.Finalise(queryErrors, queryStartDT, Nothing, ex2, Nothing, False)
+        Catch sqlEx As SqlClient.SqlException
+          item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
+        Catch ex As Exception
+          item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           If conn IsNot Nothing Then
             conn.CloseConn()
           End If
           conn.Dispose()
-          dadapter.Dispose()
+          adapter.Dispose()
         End Try
 
         ' On failure the item is returned as it is, without in-memory filtering.

@@ -40,7 +40,7 @@ Namespace DAL.Silos.StocktakeItem
             iItemResult.RootDisplayName = "StocktakeItem"
 
             ' Flag this for the logging object
-            Dim myMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Updated on every call, whether or not the cache is hit.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -75,23 +75,23 @@ Namespace DAL.Silos.StocktakeItem
                     iItemResult.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStocktakeItem)
                     iItemResult.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeItem)
                     iItemResult.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeItem)
-                    Dim dbConn As New Framework.Connection
-                    Dim sqlcmd As SqlClient.SqlCommand
-                    Dim sqlAdapter As New SqlClient.SqlDataAdapter
+                    Dim conn As New Framework.Connection
+                    Dim cmd As SqlClient.SqlCommand
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dtblResult As New DataTable
                     ' Start time in ticks, handed to Finalise to time the call.
                     Dim msecsBeforeCall As Long = Date.Now.Ticks
                     iItemResult.Parameters = iItemResult.SQLParameters
                     Try
                         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-                        If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(dbConn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
-                        sqlcmd = New SqlClient.SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = iItemResult.QueryTimeout, .CommandText = iItemResult.ProcName}
-                        sqlcmd.Parameters.AddRange(iItemResult.SQLParameters.ToArray)
-                        sqlAdapter.SelectCommand = sqlcmd
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = iItemResult.QueryTimeout, .CommandText = iItemResult.ProcName}
+                        cmd.Parameters.AddRange(iItemResult.SQLParameters.ToArray)
+                        adapter.SelectCommand = cmd
                         dtblResult.BeginLoadData()
-                        sqlAdapter.Fill(dtblResult)
+                        adapter.Fill(dtblResult)
                         dtblResult.EndLoadData()
                         ' Flag this item if the query limit would be exceeded
                         If dtblResult.Rows.Count > iItemResult.MaxRows Then
@@ -105,17 +105,17 @@ Namespace DAL.Silos.StocktakeItem
                         ' Reached only after the fill succeeds, so a failed fetch is never cached.
                         ' The item goes into the cache before Finalise runs.
                         CacheItemList.Add(iItemResult)
-                        iItemResult.Finalise(myMessage, New Long?(msecsBeforeCall))
+                        iItemResult.Finalise(webUserName, New Long?(msecsBeforeCall))
                     Catch sqlEx As SqlClient.SqlException
-                        iItemResult.Finalise(myMessage, New Long?(msecsBeforeCall), , , sqlEx)
+                        iItemResult.Finalise(webUserName, New Long?(msecsBeforeCall), , , sqlEx)
                     Catch ex As Exception
-                        iItemResult.Finalise(myMessage, New Long?(msecsBeforeCall), , ex)
+                        iItemResult.Finalise(webUserName, New Long?(msecsBeforeCall), , ex)
                     Finally
-                        If dbConn IsNot Nothing Then
-                            dbConn.CloseConn()
+                        If conn IsNot Nothing Then
+                            conn.CloseConn()
                         End If
-                        dbConn.Dispose()
-                        sqlAdapter.Dispose()
+                        conn.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed fetch returns here with Success False and skips the max-rows
                     ' handler. The outer Finally still hides the hourglass.
@@ -140,59 +140,59 @@ Namespace DAL.Silos.StocktakeItem
         ''' succeeded.
         ''' </summary>
         Public Function Save(ByVal ActualItemQty As Decimal?, ByVal ProductID As Integer?, ByVal StockLocationID As Integer?, ByVal StockTakeID As Integer?, ByVal StockTakeItemID As Integer?) As Framework.ProcResult
-            Dim iParams As New List(Of SqlClient.SqlParameter)
-            Dim iResult As Framework.ProcResult
+            Dim parameters As New List(Of SqlClient.SqlParameter)
+            Dim result As Framework.ProcResult
             ' Flag this for the logging object
-            Dim myMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                iParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ActualItemQty", SqlDbType.Decimal, ParameterDirection.Input, ActualItemQty))
-                iParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-                iParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
-                iParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.Input, StockTakeID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ActualItemQty", SqlDbType.Decimal, ParameterDirection.Input, ActualItemQty))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.Input, StockTakeID))
                 ' InputOutput so the procedure can write the id back. It is read below as
                 ' "@StockTakeItemID", so the two names must stay in step.
-                iParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTakeItemID", SqlDbType.Int, ParameterDirection.InputOutput, StockTakeItemID))
-                iResult = New QUAVIRA.Common.DAL.Framework.ProcResult With {
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTakeItemID", SqlDbType.Int, ParameterDirection.InputOutput, StockTakeItemID))
+                result = New QUAVIRA.Common.DAL.Framework.ProcResult With {
                     .ProcName = "usp_SaveStocktakeItem",
                     .RootName = "StocktakeItem",
-                    .Parameters = iParams,
+                    .Parameters = parameters,
                     .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE
             }
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-                Dim dbConn As New Framework.Connection
-                Dim sqlcmd As SqlClient.SqlCommand
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
                 Dim msecsBeforeCall As Long = Date.Now.Ticks
                 Try
-                    If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    sqlcmd = New SqlClient.SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStocktakeItem), .CommandText = iResult.ProcName}
-                    sqlcmd.Parameters.AddRange(iParams.ToArray)
-                    sqlcmd.ExecuteNonQuery()
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStocktakeItem), .CommandText = result.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     ' Read output params here.... specifically the Return Value if required
-                    If sqlcmd.Parameters("@StockTakeItemID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@StockTakeItemID").Value Is DBNull.Value Then
                         ' A missing id counts as a failure. The general Catch below finalises it
                         ' instead of letting it reach the caller.
                         Throw New Exception("No value was returned for " & "StockTakeItemID")
                     End If
-                    iResult.ReturnValue = sqlcmd.Parameters("@StockTakeItemID").Value
-                    iResult.Finalise(myMessage, New Long?(msecsBeforeCall))
+                    result.ReturnValue = cmd.Parameters("@StockTakeItemID").Value
+                    result.Finalise(webUserName, New Long?(msecsBeforeCall))
                 Catch sqlEx As SqlClient.SqlException
-                    iResult.Finalise(myMessage, New Long?(msecsBeforeCall), , , sqlEx)
+                    result.Finalise(webUserName, New Long?(msecsBeforeCall), , , sqlEx)
                 Catch ex As Exception
-                    iResult.Finalise(myMessage, New Long?(msecsBeforeCall), , ex)
+                    result.Finalise(webUserName, New Long?(msecsBeforeCall), , ex)
                 Finally
                     ' We need to expire cache here if we reach this point.
                     CacheExpiry.ExpireSaveRelatedCache()
-                    If dbConn IsNot Nothing Then
-                        dbConn.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    dbConn.Dispose()
+                    conn.Dispose()
                 End Try
-                Return iResult
+                Return result
             Finally
                 QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
@@ -230,17 +230,17 @@ Namespace DAL.Silos.StocktakeItem
 
         Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim colParams As New List(Of SqlClient.SqlParameter)
-                colParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StocktakeItemID", SqlDbType.Int, ParameterDirection.Input, StocktakeItemID))
-                Return colParams
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StocktakeItemID", SqlDbType.Int, ParameterDirection.Input, StocktakeItemID))
+                Return parameters
             End Get
         End Property
 
         Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim colParams As New List(Of SqlClient.SqlParameter)
-                colParams.AddRange(SQLParameters)
-                Return colParams
+                Dim parameters As New List(Of SqlClient.SqlParameter)
+                parameters.AddRange(SQLParameters)
+                Return parameters
             End Get
         End Property
 

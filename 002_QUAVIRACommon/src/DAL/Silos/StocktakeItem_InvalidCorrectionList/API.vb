@@ -58,7 +58,7 @@ Namespace DAL.Silos.StocktakeItem_InvalidCorrectionList
                 .RootName = "StocktakeItem_InvalidCorrectionList"
                 .RootDisplayName = "StocktakeItem_InvalidCorrectionList"
             End With
-            Dim errorMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Set on every call, whether or not the cache answers it.
             RENNONOR.LastActivityDateTime = Date.Now
@@ -112,11 +112,11 @@ Namespace DAL.Silos.StocktakeItem_InvalidCorrectionList
                     ' ----------------------------------------------------------------
                     ' execute direct SQL query to get the data rows
                     ' ----------------------------------------------------------------
-                    Using conn As New DAL.Framework.Connection, da As New SqlDataAdapter
+                    Using conn As New DAL.Framework.Connection, adapter As New SqlDataAdapter
                         Dim dt As New DataTable
                         ' Holds Ticks (100-nanosecond units), not milliseconds, and Finalise
                         ' receives it as the start time.
-                        Dim startMs As Long = Date.Now.Ticks
+                        Dim startTicks As Long = Date.Now.Ticks
                         result.Parameters = result.SQLParameters
 
                         Try
@@ -140,10 +140,10 @@ Namespace DAL.Silos.StocktakeItem_InvalidCorrectionList
                                         }
                                 cmd.Parameters.AddRange(result.SQLParameters.ToArray)
 
-                                da.SelectCommand = cmd
+                                adapter.SelectCommand = cmd
 
                                 dt.BeginLoadData()
-                                da.Fill(dt)
+                                adapter.Fill(dt)
                                 dt.EndLoadData()
 
                                 Dim resultRowsReturned As Integer = dt.Rows.Count
@@ -160,16 +160,16 @@ Namespace DAL.Silos.StocktakeItem_InvalidCorrectionList
                                 ' this line, so it is never cached.
                                 CacheItemList.Add(result)
 
-                                result.Finalise(errorMessage, startMs, Nothing, Nothing, Nothing, False)
+                                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                             End If
 
                         Catch sqlEx As SqlException
                             ' Finalise takes the SqlException and a general Exception in separate
                             ' arguments.
-                            result.Finalise(errorMessage, startMs, Nothing, Nothing, sqlEx, False)
+                            result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
                         Catch ex As Exception
-                            result.Finalise(errorMessage, startMs, Nothing, ex, Nothing, False)
+                            result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                         Finally
                             ' Runs even when OpenConn returned False.

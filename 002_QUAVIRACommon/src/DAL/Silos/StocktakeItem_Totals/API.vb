@@ -41,7 +41,7 @@ Namespace DAL.Silos.StocktakeItem_Totals
       ci.RootDisplayName = "StocktakeItem_Totals"
 
       ' Activity time is updated on every call, whether or not the cache is hit.
-      Dim SQLx As String = Nothing : RENNONOR.LastActivityDateTime = DateTime.Now
+      Dim webUserName As String = Nothing : RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
         ' Delete expired cache items from global cache list.
@@ -83,34 +83,34 @@ Namespace DAL.Silos.StocktakeItem_Totals
         If ci.MasterData Is Nothing Then
 
           ci.CacheItemID = DateTime.Now.Ticks
-          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(3521)
-          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(3521)
-          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(3521)
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStocktakeItem_Totals)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeItem_Totals)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeItem_Totals)
 
-          Dim con As New DAL.Framework.Connection
+          Dim conn As New DAL.Framework.Connection
           Dim cmd As SqlClient.SqlCommand
-          Dim da As New SqlClient.SqlDataAdapter
+          Dim adapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
-          Dim sTime As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
           ' The command below gets a separate list from a second read of SQLParameters.
           ci.Parameters = ci.SQLParameters
 
           Try
 
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If con.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
               cmd = New SqlClient.SqlCommand With {
-                .Connection = con.Conn,
+                .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
                 .CommandTimeout = ci.QueryTimeout,
                 .CommandText = ci.ProcName
               }
               cmd.Parameters.AddRange(ci.SQLParameters.ToArray) ' Add the parameter list to the query
 
-              da.SelectCommand = cmd
+              adapter.SelectCommand = cmd
               dt.BeginLoadData()
-              da.Fill(dt)
+              adapter.Fill(dt)
               dt.EndLoadData()
 
               Dim r As Integer = dt.Rows.Count
@@ -126,22 +126,22 @@ Namespace DAL.Silos.StocktakeItem_Totals
               ' Items are added only after Fill completes.
               CacheItemList.Add(ci) ' Add to cache
 
-              ci.Finalise(SQLx, sTime, Nothing, Nothing, Nothing, False) '1)
+              ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False) '1)
             Else
-              Throw New Exception(con.ConnectionError)
+              Throw New Exception(conn.ConnectionError)
             End If
 
           Catch ex As SqlException
             ' SQL errors go in the fifth Finalise argument and other errors in the fourth.
-            ci.Finalise(SQLx, sTime, Nothing, Nothing, ex, False) '2)
+            ci.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False) '2)
 
           Catch ex As Exception
-            ci.Finalise(SQLx, sTime, Nothing, ex, Nothing, False) '3)
+            ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False) '3)
 
           Finally
-            If con IsNot Nothing Then con.CloseConn()
-            con.Dispose()
-            da.Dispose()
+            If conn IsNot Nothing Then conn.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
 
           End Try
 

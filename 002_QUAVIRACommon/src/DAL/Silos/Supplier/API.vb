@@ -37,7 +37,7 @@ Public Class API
         cacheItemToLoad.RootName = "Supplier"
         cacheItemToLoad.RootDisplayName = "Supplier"
 
-        Dim transactionId As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now()
 
@@ -71,15 +71,15 @@ Public Class API
                 cacheItemToLoad.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row cap are read on every database load, so setting changes
                 ' apply to the next load and not to items already cached.
-                cacheItemToLoad.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(155)
-                cacheItemToLoad.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(155)
-                cacheItemToLoad.MaxRows = RENNONOR.DataLayer.GetMaxRows(155)
+                cacheItemToLoad.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplier)
+                cacheItemToLoad.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplier)
+                cacheItemToLoad.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplier)
 
                 Dim conn As New Framework.Connection
-                Dim SQLComm As SqlCommand = Nothing
-                Dim SQLDA As New SqlDataAdapter
+                Dim cmd As SqlCommand = Nothing
+                Dim adapter As New SqlDataAdapter
                 Dim tmpDataTable As New DataTable
-                Dim queryStartTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 cacheItemToLoad.Parameters = cacheItemToLoad.SQLParameters
 
@@ -92,17 +92,17 @@ Public Class API
                         Throw New Exception(conn.ConnectionError)
                     End If
 
-                    SQLComm = New SqlCommand With {
+                    cmd = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = cacheItemToLoad.QueryTimeout,
                         .CommandText = cacheItemToLoad.ProcName
                     }
-                    SQLComm.Parameters.AddRange(cacheItemToLoad.SQLParameters.ToArray())
-                    SQLDA.SelectCommand = SQLComm
+                    cmd.Parameters.AddRange(cacheItemToLoad.SQLParameters.ToArray())
+                    adapter.SelectCommand = cmd
 
                     tmpDataTable.BeginLoadData()
-                    SQLDA.Fill(tmpDataTable)
+                    adapter.Fill(tmpDataTable)
                     tmpDataTable.EndLoadData()
 
                     ' The query returns every row and the cap is applied afterwards. With MaxRows
@@ -119,17 +119,17 @@ Public Class API
                     ' Only a successful fill reaches this point, so a failed load is never cached.
                     CacheItemList.Add(cacheItemToLoad)
 
-                    cacheItemToLoad.Finalise(transactionId, queryStartTime)
+                    cacheItemToLoad.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    cacheItemToLoad.Finalise(transactionId, queryStartTime, , , ex)
+                    cacheItemToLoad.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    cacheItemToLoad.Finalise(transactionId, queryStartTime, , ex)
+                    cacheItemToLoad.Finalise(webUserName, startTicks, , ex)
                 Finally
                     If conn IsNot Nothing Then
                         conn.CloseConn()
                     End If
                     conn.Dispose()
-                    SQLDA.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed load returns here without the max-rows warning.
@@ -173,62 +173,62 @@ Public Class API
     VATNo As String,
     AWRSCode As String) As Framework.ProcResult
 
-        Dim params As New List(Of SqlClient.SqlParameter)
-        Dim transactionId As String = Nothing
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now()
 
         Try
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankAccountNo", SqlDbType.VarChar, ParameterDirection.Input, BankAccountNo))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankAddress", SqlDbType.VarChar, ParameterDirection.Input, BankAddress))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankName", SqlDbType.VarChar, ParameterDirection.Input, BankName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankSortCode", SqlDbType.VarChar, ParameterDirection.Input, BankSortCode))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("MainAddressID", SqlDbType.Int, ParameterDirection.Input, MainAddressID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("OperationCountryID", SqlDbType.Int, ParameterDirection.Input, OperationCountryID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierName", SqlDbType.VarChar, ParameterDirection.Input, SupplierName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierShortName", SqlDbType.VarChar, ParameterDirection.Input, SupplierShortName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.Input, SupplierTypeID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("VATCountryID", SqlDbType.Int, ParameterDirection.Input, VATCountryID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("VATNo", SqlDbType.VarChar, ParameterDirection.Input, VATNo))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("AWRSCode", SqlDbType.VarChar, ParameterDirection.Input, AWRSCode))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankAccountNo", SqlDbType.VarChar, ParameterDirection.Input, BankAccountNo))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankAddress", SqlDbType.VarChar, ParameterDirection.Input, BankAddress))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankName", SqlDbType.VarChar, ParameterDirection.Input, BankName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankSortCode", SqlDbType.VarChar, ParameterDirection.Input, BankSortCode))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("MainAddressID", SqlDbType.Int, ParameterDirection.Input, MainAddressID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("OperationCountryID", SqlDbType.Int, ParameterDirection.Input, OperationCountryID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierName", SqlDbType.VarChar, ParameterDirection.Input, SupplierName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierShortName", SqlDbType.VarChar, ParameterDirection.Input, SupplierShortName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.Input, SupplierTypeID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VATCountryID", SqlDbType.Int, ParameterDirection.Input, VATCountryID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VATNo", SqlDbType.VarChar, ParameterDirection.Input, VATNo))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("AWRSCode", SqlDbType.VarChar, ParameterDirection.Input, AWRSCode))
 
             Dim procResult = New Framework.ProcResult() With {
             .ProcName = "usp_SaveSupplier",
             .RootName = "Supplier",
-            .Parameters = params,
+            .Parameters = parameters,
             .ProcType = DAL.Constants.Enums.ProcType.SAVE
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim conn As New Framework.Connection
-            Dim sqlComm As SqlCommand
-            Dim queryStartTime As Long
+            Dim cmd As SqlCommand
+            Dim startTicks As Long
 
-            queryStartTime = DateTime.Now.Ticks
+            startTicks = DateTime.Now.Ticks
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(conn.ConnectionError)
                 End If
 
-                sqlComm = New SqlCommand With {
+                cmd = New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(333),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplier),
                 .CommandText = procResult.ProcName
                 }
-                sqlComm.Parameters.AddRange(params.ToArray())
-                sqlComm.ExecuteNonQuery()
+                cmd.Parameters.AddRange(parameters.ToArray())
+                cmd.ExecuteNonQuery()
 
                 ' The lookup name must match the name CreateParameter gives the parameter, or the
                 ' indexer throws.
-                Dim returnID = sqlComm.Parameters("@SupplierID").Value
+                Dim returnID = cmd.Parameters("@SupplierID").Value
                 ' A missing ID becomes an exception so the call is recorded as failed through
                 ' Finalise.
                 If returnID Is DBNull.Value Then
@@ -237,11 +237,11 @@ Public Class API
                     procResult.ReturnValue = CType(returnID, Nullable(Of Int32))
                 End If
 
-                procResult.Finalise(transactionId, queryStartTime)
+                procResult.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                procResult.Finalise(transactionId, queryStartTime, , , ex)
+                procResult.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                procResult.Finalise(transactionId, queryStartTime, , ex)
+                procResult.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' Related cache is cleared in Finally, so it is cleared even when the save failed.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -263,48 +263,48 @@ Public Class API
 #Region "Delete"
 
     Public Function Delete(SupplierID As Int32?) As Framework.ProcResult
-        Dim params As New List(Of SqlClient.SqlParameter)
-        Dim transactionId As String = Nothing
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now()
 
         Try
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
 
             Dim procResult = New Framework.ProcResult() With {
             .ProcName = "usp_DeleteSupplier",
             .RootName = "Supplier",
-            .Parameters = params,
+            .Parameters = parameters,
             .ProcType = DAL.Constants.Enums.ProcType.DELETE
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim conn As New Framework.Connection
-            Dim sqlComm As SqlCommand
-            Dim queryStartTime As Long
+            Dim cmd As SqlCommand
+            Dim startTicks As Long
 
-            queryStartTime = DateTime.Now.Ticks
+            startTicks = DateTime.Now.Ticks
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(conn.ConnectionError)
                 End If
 
-                sqlComm = New SqlCommand With {
+                cmd = New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(38),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplier),
                 .CommandText = procResult.ProcName
                 }
-                sqlComm.Parameters.AddRange(params.ToArray())
-                sqlComm.ExecuteNonQuery()
+                cmd.Parameters.AddRange(parameters.ToArray())
+                cmd.ExecuteNonQuery()
 
-                procResult.Finalise(transactionId, queryStartTime)
+                procResult.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                procResult.Finalise(transactionId, queryStartTime, , , ex)
+                procResult.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                procResult.Finalise(transactionId, queryStartTime, , ex)
+                procResult.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' Related cache is cleared in Finally, so it is cleared even when the delete
                 ' failed.

@@ -33,7 +33,7 @@ Namespace DAL.Silos.SupplierInvoice
         End Sub
 
         Public Function [Get](Optional ByVal DateFrom As Date? = Nothing, Optional ByVal DateTo As Date? = Nothing, Optional ByVal DBSearchText As String = Nothing, Optional ByVal CurrencyID As Int32? = Nothing, Optional ByVal InvoiceID As Int32? = Nothing, Optional ByVal SupplierID As Int32? = Nothing) As QUAVIRA.Common.DAL.Silos.SupplierInvoice.CacheItem
-            Dim result = New QUAVIRA.Common.DAL.Silos.SupplierInvoice.CacheItem(DateFrom, DateTo, DBSearchText, CurrencyID, InvoiceID, SupplierID) With {.ProcName = "usp_GetSupplierInvoice", .RootName = "SupplierInvoice", .RootDisplayName = "SupplierInvoice"}, lastActivityDetail As String = Nothing
+            Dim result = New QUAVIRA.Common.DAL.Silos.SupplierInvoice.CacheItem(DateFrom, DateTo, DBSearchText, CurrencyID, InvoiceID, SupplierID) With {.ProcName = "usp_GetSupplierInvoice", .RootName = "SupplierInvoice", .RootDisplayName = "SupplierInvoice"}, webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'clear out all the expired cache items
@@ -61,8 +61,8 @@ Namespace DAL.Silos.SupplierInvoice
                     Else
                         'not max rows so we have all the records
                         'just need to apply linq to get the subset we want
-                        If DirectCast(ExactMatch(i.DateFrom, DateFrom), Boolean) Then
-                            If DirectCast(ExactMatch(i.DateTo, DateTo), Boolean) Then
+                        If ExactMatch(i.DateFrom, DateFrom) Then
+                            If ExactMatch(i.DateTo, DateTo) Then
                                 ' ApplyLinq takes no dates or search text, so these must match the
                                 ' cached item exactly. VB string equality treats Nothing and an
                                 ' empty string as equal.
@@ -71,9 +71,9 @@ Namespace DAL.Silos.SupplierInvoice
                                     ' currency, so ApplyLinq can narrow it to any requested one.
                                     ' An item cached with a CurrencyID serves only a matching
                                     ' request. The same rule applies to InvoiceID and SupplierID.
-                                    If i.CurrencyID Is Nothing OrElse Not i.CurrencyID Is Nothing AndAlso DirectCast(ExactMatch(i.CurrencyID, CurrencyID), Boolean) Then
-                                        If i.InvoiceID Is Nothing OrElse Not i.InvoiceID Is Nothing AndAlso DirectCast(ExactMatch(i.InvoiceID, InvoiceID), Boolean) Then
-                                            If i.SupplierID Is Nothing OrElse Not i.SupplierID Is Nothing AndAlso DirectCast(ExactMatch(i.SupplierID, SupplierID), Boolean) Then
+                                    If i.CurrencyID Is Nothing OrElse Not i.CurrencyID Is Nothing AndAlso ExactMatch(i.CurrencyID, CurrencyID) Then
+                                        If i.InvoiceID Is Nothing OrElse Not i.InvoiceID Is Nothing AndAlso ExactMatch(i.InvoiceID, InvoiceID) Then
+                                            If i.SupplierID Is Nothing OrElse Not i.SupplierID Is Nothing AndAlso ExactMatch(i.SupplierID, SupplierID) Then
                                                 result = i
                                                 Exit For
 
@@ -93,12 +93,12 @@ Namespace DAL.Silos.SupplierInvoice
                 result.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row limit are all read from the data layer under the same
                 ' key.
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(156)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(156)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(156)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierInvoice)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierInvoice)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoice)
                 Dim conn As New Connection(),
                     cmd As SqlCommand,
-                    da As New SqlDataAdapter,
+                    adapter As New SqlDataAdapter,
                     dt As New DataTable,
                     queryStart As Long = Date.Now.Ticks
                 result.Parameters = result.SQLParameters
@@ -110,11 +110,11 @@ Namespace DAL.Silos.SupplierInvoice
                                                .CommandTimeout = result.QueryTimeout,
                                                .CommandText = result.ProcName}
                         cmd.Parameters.AddRange(result.SQLParameters.ToArray)
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' BeginLoadData suspends notifications, index upkeep and constraint checks
                         ' while Fill runs; EndLoadData restores them.
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         ' For example, with MaxRows 500 and 620 rows returned, the first 500 are
                         ' kept and IsMaxRows is set. Exactly 500 rows counts as complete.
@@ -130,7 +130,7 @@ Namespace DAL.Silos.SupplierInvoice
                         ' The item reaches the list only after the query and the trim succeed. Any
                         ' exception before this leaves it uncached, so the next call queries
                         ' again.
-                        result.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, Nothing, False)
+                        result.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
                     Else
                         ' Raising here sends a connection failure through the general Catch, so it
                         ' is recorded by Finalise like any other error.
@@ -138,15 +138,15 @@ Namespace DAL.Silos.SupplierInvoice
                     End If
                 Catch ex As SqlException
                     ' Finalise takes SQL errors and other errors in separate argument positions.
-                    result.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, queryStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(lastActivityDetail, queryStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then
                         conn.CloseConn()
                     End If
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed result skips the max-rows handler and ApplyLinq and is returned as is.
                 If Not result.Success Then
@@ -166,23 +166,23 @@ Namespace DAL.Silos.SupplierInvoice
         End Function
 
         Public Function Save(ByVal CurrencyID As Int32?, ByVal InvoiceDate As Date?, ByVal InvoiceID As Int32?, ByVal InvoiceNo As String, ByVal Notes As String, ByVal SupplierID As Int32?, ByVal TotalExcVAT As Decimal?, ByVal TotalIncVAT As Decimal?, ByVal TotalVAT As Decimal?) As ProcResult
-            Dim SQLParameters As New List(Of SqlParameter), lastActivityDetail As String = Nothing
+            Dim parameters As New List(Of SqlParameter), webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
             Try
-                SQLParameters.Add(ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
-                SQLParameters.Add(ParameterHelper.CreateParameter("InvoiceDate", SqlDbType.Date, ParameterDirection.Input, InvoiceDate))
+                parameters.Add(ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
+                parameters.Add(ParameterHelper.CreateParameter("InvoiceDate", SqlDbType.Date, ParameterDirection.Input, InvoiceDate))
                 ' InputOutput, so the id the stored procedure leaves in this parameter is read
                 ' back after execution.
-                SQLParameters.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.InputOutput, InvoiceID))
-                SQLParameters.Add(ParameterHelper.CreateParameter("InvoiceNo", SqlDbType.VarChar, ParameterDirection.Input, InvoiceNo))
-                SQLParameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-                SQLParameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-                SQLParameters.Add(ParameterHelper.CreateParameter("TotalExcVAT", SqlDbType.Money, ParameterDirection.Input, TotalExcVAT))
-                SQLParameters.Add(ParameterHelper.CreateParameter("TotalIncVAT", SqlDbType.Money, ParameterDirection.Input, TotalIncVAT))
-                SQLParameters.Add(ParameterHelper.CreateParameter("TotalVAT", SqlDbType.Money, ParameterDirection.Input, TotalVAT))
-                Dim pr As New ProcResult With {.ProcName = "usp_SaveSupplierInvoice",
+                parameters.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.InputOutput, InvoiceID))
+                parameters.Add(ParameterHelper.CreateParameter("InvoiceNo", SqlDbType.VarChar, ParameterDirection.Input, InvoiceNo))
+                parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+                parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+                parameters.Add(ParameterHelper.CreateParameter("TotalExcVAT", SqlDbType.Money, ParameterDirection.Input, TotalExcVAT))
+                parameters.Add(ParameterHelper.CreateParameter("TotalIncVAT", SqlDbType.Money, ParameterDirection.Input, TotalIncVAT))
+                parameters.Add(ParameterHelper.CreateParameter("TotalVAT", SqlDbType.Money, ParameterDirection.Input, TotalVAT))
+                Dim result As New ProcResult With {.ProcName = "usp_SaveSupplierInvoice",
                                            .RootName = "SupplierInvoice",
-                                           .Parameters = SQLParameters,
+                                           .Parameters = parameters,
                                            .ProcType = [Constants].Enums.ProcType.SAVE}
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Connection(),
@@ -192,34 +192,34 @@ Namespace DAL.Silos.SupplierInvoice
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         cmd = New SqlCommand With {.Connection = conn.Conn,
                                                .CommandType = CommandType.StoredProcedure,
-                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(334),
-                                               .CommandText = pr.ProcName}
-                        cmd.Parameters.AddRange(SQLParameters.ToArray)
+                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierInvoice),
+                                               .CommandText = result.ProcName}
+                        cmd.Parameters.AddRange(parameters.ToArray)
                         cmd.ExecuteNonQuery()
                         ' The indexer throws when no parameter is named @InvoiceID, which ends in
                         ' the general Catch.
                         If cmd.Parameters("@InvoiceID").Value IsNot DBNull.Value Then
-                            pr.ReturnValue = cmd.Parameters("@InvoiceID").Value
+                            result.ReturnValue = cmd.Parameters("@InvoiceID").Value
                         Else
                             ' A save that returns no id counts as a failure, so a successful
                             ' result always carries ReturnValue.
                             Throw New Exception("No value was returned for InvoiceID")
                         End If
-                        pr.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, Nothing, False)
+                        result.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
                     Else
                         Throw New Exception(conn.ConnectionError)
                     End If
                 Catch ex As SqlException
-                    pr.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, queryStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    pr.Finalise(lastActivityDetail, queryStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs in Finally, so the related caches are cleared even when the save fails.
                     CacheExpiry.ExpireSaveRelatedCache()
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return pr
+                Return result
 
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke()
@@ -231,13 +231,13 @@ Namespace DAL.Silos.SupplierInvoice
         ''' row count is checked.
         ''' </summary>
         Public Function Delete(ByVal InvoiceID As Int32?) As ProcResult
-            Dim SQLParameters As New List(Of SqlParameter), lastActivityDetail As String = Nothing
+            Dim parameters As New List(Of SqlParameter), webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
             Try
-                SQLParameters.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.Input, InvoiceID))
-                Dim pr As New ProcResult With {.ProcName = "usp_DeleteSupplierInvoice",
+                parameters.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.Input, InvoiceID))
+                Dim result As New ProcResult With {.ProcName = "usp_DeleteSupplierInvoice",
                                            .RootName = "SupplierInvoice",
-                                           .Parameters = SQLParameters,
+                                           .Parameters = parameters,
                                            .ProcType = [Constants].Enums.ProcType.DELETE}
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Connection(),
@@ -247,18 +247,18 @@ Namespace DAL.Silos.SupplierInvoice
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         cmd = New SqlCommand With {.Connection = conn.Conn,
                                                .CommandType = CommandType.StoredProcedure,
-                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(39),
-                                               .CommandText = pr.ProcName}
-                        cmd.Parameters.AddRange(SQLParameters.ToArray)
+                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierInvoice),
+                                               .CommandText = result.ProcName}
+                        cmd.Parameters.AddRange(parameters.ToArray)
                         cmd.ExecuteNonQuery()
-                        pr.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, Nothing, False)
+                        result.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
                     Else
                         Throw New Exception(conn.ConnectionError)
                     End If
                 Catch ex As SqlException
-                    pr.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, queryStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    pr.Finalise(lastActivityDetail, queryStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
                 Finally
                     ' Deleting clears more lists than saving, including the purchase order caches,
                     ' and does so even when the delete fails.
@@ -266,7 +266,7 @@ Namespace DAL.Silos.SupplierInvoice
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
                 End Try
-                Return pr
+                Return result
 
             Finally
                 RENNONOR.HideDALHourGlass?.Invoke()

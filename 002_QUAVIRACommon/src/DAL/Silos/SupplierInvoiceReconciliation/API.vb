@@ -40,7 +40,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 			ci.ProcName = "usp_GetSupplierInvoiceReconciliation"
 			ci.RootName = "SupplierInvoiceReconciliation"
 			ci.RootDisplayName = "SupplierInvoiceReconciliation"
-			Dim errorMsg As String = Nothing
+			Dim webUserName As String = Nothing
 
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -90,9 +90,9 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoiceReconciliation)
 					Dim conn = New Connection()
 					Dim cmd As SqlCommand
-					Dim da As SqlDataAdapter = New SqlDataAdapter
+					Dim adapter As SqlDataAdapter = New SqlDataAdapter
 					Dim dt As DataTable = New DataTable
-					Dim connectionStarted = Date.Now.Ticks
+					Dim startTicks = Date.Now.Ticks
 					' ci.Parameters and the command each get their own list, since one
 					' SqlParameter can sit in only one collection.
 					ci.Parameters = ci.SQLParameters
@@ -103,9 +103,9 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 						If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 						cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = ci.QueryTimeout, .CommandText = ci.ProcName}
 						cmd.Parameters.AddRange(ci.SQLParameters.ToArray)
-						da.SelectCommand = cmd
+						adapter.SelectCommand = cmd
 						dt.BeginLoadData()
-						da.Fill(dt)
+						adapter.Fill(dt)
 						dt.EndLoadData()
 						Dim rowCount As Integer = dt.Rows.Count
 						' For example, MaxRows 1000 with 1500 rows returned keeps the first 1000
@@ -118,15 +118,15 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 						ci.MasterData = dt
 						' Only a filled table is cached, so a failed fetch never enters the list.
 						Me.CacheItemList.Add(ci)
-						ci.Finalise(errorMsg, connectionStarted)
+						ci.Finalise(webUserName, startTicks)
 					Catch ex As SqlException
-						ci.Finalise(errorMsg, connectionStarted, sqlException:=ex)
+						ci.Finalise(webUserName, startTicks, sqlException:=ex)
 					Catch ex As Exception
-						ci.Finalise(errorMsg, connectionStarted, exception:=ex)
+						ci.Finalise(webUserName, startTicks, exception:=ex)
 					Finally
 						If Not conn Is Nothing Then conn.CloseConn()
 						conn.Dispose()
-						da.Dispose()
+						adapter.Dispose()
 					End Try
 
 					If Not ci.Success Then
@@ -155,7 +155,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 		Public Function Save(InvoiceID As Nullable(Of Integer), PurchaseOrderID As Nullable(Of Integer)) As QUAVIRA.Common.DAL.Framework.ProcResult
 
 			Dim parameters As List(Of System.Data.SqlClient.SqlParameter) = New List(Of System.Data.SqlClient.SqlParameter)
-			Dim errorMsg As String = Nothing
+			Dim webUserName As String = Nothing
 
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -164,28 +164,28 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("InvoiceID", System.Data.SqlDbType.Int, ParameterDirection.Input, InvoiceID))
 				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", System.Data.SqlDbType.Int, ParameterDirection.InputOutput, PurchaseOrderID))
 
-				Dim pr As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveSupplierInvoiceReconciliation", .RootName = "SupplierInvoiceReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
+				Dim result As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveSupplierInvoiceReconciliation", .RootName = "SupplierInvoiceReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
 
 				QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
 				Dim conn = New Connection()
 				Dim cmd As SqlCommand
-				Dim connectionStarted = Date.Now.Ticks
+				Dim startTicks = Date.Now.Ticks
 
 				Try
 
 					If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierInvoiceReconciliation), .CommandText = pr.ProcName}
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierInvoiceReconciliation), .CommandText = result.ProcName}
 					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 					If cmd.Parameters("@PurchaseOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderID")
-					pr.ReturnValue = CType(cmd.Parameters("@PurchaseOrderID").Value, Integer?)
-					pr.Finalise(errorMsg, connectionStarted)
+					result.ReturnValue = CType(cmd.Parameters("@PurchaseOrderID").Value, Integer?)
+					result.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlException
-					pr.Finalise(errorMsg, connectionStarted, , sqlException:=ex)
+					result.Finalise(webUserName, startTicks, , sqlException:=ex)
 				Catch ex As Exception
-					pr.Finalise(errorMsg, connectionStarted, exception:=ex)
+					result.Finalise(webUserName, startTicks, exception:=ex)
 				Finally
 					' Runs in Finally, so the caches are cleared even when the save fails.
 					CacheExpiry.ExpireSaveRelatedCache()
@@ -193,7 +193,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					conn.Dispose()
 				End Try
 
-				Return pr
+				Return result
 
 			Finally
 
@@ -209,7 +209,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 		Public Function Delete(InvoiceID As Nullable(Of Integer), PurchaseOrderID As Nullable(Of Integer)) As QUAVIRA.Common.DAL.Framework.ProcResult
 
 			Dim parameters As List(Of System.Data.SqlClient.SqlParameter) = New List(Of System.Data.SqlClient.SqlParameter)
-			Dim errorMsg As String = Nothing
+			Dim webUserName As String = Nothing
 
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -218,26 +218,26 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("InvoiceID", System.Data.SqlDbType.Int, ParameterDirection.Input, InvoiceID))
 				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", System.Data.SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
-				Dim pr As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_DeleteSupplierInvoiceReconciliation", .RootName = "SupplierInvoiceReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE}
+				Dim result As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_DeleteSupplierInvoiceReconciliation", .RootName = "SupplierInvoiceReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE}
 
 				QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
 				Dim conn = New Connection()
 				Dim cmd As SqlCommand
-				Dim connectionStarted = Date.Now.Ticks
+				Dim startTicks = Date.Now.Ticks
 
 				Try
 
 					If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierInvoiceReconciliation), .CommandText = pr.ProcName}
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierInvoiceReconciliation), .CommandText = result.ProcName}
 					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
-					pr.Finalise(errorMsg, connectionStarted)
+					result.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlException
-					pr.Finalise(errorMsg, connectionStarted, , , sqlException:=ex)
+					result.Finalise(webUserName, startTicks, , , sqlException:=ex)
 				Catch ex As Exception
-					pr.Finalise(errorMsg, connectionStarted, , exception:=ex)
+					result.Finalise(webUserName, startTicks, , exception:=ex)
 				Finally
 					' Runs in Finally, so a failed delete also clears the caches.
 					CacheExpiry.ExpireDeleteRelatedCache()
@@ -245,7 +245,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					conn.Dispose()
 				End Try
 
-				Return pr
+				Return result
 
 			Finally
 

@@ -33,7 +33,7 @@ Public Class API
     ci.ProcName = "usp_GetSupplierInvoice_Balance"
     ci.RootName = "SupplierInvoice_Balance"
     ci.RootDisplayName = "SupplierInvoice_Balance"
-    Dim strMessage As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
 
     Try
@@ -71,12 +71,12 @@ Public Class API
       ' MasterData is still Nothing only when no cached item matched.
       If ci.MasterData Is Nothing Then
         ci.CacheItemID = Date.Now.Ticks
-        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(157)
-        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(157)
-        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(157)
+        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Balance)
+        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Balance)
+        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Balance)
         Dim conn As Connection = New Connection()
         Dim cmd As SqlCommand
-        Dim da As SqlDataAdapter = New SqlDataAdapter()
+        Dim adapter As SqlDataAdapter = New SqlDataAdapter()
         Dim dt As DataTable = New DataTable()
         Dim startTicks As Long = Date.Now.Ticks
         ci.Parameters = ci.SQLParameters
@@ -86,9 +86,9 @@ Public Class API
             If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
             cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = ci.QueryTimeout, .CommandText = ci.ProcName}
             cmd.Parameters.AddRange(ci.SQLParameters.ToArray())
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
             Dim rowCount As Integer = dt.Rows.Count
             ' Example: with MaxRows 500 and 620 rows returned, the first 500 are kept and
@@ -101,16 +101,16 @@ Public Class API
             ci.MasterData = dt
             ' Only a fill that completes without an exception reaches the cache.
             CacheItemList.Add(ci)
-            ci.Finalise(strMessage, startTicks, Nothing, Nothing, Nothing, False)
+            ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlEx As SqlException
-            ci.Finalise(strMessage, startTicks, Nothing, Nothing, sqlEx, False)
+            ci.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
-            ci.Finalise(strMessage, startTicks, Nothing, ex, Nothing, False)
+            ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           End Try
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
-          da.Dispose()
+          adapter.Dispose()
         End Try
         ' On failure the item is returned as is, without ApplyLinq.
         If Not ci.Success Then

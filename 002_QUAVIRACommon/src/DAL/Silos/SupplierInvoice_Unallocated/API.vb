@@ -47,7 +47,7 @@ Public Class API
     ret.RootName = "SupplierInvoice_Unallocated"
     ret.RootDisplayName = "SupplierInvoice_Unallocated"
 
-    Dim spName As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
@@ -86,33 +86,33 @@ Public Class API
       If ret.MasterData Is Nothing Then
         'No valid cache item found, load data then try to cache it
         ret.CacheItemID = DateTime.Now.Ticks
-        ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(158)
-        ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(158)
-        ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(158)
+        ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Unallocated)
+        ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Unallocated)
+        ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Unallocated)
 
-        Dim cnt As New Connection()
+        Dim conn As New Connection()
         Dim cmd As SqlCommand
-        Dim da As New SqlClient.SqlDataAdapter
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As Data.DataTable = New DataTable()
-        Dim tickStart = DateTime.Now.Ticks
+        Dim startTicks = DateTime.Now.Ticks
 
         ret.Parameters = ret.SQLParameters
 
         Try
           Call RENNONOR.ShowDALHourGlass?.Invoke()
 
-          If Not cnt.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(cnt.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           Else
-            cmd = New SqlCommand() With {.Connection = cnt.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = ret.QueryTimeout, .CommandText = ret.ProcName}
+            cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = ret.QueryTimeout, .CommandText = ret.ProcName}
 
             'Add parameters as SqlParameters into the request body
             cmd.Parameters.AddRange(ret.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
 
@@ -132,23 +132,23 @@ Public Class API
             Me.CacheItemList.Add(ret)
 
             'Debug: code executed to populate cache
-            ret.Finalise(spName, tickStart)
+            ret.Finalise(webUserName, startTicks)
           End If
 
         Catch ex As SqlClient.SqlException
           ' The exception is stored through Finalise, and the failed item is never cached.
-          ret.Finalise(spName, tickStart, sqlException:=ex)
+          ret.Finalise(webUserName, startTicks, sqlException:=ex)
 
         Catch ex As Exception
           'Unhandled exception
-          ret.Finalise(spName, tickStart, exception:=ex)
+          ret.Finalise(webUserName, startTicks, exception:=ex)
 
         Finally
-          If cnt IsNot Nothing Then
-            cnt.CloseConn()
+          If conn IsNot Nothing Then
+            conn.CloseConn()
           End If
-          cnt.Dispose()
-          da.Dispose()
+          conn.Dispose()
+          adapter.Dispose()
         End Try
 
         ' A failed load returns here, before the max-rows handler runs.

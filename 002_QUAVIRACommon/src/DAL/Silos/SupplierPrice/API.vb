@@ -47,7 +47,7 @@ Namespace DAL.Silos.SupplierPrice
             _Result.RootName = "SupplierPrice"
             _Result.RootDisplayName = "SupplierPrice"
 
-            Dim sLogList As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Activity time is updated on cache hits as well as on loads.
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -91,15 +91,15 @@ Namespace DAL.Silos.SupplierPrice
                     _Result.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are read again on every miss, so changed
                     ' settings apply to the next load.
-                    _Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(160)
-                    _Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(160)
-                    _Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(160)
+                    _Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierPrice)
+                    _Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierPrice)
+                    _Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice)
 
                     '' Load Data from source table:-
-                    Dim _Conn As New Connection, _Command As SqlClient.SqlCommand, _DataAdapter As New SqlClient.SqlDataAdapter, _DataTable As New Data.DataTable
+                    Dim conn As New Connection, cmd As SqlClient.SqlCommand, adapter As New SqlClient.SqlDataAdapter, _DataTable As New Data.DataTable
                     ' This is taken before the connection opens, so the timing passed to Finalise
                     ' includes connect time.
-                    Dim _startTicks As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     ' The same parameter list is recorded on the result and sent to the proc
                     ' below.
@@ -107,25 +107,25 @@ Namespace DAL.Silos.SupplierPrice
 
                     Try
                         If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
-                        If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                            Throw New Exception(_Conn.ConnectionError)
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
 
-                        _Command = New SqlClient.SqlCommand With {.Connection = _Conn.Conn _
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn _
                                                                   , .CommandType = CommandType.StoredProcedure _
                                                                   , .CommandTimeout = _Result.QueryTimeout _
                                                                   , .CommandText = _Result.ProcName _
                                                                   }
                         '' Add the Params:-
-                        _Command.Parameters.AddRange(_Result.SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(_Result.SQLParameters.ToArray)
 
-                        _DataAdapter.SelectCommand = _Command
+                        adapter.SelectCommand = cmd
 
                         ' Constraint checks and index upkeep are suspended during Fill.
                         ' EndLoadData checks constraints again, and a violation lands in the
                         ' general Catch.
                         _DataTable.BeginLoadData()
-                        _DataAdapter.Fill(_DataTable)
+                        adapter.Fill(_DataTable)
                         _DataTable.EndLoadData()
 
                         '' Now Handle Max Rows here as usually the sql is split by ID separated by Union which is easier to sort and page...:-
@@ -147,20 +147,20 @@ Namespace DAL.Silos.SupplierPrice
                         '' Add to the Cache:-
                         CacheItemList.Add(_Result)
 
-                        _Result.Finalise(sLogList, _startTicks)
+                        _Result.Finalise(webUserName, startTicks)
                     Catch SQLEx As SqlException
                         ' SqlException must be caught before Exception. Otherwise the general
                         ' handler would take it and the SQL error slot of Finalise would stay
                         ' empty.
-                        _Result.Finalise(sLogList, _startTicks, , , SQLEx)
+                        _Result.Finalise(webUserName, startTicks, , , SQLEx)
                     Catch ex As Exception
-                        _Result.Finalise(sLogList, _startTicks, , ex)
+                        _Result.Finalise(webUserName, startTicks, , ex)
                     Finally
                         '' Close the DB when we are done:-
-                        If _Conn IsNot Nothing Then _Conn.CloseConn()
-                        _Conn.Dispose()
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
                         ' The adapter is disposed even when the fill threw.
-                        _DataAdapter.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     '' Optionally Display any Error, catch by Calling routine via Return Object:-
@@ -197,23 +197,23 @@ Namespace DAL.Silos.SupplierPrice
             , ByVal SupplierQuoteID? As Integer _
             ) As ProcResult
 
-            ' _Result is assigned before the inner Try, so every Catch has an object to finalise.
-            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), sLogList As String = Nothing
+            ' result is assigned before the inner Try, so every Catch has an object to finalise.
+            Dim result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                _Parameters.Add(ParameterHelper.CreateParameter("BatchPrice", SqlDbType.Money, ParameterDirection.Input, BatchPrice))
-                _Parameters.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
-                _Parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(ParameterHelper.CreateParameter("BatchPrice", SqlDbType.Money, ParameterDirection.Input, BatchPrice))
+                parameters.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
                 ' The parameter is InputOutput so the proc can write the saved row's ID back; it
                 ' is read after execution.
-                _Parameters.Add(ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierPriceID))
-                _Parameters.Add(ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
+                parameters.Add(ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierPriceID))
+                parameters.Add(ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
 
-                _Result = New ProcResult() With {.ProcName = "usp_SaveSupplierPrice" _
+                result = New ProcResult() With {.ProcName = "usp_SaveSupplierPrice" _
                                                  , .RootName = "SupplierPrice" _
-                                                 , .Parameters = _Parameters _
+                                                 , .Parameters = parameters _
                                                  , .ProcType = Enums.ProcType.SAVE _
                                                  }
 
@@ -222,51 +222,51 @@ Namespace DAL.Silos.SupplierPrice
                 If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '' Load Data from source table:-
-                Dim _Conn As New Connection, _Command As SqlClient.SqlCommand
-                Dim _startTicks As Long = DateTime.Now.Ticks
+                Dim conn As New Connection, cmd As SqlClient.SqlCommand
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
-                    If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(_Conn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    _Command = New SqlClient.SqlCommand With {.Connection = _Conn.Conn _
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn _
                                                               , .CommandType = CommandType.StoredProcedure _
-                                                              , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(336) _
-                                                              , .CommandText = _Result.ProcName _
+                                                              , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPrice) _
+                                                              , .CommandText = result.ProcName _
                                                               }
-                    _Command.Parameters.AddRange(_Parameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    _Command.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     '' So now we can finally handle the SupplierPriceID's value:-
-                    If _Command.Parameters("@SupplierPriceID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@SupplierPriceID").Value Is DBNull.Value Then
                         ' A missing ID is treated as a failed save. This exception is recorded by
                         ' the general Catch rather than raised to the caller.
                         Throw New Exception("No value was returned for SupplierPriceID")
                     End If
                     ' The indexer finds the parameter only if it was created under the name
                     ' "@SupplierPriceID". Otherwise it throws and the save is reported as failed.
-                    _Result.ReturnValue = CType(_Command.Parameters("@SupplierPriceID").Value, Integer?)
+                    result.ReturnValue = CType(cmd.Parameters("@SupplierPriceID").Value, Integer?)
 
-                    _Result.Finalise(sLogList, _startTicks)
+                    result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(sLogList, _startTicks, , , SQLEx)
+                    result.Finalise(webUserName, startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(sLogList, _startTicks, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
 
                     '' Expire any supplierprice cache
                     CacheExpiry.ExpireSaveRelatedCache()
 
                     '' Close the DB when we are done:-
-                    If _Conn IsNot Nothing Then _Conn.CloseConn()
+                    If conn IsNot Nothing Then conn.CloseConn()
                     ' The related caches above are expired even when the save failed or threw.
-                    _Conn.Dispose()
+                    conn.Dispose()
                 End Try
 
-                Return _Result
+                Return result
 
             Finally
                 If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()
@@ -278,57 +278,57 @@ Namespace DAL.Silos.SupplierPrice
             ByVal SupplierPriceID? As Integer
             ) As ProcResult
 
-            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), sLogList As String = Nothing
+            Dim result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                _Parameters.Add(ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.Input, SupplierPriceID))
+                parameters.Add(ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.Input, SupplierPriceID))
 
-                _Result = New ProcResult() With {.ProcName = "usp_DeleteSupplierPrice" _
+                result = New ProcResult() With {.ProcName = "usp_DeleteSupplierPrice" _
                                                  , .RootName = "SupplierPrice" _
-                                                 , .Parameters = _Parameters _
+                                                 , .Parameters = parameters _
                                                  , .ProcType = Enums.ProcType.DELETE _
                                                  }
 
                 If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '' Load Data from source table:-
-                Dim _Conn As New Connection, _Command As SqlClient.SqlCommand
-                Dim _startTicks As Long = DateTime.Now.Ticks
+                Dim conn As New Connection, cmd As SqlClient.SqlCommand
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
-                    If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(_Conn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    _Command = New SqlClient.SqlCommand With {.Connection = _Conn.Conn _
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn _
                                                               , .CommandType = CommandType.StoredProcedure _
-                                                              , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(40) _
-                                                              , .CommandText = _Result.ProcName _
+                                                              , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierPrice) _
+                                                              , .CommandText = result.ProcName _
                                                               }
-                    _Command.Parameters.AddRange(_Parameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' The affected-row count is ignored, so success means the proc raised no
                     ' error, not that a row was removed.
-                    _Command.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
-                    _Result.Finalise(sLogList, _startTicks)
+                    result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(sLogList, _startTicks, , , SQLEx)
+                    result.Finalise(webUserName, startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(sLogList, _startTicks, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' This runs on failure too, so caches are cleared whether or not the delete
                     ' took effect.
                     CacheExpiry.ExpireDeleteRelatedCache()
                     '' Close the DB when we are done:-
-                    If _Conn IsNot Nothing Then _Conn.CloseConn()
-                    _Conn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
-                Return _Result
+                Return result
 
             Finally
                 If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()

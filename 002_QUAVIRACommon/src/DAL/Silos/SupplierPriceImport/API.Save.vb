@@ -13,7 +13,7 @@ Partial Public Class API
     ''' </summary>
     Public Function Save(ByVal BatchPrice As Decimal?, ByVal IsValid As Boolean, ByVal SupplierPriceID As Integer?, ByVal ErrorMessage As String, ByVal RowNo As Integer?) As ProcResult
     Dim Parameters As New List(Of SqlParameter)
-        Dim spName As String = Nothing
+        Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
         Try
@@ -25,20 +25,20 @@ Partial Public Class API
             Parameters.Add(ParameterHelper.CreateParameter("ErrorMessage", SqlDbType.VarChar, ParameterDirection.Input, ErrorMessage))
             Parameters.Add(ParameterHelper.CreateParameter("RowNo", SqlDbType.Int, ParameterDirection.Input, RowNo))
 
-      Dim ret As New ProcResult() With {.ProcName = "usp_SaveSupplierPriceImport", .RootName = "SupplierPriceImport", .Parameters = Parameters, .ProcType = Enums.ProcType.SAVE}
+      Dim result As New ProcResult() With {.ProcName = "usp_SaveSupplierPriceImport", .RootName = "SupplierPriceImport", .Parameters = Parameters, .ProcType = Enums.ProcType.SAVE}
 
       Call RENNONOR.ShowDALHourGlass?.Invoke()
 
-      Dim cnt As New Connection()
+      Dim conn As New Connection()
       Dim cmd As SqlCommand
-      Dim tickStart As Long = DateTime.Now.Ticks
+      Dim startTicks As Long = DateTime.Now.Ticks
       ' The inner Finally clears the related import caches after every attempt, including failed
       ' connections and failed saves.
       Try
-        If Not cnt.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-          Throw New Exception(cnt.ConnectionError)
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+          Throw New Exception(conn.ConnectionError)
         Else
-          cmd = New SqlCommand() With {.Connection = cnt.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(337), .CommandText = ret.ProcName}
+          cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPriceImport), .CommandText = result.ProcName}
 
           'Add parameters as SqlParameters into the request body
           cmd.Parameters.AddRange(Parameters.ToArray)
@@ -49,31 +49,31 @@ Partial Public Class API
           If cmd.Parameters("@SupplierPriceID").Value Is DBNull.Value Then
             Throw New Exception("No value was returned for SupplierPriceID")
           Else
-            ret.ReturnValue = DirectCast(cmd.Parameters("@SupplierPriceID").Value, Integer?)
+            result.ReturnValue = DirectCast(cmd.Parameters("@SupplierPriceID").Value, Integer?)
           End If
 
-                    ret.Finalise(spName, tickStart)
+                    result.Finalise(webUserName, startTicks)
                 End If
 
             Catch ex As SqlClient.SqlException
-                ret.Finalise(spName, tickStart, sqlException:=ex)
+                result.Finalise(webUserName, startTicks, sqlException:=ex)
 
             Catch ex As Exception
                 'Unhandled exception
-                ret.Finalise(spName, tickStart, exception:=ex)
+                result.Finalise(webUserName, startTicks, exception:=ex)
 
             Finally
                 'Expire related caches
                 CacheExpiry.ExpireSaveRelatedCache()
 
-                If cnt IsNot Nothing Then
-                    cnt.CloseConn()
+                If conn IsNot Nothing Then
+                    conn.CloseConn()
                 End If
 
-                cnt.Dispose()
+                conn.Dispose()
             End Try
 
-      Return ret
+      Return result
     Finally
       Call RENNONOR.HideDALHourGlass?.Invoke()
     End Try

@@ -40,67 +40,67 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
         Public Function Execute() As ProcResult
 
             ' The proc takes no parameters, so this list stays empty.
-            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), sLogList As String = Nothing
+            Dim result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                _Result = New ProcResult() With {.ProcName = "usp_ProcessSupplierPriceImport_Delete" _
+                result = New ProcResult() With {.ProcName = "usp_ProcessSupplierPriceImport_Delete" _
                                                  , .RootName = "SupplierPriceImport_Delete" _
-                                                 , .Parameters = _Parameters _
+                                                 , .Parameters = parameters _
                                                  , .ProcType = Enums.ProcType.PROCESS _
                                                  }
 
                 If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '' Load Data from source table:-
-                Dim _Conn As New Connection, _Command As New System.Data.SqlClient.SqlCommand
-                Dim _startTicks As Long = DateTime.Now.Ticks
+                Dim conn As New Connection, cmd As New System.Data.SqlClient.SqlCommand
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
                     ' The builder is reset before the handler is attached so messages from earlier
                     ' calls are not carried over.
                     _infoMessage = New Text.StringBuilder
-                    If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(_Conn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    _Command.Connection = _Conn.Conn
-                    _Command.CommandType = CommandType.StoredProcedure
-                    _Command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(281)
-                    _Command.CommandText = _Result.ProcName
-                    _Command.Parameters.AddRange(_Parameters.ToArray)
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSupplierPriceImport_Delete)
+                    cmd.CommandText = result.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' InfoMessage delivers PRINT output and low-severity messages, which
                     ' ExecuteNonQuery would otherwise discard.
-                    AddHandler _Command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-                    _Command.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
-                    _Result.Finalise(sLogList, _startTicks)
+                    result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(sLogList, _startTicks, , , SQLEx)
+                    result.Finalise(webUserName, startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(sLogList, _startTicks, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
 
                     ' This is set in Finally so messages printed before a failure are still
                     ' returned.
-                    _Result.Information = _infoMessage
+                    result.Information = _infoMessage
 
                     ' Connection is only set once the open succeeded. Detaching stops this
                     ' instance from collecting messages from later use of that connection.
-                    If _Command.Connection IsNot Nothing Then RemoveHandler _Command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     '' Cache expiry for all product related
                     CacheExpiry.ExpireProcessRelatedCache()
                     '' Close the DB when we are done:-
-                    If _Conn IsNot Nothing Then _Conn.CloseConn()
-                    _Conn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
-                Return _Result
+                Return result
 
             Finally
                 If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()

@@ -31,14 +31,14 @@ Namespace DAL.Silos.SupplierPrice_Commit
 
         Public Function Execute() As ProcResult
 
-            Dim procParameters As New List(Of SqlParameter)
-            Dim cacheError As String = Nothing
+            Dim parameters As New List(Of SqlParameter)
+            Dim webUserName As String = Nothing
 
             ' Set before the Try, so activity is recorded even when the run fails.
             RENNONOR.LastActivityDateTime = Date.Now
 
             Try
-                Dim procResult As New ProcResult With {.ProcName = "usp_ProcessSupplierPrice_Commit", .RootName = "SupplierPrice_Commit", .Parameters = procParameters, .ProcType = Constants.Enums.ProcType.PROCESS}
+                Dim procResult As New ProcResult With {.ProcName = "usp_ProcessSupplierPrice_Commit", .RootName = "SupplierPrice_Commit", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -55,21 +55,21 @@ Namespace DAL.Silos.SupplierPrice_Commit
 
                     cmd.Connection = Conn.Conn
                     cmd.CommandType = Data.CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(280)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSupplierPrice_Commit)
                     cmd.CommandText = procResult.ProcName
-                    cmd.Parameters.AddRange(procParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()
 
-                    procResult.Finalise(cacheError, startTicks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' This Catch must stay ahead of the general one. SQL errors go to Finalise's
                     ' fifth argument, and other errors go to its fourth.
-                    procResult.Finalise(cacheError, startTicks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(cacheError, startTicks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     procResult.Information = _infoMessage
                     ' cmd.Connection is Nothing when OpenConn failed. Removing the handler stops

@@ -38,11 +38,11 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
         .RootName = "SupplierPrice_InvalidImport",
         .RootDisplayName = "SupplierPrice_InvalidImport"
       }
-      Dim userName As String = Nothing
-      Dim dataLayer As DAL.Framework.Connection
+      Dim webUserName As String = Nothing
+      Dim conn As DAL.Framework.Connection
       Dim sqlCommand As SqlCommand
-      Dim sqlDataAdapater As SqlDataAdapter
-      Dim sqlExecTime As Long
+      Dim adapter As SqlDataAdapter
+      Dim startTicks As Long
       Dim dt As DataTable
       RENNONOR.LastActivityDateTime = Date.Now
       Try
@@ -62,27 +62,27 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
         If cacheItem.MasterData Is Nothing Then
           ' The creation time in ticks becomes the cache ID used by CacheExists.
           cacheItem.CacheItemID = Date.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(1942)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(1942)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(1942)
-          dataLayer = New DAL.Framework.Connection
-          sqlDataAdapater = New SqlClient.SqlDataAdapter
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierPrice_InvalidImport)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierPrice_InvalidImport)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice_InvalidImport)
+          conn = New DAL.Framework.Connection
+          adapter = New SqlClient.SqlDataAdapter
           dt = New DataTable
-          sqlExecTime = Date.Now.Ticks
+          startTicks = Date.Now.Ticks
           cacheItem.Parameters = cacheItem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If Not dataLayer.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayer.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
             sqlCommand = New SqlClient.SqlCommand With {
-                            .Connection = dataLayer.Conn,
+                            .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = cacheItem.QueryTimeout,
                             .CommandText = cacheItem.ProcName
                           }
             sqlCommand.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            sqlDataAdapater.SelectCommand = sqlCommand
+            adapter.SelectCommand = sqlCommand
             dt.BeginLoadData()
-            sqlDataAdapater.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
             ' Rows beyond MaxRows are dropped and flagged. For example, 12,000 rows with MaxRows
             ' 10,000 keeps the first 10,000 and sets IsMaxRows.
@@ -94,15 +94,15 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
             ' Only a fully loaded table is cached; a failed load is reported through Finalise and
             ' never stored.
             CacheItemList.Add(cacheItem)
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, Nothing, Nothing, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlEx As System.Data.SqlClient.SqlException
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, Nothing, sqlEx, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, ex, Nothing, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            dataLayer?.CloseConn()
-            dataLayer.Dispose()
-            sqlDataAdapater.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
           ' A failed load returns here, so the truncation notice is skipped, while the outer
           ' Finally still hides the busy indicator.

@@ -44,11 +44,11 @@ Namespace DAL.Silos.SupplierPrice_List
         .RootName = "SupplierPrice_List",
         .RootDisplayName = "SupplierPrice_List"
       }
-      Dim userName As String = Nothing
-      Dim dataLayer As DAL.Framework.Connection
+      Dim webUserName As String = Nothing
+      Dim conn As DAL.Framework.Connection
       Dim sqlCommand As SqlCommand
-      Dim sqlDataAdapater As SqlDataAdapter
-      Dim sqlExecTime As Long
+      Dim adapter As SqlDataAdapter
+      Dim startTicks As Long
       Dim dt As DataTable
       RENNONOR.LastActivityDateTime = Date.Now
       Try
@@ -106,27 +106,27 @@ Namespace DAL.Silos.SupplierPrice_List
         ' Reached with MasterData empty only when no cached entry qualified.
         If cacheItem.MasterData Is Nothing Then
           cacheItem.CacheItemID = Date.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18421)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18421)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18421)
-          dataLayer = New DAL.Framework.Connection
-          sqlDataAdapater = New SqlClient.SqlDataAdapter
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierPrice_List)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierPrice_List)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice_List)
+          conn = New DAL.Framework.Connection
+          adapter = New SqlClient.SqlDataAdapter
           dt = New DataTable
-          sqlExecTime = Date.Now.Ticks
+          startTicks = Date.Now.Ticks
           cacheItem.Parameters = cacheItem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
-            If Not dataLayer.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayer.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
             sqlCommand = New SqlClient.SqlCommand With {
-                          .Connection = dataLayer.Conn,
+                          .Connection = conn.Conn,
                           .CommandType = CommandType.StoredProcedure,
                           .CommandTimeout = cacheItem.QueryTimeout,
                           .CommandText = cacheItem.ProcName
                         }
             sqlCommand.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            sqlDataAdapater.SelectCommand = sqlCommand
+            adapter.SelectCommand = sqlCommand
             dt.BeginLoadData()
-            sqlDataAdapater.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
             ' Same cut as the first MaxRows rows; IsMaxRows later limits reuse to identical
             ' filters.
@@ -137,15 +137,15 @@ Namespace DAL.Silos.SupplierPrice_List
             cacheItem.MasterData = dt
             ' Only a successful load is cached; failures go through Finalise.
             CacheItemList.Add(cacheItem)
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, Nothing, Nothing, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlEx As System.Data.SqlClient.SqlException
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, Nothing, sqlEx, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, ex, Nothing, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
-            dataLayer?.CloseConn()
-            dataLayer.Dispose()
-            sqlDataAdapater.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
           ' A failed load returns here, before truncation handling and ApplyLinq.
           If Not cacheItem.Success Then

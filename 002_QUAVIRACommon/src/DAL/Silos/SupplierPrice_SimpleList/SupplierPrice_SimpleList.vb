@@ -34,7 +34,7 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
             Item.ProcName = "usp_GetSupplierPrice_SimpleList"
             Item.RootName = "SupplierPrice_SimpleList"
             Item.RootDisplayName = "SupplierPrice_SimpleList"
-            Dim ErrorMessage As String = Nothing
+            Dim webUserName As String = Nothing
             ' Stamped on every call, cache hits included.
             RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -73,18 +73,18 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                     ' Get a unique key for this iteration
                     Item.CacheItemID = Date.Now.Ticks
                     ' Set timeout and expiry
-                    Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15206)
-                    Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15206)
-                    Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(15206)
+                    Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierPrice_SimpleList)
+                    Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierPrice_SimpleList)
+                    Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice_SimpleList)
                     ' Create the connection
                     Dim conn As New Connection
                     ' Create the dataadapter
-                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim adapter As New SqlClient.SqlDataAdapter
                     ' Create the data table to hold the records
                     Dim dt As New DataTable
                     ' NB. BeginLoadData
                     ' Improves performance by turning off Notification, Index maintenance, and Constraints. Calling the BeginLoadData method before using the Fill method or Load method loads data into a DataTable efficiently
-                    Dim starttick As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
                     ' Add parameters if any
                     Item.Parameters = Item.SQLParameters
                     ' Initialise the command
@@ -102,10 +102,10 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                         ' Add the parameters if any
                         cmd.Parameters.AddRange(Item.SQLParameters.ToArray)
                         ' The command to extract the data
-                        da.SelectCommand = cmd
+                        adapter.SelectCommand = cmd
                         ' Fill the datatable
                         dt.BeginLoadData()
-                        da.Fill(dt)
+                        adapter.Fill(dt)
                         dt.EndLoadData()
                         Dim resultsCount As Integer = dt.Rows.Count()
                         ' Example: with MaxRows 1000 and 1500 rows returned, the first 1000 are
@@ -119,17 +119,17 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                         Item.MasterData = dt
                         ' Cache this item
                         CacheItemList.Add(Item)
-                        Item.Finalise(ErrorMessage, starttick)
+                        Item.Finalise(webUserName, startTicks)
                     Catch ex As SqlException
-                        Item.Finalise(ErrorMessage, starttick, , , ex)
+                        Item.Finalise(webUserName, startTicks, , , ex)
                     Catch ex As Exception
-                        Item.Finalise(ErrorMessage, starttick, , ex)
+                        Item.Finalise(webUserName, startTicks, , ex)
                     Finally
                         If Not conn Is Nothing Then
                             conn.CloseConn()
                         End If
                         conn.Dispose()
-                        da.Dispose()
+                        adapter.Dispose()
                     End Try
                     ' A failed fetch returns here without filtering.
                     If Item.Success = False Then Return Item

@@ -52,7 +52,7 @@ Namespace DAL.Silos.SupplierPrice_Update
         ''' </summary>
         Public Function Save(ByVal BatchPrice As Decimal?, ByVal BatchSize As Integer?, ByVal ProductID As Integer?, ByVal SupplierPriceID As Integer?, ByVal SupplierQuoteID As Integer?) As ProcResult
             Dim params As New List(Of Data.SqlClient.SqlParameter)
-            Dim identifier As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
@@ -73,22 +73,22 @@ Namespace DAL.Silos.SupplierPrice_Update
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim cache As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
-                    If (cache.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False) Then
-                        Throw New Exception(cache.ConnectionError)
+                    If (conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     cmd = New SqlClient.SqlCommand
 
                     With cmd
-                        .Connection = cache.Conn
+                        .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
 
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15991)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPrice_Update)
 
                         .CommandText = result.ProcName
                     End With
@@ -104,24 +104,24 @@ Namespace DAL.Silos.SupplierPrice_Update
                         result.ReturnValue = DirectCast(cmd.Parameters("@SupplierPriceID").Value, Integer?)
                     End If
 
-                    result.Finalise(identifier, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(identifier, startTicks, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
-                    result.Finalise(identifier, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' This sits in Finally, so related caches are expired even when the save
                     ' fails.
                     CacheExpiry.ExpireSaveRelatedCache()
 
-                    If cache IsNot Nothing Then
-                        cache.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
 
-                    cache.Dispose()
+                    conn.Dispose()
                 End Try
 
                 Return result

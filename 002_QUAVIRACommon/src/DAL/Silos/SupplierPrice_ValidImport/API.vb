@@ -42,7 +42,7 @@ Public Class API
         Dim ci As New CacheItem With {.ProcName = "usp_GetSupplierPrice_ValidImport",
                                       .RootName = "SupplierPrice_ValidImport",
                                       .RootDisplayName = "SupplierPrice_ValidImport"}
-        Dim errors As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Updated on every call, whether the data comes from the cache or the database.
         LastActivityDateTime = Date.Now
@@ -77,10 +77,10 @@ Public Class API
                 ' Get new data
                 Dim conn As Connection = New Connection
                 Dim cmd As SqlCommand
-                Dim da As New SqlDataAdapter
+                Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
                 ' Start time in ticks, passed to Finalise on every outcome.
-                Dim th As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 ' Set the parameters
                 ci.Parameters = ci.SQLParameters
@@ -102,11 +102,11 @@ Public Class API
                     cmd.Parameters.AddRange(ci.SQLParameters.ToArray)
 
                     ' Pass the command to the data adapter 
-                    da.SelectCommand = cmd
+                    adapter.SelectCommand = cmd
 
                     ' run the Fill command
                     dt.BeginLoadData()
-                    da.Fill(dt)
+                    adapter.Fill(dt)
                     dt.EndLoadData()
 
                     ' Check for Max rows
@@ -127,22 +127,22 @@ Public Class API
 
                     ' Reached only after a successful fill, so a failed query never leaves an
                     ' entry in the cache.
-                    ci.Finalise(errors, CType(th, Long))
+                    ci.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
 
                     ' SQL errors go in their own Finalise argument, separate from other
                     ' exceptions.
-                    ci.Finalise(errors, CType(th, Long), , , ex)
+                    ci.Finalise(webUserName, startTicks, , , ex)
 
                 Catch ex As Exception
 
-                    ci.Finalise(errors, CType(th, Long), , ex, , False)
+                    ci.Finalise(webUserName, startTicks, , ex, , False)
 
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
-                    da.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed load returns here, before the max-rows handler runs.

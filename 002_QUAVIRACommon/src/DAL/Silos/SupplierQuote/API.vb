@@ -58,7 +58,7 @@ Namespace DAL.Silos.SupplierQuote
             CacheItem.RootDisplayName = "SupplierQuote"
 
             'Initialise an empty error message (this variable will be set with a DB related error message)
-            Dim ErrMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Update the last activity date/time
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -142,14 +142,14 @@ Namespace DAL.Silos.SupplierQuote
                     CacheItem.CacheItemID = DateTime.Now.Ticks
 
                     'Get the query timeout value for this proc from the DataLayer config
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(162)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierQuote)
 
                     'Get the default cache expiry time (in minutes) for this proc from the DataLayer config
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(162)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierQuote)
 
                     'Get the maximum number of rows that this proc can return should the caller not specify a max number of rows 
                     'to return (to be used to prevent excessive database reads)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(162)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierQuote)
 
                     'Create a new connection
                     Dim Conn As New Connection
@@ -158,7 +158,7 @@ Namespace DAL.Silos.SupplierQuote
                     Dim Cmd As SqlCommand
 
                     'Create a SqlDataAdapter object
-                    Dim SqlAdapter As New SqlDataAdapter
+                    Dim adapter As New SqlDataAdapter
 
                     'Create a DataTable to hold the returned reult set
                     Dim DT As DataTable = New DataTable
@@ -191,12 +191,12 @@ Namespace DAL.Silos.SupplierQuote
 
                         'Add the SqlCommand to the SqlAdapter - this helps speed any subsequent selects against the DataTable.
                         'Then fill the DataTable with the results from the table - without scanning for schema.
-                        SqlAdapter.SelectCommand = Cmd
+                        adapter.SelectCommand = Cmd
                         ' BeginLoadData suspends notifications, index upkeep and constraint checks
                         ' while the rows load. EndLoadData turns them back on and can throw, which
                         ' the general Exception catch below handles.
                         DT.BeginLoadData()
-                        SqlAdapter.Fill(DT)
+                        adapter.Fill(DT)
                         DT.EndLoadData()
                         ' When MaxRows is Nothing, the nullable comparison below yields Nothing,
                         ' which VB treats as False, so no cap applies. With MaxRows 500 and 620
@@ -223,18 +223,18 @@ Namespace DAL.Silos.SupplierQuote
                         CacheItemList.Add(CacheItem)
 
                         'Finalise this cache
-                        CacheItem.Finalise(ErrMsg,
+                        CacheItem.Finalise(webUserName,
                                            StartTimeTicks)
                     Catch ex As SqlException
                         ' SqlException must be caught before Exception because it derives from it.
                         ' It is passed in a different Finalise argument position than a general
                         ' exception, so the two are reported separately.
-                        CacheItem.Finalise(ErrMsg,
+                        CacheItem.Finalise(webUserName,
                                            StartTimeTicks,
                                            , ,
                                            ex)
                     Catch ex As Exception
-                        CacheItem.Finalise(ErrMsg,
+                        CacheItem.Finalise(webUserName,
                                            StartTimeTicks,
                                            , ex)
                     Finally
@@ -244,7 +244,7 @@ Namespace DAL.Silos.SupplierQuote
 
                         'Dispose of the objects
                         Conn.Dispose()
-                        SqlAdapter.Dispose()
+                        adapter.Dispose()
                     End Try
 
                     'Was there an error?
@@ -280,7 +280,7 @@ Namespace DAL.Silos.SupplierQuote
             Dim Parameters As New List(Of SqlParameter)
 
             'Initialise an empty error message (this variable will be set with a DB related error message)
-            Dim ErrMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Update the last activity date/time
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -296,7 +296,7 @@ Namespace DAL.Silos.SupplierQuote
                 Parameters.Add(ParameterHelper.CreateParameter("SupplierQuoteName", SqlDbType.VarChar, ParameterDirection.Input, SupplierQuoteName))
 
                 'Create new ProcResult
-                Dim res As ProcResult = New ProcResult With {
+                Dim result As ProcResult = New ProcResult With {
                     .ProcName = "usp_SaveSupplierQuote",
                     .RootName = "SupplierQuote",
                     .Parameters = Parameters,
@@ -319,8 +319,8 @@ Namespace DAL.Silos.SupplierQuote
                     Cmd = New SqlCommand With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(338),
-                        .CommandText = res.ProcName
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierQuote),
+                        .CommandText = result.ProcName
                     }
 
                     'Add the parameters into the SqlCommand object
@@ -333,21 +333,21 @@ Namespace DAL.Silos.SupplierQuote
                     If Cmd.Parameters("@SupplierQuoteID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SupplierQuoteID")
 
                     'Set back the id in the returned ProcResult
-                    res.ReturnValue = DirectCast(Cmd.Parameters("@SupplierQuoteID").Value, Integer?)
+                    result.ReturnValue = DirectCast(Cmd.Parameters("@SupplierQuoteID").Value, Integer?)
 
                     'Finalise this result
-                    res.Finalise(ErrMsg,
+                    result.Finalise(webUserName,
                             startTimer:=StartTimeTicks)
 
                 Catch ex As SqlException
                     ' A SqlException goes into its own Finalise argument position, apart from a
                     ' general exception.
-                    res.Finalise(ErrMsg,
+                    result.Finalise(webUserName,
                             StartTimeTicks,
                             , ,
                             ex)
                 Catch ex As Exception
-                    res.Finalise(ErrMsg,
+                    result.Finalise(webUserName,
                             StartTimeTicks,
                             , ex)
                 Finally
@@ -362,9 +362,9 @@ Namespace DAL.Silos.SupplierQuote
                     Conn.Dispose()
                 End Try
 
-                ' Exceptions from the database call have already been absorbed into res, so
+                ' Exceptions from the database call have already been absorbed into result, so
                 ' callers must read the outcome from it rather than catch.
-                Return res
+                Return result
 
             Finally
 
@@ -384,7 +384,7 @@ Namespace DAL.Silos.SupplierQuote
             Dim Parameters As New List(Of SqlParameter)
 
             'Initialise an empty error message (this variable will be set with a DB related error message)
-            Dim ErrMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Update the last activity date/time
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -394,7 +394,7 @@ Namespace DAL.Silos.SupplierQuote
                 Parameters.Add(ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
 
                 'Create new ProcResult without a CacheItem
-                Dim res As ProcResult = New ProcResult With {
+                Dim result As ProcResult = New ProcResult With {
                     .ProcName = "usp_DeleteSupplierQuote",
                     .RootName = "SupplierQuote",
                     .Parameters = Parameters,
@@ -418,8 +418,8 @@ Namespace DAL.Silos.SupplierQuote
                     'Create a new SQLCommand object, passing in the Connection and specifying the query type (Stored Proc).
                     Cmd = New SqlCommand With {.Connection = Conn.Conn,
                                                     .CommandType = CommandType.StoredProcedure,
-                                                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20750),
-                                                    .CommandText = res.ProcName}
+                                                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierQuote),
+                                                    .CommandText = result.ProcName}
                     'Add the parameters into the SqlCommand object
                     Cmd.Parameters.AddRange(Parameters.ToArray())
 
@@ -427,18 +427,18 @@ Namespace DAL.Silos.SupplierQuote
                     Cmd.ExecuteNonQuery()
 
                     'Finalise this result
-                    res.Finalise(ErrMsg,
+                    result.Finalise(webUserName,
                                 startTimer:=StartTimeTicks)
 
                 Catch ex As SqlException
                     ' A SqlException goes into its own Finalise argument position, apart from a
                     ' general exception.
-                    res.Finalise(ErrMsg,
+                    result.Finalise(webUserName,
                                 StartTimeTicks,
                                 , ,
                                 ex)
                 Catch ex As Exception
-                    res.Finalise(ErrMsg,
+                    result.Finalise(webUserName,
                                 StartTimeTicks,
                                 , ex)
                 Finally
@@ -453,9 +453,9 @@ Namespace DAL.Silos.SupplierQuote
                     Conn.Dispose()
                 End Try
 
-                ' Exceptions from the database call have already been absorbed into res, so
+                ' Exceptions from the database call have already been absorbed into result, so
                 ' callers must read the outcome from it rather than catch.
-                Return res
+                Return result
 
             Finally
 

@@ -31,7 +31,7 @@ Public Class API
         Result.RootName = "SupplierType"
         Result.RootDisplayName = "SupplierType"
 
-        Dim sLastCallingMethod As String = Nothing
+        Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
 
@@ -51,14 +51,14 @@ Public Class API
             If Result.MasterData Is Nothing Then
                 ' Creation ticks serve as the cache item ID.
                 Result.CacheItemID = Date.Now.Ticks
-                Result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(164)
-                Result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(164)
-                Result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(164)
+                Result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierType)
+                Result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierType)
+                Result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierType)
 
                 Dim Conn As New Framework.Connection
 
                 Dim SqlCommand As SqlClient.SqlCommand
-                Dim SQLData As New SqlClient.SqlDataAdapter
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim DT As New DataTable
                 Dim StartTicks As Long = Date.Now.Ticks
 
@@ -73,9 +73,9 @@ Public Class API
                                          .CommandTimeout = Result.QueryTimeout,
                                          .CommandText = Result.ProcName}
                     SqlCommand.Parameters.AddRange(Result.SQLParameters.ToArray)
-                    SQLData.SelectCommand = SqlCommand
+                    adapter.SelectCommand = SqlCommand
                     DT.BeginLoadData()
-                    SQLData.Fill(DT)
+                    adapter.Fill(DT)
                     DT.EndLoadData()
 
                     ' Example: MaxRows 500 and 650 rows returned keeps the first 500 and sets
@@ -90,17 +90,17 @@ Public Class API
                     ' Only a fill that got this far is cached, so failed reads are queried again
                     ' on the next call.
                     CacheItemList.Add(Result)
-                    Result.Finalise(sLastCallingMethod, StartTicks)
-                Catch ex_ As SqlClient.SqlException
-                    Result.Finalise(sLastCallingMethod, StartTicks, , , ex_)
+                    Result.Finalise(webUserName, StartTicks)
+                Catch sqlEx As SqlClient.SqlException
+                    Result.Finalise(webUserName, StartTicks, , , sqlEx)
                 Catch ex As Exception
-                    Result.Finalise(sLastCallingMethod, StartTicks, , ex)
+                    Result.Finalise(webUserName, StartTicks, , ex)
                 Finally
                     ' Runs whether or not the fill succeeded, so the connection and adapter are
                     ' always released.
                     If Conn IsNot Nothing Then Conn.CloseConn()
                     Conn.Dispose()
-                    SQLData.Dispose()
+                    adapter.Dispose()
                 End Try
                 'If No Data Or Error Then Exit This Part
                 If Not Result.Success Then Return Result
@@ -123,17 +123,17 @@ Public Class API
     ''' </summary>
     Public Function Save(SupplierTypeID As Integer?,
                          SupplierTypeName As String) As Framework.ProcResult
-        Dim Params As New List(Of SqlClient.SqlParameter)
-        Dim sLastCallingMethod As String = Nothing
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try  'We need to show the HourGlass if called from a DAL Method
-            Params.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierTypeID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeName", SqlDbType.VarChar, ParameterDirection.Input, SupplierTypeName))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierTypeID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeName", SqlDbType.VarChar, ParameterDirection.Input, SupplierTypeName))
 
 
             ' Errors from building the parameters above escape to the caller. Database errors are
             ' captured by Finalise instead.
-            Dim  Result As New Framework.ProcResult With {.ProcName = "usp_SaveSupplierType", .RootName = "SupplierType", .Parameters = Params, .ProcType = Constants.Enums.ProcType.SAVE}
+            Dim  Result As New Framework.ProcResult With {.ProcName = "usp_SaveSupplierType", .RootName = "SupplierType", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
             Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke
             Dim Conn As New Framework.Connection
 
@@ -143,20 +143,20 @@ Public Class API
                 If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Conn.ConnectionError)
                 SqlCommand = New SqlClient.SqlCommand With {.Connection = Conn.Conn,
                                          .CommandType = CommandType.StoredProcedure,
-                                         .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(339),
+                                         .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierType),
                                          .CommandText = Result.ProcName}
-                SqlCommand.Parameters.AddRange(Params.ToArray)
+                SqlCommand.Parameters.AddRange(parameters.ToArray)
                 SqlCommand.ExecuteNonQuery()
                 ' A DBNull ID is treated as a failed save even if ExecuteNonQuery raised nothing.
                 If SqlCommand.Parameters("@SupplierTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SupplierTypeID")
                 Result.ReturnValue = SqlCommand.Parameters("@SupplierTypeID").Value
 
-                Result.Finalise(sLastCallingMethod, StartTicks)
+                Result.Finalise(webUserName, StartTicks)
 
-            Catch ex_ As SqlClient.SqlException
-                Result.Finalise(sLastCallingMethod, StartTicks, , , ex_)
+            Catch sqlEx As SqlClient.SqlException
+                Result.Finalise(webUserName, StartTicks, , , sqlEx)
             Catch ex As Exception
-                Result.Finalise(sLastCallingMethod, StartTicks, , ex)
+                Result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 ' Clears the dependent caches even when the save failed, so the next reads go to
                 ' the database.
@@ -175,15 +175,15 @@ Public Class API
     ''' Nothing is read back, so success means only that the procedure raised no error.
     ''' </summary>
     Public Function Delete(SupplierTypeID As Integer?) As Framework.ProcResult
-        Dim Params As New List(Of SqlClient.SqlParameter)
-        Dim sLastCallingMethod As String = Nothing
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
         Try  'We need to show the HourGlass if called from a DAL Method
-            Params.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.Input, SupplierTypeID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.Input, SupplierTypeID))
 
 
-            Dim  Result As New Framework.ProcResult With {.ProcName = "usp_DeleteSupplierType", .RootName = "SupplierType", .Parameters = Params, .ProcType = Constants.Enums.ProcType.DELETE}
+            Dim  Result As New Framework.ProcResult With {.ProcName = "usp_DeleteSupplierType", .RootName = "SupplierType", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
             Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke
             Dim Conn As New Framework.Connection
 
@@ -193,18 +193,18 @@ Public Class API
                 If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Conn.ConnectionError)
                 SqlCommand = New SqlClient.SqlCommand With {.Connection = Conn.Conn,
                                          .CommandType = CommandType.StoredProcedure,
-                                         .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(42),
+                                         .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierType),
                                          .CommandText = Result.ProcName}
-                SqlCommand.Parameters.AddRange(Params.ToArray)
+                SqlCommand.Parameters.AddRange(parameters.ToArray)
                 SqlCommand.ExecuteNonQuery()
 
 
-                Result.Finalise(sLastCallingMethod, StartTicks)
+                Result.Finalise(webUserName, StartTicks)
 
-            Catch ex_ As SqlClient.SqlException
-                Result.Finalise(sLastCallingMethod, StartTicks, , , ex_)
+            Catch sqlEx As SqlClient.SqlException
+                Result.Finalise(webUserName, StartTicks, , , sqlEx)
             Catch ex As Exception
-                Result.Finalise(sLastCallingMethod, StartTicks, , ex)
+                Result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 ' Clears the related caches on failure as well as on success.
                 CacheExpiry.ExpireDeleteRelatedCache()

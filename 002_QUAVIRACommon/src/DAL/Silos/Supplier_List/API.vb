@@ -39,7 +39,7 @@ Namespace DAL.Silos.Supplier_List
       cacheEntry.ProcName = "usp_GetSupplier_List"
       cacheEntry.RootName = "Supplier_List"
       cacheEntry.RootDisplayName = "Supplier_List"
-      Dim errorText As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
@@ -84,15 +84,15 @@ Namespace DAL.Silos.Supplier_List
         If cacheEntry.MasterData Is Nothing Then
 
           cacheEntry.CacheItemID = DateTime.Now.Ticks
-          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15241)
-          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15241)
-          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(15241)
+          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplier_List)
+          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplier_List)
+          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplier_List)
 
           Dim conn As New Connection()
           Dim Cmd As SqlCommand
-          Dim da As New SqlDataAdapter()
+          Dim adapter As New SqlDataAdapter()
           Dim dt As New DataTable
-          Dim startTimeTicks As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
           cacheEntry.Parameters = cacheEntry.SQLParameters
 
           Try
@@ -113,10 +113,10 @@ Namespace DAL.Silos.Supplier_List
             ' by another command's collection cannot be added, so the list stored in Parameters is
             ' not passed here.
             Cmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
-            da.SelectCommand = Cmd
+            adapter.SelectCommand = Cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             Dim totalRowsFound As Integer = dt.Rows.Count
@@ -131,18 +131,18 @@ Namespace DAL.Silos.Supplier_List
             ' Only a list that loaded without error is cached; a failed load is never added.
             CacheItemList.Add(cacheEntry)
 
-            cacheEntry.Finalise(errorText, startTimeTicks, Nothing, Nothing, Nothing, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlException
-            cacheEntry.Finalise(errorText, startTimeTicks, Nothing, Nothing, ex, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            cacheEntry.Finalise(errorText, startTimeTicks, Nothing, ex, Nothing, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then
               conn.CloseConn()
             End If
             conn.Dispose()
-            da.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed load returns the unfiltered entry with its error, skipping the max-rows

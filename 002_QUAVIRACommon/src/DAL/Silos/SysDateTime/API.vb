@@ -34,7 +34,7 @@ Public Class API
         CacheData.RootName = "SysDateTime"
         CacheData.RootDisplayName = "SysDateTime"
 
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
 
         Try
@@ -62,13 +62,13 @@ Public Class API
                 CacheData.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetSysDateTime)
 
 
-                Dim _Conn As New Connection
-                Dim _SqlCmd As SqlCommand
-                Dim _MasterSqlDA As New SqlDataAdapter
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim _MasterDT As New DataTable
 
                 ' Captured before connecting, so the time passed to Finalise includes the query.
-                Dim _CacheItemCreationDateTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 CacheData.Parameters = CacheData.SQLParameters
 
@@ -78,22 +78,22 @@ Public Class API
 
                     ' A failed open becomes an ordinary Exception, which the general Catch
                     ' records.
-                    If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(_Conn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    _SqlCmd = New SqlCommand() With {
-                                    .Connection = _Conn.Conn,
+                    cmd = New SqlCommand() With {
+                                    .Connection = conn.Conn,
                                     .CommandType = CommandType.StoredProcedure,
                                     .CommandTimeout = CacheData.QueryTimeout,
                                     .CommandText = CacheData.ProcName
                                 }
-                    _SqlCmd.Parameters.AddRange(CacheData.SQLParameters.ToArray())
+                    cmd.Parameters.AddRange(CacheData.SQLParameters.ToArray())
 
-                    _MasterSqlDA.SelectCommand = _SqlCmd
+                    adapter.SelectCommand = cmd
 
                     _MasterDT.BeginLoadData()
-                    _MasterSqlDA.Fill(_MasterDT)
+                    adapter.Fill(_MasterDT)
                     _MasterDT.EndLoadData()
 
                     Dim rowCount = _MasterDT.Rows.Count
@@ -113,23 +113,23 @@ Public Class API
                     ' queries again.
                     CacheItemList.Add(CacheData)
 
-                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime)
+                    CacheData.Finalise(webUserName, startTicks)
 
 
                 Catch sqlex As SqlException
 
-                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime, , , sqlex)
+                    CacheData.Finalise(webUserName, startTicks, , , sqlex)
 
                 Catch ex As Exception
 
-                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime, , ex)
+                    CacheData.Finalise(webUserName, startTicks, , ex)
 
                 Finally
 
-                    If _Conn IsNot Nothing Then _Conn.CloseConn()
-                    _Conn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
 
-                    _MasterSqlDA.Dispose()
+                    adapter.Dispose()
 
                 End Try
 

@@ -55,7 +55,7 @@ Namespace DAL.Silos.TillReconciliation
       ci.RootDisplayName = "TillReconciliation"
 
 
-      Dim methodName As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' Set before the cache check, so a cache hit also counts as activity.
       RENNONOR.LastActivityDateTime = Date.Now
@@ -114,13 +114,13 @@ Namespace DAL.Silos.TillReconciliation
           ' Prepare for the call
 
           ci.CacheItemID = DateTime.Now.Ticks
-          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(165)
-          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(165)
-          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(165)
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTillReconciliation)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTillReconciliation)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTillReconciliation)
 
-          Dim l_Connection As New Connection
-          Dim l_SQLCommand As SqlCommand
-          Dim l_SQLDataAdapter As New SqlDataAdapter
+          Dim conn As New Connection
+          Dim cmd As SqlCommand
+          Dim adapter As New SqlDataAdapter
           Dim l_DataTable As New DataTable
 
           ' Taken after the settings lookups, so the time given to Finalise covers the connection
@@ -136,34 +136,34 @@ Namespace DAL.Silos.TillReconciliation
 
             ' Open the DB connection
 
-            If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                                          _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
               ' Raised inside the Try so a connection failure comes back as an unsuccessful
               ' result, not as an exception to the caller.
-              Throw New Exception(l_Connection.ConnectionError)
+              Throw New Exception(conn.ConnectionError)
 
             End If
 
 
             ' Prepare and call the procedure
 
-            l_SQLCommand = New SqlCommand With
+            cmd = New SqlCommand With
               {
-                .Connection = l_Connection.Conn,
+                .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
                 .CommandTimeout = ci.QueryTimeout,
                 .CommandText = ci.ProcName
               }
 
-            l_SQLCommand.Parameters.AddRange(ci.SQLParameters.ToArray)
+            cmd.Parameters.AddRange(ci.SQLParameters.ToArray)
 
-            l_SQLDataAdapter.SelectCommand = l_SQLCommand
+            adapter.SelectCommand = cmd
 
             ' BeginLoadData suspends notifications, index upkeep and constraints during Fill, and
             ' EndLoadData reapplies them.
             l_DataTable.BeginLoadData()
-            l_SQLDataAdapter.Fill(l_DataTable)
+            adapter.Fill(l_DataTable)
             l_DataTable.EndLoadData()
 
             ' Deal with returned rows
@@ -188,24 +188,24 @@ Namespace DAL.Silos.TillReconciliation
 
             ' Finalise
 
-            ci.Finalise(methodName, startTicks)
+            ci.Finalise(webUserName, startTicks)
 
           Catch ex As SqlException
             ' A SqlException goes in the fifth argument and any other exception in the fourth.
-            ci.Finalise(methodName, startTicks, , , ex)
+            ci.Finalise(webUserName, startTicks, , , ex)
 
           Catch ex As Exception
-            ci.Finalise(methodName, startTicks, , ex)
+            ci.Finalise(webUserName, startTicks, , ex)
 
           Finally
 
             ' Close the DB connection and tidy up
-            If l_Connection IsNot Nothing Then
+            If conn IsNot Nothing Then
               ' Runs on every path, including connection and query failures.
-              l_Connection.CloseConn()
+              conn.CloseConn()
             End If
-            l_Connection.Dispose()
-            l_SQLDataAdapter.Dispose()
+            conn.Dispose()
+            adapter.Dispose()
 
           End Try
 
@@ -255,88 +255,88 @@ Namespace DAL.Silos.TillReconciliation
                          Notes As String,
                          TillReconciliationID As Integer?) As ProcResult
 
-      Dim l_SQLParameters As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
 
       Const cl_ProcName As String = "usp_SaveTillReconciliation"
 
-      Dim methodName As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
       Try
 
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CardsActualBalance", SqlDbType.Money, ParameterDirection.Input, CardsActualBalance))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashActualBalance", SqlDbType.Money, ParameterDirection.Input, CashActualBalance))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashBanked", SqlDbType.Money, ParameterDirection.Input, CashBanked))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashFromSafe", SqlDbType.Money, ParameterDirection.Input, CashFromSafe))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashSpent", SqlDbType.Money, ParameterDirection.Input, CashSpent))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashToSafe", SqlDbType.Money, ParameterDirection.Input, CashToSafe))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("ChequesActualBalance", SqlDbType.Money, ParameterDirection.Input, ChequesActualBalance))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("ChequesBanked", SqlDbType.Money, ParameterDirection.Input, ChequesBanked))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CardsActualBalance", SqlDbType.Money, ParameterDirection.Input, CardsActualBalance))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CashActualBalance", SqlDbType.Money, ParameterDirection.Input, CashActualBalance))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CashBanked", SqlDbType.Money, ParameterDirection.Input, CashBanked))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CashFromSafe", SqlDbType.Money, ParameterDirection.Input, CashFromSafe))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CashSpent", SqlDbType.Money, ParameterDirection.Input, CashSpent))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CashToSafe", SqlDbType.Money, ParameterDirection.Input, CashToSafe))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("ChequesActualBalance", SqlDbType.Money, ParameterDirection.Input, ChequesActualBalance))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("ChequesBanked", SqlDbType.Money, ParameterDirection.Input, ChequesBanked))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
         ' InputOutput so the ID set by the procedure comes back in this parameter.
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
 
-        Dim l_ProcResult As New ProcResult With {.ProcName = cl_ProcName,
+        Dim result As New ProcResult With {.ProcName = cl_ProcName,
                                                  .RootName = "TillReconciliation",
-                                                 .Parameters = l_SQLParameters,
+                                                 .Parameters = parameters,
                                                  .ProcType = ProcType.SAVE}
 
         ' Placed inside the outer Try so the Hide in its Finally always pairs with this Show.
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim l_Connection As New Connection
-        Dim ClientSQLConnection As SqlCommand
+        Dim conn As New Connection
+        Dim cmd As SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
-          If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                                        _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-            Throw New Exception(l_Connection.ConnectionError)
+            Throw New Exception(conn.ConnectionError)
 
           End If
 
-          ClientSQLConnection = New SqlCommand With
+          cmd = New SqlCommand With
             {
-              .Connection = l_Connection.Conn,
+              .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(340),
-              .CommandText = l_ProcResult.ProcName
+              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTillReconciliation),
+              .CommandText = result.ProcName
             }
 
-          ClientSQLConnection.Parameters.AddRange(l_SQLParameters.ToArray)
-          ClientSQLConnection.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
           ' ADO.NET reports an SQL NULL output as DBNull.Value, not Nothing. Throwing here marks
           ' the result failed even though the procedure has already run.
-          If ClientSQLConnection.Parameters("@TillReconciliationID").Value Is DBNull.Value Then
+          If cmd.Parameters("@TillReconciliationID").Value Is DBNull.Value Then
 
             Throw New Exception("No value was returned for TillReconciliationID")
 
           Else
 
-            l_ProcResult.ReturnValue = ClientSQLConnection.Parameters("@TillReconciliationID").Value
+            result.ReturnValue = cmd.Parameters("@TillReconciliationID").Value
 
           End If
 
-          l_ProcResult.Finalise(methodName, startTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          l_ProcResult.Finalise(methodName, startTicks, , , ex)
+          result.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
-          l_ProcResult.Finalise(methodName, startTicks, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
           ' In Finally, so a failed or timed-out save still forces the next Get and list load to
           ' read from the database.
           CacheExpiry.ExpireSaveRelatedCache()
-          If l_Connection IsNot Nothing Then l_Connection.CloseConn()
-          l_Connection.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
 
         End Try
 
-        Return l_ProcResult
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()
@@ -352,66 +352,66 @@ Namespace DAL.Silos.TillReconciliation
     ''' </summary>
     Public Function Delete(ByVal TillReconciliationID As Integer?) As ProcResult
 
-      Dim l_SQLParameters As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
 
       Const cl_ProcName As String = "usp_DeleteTillReconciliation"
 
-      Dim methodName As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
       Try
 
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.Input, TillReconciliationID))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.Input, TillReconciliationID))
 
-        Dim l_ProcResult As New ProcResult With {.ProcName = cl_ProcName,
+        Dim result As New ProcResult With {.ProcName = cl_ProcName,
                                                  .RootName = "TillReconciliation",
-                                                 .Parameters = l_SQLParameters,
+                                                 .Parameters = parameters,
                                                  .ProcType = ProcType.DELETE}
 
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim l_Connection As New Connection
+        Dim conn As New Connection
 
-        Dim ClientSQLConnection As SqlCommand
+        Dim cmd As SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
-          If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                                        _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-            Throw New Exception(l_Connection.ConnectionError)
+            Throw New Exception(conn.ConnectionError)
 
           End If
 
-          ClientSQLConnection = New SqlCommand With
+          cmd = New SqlCommand With
             {
-              .Connection = l_Connection.Conn,
+              .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(43),
-              .CommandText = l_ProcResult.ProcName
+              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTillReconciliation),
+              .CommandText = result.ProcName
             }
 
-          ClientSQLConnection.Parameters.AddRange(l_SQLParameters.ToArray)
-          ClientSQLConnection.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
-          l_ProcResult.Finalise(methodName, startTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          l_ProcResult.Finalise(methodName, startTicks, , , ex)
+          result.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
-          l_ProcResult.Finalise(methodName, startTicks, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
 
         Finally
 
           ' Cleared on failure too, as in Save.
           CacheExpiry.ExpireDeleteRelatedCache()
-          If l_Connection IsNot Nothing Then l_Connection.CloseConn()
-          l_Connection.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
 
         End Try
 
-        Return l_ProcResult
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke()

@@ -49,7 +49,7 @@ Public Class API
     cacheItem.RootName = "VATRate"
     cacheItem.RootDisplayName = "VATRate"
 
-    Dim invokerClassAndProc As String = Nothing
+    Dim webUserName As String = Nothing
 
     Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -103,17 +103,17 @@ Public Class API
         ' Ticks serve as the ID. Two fetches in the same tick would share an ID, and CacheExists
         ' still reports True for it.
         cacheItem.CacheItemID = Date.Now.Ticks
-        cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(168)
-        cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(168)
-        cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(168)
+        cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVATRate)
+        cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVATRate)
+        cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVATRate)
 
 #End Region 'Set DAL-Related Cache Item Properties
 
         Using conn As New Framework.Connection
-          Dim sqlCmd As SqlClient.SqlCommand
+          Dim cmd As SqlClient.SqlCommand
           Dim sqlDataAdapter As New SqlClient.SqlDataAdapter
           Dim dtResult As New DataTable
-          Dim dtStart As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           ' Parameters is set before the call so that Finalise has them for the report even when
           ' the call fails.
@@ -130,14 +130,14 @@ Public Class API
                              _appDbCredentials.UserName,
                              _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
 
-            sqlCmd = New SqlClient.SqlCommand With {
+            cmd = New SqlClient.SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
                 .CommandTimeout = cacheItem.QueryTimeout,
                 .CommandText = cacheItem.ProcName
             }
-            sqlCmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
-            sqlDataAdapter.SelectCommand = sqlCmd
+            cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+            sqlDataAdapter.SelectCommand = cmd
             dtResult.BeginLoadData()
             sqlDataAdapter.Fill(dtResult)
             dtResult.EndLoadData()
@@ -158,12 +158,12 @@ Public Class API
             ' cache.
             CacheItemList.Add(cacheItem)
 
-            cacheItem.Finalise(invokerClassAndProc, dtStart)
+            cacheItem.Finalise(webUserName, startTicks)
 
           Catch sqlEx As SqlClient.SqlException
-            cacheItem.Finalise(invokerClassAndProc, dtStart, Nothing, Nothing, sqlEx)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
           Catch ex As Exception
-            cacheItem.Finalise(invokerClassAndProc, dtStart, Nothing, ex)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, ex)
           Finally
             conn.CloseConn()
             sqlDataAdapter.Dispose()
@@ -212,13 +212,13 @@ Public Class API
                        VATRate As Decimal?,
                        VATRateID As Integer?,
                        VATTypeID As Integer?) As Framework.ProcResult
-    Dim paramList As New List(Of SqlClient.SqlParameter)
-    Dim invokerClassAndProc As String = Nothing
+    Dim parameters As New List(Of SqlClient.SqlParameter)
+    Dim webUserName As String = Nothing
 
     Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
     Try
-      With paramList
+      With parameters
         .Add(DAL.Helpers.ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, DateFrom))
         .Add(DAL.Helpers.ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, DateTo))
         .Add(DAL.Helpers.ParameterHelper.CreateParameter("VATRate", SqlDbType.Decimal, ParameterDirection.Input, VATRate))
@@ -231,7 +231,7 @@ Public Class API
       Dim procResult As New Framework.ProcResult With {
         .ProcName = "usp_SaveVATRate",
         .RootName = "VATRate",
-        .Parameters = paramList,
+        .Parameters = parameters,
         .ProcType = DAL.Constants.Enums.ProcType.SAVE
       }
 
@@ -240,8 +240,8 @@ Public Class API
 #Region " Update One Or More Records "
 
       Using conn As New Framework.Connection
-        Dim sqlCmd As SqlClient.SqlCommand
-        Dim dtStart As Long = Date.Now.Ticks
+        Dim cmd As SqlClient.SqlCommand
+        Dim startTicks As Long = Date.Now.Ticks
 
         Try
           If conn.OpenConn(_appDbCredentials.Server,
@@ -249,23 +249,23 @@ Public Class API
                            _appDbCredentials.UserName,
                            _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
 
-          sqlCmd = New SqlClient.SqlCommand With {
+          cmd = New SqlClient.SqlCommand With {
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(343),
+            .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVATRate),
             .CommandText = procResult.ProcName
           }
-          sqlCmd.Parameters.AddRange(paramList.ToArray)
-          sqlCmd.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
-          If sqlCmd.Parameters("@VATRateID").Value Is DBNull.Value Then Throw New Exception("No value was returned for VATRateID")
-          procResult.ReturnValue = CType(sqlCmd.Parameters("@VATRateID").Value, Integer?)
-          procResult.Finalise(invokerClassAndProc, dtStart)
+          If cmd.Parameters("@VATRateID").Value Is DBNull.Value Then Throw New Exception("No value was returned for VATRateID")
+          procResult.ReturnValue = CType(cmd.Parameters("@VATRateID").Value, Integer?)
+          procResult.Finalise(webUserName, startTicks)
 
         Catch sqlEx As SqlClient.SqlException
-          procResult.Finalise(invokerClassAndProc, dtStart, Nothing, Nothing, sqlEx)
+          procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
         Catch ex As Exception
-          procResult.Finalise(invokerClassAndProc, dtStart, Nothing, ex)
+          procResult.Finalise(webUserName, startTicks, Nothing, ex)
         Finally
           ' The related cache is expired whether the save succeeded or failed.
           CacheExpiry.ExpireSaveRelatedCache()
@@ -284,20 +284,20 @@ Public Class API
   End Function
 
   Public Function Delete(VATRateID As Integer?) As Framework.ProcResult
-    Dim paramList As New List(Of SqlClient.SqlParameter)
-    Dim invokerClassAndProc As String = Nothing
+    Dim parameters As New List(Of SqlClient.SqlParameter)
+    Dim webUserName As String = Nothing
 
     Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
     Try
-      With paramList
+      With parameters
         .Add(DAL.Helpers.ParameterHelper.CreateParameter("VATRateID", SqlDbType.Int, ParameterDirection.Input, VATRateID))
       End With
 
       Dim procResult As New Framework.ProcResult With {
         .ProcName = "usp_DeleteVATRate",
         .RootName = "VATRate",
-        .Parameters = paramList,
+        .Parameters = parameters,
         .ProcType = DAL.Constants.Enums.ProcType.DELETE
       }
 
@@ -306,8 +306,8 @@ Public Class API
 #Region " Delete Items From DB "
 
       Using conn As New Framework.Connection
-        Dim sqlCmd As SqlClient.SqlCommand
-        Dim dtStart As Long = Date.Now.Ticks
+        Dim cmd As SqlClient.SqlCommand
+        Dim startTicks As Long = Date.Now.Ticks
 
         Try
           If conn.OpenConn(_appDbCredentials.Server,
@@ -315,21 +315,21 @@ Public Class API
                            _appDbCredentials.UserName,
                            _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
 
-          sqlCmd = New SqlClient.SqlCommand With {
+          cmd = New SqlClient.SqlCommand With {
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(46),
+            .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVATRate),
             .CommandText = procResult.ProcName
           }
-          sqlCmd.Parameters.AddRange(paramList.ToArray)
-          sqlCmd.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
-          procResult.Finalise(invokerClassAndProc, dtStart)
+          procResult.Finalise(webUserName, startTicks)
 
         Catch sqlEx As SqlClient.SqlException
-          procResult.Finalise(invokerClassAndProc, dtStart, Nothing, Nothing, sqlEx)
+          procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
         Catch ex As Exception
-          procResult.Finalise(invokerClassAndProc, dtStart, Nothing, ex)
+          procResult.Finalise(webUserName, startTicks, Nothing, ex)
         Finally
           ' The related cache is expired whether the delete succeeded or failed.
           CacheExpiry.ExpireDeleteRelatedCache()

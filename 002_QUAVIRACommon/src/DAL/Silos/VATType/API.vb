@@ -39,7 +39,7 @@ Public Class API
         lookforcacheitem.RootName = "VATType"
         lookforcacheitem.RootDisplayName = "VATType"
 
-        Dim UserMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
@@ -57,20 +57,20 @@ Public Class API
                 'Harvest fresh stuff
                 lookforcacheitem.CacheItemID = DateTime.Now.Ticks
 
-                lookforcacheitem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(169)
-                lookforcacheitem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(169)
+                lookforcacheitem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVATType)
+                lookforcacheitem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVATType)
                 'Set the Query Row Limit for safety
-                lookforcacheitem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(169)
+                lookforcacheitem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVATType)
 
-                Dim sqlConnectionWrapper As New Framework.Connection
+                Dim conn As New Framework.Connection
 
-                Dim sqlcmd As SqlClient.SqlCommand
-                Dim sqlAdaptor As New SqlClient.SqlDataAdapter
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
 
                 Dim dtFetched As New DataTable()
 
                 ' Start time for Finalise's timing.
-                Dim dtStart As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 lookforcacheitem.Parameters = lookforcacheitem.SQLParameters
 
@@ -78,19 +78,19 @@ Public Class API
                     QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                     ' A failed open is turned into an exception so it reaches the catches and is
                     ' recorded by Finalise.
-                    If Not sqlConnectionWrapper.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(sqlConnectionWrapper.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    sqlcmd = New SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = lookforcacheitem.QueryTimeout, .CommandText = lookforcacheitem.ProcName}
-                    sqlcmd.Parameters.AddRange(lookforcacheitem.SQLParameters.ToArray)
+                    cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = lookforcacheitem.QueryTimeout, .CommandText = lookforcacheitem.ProcName}
+                    cmd.Parameters.AddRange(lookforcacheitem.SQLParameters.ToArray)
 
 
-                    sqlAdaptor.SelectCommand = sqlcmd
+                    adapter.SelectCommand = cmd
                     ' Notifications, index upkeep and constraints are suspended while Fill loads
                     ' rows.
                     dtFetched.BeginLoadData()
-                    sqlAdaptor.Fill(dtFetched)
+                    adapter.Fill(dtFetched)
                     dtFetched.EndLoadData()
                     Dim rowCount As Integer = dtFetched.Rows.Count
 
@@ -110,19 +110,19 @@ Public Class API
                     CacheItemList.Add(lookforcacheitem)
 
                     ' The item is already visible to other callers before Finalise runs.
-                    lookforcacheitem.Finalise(UserMessage, dtStart)
+                    lookforcacheitem.Finalise(webUserName, startTicks)
 
                 Catch e As Data.SqlClient.SqlException
                     ' A SqlException goes in a different Finalise slot than other exceptions.
-                    lookforcacheitem.Finalise(UserMessage, dtStart, , , e)
+                    lookforcacheitem.Finalise(webUserName, startTicks, , , e)
 
                 Catch ex As Exception
-                    lookforcacheitem.Finalise(UserMessage, dtStart, , ex)
+                    lookforcacheitem.Finalise(webUserName, startTicks, , ex)
 
                 Finally
-                    sqlConnectionWrapper?.CloseConn()
-                    sqlConnectionWrapper.Dispose()
-                    sqlAdaptor.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 ' A failed item returns here, before the row-limit handler.
                 If Not lookforcacheitem.Success Then
@@ -160,7 +160,7 @@ Public Class API
 
         Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
 
-        Dim UserMessage As String = Nothing
+        Dim webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             parameters.Add(ParameterHelper.CreateParameter("SortOrder", Data.SqlDbType.Int, Data.ParameterDirection.Input, SortOrder))
@@ -169,36 +169,36 @@ Public Class API
             parameters.Add(ParameterHelper.CreateParameter("VATTypeName", Data.SqlDbType.VarChar, Data.ParameterDirection.Input, VATTypeName))
             Dim procresult As Framework.ProcResult = New Framework.ProcResult() With {.ProcName = "usp_SaveVATType", .RootName = "VATType", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim sqlConnectionWrapper As Framework.Connection = New Framework.Connection()
-            Dim dtStart As Long = DateTime.Now.Ticks
+            Dim conn As Framework.Connection = New Framework.Connection()
+            Dim startTicks As Long = DateTime.Now.Ticks
             Try
-                If Not sqlConnectionWrapper.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(sqlConnectionWrapper.ConnectionError)
-                Dim sqlcmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(344), .CommandText = procresult.ProcName}
-                sqlcmd.Parameters.AddRange(parameters.ToArray)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                Dim cmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVATType), .CommandText = procresult.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
                 ' After the call the VATTypeID output must hold a value. A DBNull is recorded as a
                 ' failure even if the procedure ran.
-                sqlcmd.ExecuteNonQuery()
+                cmd.ExecuteNonQuery()
 
                 'Get the PRIMARY KEY if not set (Insert)
-                If sqlcmd.Parameters("@VATTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for VATTypeID")
+                If cmd.Parameters("@VATTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for VATTypeID")
                 ' ReturnValue holds the key exactly as the procedure returned it.
-                procresult.ReturnValue = CType(sqlcmd.Parameters("@VATTypeID").Value, Nullable(Of Integer))
+                procresult.ReturnValue = CType(cmd.Parameters("@VATTypeID").Value, Nullable(Of Integer))
 
-                procresult.Finalise(UserMessage, dtStart)
+                procresult.Finalise(webUserName, startTicks)
 
             Catch e As Data.SqlClient.SqlException
-                procresult.Finalise(UserMessage, dtStart, , , e)
+                procresult.Finalise(webUserName, startTicks, , , e)
             Catch ex As Exception
-                procresult.Finalise(UserMessage, dtStart, , ex)
+                procresult.Finalise(webUserName, startTicks, , ex)
             Finally
 
 
                 ' This sits in Finally, so related caches are expired even when the save failed.
                 CacheExpiry.ExpireSaveRelatedCache()
 
-                sqlConnectionWrapper?.CloseConn()
+                conn?.CloseConn()
 
-                sqlConnectionWrapper.Dispose()
+                conn.Dispose()
             End Try
             ' Database and connection errors are reported through procresult and are not rethrown.
             Return procresult
@@ -217,36 +217,36 @@ Public Class API
                                             ) As Framework.ProcResult
 
         Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)()
-        Dim UserMessage As String = Nothing
+        Dim webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             parameters.Add(ParameterHelper.CreateParameter("VATTypeID", Data.SqlDbType.Int, Data.ParameterDirection.Input, VATTypeID))
 
             Dim procresult As Framework.ProcResult = New Framework.ProcResult() With {.ProcName = "usp_DeleteVATType", .RootName = "VATType", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim sqlConnectionWrapper As Framework.Connection = New Framework.Connection()
-            Dim dtStart As Long = DateTime.Now.Ticks
+            Dim conn As Framework.Connection = New Framework.Connection()
+            Dim startTicks As Long = DateTime.Now.Ticks
             Try
-                If Not sqlConnectionWrapper.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(sqlConnectionWrapper.ConnectionError)
-                Dim sqlcmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(47), .CommandText = procresult.ProcName}
-                sqlcmd.Parameters.AddRange(parameters.ToArray)
-                sqlcmd.ExecuteNonQuery()
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                Dim cmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVATType), .CommandText = procresult.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
 
-                procresult.Finalise(UserMessage, dtStart)
+                procresult.Finalise(webUserName, startTicks)
 
             Catch e As Data.SqlClient.SqlException
-                procresult.Finalise(UserMessage, dtStart, , , e)
+                procresult.Finalise(webUserName, startTicks, , , e)
             Catch ex As Exception
-                procresult.Finalise(UserMessage, dtStart, , ex)
+                procresult.Finalise(webUserName, startTicks, , ex)
             Finally
 
 
                 ' This sits in Finally, so related caches are expired even when the delete failed.
                 CacheExpiry.ExpireDeleteRelatedCache()
 
-                sqlConnectionWrapper?.CloseConn()
+                conn?.CloseConn()
 
-                sqlConnectionWrapper.Dispose()
+                conn.Dispose()
             End Try
             ' Database and connection errors are reported through procresult and are not rethrown.
             Return procresult

@@ -28,7 +28,7 @@ Public Class API
     Public Overloads Function [Get](Optional ByVal DBSearchText As String = Nothing) As CacheItem
 
         Dim newCacheItem As New CacheItem(DBSearchText) With {.ProcName = "usp_GetVariety", .RootName = "Variety", .RootDisplayName = "Variety"}
-        Dim DBDateFormat As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Recorded on every call, including cache hits.
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
@@ -66,17 +66,17 @@ Public Class API
                 ' Ticks serve as a unique ID. Two items created in the same tick would share an ID,
                 ' and CacheExists still reports True for it.
                 newCacheItem.CacheItemID = Date.Now.Ticks
-                newCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(167)
-                newCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(167)
-                newCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(167)
+                newCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVariety)
+                newCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVariety)
+                newCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVariety)
 
-                Dim SqlConn As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim SqlCommand As SqlClient.SqlCommand
                 Dim SqlDataAdapter As New SqlClient.SqlDataAdapter
                 Dim SqlDataTable As New DataTable
                 ' Started before the connection opens, so the timing passed to Finalise includes
                 ' connecting.
-                Dim startDateTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 ' SQLParameters creates new SqlParameter objects on every read. The list kept here
                 ' is therefore separate from the one attached to the command below.
@@ -86,13 +86,13 @@ Public Class API
                     ' Shown only on the database path. The outer Finally hides it on every call.
                     If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
-                    If Not SqlConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(SqlConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     SqlCommand = New SqlClient.SqlCommand
                     With SqlCommand
-                        .Connection = SqlConn.Conn
+                        .Connection = conn.Conn
                         .CommandType = System.Data.CommandType.StoredProcedure
                         .CommandTimeout = newCacheItem.QueryTimeout
                         .CommandText = newCacheItem.ProcName
@@ -121,15 +121,15 @@ Public Class API
                     ' the next call retries.
                     CacheItemList.Add(newCacheItem)
 
-                    newCacheItem.Finalise(DBDateFormat, startDateTime)
+                    newCacheItem.Finalise(webUserName, startTicks)
 
                 Catch sqlEx As SqlException
-                    newCacheItem.Finalise(DBDateFormat, startDateTime, sqlException:=sqlEx)
+                    newCacheItem.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                 Catch ex As Exception
-                    newCacheItem.Finalise(DBDateFormat, startDateTime, exception:=ex)
+                    newCacheItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
-                    SqlConn.CloseConn()
-                    SqlConn.Dispose()
+                    conn.CloseConn()
+                    conn.Dispose()
                     SqlDataAdapter.Dispose()
                 End Try
 
@@ -161,9 +161,9 @@ Public Class API
         ) As DAL.Framework.ProcResult
 
         Dim parameters As New List(Of SqlParameter)
-        Dim DBDateFormat As String = Nothing
-        Dim item As Framework.ProcResult
-        Dim spStartTime As Long
+        Dim webUserName As String = Nothing
+        Dim result As Framework.ProcResult
+        Dim startTicks As Long
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
 
@@ -174,30 +174,30 @@ Public Class API
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyName", Data.SqlDbType.VarChar, Data.ParameterDirection.Input, VarietyName))
 
 
-            item = New Framework.ProcResult With {.ProcName = "usp_SaveVariety",
+            result = New Framework.ProcResult With {.ProcName = "usp_SaveVariety",
                    .RootName = "Variety",
                    .Parameters = parameters,
                    .ProcType = DAL.Constants.Enums.ProcType.SAVE}
 
             If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
-            Dim SqlConn As New Framework.Connection
+            Dim conn As New Framework.Connection
 
             Dim SqlCommand As SqlClient.SqlCommand
 
-            spStartTime = Date.Now.Ticks
+            startTicks = Date.Now.Ticks
 
             Try
-                If Not SqlConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(SqlConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
                 SqlCommand = New SqlClient.SqlCommand
                 With SqlCommand
-                    .Connection = SqlConn.Conn
+                    .Connection = conn.Conn
                     .CommandType = System.Data.CommandType.StoredProcedure
-                    .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(342)
-                    .CommandText = item.ProcName
+                    .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVariety)
+                    .CommandText = result.ProcName
 
                     .Parameters.AddRange(parameters.ToArray)
                     .ExecuteNonQuery()
@@ -207,25 +207,25 @@ Public Class API
                         Throw New Exception("No value was returned for VarietyID")
                     End If
 
-                    item.ReturnValue = .Parameters("@VarietyID").Value
+                    result.ReturnValue = .Parameters("@VarietyID").Value
                 End With
 
-                item.Finalise(DBDateFormat, spStartTime)
+                result.Finalise(webUserName, startTicks)
 
 
             Catch sqlEx As SqlException
-                item.Finalise(DBDateFormat, spStartTime, sqlException:=sqlEx)
+                result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
             Catch ex As Exception
-                item.Finalise(DBDateFormat, spStartTime, exception:=ex)
+                result.Finalise(webUserName, startTicks, exception:=ex)
             Finally
                 ' Runs in Finally, so the caches are cleared whether or not the save succeeded.
                 CacheExpiry.ExpireSaveRelatedCache()
 
-                SqlConn.CloseConn()
-                SqlConn.Dispose()
+                conn.CloseConn()
+                conn.Dispose()
             End Try
 
-            Return item
+            Return result
 
         Finally
             If QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass.Invoke()
@@ -237,61 +237,61 @@ Public Class API
         ) As DAL.Framework.ProcResult
 
         Dim parameters As New List(Of SqlParameter)
-        Dim DBDateFormat As String = Nothing
-        Dim item As Framework.ProcResult
-        Dim spStartTime As Long
+        Dim webUserName As String = Nothing
+        Dim result As Framework.ProcResult
+        Dim startTicks As Long
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
 
         Try
             parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", Data.SqlDbType.Int, Data.ParameterDirection.Input, VarietyID))
 
-            item = New Framework.ProcResult With {.ProcName = "usp_DeleteVariety",
+            result = New Framework.ProcResult With {.ProcName = "usp_DeleteVariety",
                    .RootName = "Variety",
                    .Parameters = parameters,
                    .ProcType = DAL.Constants.Enums.ProcType.DELETE}
 
             If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
-            Dim SqlConn As New Framework.Connection
+            Dim conn As New Framework.Connection
 
             Dim SqlCommand As SqlClient.SqlCommand
 
-            spStartTime = Date.Now.Ticks
+            startTicks = Date.Now.Ticks
 
             Try
-                If Not SqlConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(SqlConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
                 SqlCommand = New SqlClient.SqlCommand
                 With SqlCommand
-                    .Connection = SqlConn.Conn
+                    .Connection = conn.Conn
                     .CommandType = System.Data.CommandType.StoredProcedure
-                    .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(45)
-                    .CommandText = item.ProcName
+                    .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVariety)
+                    .CommandText = result.ProcName
 
                     .Parameters.AddRange(parameters.ToArray)
                     .ExecuteNonQuery()
 
                 End With
 
-                item.Finalise(DBDateFormat, spStartTime)
+                result.Finalise(webUserName, startTicks)
 
 
             Catch sqlEx As SqlException
-                item.Finalise(DBDateFormat, spStartTime, sqlException:=sqlEx)
+                result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
             Catch ex As Exception
-                item.Finalise(DBDateFormat, spStartTime, exception:=ex)
+                result.Finalise(webUserName, startTicks, exception:=ex)
             Finally
                 ' Runs in Finally, so the caches are cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
 
-                SqlConn.CloseConn()
-                SqlConn.Dispose()
+                conn.CloseConn()
+                conn.Dispose()
             End Try
 
-            Return item
+            Return result
 
         Finally
             If QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass.Invoke()

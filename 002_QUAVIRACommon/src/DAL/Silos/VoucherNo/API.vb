@@ -36,7 +36,7 @@ Public Class API
     item.RootDisplayName = "VoucherNo"
 
 
-    Dim errMsg As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Date.Now
     Try
@@ -79,30 +79,30 @@ Public Class API
         item.CacheItemID = Date.Now.Ticks
 
         ' All three settings are read with the same key.
-        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14853)
-        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14853)
-        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(14853)
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVoucherNo)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVoucherNo)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVoucherNo)
         '  setup data adapter
-        Dim dc As New Framework.Connection
+        Dim conn As New Framework.Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim da As New SqlClient.SqlDataAdapter
+        Dim adapter As New SqlClient.SqlDataAdapter
         Dim dt As New DataTable
-        Dim timerStart As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         item.Parameters = item.SQLParameters
         Try   'These two catch statements are purely to make it easier when debugging.
           RENNONOR.ShowDALHourGlass?.Invoke()
           ' Throwing sends a connection failure through the general catch, so Finalise reports it
           ' like any other error.
-          If dc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-            Throw New Exception(dc.ConnectionError)
+          If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+            Throw New Exception(conn.ConnectionError)
           End If
-          cmd = New SqlClient.SqlCommand With {.Connection = dc.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = item.QueryTimeout, .CommandText = item.ProcName}
+          cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = item.QueryTimeout, .CommandText = item.ProcName}
           cmd.Parameters.AddRange(item.SQLParameters.ToArray)
-          da.SelectCommand = cmd
+          adapter.SelectCommand = cmd
 
           dt.BeginLoadData()
-          da.Fill(dt)
+          adapter.Fill(dt)
           dt.EndLoadData()
 
           Dim rows = dt.Rows.Count
@@ -118,21 +118,21 @@ Public Class API
           ' Added only after a successful fill, so failed calls are never cached.
           CacheItemList.Add(item)
 
-          item.Finalise(errMsg, timerStart, Nothing, Nothing, Nothing, False)
+          item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlClient.SqlException
-          item.Finalise(errMsg, timerStart, Nothing, Nothing, ex, False)
+          item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
         Catch ex As Exception
-          item.Finalise(errMsg, timerStart, Nothing, ex, Nothing, False)
+          item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
         Finally
-          If dc IsNot Nothing Then
-            dc.CloseConn()
+          If conn IsNot Nothing Then
+            conn.CloseConn()
           End If
 
-          dc.Dispose()
-          da.Dispose()
+          conn.Dispose()
+          adapter.Dispose()
 
         End Try
 

@@ -48,7 +48,7 @@ Public Class API
         _Item.ProcName = "usp_GetWooCommerceExport_Product"
         _Item.RootName = "WooCommerceExport_Product"
         _Item.RootDisplayName = "WooCommerceExport_Product"
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         ' Updated on each call, cache hit or not.
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -69,31 +69,31 @@ Public Class API
             If _Item.MasterData Is Nothing Then
                 ' Tick-based IDs can collide when two items are built within the same 100 ns tick.
                 _Item.CacheItemID = Date.Now.Ticks
-                _Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18125)
-                _Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18125)
+                _Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Product)
+                _Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Product)
                 ' One shared setting key supplies the timeout, expiry and row cap for this
                 ' procedure.
-                _Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18125)
-                Dim p_DBConnection As New Connection
-                Dim p_SqlCommand As SqlCommand
-                Dim p_SqlAdapter As New SqlDataAdapter
+                _Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Product)
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
+                Dim adapter As New SqlDataAdapter
                 Dim p_Table As New DataTable
-                Dim SProcStartTime = Date.Now.Ticks
+                Dim startTicks = Date.Now.Ticks
                 _Item.Parameters = _Item.SQLParameters
                 '    Get data
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
-                    If p_DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        p_SqlCommand = New SqlCommand With {
-                            .Connection = p_DBConnection.Conn,
+                    If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        cmd = New SqlCommand With {
+                            .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
                             .CommandTimeout = _Item.QueryTimeout,
                             .CommandText = _Item.ProcName
                         }
-                        p_SqlCommand.Parameters.AddRange(_Item.SQLParameters.ToArray())
-                        p_SqlAdapter.SelectCommand = p_SqlCommand
+                        cmd.Parameters.AddRange(_Item.SQLParameters.ToArray())
+                        adapter.SelectCommand = cmd
                         p_Table.BeginLoadData()
-                        p_SqlAdapter.Fill(p_Table)
+                        adapter.Fill(p_Table)
                         p_Table.EndLoadData()
                         Dim rowCount As Integer = p_Table.Rows.Count
                         ' A Nothing cap never truncates. Example: MaxRows 1000 with 1500 rows
@@ -107,18 +107,18 @@ Public Class API
                         ' Cached only after the fill completes, so a failed load is retried on the
                         ' next call.
                         CacheItemList.Add(_Item)
-                        _Item.Finalise(ErrorMsg, SProcStartTime)
+                        _Item.Finalise(webUserName, startTicks)
                     Else
-                        Throw New Exception(p_DBConnection.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
                 Catch sqlEx As SqlException
-                    _Item.Finalise(ErrorMsg, SProcStartTime, , , sqlEx)
+                    _Item.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
-                    _Item.Finalise(ErrorMsg, SProcStartTime, , ex)
+                    _Item.Finalise(webUserName, startTicks, , ex)
                 Finally
-                    If p_DBConnection IsNot Nothing Then p_DBConnection.CloseConn()
-                    p_DBConnection.Dispose()
-                    p_SqlAdapter.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
                 '        If we failed to load data then return the results
                 If Not _Item.Success Then
@@ -145,15 +145,15 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
-            Dim response As New List(Of SqlParameter)
-            Return response
+            Dim parameters As New List(Of SqlParameter)
+            Return parameters
         End Get
     End Property
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
         Get
-            Dim response As New List(Of SqlParameter)
-            response.AddRange(SQLParameters)
-            Return response
+            Dim parameters As New List(Of SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
         End Get
     End Property
     Public Sub New()

@@ -20,17 +20,17 @@ Public Class CacheItem
 		Get			
 			' A new list of new SqlParameter objects is built on every read, so each command gets
 			' its own instances. A SqlParameter can belong to only one SqlParameterCollection.
-			Dim p = New List(Of SqlClient.SqlParameter)			
-			p.Add(Helpers.ParameterHelper.CreateParameter("ExportProductID", SqlDbType.Int, ParameterDirection.Input, ExportProductID))			
-			Return p
+			Dim parameters = New List(Of SqlClient.SqlParameter)			
+			parameters.Add(Helpers.ParameterHelper.CreateParameter("ExportProductID", SqlDbType.Int, ParameterDirection.Input, ExportProductID))			
+			Return parameters
 		End Get
 	End Property
 	
 	Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
 		Get
-			Dim p = New List(Of SqlClient.SqlParameter)			
-			p.AddRange(SQLParameters)			
-			Return p
+			Dim parameters = New List(Of SqlClient.SqlParameter)			
+			parameters.AddRange(SQLParameters)			
+			Return parameters
 		End Get
 	End Property
 	
@@ -77,7 +77,7 @@ Public Class API
 			.RootDisplayName = "WooCommerceExport_ProductAttribute"
 		End With
 		
-		Dim ExceptionMessage As String = Nothing
+		Dim webUserName As String = Nothing
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
 			For i As Integer = 1 To CacheItemList.Count
@@ -104,30 +104,30 @@ Public Class API
 			If item.MasterData Is Nothing Then
 				' The ticks of the load time become the id that CacheExists looks up.
 				item.CacheItemID = DateTime.Now.Ticks
-				item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18153)
-				item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18153)
-				item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18153)
-				Dim dc As DAL.Framework.Connection = New DAL.Framework.Connection
-				Dim command As SqlClient.SqlCommand
-				Dim DA As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter
+				item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductAttribute)
+				item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductAttribute)
+				item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductAttribute)
+				Dim conn As DAL.Framework.Connection = New DAL.Framework.Connection
+				Dim cmd As SqlClient.SqlCommand
+				Dim adapter As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter
 				Dim DT As DataTable = New DataTable
-				Dim BeginTicks As Long = DateTime.Now.Ticks
+				Dim startTicks As Long = DateTime.Now.Ticks
 				item.Parameters = item.SQLParameters
 				Try
 					QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-					If Not dc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						Throw New Exception(dc.ConnectionError)
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New Exception(conn.ConnectionError)
 					End If
-					command = New SqlClient.SqlCommand With {
-						.Connection = dc.Conn,
+					cmd = New SqlClient.SqlCommand With {
+						.Connection = conn.Conn,
 						.CommandType = System.Data.CommandType.StoredProcedure,
 						.CommandTimeout = item.QueryTimeout,
 						.CommandText = item.ProcName
 					}
-					command.Parameters.AddRange(item.SQLParameters.ToArray)
-					DA.SelectCommand = command
+					cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+					adapter.SelectCommand = cmd
 					DT.BeginLoadData()
-					DA.Fill(DT)
+					adapter.Fill(DT)
 					DT.EndLoadData()
 					' Example: MaxRows 500 with 620 rows returned keeps the first 500 and sets
 					' IsMaxRows. A MaxRows of 0 keeps an empty table with the same columns.
@@ -139,17 +139,17 @@ Public Class API
 					' Added only after a successful fill, so a failed query adds nothing to the
 					' cache.
 					CacheItemList.Add(item)
-					item.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, Nothing, False)
+					item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlClient.SqlException
-					item.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, ex, False)
+					item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					item.Finalise(ExceptionMessage, BeginTicks, Nothing, ex, Nothing, False)
+					item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
-					If dc IsNot Nothing Then
-						dc.CloseConn
+					If conn IsNot Nothing Then
+						conn.CloseConn
 					End If
-					dc.Dispose
-					DA.Dispose
+					conn.Dispose
+					adapter.Dispose
 				End Try
 				' A failed load returns before the max-rows handler runs.
 				If Not item.Success Then

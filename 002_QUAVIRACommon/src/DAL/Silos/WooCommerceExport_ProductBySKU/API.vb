@@ -24,7 +24,7 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
     ''' </summary>
     Public Function [Get](Optional ByVal SKU As String = Nothing) As CacheItem
       Dim returnValue As New CacheItem(SKU) With {.ProcName = "usp_GetWooCommerceExport_ProductBySKU", .RootName = "WooCommerceExport_ProductBySKU", .RootDisplayName = "WooCommerceExport_ProductBySKU"}
-      Dim errMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -54,12 +54,12 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
         If returnValue.MasterData Is Nothing Then
           ' The tick count becomes the cache ID that CacheExists looks up.
           returnValue.CacheItemID = Date.Now.Ticks
-          returnValue.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18643)
-          returnValue.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18643)
-          returnValue.MaxRows = RENNONOR.DataLayer.GetMaxRows(18643)
-          Dim db As New Connection
+          returnValue.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductBySKU)
+          returnValue.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductBySKU)
+          returnValue.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductBySKU)
+          Dim conn As New Connection
           Dim cmd As SqlCommand
-          Dim da As New SqlDataAdapter
+          Dim adapter As New SqlDataAdapter
           Dim dt As New DataTable
           Dim startTicks As Long = Date.Now.Ticks
 
@@ -67,19 +67,19 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
 
           Try
             RENNONOR.ShowDALHourGlass?.Invoke
-            If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(db.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
             ' SQLParameters builds a new list on each read, so the command gets its own parameter
             ' objects rather than the list stored in Parameters.
-            cmd = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = returnValue.QueryTimeout, .CommandText = returnValue.ProcName}
+            cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = returnValue.QueryTimeout, .CommandText = returnValue.ProcName}
             cmd.Parameters.AddRange(returnValue.SQLParameters.ToArray)
 
-            da.SelectCommand = cmd
+            adapter.SelectCommand = cmd
 
             dt.BeginLoadData()
-            da.Fill(dt)
+            adapter.Fill(dt)
             dt.EndLoadData()
 
             ' MaxRows is nullable. When it is Nothing the comparison yields Nothing, which If
@@ -93,16 +93,16 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
             returnValue.MasterData = dt
             ' Only a successful fill reaches the cache; failed queries are never stored.
             CacheItemList.Add(returnValue)
-            returnValue.Finalise(errMsg, startTicks)
+            returnValue.Finalise(webUserName, startTicks)
 
           Catch ex As SqlException
-            returnValue.Finalise(errMsg, startTicks, Nothing, Nothing, ex)
+            returnValue.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
           Catch ex As Exception
-            returnValue.Finalise(errMsg, startTicks, Nothing, ex)
+            returnValue.Finalise(webUserName, startTicks, Nothing, ex)
           Finally
-            db?.CloseConn()
-            db.Dispose()
-            da.Dispose()
+            conn?.CloseConn()
+            conn.Dispose()
+            adapter.Dispose()
           End Try
 
           ' A failed query returns here and skips the max-rows handler.
@@ -140,16 +140,16 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
       Get
-        Dim returnValue As New List(Of SqlParameter)
-        returnValue.Add(DAL.Helpers.ParameterHelper.CreateParameter("SKU", SqlDbType.VarChar, ParameterDirection.Input, Me.SKU))
-        Return returnValue
+        Dim parameters As New List(Of SqlParameter)
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SKU", SqlDbType.VarChar, ParameterDirection.Input, Me.SKU))
+        Return parameters
       End Get
     End Property
     Public ReadOnly Property LinqParameters As List(Of SqlParameter)
       Get
-        Dim returnValue As New List(Of SqlParameter)
-        returnValue.AddRange(Me.SQLParameters)
-        Return returnValue
+        Dim parameters As New List(Of SqlParameter)
+        parameters.AddRange(Me.SQLParameters)
+        Return parameters
       End Get
     End Property
 #End Region

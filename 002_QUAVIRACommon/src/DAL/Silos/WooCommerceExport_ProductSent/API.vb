@@ -30,7 +30,7 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
     Public Function Execute(Optional ByVal ExportProductID As Integer? = Nothing,
                             Optional ByVal WooCommerceProductID As Integer? = Nothing) As ProcResult
       Dim parameters As New List(Of SqlParameter)
-      Dim errMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -38,10 +38,10 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
         parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ExportProductID", SqlDbType.Int, ParameterDirection.Input, ExportProductID))
         parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceProductID", SqlDbType.Int, ParameterDirection.Input, WooCommerceProductID))
 
-        Dim returnValue As New ProcResult With {.ProcName = "usp_ProcessWooCommerceExport_ProductSent", .RootName = "WooCommerceExport_ProductSent", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.PROCESS}
+        Dim result As New ProcResult With {.ProcName = "usp_ProcessWooCommerceExport_ProductSent", .RootName = "WooCommerceExport_ProductSent", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.PROCESS}
 
         RENNONOR.ShowDALHourGlass?.Invoke
-        Dim db As New Connection
+        Dim conn As New Connection
         Dim cmd As New SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
 
@@ -49,14 +49,14 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
           ' A fresh builder is created before the handler is attached, so only this run's server
           ' messages are collected.
           _infoMessage = New StringBuilder
-          If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(db.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
 
-          cmd.Connection = db.Conn
+          cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18141)
-          cmd.CommandText = returnValue.ProcName
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_ProductSent)
+          cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
 
           ' SqlConnection raises InfoMessage for messages the server sends alongside results, such
@@ -64,16 +64,16 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           cmd.ExecuteNonQuery()
-          returnValue.Finalise(errMsg, startTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          returnValue.Finalise(errMsg, startTicks, , , ex)
+          result.Finalise(webUserName, startTicks, , , ex)
         Catch ex As Exception
-          returnValue.Finalise(errMsg, startTicks, , ex)
+          result.Finalise(webUserName, startTicks, , ex)
         Finally
           ' Set even when the procedure fails, so any messages received before the failure are
           ' still returned.
-          returnValue.Information = _infoMessage
+          result.Information = _infoMessage
           ' Detached so later messages on this connection object are not appended to this
           ' instance's builder.
           If cmd.Connection IsNot Nothing Then
@@ -82,11 +82,11 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
           ' Runs whether or not the procedure succeeded, so the next product read always queries
           ' the database again.
           CacheExpiry.ExpireProcessRelatedCache()
-          db?.CloseConn()
-          db.Dispose()
+          conn?.CloseConn()
+          conn.Dispose()
         End Try
 
-        Return returnValue
+        Return result
 
       Finally
         RENNONOR.HideDALHourGlass?.Invoke

@@ -27,52 +27,52 @@ Public Class API
     End Property
     Public Function Execute() As ProcResult
         ' Stays empty; the procedure is given no arguments.
-        Dim _Parameters As New List(Of SqlParameter)
-        Dim ErrorMsg As String = Nothing
+        Dim parameters As New List(Of SqlParameter)
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            Dim response As New ProcResult
-            response.ProcName = "usp_ProcessWooCommerceExport_Refresh"
-            response.RootName = "WooCommerceExport_Refresh"
-            response.Parameters = _Parameters
-            response.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.PROCESS
+            Dim result As New ProcResult
+            result.ProcName = "usp_ProcessWooCommerceExport_Refresh"
+            result.RootName = "WooCommerceExport_Refresh"
+            result.Parameters = parameters
+            result.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.PROCESS
 
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim p_DBConnection As New Connection
-            Dim p_SQLCommand As New SqlCommand
-            Dim SProcStartTime = Date.Now.Ticks
+            Dim conn As New Connection
+            Dim cmd As New SqlCommand
+            Dim startTicks = Date.Now.Ticks
             Try
                 _infoMessage = New StringBuilder
-                If p_DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-                    Throw New Exception(p_DBConnection.ConnectionError)
+                If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                    Throw New Exception(conn.ConnectionError)
                 Else
-                    p_SQLCommand.Connection = p_DBConnection.Conn
-                    p_SQLCommand.CommandType = CommandType.StoredProcedure
-                    p_SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18165)
-                    p_SQLCommand.CommandText = response.ProcName
-                    p_SQLCommand.Parameters.AddRange(_Parameters.ToArray())
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_Refresh)
+                    cmd.CommandText = result.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray())
                     '    Attach the info message event handler
                     ' SQL Server delivers PRINT output and low-severity RAISERROR messages through
                     ' InfoMessage instead of raising them as errors.
-                    AddHandler p_SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
-                    p_SQLCommand.ExecuteNonQuery()
-                    response.Finalise(ErrorMsg, SProcStartTime)
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    cmd.ExecuteNonQuery()
+                    result.Finalise(webUserName, startTicks)
                 End If
             Catch sqlEx As SqlException
-                response.Finalise(ErrorMsg, SProcStartTime, , , sqlEx)
+                result.Finalise(webUserName, startTicks, , , sqlEx)
             Catch ex As Exception
-                response.Finalise(ErrorMsg, SProcStartTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
-                response.Information = _infoMessage
+                result.Information = _infoMessage
                 ' Detached so later messages on this connection are not appended to this builder.
-                If p_SQLCommand.Connection IsNot Nothing Then RemoveHandler p_SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 ' Inside the Finally, so the caches are cleared whether the procedure succeeded or
                 ' failed.
                 CacheExpiry.ExpireProcessRelatedCache()
-                If p_DBConnection IsNot Nothing Then p_DBConnection.CloseConn()
-                p_DBConnection.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
-            Return response
+            Return result
         Finally
             RENNONOR.HideDALHourGlass?.Invoke()
         End Try

@@ -19,8 +19,8 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
     ''' </summary>
     Function Execute(Optional TagID As Integer? = Nothing, Optional WooCommerceTagID As Integer? = Nothing) As ProcResult
 
-      Dim procParams As New List(Of SqlParameter)
-      Dim errNumber As String = Nothing
+      Dim parameters As New List(Of SqlParameter)
+      Dim webUserName As String = Nothing
 
       ' Activity is stamped before any work, so a call that fails still counts as activity.
       Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -29,36 +29,36 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
       ' the connection throws.
       Try
 
-        procParams.Add(CreateParameter("TagID", SqlDbType.Int, ParameterDirection.Input, TagID))
-        procParams.Add(CreateParameter("WooCommerceTagID", SqlDbType.Int, ParameterDirection.Input, WooCommerceTagID))
+        parameters.Add(CreateParameter("TagID", SqlDbType.Int, ParameterDirection.Input, TagID))
+        parameters.Add(CreateParameter("WooCommerceTagID", SqlDbType.Int, ParameterDirection.Input, WooCommerceTagID))
 
         '  careful what is returned in the info buffer. Usually used for Print statements
         '  do not just return all the context info
         Execute = New ProcResult With {
           .ProcName = "usp_ProcessWooCommerceExport_TagSent",
           .RootName = "WooCommerceExport_TagSent",
-          .Parameters = procParams,
+          .Parameters = parameters,
           .ProcType = Constants.Enums.ProcType.PROCESS
         }
 
         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-        Dim dbConn As New Connection
+        Dim conn As New Connection
         Dim cmd As New SqlCommand
-        Dim queryStartTicks As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         Try
           ' A new buffer is made for each call, so print output from an earlier run never shows up
           ' in this result.
           _infoMessage = New Text.StringBuilder
-          If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
                                  _appDbCredentials.Password) Then _
-            Throw New Exception(dbConn.ConnectionError)
+            Throw New Exception(conn.ConnectionError)
 
-          cmd.Connection = dbConn.Conn
+          cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_TagSent)
           cmd.CommandText = Execute.ProcName
-          cmd.Parameters.AddRange(procParams.ToArray)
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -66,12 +66,12 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
 
           ' Errors are recorded through Finalise and not rethrown, so callers must check the
           ' returned result.
-          Execute.Finalise(errNumber, queryStartTicks)
+          Execute.Finalise(webUserName, startTicks)
 
         Catch sqlEx As SqlException
-          Execute.Finalise(errNumber, queryStartTicks, sqlException:=sqlEx)
+          Execute.Finalise(webUserName, startTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          Execute.Finalise(errNumber, queryStartTicks, exception:=ex)
+          Execute.Finalise(webUserName, startTicks, exception:=ex)
         Finally
           ' This is set in Finally so print output gathered before a failure is still returned.
           Execute.Information = _infoMessage
@@ -80,8 +80,8 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
           If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           ' The tag caches are cleared whether or not the procedure succeeded.
           CacheExpiry.ExpireProcessRelatedCache
-          If dbConn IsNot Nothing Then dbConn.CloseConn
-          dbConn.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn
+          conn.Dispose()
         End Try
 
       Finally

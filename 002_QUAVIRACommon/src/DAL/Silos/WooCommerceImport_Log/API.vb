@@ -47,7 +47,7 @@ Public Class API
         currentItem.ProcName = "usp_GetWooCommerceImport_Log"
         currentItem.RootName = "WooCommerceImport_Log"
         currentItem.RootDisplayName = "WooCommerceImport_Log"
-        Dim sourceSection As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Now()
 
@@ -95,31 +95,31 @@ Public Class API
                 currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceImport_Log)
                 currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceImport_Log)
                 currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceImport_Log)
-                Dim cn As New Connection
-                Dim command As SqlClient.SqlCommand
-                Dim dataAdapter As New SqlClient.SqlDataAdapter
+                Dim conn As New Connection
+                Dim cmd As SqlClient.SqlCommand
+                Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dtReturn As New DataTable
-                Dim sourceStartTicks As Long = Now.Ticks
+                Dim startTicks As Long = Now.Ticks
 
                 currentItem.Parameters = currentItem.SQLParameters
 
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
 
-                    If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(cn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    command = New SqlClient.SqlCommand
-                    command.Connection = cn.Conn
-                    command.CommandType = CommandType.StoredProcedure
-                    command.CommandTimeout = currentItem.QueryTimeout
-                    command.CommandText = currentItem.ProcName
-                    command.Parameters.AddRange(currentItem.SQLParameters.ToArray)
+                    cmd = New SqlClient.SqlCommand
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = currentItem.QueryTimeout
+                    cmd.CommandText = currentItem.ProcName
+                    cmd.Parameters.AddRange(currentItem.SQLParameters.ToArray)
 
-                    dataAdapter.SelectCommand = command
+                    adapter.SelectCommand = cmd
                     dtReturn.BeginLoadData()
-                    dataAdapter.Fill(dtReturn)
+                    adapter.Fill(dtReturn)
                     dtReturn.EndLoadData()
 
                     ' With MaxRows 1000 and 1200 rows returned, the first 1000 are kept and
@@ -135,16 +135,16 @@ Public Class API
                     ' the next call queries again.
                     CacheItemList.Add(currentItem)
 
-                    currentItem.Finalise(sourceSection, sourceStartTicks)
+                    currentItem.Finalise(webUserName, startTicks)
 
                 Catch sqlex As SqlClient.SqlException
-                    currentItem.Finalise(sourceSection, sourceStartTicks, sqlException:=sqlex)
+                    currentItem.Finalise(webUserName, startTicks, sqlException:=sqlex)
                 Catch ex As Exception
-                    currentItem.Finalise(sourceSection, sourceStartTicks, exception:=ex)
+                    currentItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
-                    If cn IsNot Nothing Then cn.CloseConn()
-                    cn.Dispose()
-                    dataAdapter.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+                    adapter.Dispose()
                 End Try
 
                 ' A failed load is returned as it is, without ApplyLinq or the max-rows handler.
@@ -182,7 +182,7 @@ Public Class API
                             As ProcResult
 
         Dim parameters As New List(Of SqlParameter)
-        Dim sourceSection As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Now()
 
@@ -211,51 +211,51 @@ Public Class API
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            Dim cn As New Connection
-            Dim command As New SqlClient.SqlCommand()
-            Dim sourceStartTicks As Long = Now.Ticks
+            Dim conn As New Connection
+            Dim cmd As New SqlClient.SqlCommand()
+            Dim startTicks As Long = Now.Ticks
 
             Try
                 ' Reset on each call. Being an instance field, it is shared by all calls on this
                 ' instance.
                 _infoMessage = New StringBuilder()
-                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(cn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
-                command.Connection = cn.Conn
-                command.CommandType = CommandType.StoredProcedure
-                command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceImport_Log)
-                command.CommandText = result.ProcName
-                command.Parameters.AddRange(parameters.ToArray)
+                cmd.Connection = conn.Conn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceImport_Log)
+                cmd.CommandText = result.ProcName
+                cmd.Parameters.AddRange(parameters.ToArray)
                 ' Attached before executing so that messages printed by the procedure are
                 ' collected. It is detached in Finally on every path.
-                AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
-                command.ExecuteNonQuery()
-                If command.Parameters("@LogID").Value Is DBNull.Value Then
+                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                cmd.ExecuteNonQuery()
+                If cmd.Parameters("@LogID").Value Is DBNull.Value Then
                     result.ReturnValue = Nothing
                 Else
-                    result.ReturnValue = DirectCast(command.Parameters("@LogID").Value, Integer?)
+                    result.ReturnValue = DirectCast(cmd.Parameters("@LogID").Value, Integer?)
                 End If
 
-                result.Finalise(sourceSection, sourceStartTicks)
+                result.Finalise(webUserName, startTicks)
 
             Catch sqlex As SqlClient.SqlException
-                result.Finalise(sourceSection, sourceStartTicks, sqlException:=sqlex)
+                result.Finalise(webUserName, startTicks, sqlException:=sqlex)
             Catch ex As Exception
-                result.Finalise(sourceSection, sourceStartTicks, exception:=ex)
+                result.Finalise(webUserName, startTicks, exception:=ex)
             Finally
                 ' Set even when the call failed, so messages printed before the error are still
                 ' returned.
                 result.Information = _infoMessage
-                If command.Connection IsNot Nothing Then
-                    RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If cmd.Connection IsNot Nothing Then
+                    RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 End If
                 ' Runs even when the call failed, so the listed caches reload from the database on
                 ' their next Get.
                 CacheExpiry.ExpireProcessRelatedCache()
-                If cn IsNot Nothing Then cn.CloseConn()
-                cn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return result

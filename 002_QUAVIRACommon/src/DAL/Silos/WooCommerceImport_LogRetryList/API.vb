@@ -34,7 +34,7 @@ Public Class API
         inputCacheItem.ProcName = "usp_GetWooCommerceImport_LogRetryList"
         inputCacheItem.RootName = "WooCommerceImport_LogRetryList"
         inputCacheItem.RootDisplayName = "WooCommerceImport_LogRetryList"
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -77,10 +77,10 @@ Public Class API
                 inputCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceImport_LogRetryList)
 
                Using conn As New Connection
-                    Using da As New SqlClient.SqlDataAdapter
+                    Using adapter As New SqlClient.SqlDataAdapter
                         Dim cmd As SqlClient.SqlCommand
                         Dim dt As New DataTable
-                        Dim start As Long = DateTime.Now.Ticks
+                        Dim startTicks As Long = DateTime.Now.Ticks
 
                         ' Set before the Try so the item records what was sent even when the fetch
                         ' fails.
@@ -103,9 +103,9 @@ Public Class API
                                 .CommandText = inputCacheItem.ProcName
                             }
                             cmd.Parameters.AddRange(inputCacheItem.SQLParameters.ToArray)
-                            da.SelectCommand = cmd
+                            adapter.SelectCommand = cmd
                             dt.BeginLoadData()
-                            da.Fill(dt)
+                            adapter.Fill(dt)
                             dt.EndLoadData()
                             Dim rowCount As Integer = dt.Rows.Count
 
@@ -119,12 +119,12 @@ Public Class API
                             ' Only a completed fill is cached. A failed fetch leaves the list
                             ' unchanged.
                             CacheItemList.Add(inputCacheItem)
-                            inputCacheItem.Finalise(errorMessage, start)
+                            inputCacheItem.Finalise(webUserName, startTicks)
 
                         Catch ex As SqlClient.SqlException
-                            inputCacheItem.Finalise(errorMessage, start, sqlException:=ex)
+                            inputCacheItem.Finalise(webUserName, startTicks, sqlException:=ex)
                         Catch ex As Exception
-                            inputCacheItem.Finalise(errorMessage, start, exception:=ex)
+                            inputCacheItem.Finalise(webUserName, startTicks, exception:=ex)
                         Finally
                             conn.CloseConn()
                         End Try

@@ -46,7 +46,7 @@ Namespace DAL.Silos.WooCommerceImport_Tag
         Public Function Save(ByVal TagName As String, ByVal WooCommerceTagID As Integer?) As Framework.ProcResult
 
             Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
-            Dim errorMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -66,7 +66,7 @@ Namespace DAL.Silos.WooCommerceImport_Tag
 
                 Dim conn As Framework.Connection = New Framework.Connection
                 ' Taken before opening, so the timing includes connecting.
-                Dim ticks As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(conn.ConnectionError)
@@ -75,7 +75,7 @@ Namespace DAL.Silos.WooCommerceImport_Tag
                     {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18162),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveWooCommerceImport_Tag),
                         .CommandText = procResult.ProcName
                     }
 
@@ -86,12 +86,12 @@ Namespace DAL.Silos.WooCommerceImport_Tag
                     End If
                     procResult.ReturnValue = CType(cmd.Parameters("@WooCommerceTagID").Value, Integer?)
 
-                    procResult.Finalise(errorMessage, ticks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessage, ticks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessage, ticks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
 
                     ' Clears the export tag cache even when the save failed.
