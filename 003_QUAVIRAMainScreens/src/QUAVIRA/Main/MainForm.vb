@@ -160,7 +160,7 @@ Namespace Global.QUAVIRA.Main
 
                         ' Need to Log Out if the User remained logged in for longer than the configured session logout hours.
                         Dim LogOutMessage As String = $"Your session has exceeded the maximum allowed duration.{vbNewLine}{vbNewLine}Click 'OK' to restart {RENNONOR.AppDisplayName}."
-                        LogError("Session Hours Logout", 26, LogOutMessage,
+                        LogError("Session Hours Logout", DAL.Constants.Enums.ErrorType.SecurityIssue, LogOutMessage,
                                  Nothing, $"Database: {RENNONOR.DataLayer.DBConnection.AppDbCredentials.Database}{vbNewLine}Current Date/Time: {DateTime.Now}{vbNewLine}Login Date/Time: {WFSV.LogInDateTime}{vbNewLine}Session (hours): {UpdateLogInMins}{vbNewLine}Last User Activity Date/Time: {RENNONOR.LastActivityDateTime}{vbNewLine}")
                         InvokeUIUpdate = Sub()
                                              PerformLogOut(LogOutMessage, True)
@@ -190,7 +190,7 @@ Namespace Global.QUAVIRA.Main
                                 ' Anything other than exactly one row is logged and no forced
                                 ' log-out is applied for this tick.
                                 If Not .IsSingleRow Then
-                                    LogError("RunTimer DBUser_ForcedLogOut Data Error", 11, .SingleRowUserDataErrorMessage,
+                                    LogError("RunTimer DBUser_ForcedLogOut Data Error", DAL.Constants.Enums.ErrorType.WindowsMethodException, .SingleRowUserDataErrorMessage,
                                              .SingleRowDataErrorMessage)
                                 Else
 
@@ -257,7 +257,7 @@ Namespace Global.QUAVIRA.Main
                 End If
 
             Catch ex As Exception
-                LogError("RunTimer", 11, Nothing, Nothing, Nothing, ex)
+                LogError("RunTimer", DAL.Constants.Enums.ErrorType.WindowsMethodException, Nothing, Nothing, Nothing, ex)
             Finally
 
                 'Reset last Timer run DateTime.
@@ -288,7 +288,7 @@ Namespace Global.QUAVIRA.Main
             Catch ex As Exception
                 ' UI failures are logged separately, so one failing delegate is reported without
                 ' affecting the timer, which is already running again.
-                LogError("RunTimer UI Update Failure", 11, Nothing, Nothing, Nothing, ex)
+                LogError("RunTimer UI Update Failure", DAL.Constants.Enums.ErrorType.WindowsMethodException, Nothing, Nothing, Nothing, ex)
             End Try
 
         End Sub
@@ -587,7 +587,7 @@ Namespace Global.QUAVIRA.Main
 
             ElseIf VersionHelper.GetVersionStatus() = VersionHelper.VersionStatus.Failed Then
 
-                MessageBoxHelper.ShowOK($"{"An error occurred while"} looking up the application version", False)
+                MessageBoxHelper.ShowOK($"{AN_ERROR_OCCURRED_WHILE} looking up the application version", False)
                 MainForm_ForceExit()
 
             ElseIf VersionHelper.GetVersionStatus() = VersionHelper.VersionStatus.PreRelease Then
@@ -625,8 +625,8 @@ Namespace Global.QUAVIRA.Main
                 End If
 
             Catch ex As Exception
-                LogError("Persistent Login Credentials Not Saved", 11, Nothing,
-                         $"{"An error occurred while"} updating the Persistent Login credentials, the previously saved credentials will be provided for the next login", Nothing, ex)
+                LogError("Persistent Login Credentials Not Saved", DAL.Constants.Enums.ErrorType.WindowsMethodException, Nothing,
+                         $"{AN_ERROR_OCCURRED_WHILE} updating the Persistent Login credentials, the previously saved credentials will be provided for the next login", Nothing, ex)
             End Try
 
             ' Load the User Screen.
@@ -686,7 +686,7 @@ Namespace Global.QUAVIRA.Main
 
                     ' The User cannot logon if these details are not populated.
                     ' Force the User to logoff.
-                    PerformLogOut($"{"An error occurred while"} looking up DatabaseID from Config table", True)
+                    PerformLogOut($"{AN_ERROR_OCCURRED_WHILE} looking up DatabaseID from Config table", True)
                 End If
 
                 ' The login time comes from RENNONOR.LocalDateTime, while the timer measures against
@@ -694,7 +694,7 @@ Namespace Global.QUAVIRA.Main
                 WFSV.LogInDateTime = RENNONOR.LocalDateTime
                 If WFSV.LogInDateTime Is Nothing _
                         Then
-                    PerformLogOut($"{"An error occurred while"} looking up current Date / Time", True)
+                    PerformLogOut($"{AN_ERROR_OCCURRED_WHILE} looking up current Date / Time", True)
                 End If
 
                 WFSV.CurrentUser.DatabaseID = .Data.Rows(0).Field(Of Integer?)(Silos.Config.Fields.DATABASEID)
@@ -710,7 +710,7 @@ Namespace Global.QUAVIRA.Main
                 If (WFSV.TimerSleepInactivityMins Is Nothing AndAlso WFSV.SessionLogoutInactivityMins Is Nothing) _
                         OrElse (WFSV.TimerSleepInactivityMins IsNot Nothing AndAlso WFSV.SessionLogoutInactivityMins IsNot Nothing) Then
 
-                    PerformLogOut($"{"An error occurred while"} validating Config: 'Session Logout' or 'Timer Sleep' must be configured", True)
+                    PerformLogOut($"{AN_ERROR_OCCURRED_WHILE} validating Config: 'Session Logout' or 'Timer Sleep' must be configured", True)
 
                 End If
 
@@ -827,7 +827,7 @@ Namespace Global.QUAVIRA.Main
                 ' Stop Timer until this cycle has completed.
                 statusBarTimer.Enabled = False
 
-                LogError("Logout", 7, logOutMessage)
+                LogError("Logout", DAL.Constants.Enums.ErrorType.Login, logOutMessage)
 
                 WFSV.IsUserLoggedIn = False
                 ' After this, GetCredentials hands reporting windows a Nothing password.
@@ -841,7 +841,7 @@ Namespace Global.QUAVIRA.Main
                 CloseAllScreens()
 
             Catch ex As Exception
-                MessageBoxHelper.ShowOK($"{"An error occurred while"} logging out: {ex.Message}", False)
+                MessageBoxHelper.ShowOK($"{AN_ERROR_OCCURRED_WHILE} logging out: {ex.Message}", False)
             Finally
                 ' This is in Finally, so the restart and exit happen even when closing screens
                 ' fails. The new instance is started before this one exits.
@@ -950,7 +950,7 @@ Namespace Global.QUAVIRA.Main
 
             ' set up the error type if not set prior to this.
             Dim contextFileName As String = String.Format("{0} - {1}", TrimBeforeFirst(TrimAfter(TrimAfter(filePath.ToString, ".Main\Screens\Gen\"), "\"), "\"), methodName)
-            LogError(contextFileName, 22, procResult.UserErrorMessage(), procResult.ExtendedErrorMessage, Nothing, Nothing, Nothing, Nothing, Nothing, procResult.ParameterText)
+            LogError(contextFileName, DAL.Constants.Enums.ErrorType.ScreenProcResultError, procResult.UserErrorMessage(), procResult.ExtendedErrorMessage, Nothing, Nothing, Nothing, Nothing, Nothing, procResult.ParameterText)
 
         End Sub
 
@@ -960,7 +960,7 @@ Namespace Global.QUAVIRA.Main
 
             ' set up the error type if not set prior to this.
             Dim contextFileName As String = String.Format("{0} - {1}", TrimBeforeFirst(TrimAfter(TrimAfter(filePath.ToString, ".Main\Screens\Gen\"), "\"), "\"), methodName)
-            LogError(contextFileName, 17, Nothing, Nothing, Nothing, ex)
+            LogError(contextFileName, DAL.Constants.Enums.ErrorType.CustomMethodException, Nothing, Nothing, Nothing, ex)
 
         End Sub
 
@@ -970,7 +970,7 @@ Namespace Global.QUAVIRA.Main
                                                          Optional ex As Exception = Nothing)
 
             ' Handled exceptions reported by the base form are logged with error type 11.
-            LogError(eventName, 11, userErrorMessage, Nothing, Nothing, ex, Nothing, Nothing, Nothing, parameterText)
+            LogError(eventName, DAL.Constants.Enums.ErrorType.WindowsMethodException, userErrorMessage, Nothing, Nothing, ex, Nothing, Nothing, Nothing, parameterText)
         End Sub
 
         Public Sub LogScreenRuntimeError(errorMessage As String,
@@ -979,7 +979,7 @@ Namespace Global.QUAVIRA.Main
 
             ' set up the error type if not set prior to this.
             Dim contextFileName As String = String.Format("{0} - {1}", TrimBeforeFirst(TrimAfter(TrimAfter(filePath.ToString, ".Main\Screens\Gen\"), "\"), "\"), methodName)
-            LogError(contextFileName, 29, Nothing, errorMessage)
+            LogError(contextFileName, DAL.Constants.Enums.ErrorType.ScreenRuntimeError, Nothing, errorMessage)
 
         End Sub
 
@@ -1105,7 +1105,7 @@ Namespace Global.QUAVIRA.Main
                 End If
 
                 ' Logged after the email attempt and includes the user's feedback.
-                LogError("Critical Error", 4, systemMessage, Nothing, Nothing, ex, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, feedback)
+                LogError("Critical Error", DAL.Constants.Enums.ErrorType.AppCriticalError, systemMessage, Nothing, Nothing, ex, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, feedback)
 
                 ' Out-of-memory exits without a restart, since the message advises restarting the
                 ' computer. All other errors start a new instance first.
@@ -1119,7 +1119,7 @@ Namespace Global.QUAVIRA.Main
                 Application.Exit()
             Catch
                 Try
-                    LogError("Critical Error", 4, systemMessage, Nothing, Nothing, ex, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, feedback)
+                    LogError("Critical Error", DAL.Constants.Enums.ErrorType.AppCriticalError, systemMessage, Nothing, Nothing, ex, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, feedback)
                 Catch
                 End Try
                 Try
@@ -1691,7 +1691,7 @@ Namespace Global.QUAVIRA.Main
                     ' Only log this the first time in this iteration of this looped section.
                     If WFSV.LastTimerFailureErrorLogDateTime Is Nothing _
                             OrElse DateDiff(DateInterval.Minute, CDate(WFSV.LastTimerFailureErrorLogDateTime), DateTime.Now) > 0 Then
-                        LogError("Timer Failure", 11, Nothing, "An unexpected error occurred while running the timer background process", $"Database: {RENNONOR.DataLayer.DBConnection.AppDbCredentials.Database}{vbNewLine}Application Current Date/Time: {DateTime.Now}{vbNewLine}Login Date/Time: {WFSV.LogInDateTime}{vbNewLine}Last User Activity Date/Time: {RENNONOR.LastActivityDateTime}{vbNewLine}Last Timer Run Date/Time: {WFSV.LastTimerRunDateTime} (seconds){vbNewLine}Timer Interval: 60 (seconds)")
+                        LogError("Timer Failure", DAL.Constants.Enums.ErrorType.WindowsMethodException, Nothing, "An unexpected error occurred while running the timer background process", $"Database: {RENNONOR.DataLayer.DBConnection.AppDbCredentials.Database}{vbNewLine}Application Current Date/Time: {DateTime.Now}{vbNewLine}Login Date/Time: {WFSV.LogInDateTime}{vbNewLine}Last User Activity Date/Time: {RENNONOR.LastActivityDateTime}{vbNewLine}Last Timer Run Date/Time: {WFSV.LastTimerRunDateTime} (seconds){vbNewLine}Timer Interval: 60 (seconds)")
                         WFSV.LastTimerFailureErrorLogDateTime = DateTime.Now
                     End If
                 End If

@@ -87,7 +87,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
                 If Not export.ExportCSVFile(True) Then
                     ' The helper's message follows a blank line under a fixed heading, so the user
                     ' sees both the context and the cause.
-                    Return New CustomMethodError($"{"An error occurred while"} exporting the Sales Analysis Report:{vbCrLf}{vbCrLf}{export.ErrorMessage}")
+                    Return New CustomMethodError($"{AN_ERROR_OCCURRED_WHILE} exporting the Sales Analysis Report:{vbCrLf}{vbCrLf}{export.ErrorMessage}")
                 Else
                     Return New CustomMethodSuccess
                 End If
