@@ -95,4 +95,14 @@ Public Class CacheTests
         Assert.Contains("Database Server cannot be NULL", ex.CacheItem.ExtendedErrorMessage)
     End Sub
 
+    <Fact>
+    Public Sub ASavedUserIsNotServedFromTheByUserNameCache()
+        Dim dataLayer = DataLayerWithCachedConfig(600)
+        dataLayer.DBUser_ByUserName.CacheItemList.Add(New Common.DAL.Silos.DBUser_ByUserName.CacheItem("checker") With {.MasterData = New DataTable, .CacheItemID = 1, .CacheExpiryMins = 600})
+
+        Common.DAL.Silos.DBUser.CacheExpiry.ExpireSaveRelatedCache()
+
+        Assert.Empty(dataLayer.DBUser_ByUserName.CacheItemList)
+    End Sub
+
 End Class

@@ -156,6 +156,7 @@ Public Class CacheExpiry
         ' DBUser_SimpleList is cleared in the block above, not here, but it is still cleared in
         ' both routines.
         RENNONOR.DataLayer.DBUser.CacheItemList.Clear()
+        RENNONOR.DataLayer.DBUser_ByUserName.CacheItemList.Clear()
         RENNONOR.DataLayer.DBUser_IsAllPasswordResetEmailPending.CacheItemList.Clear()
         RENNONOR.DataLayer.DBUser_IsTwoFactorAuthenticatorEmailPending.CacheItemList.Clear()
         RENNONOR.DataLayer.DBUser_IsVerifyEmailPending.CacheItemList.Clear()
@@ -327,6 +328,7 @@ Public Class CacheExpiry
         RENNONOR.DataLayer.WooCommerceImport_LogList.CacheItemList.Clear()
 
         RENNONOR.DataLayer.DBUser.CacheItemList.Clear()
+        RENNONOR.DataLayer.DBUser_ByUserName.CacheItemList.Clear()
         RENNONOR.DataLayer.DBUser_IsAllPasswordResetEmailPending.CacheItemList.Clear()
         RENNONOR.DataLayer.DBUser_IsTwoFactorAuthenticatorEmailPending.CacheItemList.Clear()
         RENNONOR.DataLayer.DBUser_IsVerifyEmailPending.CacheItemList.Clear()

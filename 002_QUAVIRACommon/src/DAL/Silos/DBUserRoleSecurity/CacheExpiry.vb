@@ -196,6 +196,7 @@ Namespace DAL.Silos.DBUserRoleSecurity
             ' permission change is seen by the next check instead of cached rights.
             With RENNONOR.DataLayer
                 .DBUser.CacheItemList.Clear()
+                .DBUser_ByUserName.CacheItemList.Clear()
                 .DBUser_IsAllPasswordResetEmailPending.CacheItemList.Clear()
                 .DBUser_IsTwoFactorAuthenticatorEmailPending.CacheItemList.Clear()
                 .DBUser_IsVerifyEmailPending.CacheItemList.Clear()
