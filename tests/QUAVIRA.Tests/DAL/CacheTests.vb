@@ -105,4 +105,14 @@ Public Class CacheTests
         Assert.Empty(dataLayer.DBUser_ByUserName.CacheItemList)
     End Sub
 
+    <Fact>
+    Public Sub CurrentStockIsNotServedFromTheCacheAfterItsRecalculation()
+        Dim dataLayer = DataLayerWithCachedConfig(600)
+        dataLayer.Movement_CurrentStock.CacheItemList.Add(New Common.DAL.Silos.Movement_CurrentStock.CacheItem With {.MasterData = New DataTable, .CacheItemID = 1, .CacheExpiryMins = 600})
+
+        Common.DAL.Silos.Movement_CalcIsCurrent.CacheExpiry.ExpireProcessRelatedCache()
+
+        Assert.Empty(dataLayer.Movement_CurrentStock.CacheItemList)
+    End Sub
+
 End Class
