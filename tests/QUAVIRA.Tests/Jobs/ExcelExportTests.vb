@@ -87,6 +87,22 @@ Namespace Jobs
             Assert.Equal({"""Buying Client"",""Delivery Postcode""", "=""Hartley Wines Cellar door"",=""YO1 7HH"""}, lines)
         End Sub
 
+        <Fact>
+        Public Sub ACsvExportWithHiddenColumnHeadersWritesNoHeaderLine()
+            Dim data As New DataTable
+            data.Columns.Add("CLIENTNAME", GetType(String))
+            data.Rows.Add("Hartley Wines")
+            Dim model As New QUAVIRA.Common.Helpers.CSVExportHelper.Model.CSVExportModel With {.OutputFilename = $"Clients_{Guid.NewGuid():N}.csv", .DataSource = data, .HideColumnHeaders = True}
+            model.Columns.Add(New QUAVIRA.Common.Helpers.CSVExportHelper.Model.CSVColumn With {.Caption = "Buying Client", .FieldName = "CLIENTNAME"})
+            Dim helper As New QUAVIRA.Common.Helpers.CSVExportHelper.CSVExportHelper(model)
+
+            Assert.True(helper.ExportCSVFile(), helper.ErrorMessage)
+            Dim lines = IO.File.ReadAllLines(helper.FileFullName)
+            IO.File.Delete(helper.FileFullName)
+
+            Assert.Equal({"=""Hartley Wines"""}, lines)
+        End Sub
+
     End Class
 
 End Namespace

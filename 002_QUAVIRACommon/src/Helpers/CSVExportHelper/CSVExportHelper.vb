@@ -70,7 +70,7 @@ Namespace Helpers.CSVExportHelper
             ' output.
             _csvBuilder.Clear()
 
-            If CreateHeader() Then
+            If _model.HideColumnHeaders OrElse CreateHeader() Then
                 If CreateRows(_model.DataSource) Then
                     blnSuccess = True
                 End If
