@@ -65,6 +65,18 @@ Public Class LoginTests
     End Sub
 
     <Fact>
+    Public Sub ASecondOpenClosesTheFirstConnection()
+        Using connection As New Common.DAL.Framework.Connection()
+            Assert.True(connection.OpenConn(SERVER, "QUAVIRA", RENNONOR.AppNamespace & "_" & USER_NAME, PASSWORD), connection.ConnectionError)
+            Dim first = connection.Conn
+
+            Assert.True(connection.OpenConn(SERVER, "QUAVIRA", RENNONOR.AppNamespace & "_" & USER_NAME, PASSWORD), connection.ConnectionError)
+
+            Assert.Equal(ConnectionState.Closed, first.State)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AnAdministratorResetsAUsersPasswordFromTheUsersList()
         RENNONOR.DataLayer = New AppDBService()
         Assert.True(RENNONOR.DataLayer.OpenConn(SERVER, "QUAVIRA", RENNONOR.AppNamespace & "_" & USER_NAME, PASSWORD), RENNONOR.DataLayer.DBConnection.ConnectionError)

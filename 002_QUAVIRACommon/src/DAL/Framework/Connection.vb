@@ -102,12 +102,8 @@ Namespace DAL.Framework
             Me.AppDbCredentials.Password = dbUserPassword
 
             ConnectionError = ""
-            ' Only a connection that isn't open is closed and released here.
-            If _connection IsNot Nothing Then
-                If _connection.State <> ConnectionState.Open Then
-                    CloseConn()
-                End If
-            End If
+            ' Any earlier connection, open or not, is closed and released here.
+            If _connection IsNot Nothing Then CloseConn()
 
             Dim connOpen As Boolean = False
             ' Unlike Conn, an empty Database is not rejected here.
