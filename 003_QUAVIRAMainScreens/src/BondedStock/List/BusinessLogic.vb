@@ -924,10 +924,7 @@ Namespace BondedStock.List
 
                         'Reset Main Filters to original values
                         .DBSearchTextFilterTextBox.Value = _DBSearchTextLockValue
-                        ' ProductID is restored as an ID only. Its display text is rebuilt from
-                        ' the ID at the end of the handler.
                         .LocationIDFilterComboBox.SelectedValue = _LocationIDLockValue
-                        .ProductID = _ProductIDLockValue
                         ' Type, category and sub-category are restored parent first. Each child
                         ' list is loaded from its parent's selection in the change handlers.
                         .ProductTypeIDFilterComboBox.SelectedValue = _ProductTypeIDLockValue
@@ -951,6 +948,10 @@ Namespace BondedStock.List
                         .FilterVarietyIDFilterComboBox.SelectedValue = _FilterVarietyIDLockValue
                         .VintageFilterTextBox.Value = _VintageLockValue
                         .IsNonZeroStockFilterCheckBox.IsChecked = _IsNonZeroStockLockValue
+                        ' ProductID is restored last, as restoring the filters above runs their
+                        ' change handlers, which clear it. It is restored as an ID only, and its
+                        ' display text is rebuilt from the ID at the end of the handler.
+                        .ProductID = _ProductIDLockValue
 
                         ' Unlocking resets only the super filter lock, and the other permissions
                         ' on each control still apply.
