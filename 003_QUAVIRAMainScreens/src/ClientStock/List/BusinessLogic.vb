@@ -957,7 +957,6 @@ Namespace ClientStock.List
             .DBSearchTextFilterTextBox.Value = _DBSearchTextLockValue
             .LocationIDFilterComboBox.SelectedValue = _LocationIDLockValue
             .ClientID = _ClientIDLockValue
-            .ProductID = _ProductIDLockValue
             .ProductTypeIDFilterComboBox.SelectedValue = _ProductTypeIDLockValue
             .ProductCategoryIDFilterComboBox.SelectedValue = _ProductCategoryIDLockValue
             .ProductSubCategoryIDFilterComboBox.SelectedValue = _ProductSubCategoryIDLockValue
@@ -976,6 +975,9 @@ Namespace ClientStock.List
             .IsWooCommerceFilterCheckBox.IsChecked = _IsWooCommerceLockValue
             .IsNotWooCommerceFilterCheckBox.IsChecked = _IsNotWooCommerceLockValue
             .IsNonZeroStockFilterCheckBox.IsChecked = _IsNonZeroStockLockValue
+            ' ProductID is restored last, as restoring the filters above runs their change
+            ' handlers, which clear it.
+            .ProductID = _ProductIDLockValue
             .DBSearchTextFilterTextBox.ControlPermissions.SuperFilterLockPermissionType = Security.PermissionType.Enabled
             .LocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = Security.PermissionType.Enabled
             .ClientIDFilterSelector.ControlPermissions.SuperFilterLockPermissionType = Security.PermissionType.Enabled
@@ -1138,7 +1140,6 @@ Namespace ClientStock.List
             .DBSearchTextFilterTextBox.Value = _DBSearchTextLockValue
             .LocationIDFilterComboBox.SelectedValue = _LocationIDLockValue
             .ClientID = _ClientIDLockValue
-            .ProductID = _ProductIDLockValue
             .ProductTypeIDFilterComboBox.SelectedValue = _ProductTypeIDLockValue
             .ProductCategoryIDFilterComboBox.SelectedValue = _ProductCategoryIDLockValue
             .ProductSubCategoryIDFilterComboBox.SelectedValue = _ProductSubCategoryIDLockValue
@@ -1157,6 +1158,9 @@ Namespace ClientStock.List
             .IsWooCommerceFilterCheckBox.IsChecked = _IsWooCommerceLockValue
             .IsNotWooCommerceFilterCheckBox.IsChecked = _IsNotWooCommerceLockValue
             .IsNonZeroStockFilterCheckBox.IsChecked = _IsNonZeroStockLockValue
+            ' ProductID is restored last, as restoring the filters above runs their change
+            ' handlers, which clear it.
+            .ProductID = _ProductIDLockValue
             .DBSearchTextFilterTextBox.ControlPermissions.SuperFilterLockPermissionType = Security.PermissionType.Enabled
             .LocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = Security.PermissionType.Enabled
             .ClientIDFilterSelector.ControlPermissions.SuperFilterLockPermissionType = Security.PermissionType.Enabled
