@@ -247,10 +247,10 @@ Public Class Configuration
 
             layoutPanel.Visible = isVisible
 
-            ' Hidden while content is visible; otherwise disabled, so the filter panel cannot be
+            ' Enabled while content is visible; otherwise disabled, so the filter panel cannot be
             ' collapsed while no content is shown.
             If isVisible Then
-                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = PermissionType.Hidden
+                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
                 .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
             End If
