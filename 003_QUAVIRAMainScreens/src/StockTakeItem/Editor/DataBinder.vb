@@ -107,15 +107,15 @@ Namespace StockTakeItem.Editor
                 ' StockLocationIDComboBox
                 If .LocationID IsNot Nothing Then
                     ' Locations are only loaded when a location is known; without one no list is
-                    ' fetched and the combo is left Enabled.
-                    .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.No
+                    ' fetched and the combo is hidden.
+                    .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                     SCREENDATA.StockLocationIDComboBox_CACHEITEM = RENNONOR.DataLayer.StockLocation.Get(Nothing, .LocationID)
                     If Not SCREENDATA.StockLocationIDComboBox_CACHEITEM.Success Then
                         Throw New ScreenDataException(SCREENDATA.StockLocationIDComboBox_CACHEITEM)
                     End If
                     .StockLocationIDComboBox.Initialize(SCREENDATA.StockLocationIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
                 Else
-                    .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
+                    .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.No
                 End If
                 If .StocktakeItemID IsNot Nothing Then
                     .StockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.StocktakeItem.Fields.STOCKLOCATIONID, True)
