@@ -97,11 +97,11 @@ Public Class DataBinder
         .WooCommerceTransactionID = SCREENDATA.CacheItem.GetSingleValue(Of String)(DAL.Silos.ClientReceipt.Fields.WOOCOMMERCETRANSACTIONID, True)
       End If
 
-      ' IsPayment is set to False for an existing receipt and is not read from the record. Only a
-      ' new receipt takes it from the spawn parameters.
+      ' IsPayment is set to True for an existing record, as only payment rows open this editor, and
+      ' is not read from the record. Only a new receipt takes it from the spawn parameters.
       If .ClientReceiptID.HasValue Then
         If Not _cfg.IsInitialised Then
-          .IsPayment = False
+          .IsPayment = True
         End If
       End If
 
