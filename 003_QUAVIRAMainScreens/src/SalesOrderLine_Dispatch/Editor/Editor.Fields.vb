@@ -148,10 +148,9 @@ Namespace SalesOrderLine_Dispatch.Editor
                 .Caption = "Client:"
             }
             ClientNameTextBox_Label.ControlPermissions.SecurityGroup = "Stock Control"
-            ' Range is 0 to 100,000,000,000 inclusive, so a zero dispatch is within range. "g3"
-            ' keeps three significant digits and switches to scientific form once the integer part
-            ' needs more. For example, 12.5 shows as "12.5" but 1234.5 shows as "1.23E+03". Item
-            ' and outstanding quantities use the same format, so all three display alike.
+            ' Range is 0 to 100,000,000,000 inclusive, so a zero dispatch is within range. "n0"
+            ' shows a whole number with thousands separators, so 1234 shows as "1,234". Item and
+            ' outstanding quantities use the same format, so all three display alike.
             DispatchQtyTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)() _
             With {
                 .Name = "DispatchQtyTextBox",
@@ -159,7 +158,7 @@ Namespace SalesOrderLine_Dispatch.Editor
                 .MinValue = 0,
                 .MaxValue = 100000000000D,
                 .MaxLength = 28,
-                .FormatString = "g3",
+                .FormatString = "n0",
                 .Height = 23
             }
             DispatchQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
@@ -171,12 +170,11 @@ Namespace SalesOrderLine_Dispatch.Editor
                 .Caption = "Dispatched Item Qty: *"
             }
             DispatchQtyTextBox_Label.ControlPermissions.SecurityGroup = "Stock Control"
-            ' Same "g3" display as the dispatched quantity. Large order quantities appear in
-            ' scientific form.
+            ' Same "n0" display as the dispatched quantity.
             ItemQtyTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)() _
             With {
                 .Name = "ItemQtyTextBox",
-                .FormatString = "g3",
+                .FormatString = "n0",
                 .Height = 23
             }
             ItemQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
@@ -205,7 +203,7 @@ Namespace SalesOrderLine_Dispatch.Editor
             OutstandingQtyTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)() _
             With {
                 .Name = "OutstandingQtyTextBox",
-                .FormatString = "g3",
+                .FormatString = "n0",
                 .Height = 23
             }
             OutstandingQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
