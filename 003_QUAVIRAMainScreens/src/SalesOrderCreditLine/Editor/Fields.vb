@@ -168,8 +168,8 @@ Namespace SalesOrderCreditLine.Editor
 		''' </summary>
 		Public Property CreditItemQtyTextBox_Label As Label
 		''' <summary>
-		''' Quantity cannot go below zero, unlike the prices. With .NET's "g3" format it shows three
-		''' significant digits, so 12.345 displays as 12.3.
+		''' Quantity cannot go below zero, unlike the prices. With the "n0" format it shows a whole
+		''' number with thousands separators, so 1234 displays as 1,234.
 		''' </summary>
 		Public Property CreditItemQtyTextBox As MaskedNumericTextBox(Of Decimal)
 		''' <summary>
